@@ -1,0 +1,12 @@
+namespace ElectrolyteNRTL
+{
+    /// <summary>
+    /// Species roles within the electrolyte NRTL model namespace.
+    /// </summary>
+    public enum SpeciesType
+    {
+        Solvent,
+        Cation,
+        Anion
+    }
+}
