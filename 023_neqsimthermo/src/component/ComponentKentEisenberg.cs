@@ -1,16 +1,12 @@
 using System;
 using System.Runtime.CompilerServices;
 using System.Runtime.Serialization;
-using ikvm.lang;
-using ikvm.runtime;
 using IKVM.Attributes;
 using neqsim.thermo;
 using neqsim.thermo.atomElement;
-using neqsim.thermo.characterization;
 using neqsim.thermo.component;
 using neqsim.thermo.component.attractiveEosTerm;
-using neqsim.thermo.hydrate;
-using neqsim.thermo.mixingrule;
+using neqsim.thermo.mixingRule;
 using neqsim.thermo.phase;
 using neqsim.util.database;
 using neqsim.util.exception;

@@ -1056,4 +1056,15 @@ public class PhaseGEUniquac : PhaseGE
 	{
 		return base.FnV();
 	}
+
+	// IKVM's class-initialisation trigger and deserialization constructor, as PhaseGEUniquac's
+	// siblings have them; PhaseGEUniquacmodifiedHV calls both.
+	public static void cop()
+	{
+	}
+
+	protected PhaseGEUniquac(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
+		: base(info, context)
+	{
+	}
 }

@@ -7,8 +7,6 @@ using IKVM.Runtime;
 using ikvm.@internal;
 using java.io;
 using java.lang;
-using java.lang.@ref;
-using java.lang.reflect;
 using neqsim.physicalProperties;
 using neqsim.physicalProperties.physicalPropertySystem;
 using neqsim.thermo;
