@@ -190,11 +190,11 @@ namespace neqsim.thermo.phase
 		public override double molarVolume(double pressure, double temperature, double A, double B, int phase)
 		{
 			// The molar volume is Z·8.314·T/P. For example, Z = 1, T = 300 and P = 10 give 249.42.
-			double num2 = GERG2004EOS.ZOTPX(temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE) * 8.314 * temperature / pressure;
+			double num2 = GERG2004EOS.ZOTPX(temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
 			// A result within 0.1 of -2222 or -1111 marks the volume as failed, and init then
 			// retries with the other IPHASE value.
 			this.okVolume = !(System.Math.Abs(2222.0 + num2) < 0.1 || System.Math.Abs(1111.0 + num2) < 0.1);
-			return num2;
+			return num2 * 8.314 * temperature / pressure;
 		}
 	}
 }

@@ -179,8 +179,8 @@ namespace neqsim.thermo.phase
     [LineNumberTable(new byte[] {37, 168, 114, 104, 44, 161, 98, 104, 44, 225, 72})]
     public override void addcomponent(
       string componentName,
-      double molesInPhase,
       double moles,
+      double molesInPhase,
       int compNumber)
     {
       // The base method runs first with the phase mole amount, and only then is the slot at

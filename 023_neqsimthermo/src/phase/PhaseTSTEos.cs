@@ -45,8 +45,8 @@ namespace neqsim.thermo.phase
                 // objects added below belong to the same equation.
                 uEOS = 2.5;
                 wEOS = -1.5;
-                delta1 = 1 + System.Math.Sqrt(2);
-                delta2 = 1 - System.Math.Sqrt(2);
+                delta1 = 3.0;
+                delta2 = -0.5;
             }
         }
 

@@ -38,7 +38,7 @@ namespace neqsim.thermo.phase
 			this.phaseTypeName = "wax";
 		}
 
-		public override void addcomponent(string componentName, double molesInPhase, double moles, int compNumber)
+		public override void addcomponent(string componentName, double moles, double molesInPhase, int compNumber)
 		{
 			base.addcomponent(molesInPhase);
 			// The base call gets only molesInPhase; slot compNumber always ends up holding a

@@ -1,6 +1,5 @@
 // Stand-in for NeqSim's SystemInterface (a fluid: components and its phases), with the members
-// 019 and the flash stand-in (stubs/NeqSim/System) call. The systems themselves are built on
-// 023's phases in stubs/NeqSim/System.
+// 019 calls. The systems themselves are built on 023's phases in stubs/NeqSim/System.
 using neqsim.thermo.phase;
 
 namespace neqsim.thermo.system
@@ -12,13 +11,7 @@ namespace neqsim.thermo.system
         void setTemperature(double temperature);
         double getPressure();
         void setPressure(double pressure);
-        int getNumberOfComponents();
-        double getTotalNumberOfMoles();
-        PhaseInterface getPhase(int i);
         PhaseInterface getGasPhase();
         PhaseInterface getLiquidPhase();
-        double getBeta();
-        void setBeta(double beta);
-        void init(int type);
     }
 }
