@@ -1,0 +1,78 @@
+// Stand-in for the host program: opens an object's or package's Windows Forms editor, writes a screenshot
+// of it to a PNG and closes it (or keeps it open for EditorInput), as the simulator would show it.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using WELNOLIO.Interfaces;
+
+namespace WELNOLIO.Host
+{
+    public static class Editors
+    {
+        private static readonly List<Form> open = new List<Form>();
+
+        public static void Open(HostRun run, XElement el, object target)
+        {
+            var before = Application.OpenForms.Cast<Form>().ToList();
+            int shown = run.Flowsheet.Forms.Count;
+            if (target is IPropertyPackage pp) pp.DisplayEditingForm();
+            else ((ISimulationObject)target).DisplayEditForm();
+            var forms = Application.OpenForms.Cast<Form>().Except(before).Union(run.Flowsheet.Forms.Skip(shown)).ToList();
+            if (forms.Count == 0) throw new InvalidOperationException("No Windows Forms editor opened.");
+            Pump();
+            for (int i = 0; i < forms.Count; i++)
+            {
+                var f = forms[i];
+                run.Out.WriteLine("Editor opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
+                var png = (string)el.Attribute("png");
+                if (png != null)
+                {
+                    if (i > 0) png = System.IO.Path.ChangeExtension(png, null) + "-" + i + ".png";
+                    png = Program.FindPath(run, png, false);
+                    Screenshot(f).Save(png, ImageFormat.Png);
+                    run.Out.WriteLine("Screenshot: " + png);
+                }
+                if ((string)el.Attribute("keepOpen") == "true") open.Add(f); else f.Close();
+            }
+            Pump();
+        }
+
+        /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,
+        /// the item's text for combo boxes, true/false for check boxes.</summary>
+        public static void Input(HostRun run, XElement el)
+        {
+            string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
+            var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
+            if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
+            if (c is ComboBox cb) cb.SelectedItem = cb.Items.Cast<object>().First(x => x.ToString() == value);
+            else if (c is CheckBox chk) chk.Checked = bool.Parse(value);
+            else c.Text = value;
+            Pump();
+            run.Out.WriteLine("Editor input: " + name + " = " + value);
+        }
+
+        public static void CloseAll(HostRun run)
+        {
+            foreach (var f in open.Where(f => !f.IsDisposed)) f.Close();
+            open.Clear();
+            Pump();
+        }
+
+        private static void Pump()
+        {
+            for (int i = 0; i < 10; i++) { Application.DoEvents(); Thread.Sleep(20); }
+        }
+
+        private static Bitmap Screenshot(Form f)
+        {
+            var bmp = new Bitmap(f.Width, f.Height);
+            f.DrawToBitmap(bmp, new Rectangle(0, 0, f.Width, f.Height));
+            return bmp;
+        }
+    }
+}

@@ -1,0 +1,89 @@
+// Stand-in for the host program: prints flowsheet objects (properties in the selected unit system,
+// streams with their phases, ExtraProperties, error and debug text).
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Linq;
+using WELNOLIO.Interfaces;
+using WELNOLIO.Interfaces.Enums;
+using WELNOLIO.SharedClasses.UnitOperations;
+using WELNOLIO.Thermodynamics.Streams;
+
+namespace WELNOLIO.Host
+{
+    public static class Printer
+    {
+        private static readonly CultureInfo ci = CultureInfo.InvariantCulture;
+
+        public static string Show(object v)
+        {
+            switch (v)
+            {
+                case null: return "(null)";
+                case double d: return d.ToString("G6", ci);
+                case float f: return f.ToString("G6", ci);
+                case string s: return s;
+                case IDictionary dict: return "{" + string.Join(", ", dict.Keys.Cast<object>().Select(k => Show(k) + ": " + Show(dict[k]))) + "}";
+                case IEnumerable seq: return "[" + string.Join(", ", seq.Cast<object>().Select(Show)) + "]";
+                case IFormattable fo: return fo.ToString(null, ci);
+                default: return v.ToString();
+            }
+        }
+
+        public static void Print(HostRun run, string name)
+        {
+            var fs = run.Flowsheet;
+            var objs = name == null ? fs.SimulationObjects.Values.ToList() : new List<ISimulationObject> { Program.Obj(run, name) };
+            foreach (var o in objs)
+            {
+                if (o is MaterialStream ms) PrintStream(run, ms);
+                else PrintObject(run, o);
+            }
+        }
+
+        private static void PrintObject(HostRun run, ISimulationObject o)
+        {
+            var su = run.Flowsheet.FlowsheetOptions.SelectedUnitSystem;
+            var w = run.Out;
+            w.WriteLine("== " + o.Name + " (" + o.GetDisplayName() + ", " + o.GetType().Name + ")" + (o.Calculated ? "" : " not calculated"));
+            foreach (var p in o.GetProperties(PropertyType.ALL))
+            {
+                string unit = o.GetPropertyUnit(p, su);
+                w.WriteLine("  " + p + " = " + Show(o.GetPropertyValue(p, su)) + (string.IsNullOrEmpty(unit) ? "" : " " + unit));
+            }
+            if (!string.IsNullOrEmpty(o.ErrorMessage)) w.WriteLine("  Error: " + o.ErrorMessage);
+            PrintExtra(run, o);
+            if (o is BaseClass b && !string.IsNullOrEmpty(b.DebugText))
+                foreach (var line in b.DebugText.TrimEnd().Split('\n')) w.WriteLine("  Debug: " + line.TrimEnd());
+        }
+
+        private static void PrintExtra(HostRun run, ISimulationObject o)
+        {
+            if (o.ExtraProperties is IDictionary<string, object> extra)
+                foreach (var kv in extra) run.Out.WriteLine("  Extra " + kv.Key + " = " + Show(kv.Value));
+        }
+
+        public static void PrintStream(HostRun run, MaterialStream ms)
+        {
+            var su = run.Flowsheet.FlowsheetOptions.SelectedUnitSystem;
+            var w = run.Out;
+            w.WriteLine("== " + ms.Name + " (Material Stream, spec " + ms.FlashSpec + ")" + (ms.Calculated ? "" : " not calculated"));
+            foreach (var p in ms.GetProperties(PropertyType.ALL))
+                w.WriteLine("  " + p + " = " + Show(ms.GetPropertyValue(p, su)) + " " + ms.GetPropertyUnit(p, su));
+            if (!string.IsNullOrEmpty(ms.ErrorMessage)) w.WriteLine("  Error: " + ms.ErrorMessage);
+            if (!ms.Calculated) return;
+            foreach (var kv in ms.Phases)
+            {
+                var p = kv.Value.Properties;
+                if (kv.Key == 3 || !(p.molarfraction > 0)) continue;
+                w.WriteLine(string.Format(ci, "  phase {0} {1}: mole fraction {2:G6}, mass fraction {3:G6}, {4:G6} kg/s, T {5:G6} K, P {6:G6} Pa, " +
+                    "rho {7:G6} kg/m3, h {8:G6} kJ/kg, s {9:G6} kJ/[kg.K], Cp {10:G6} kJ/[kg.K], mu {11:G6} Pa.s, k {12:G6} W/[m.K]",
+                    kv.Key, kv.Value.Name, p.molarfraction, p.massfraction, p.massflow, p.temperature, p.pressure,
+                    p.density, p.enthalpy, p.entropy, p.heatCapacityCp, p.viscosity, p.thermalConductivity));
+                w.WriteLine("    x: " + string.Join(", ", kv.Value.Compounds.Values.Select(c => c.Name + " " + c.MoleFraction.GetValueOrDefault().ToString("G6", ci))));
+            }
+            PrintExtra(run, ms);
+        }
+    }
+}

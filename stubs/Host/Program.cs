@@ -1,0 +1,345 @@
+// Stand-in for the host program: loads the plug-in assemblies an input file names, builds the flowsheet it
+// describes and runs its actions in order, printing what they give. The input format is in README.md
+// ("Host input format"). Errors are printed; the exit code is 1 when any step failed.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using WELNOLIO.FlowsheetBase;
+using WELNOLIO.Interfaces;
+using WELNOLIO.Interfaces.Enums;
+using WELNOLIO.SharedClasses.SystemsOfUnits;
+using WELNOLIO.Thermodynamics.PropertyPackages;
+using WELNOLIO.Thermodynamics.Streams;
+
+namespace WELNOLIO.Host
+{
+    /// <summary>One run of an input file: the flowsheet it built and the number of failed steps.</summary>
+    public class HostRun
+    {
+        public Flowsheet Flowsheet { get; } = new Flowsheet();
+        public List<Assembly> Plugins { get; } = new List<Assembly>();
+        public int Errors { get; set; }
+        public TextWriter Out { get; set; }
+        public string BaseDir { get; set; }
+    }
+
+    public static class Program
+    {
+        private static readonly CultureInfo ci = CultureInfo.InvariantCulture;
+        private static readonly List<string> pluginDirs = new List<string>();
+
+        [STAThread]
+        public static int Main(string[] args)
+        {
+            if (args.Length != 1)
+            {
+                Console.Error.WriteLine("usage: mono Host.exe input.xml");
+                return 2;
+            }
+            return RunFile(args[0], Console.Out).Errors == 0 ? 0 : 1;
+        }
+
+        public static HostRun RunFile(string path, TextWriter output)
+        {
+            var full = Path.GetFullPath(path);
+            return Run(File.ReadAllText(full), Path.GetDirectoryName(full), output);
+        }
+
+        /// <summary>Runs an input document; paths in it are taken from baseDir or the folders above it.</summary>
+        public static HostRun Run(string xml, string baseDir, TextWriter output)
+        {
+            var run = new HostRun { Out = output, BaseDir = baseDir };
+            run.Flowsheet.Log = output;
+            AppDomain.CurrentDomain.AssemblyResolve -= Resolve;
+            AppDomain.CurrentDomain.AssemblyResolve += Resolve;
+            foreach (var el in XDocument.Parse(xml).Root.Elements())
+            {
+                try
+                {
+                    Step(run, el);
+                }
+                catch (Exception ex)
+                {
+                    while (ex is TargetInvocationException && ex.InnerException != null) ex = ex.InnerException;
+                    run.Errors++;
+                    output.WriteLine("ERROR in <" + el.Name + ">: " + ex.GetType().Name + ": " + ex.Message);
+                }
+            }
+            output.Flush();
+            return run;
+        }
+
+        private static Assembly Resolve(object sender, ResolveEventArgs args)
+        {
+            var name = new AssemblyName(args.Name).Name;
+            var loaded = AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => a.GetName().Name == name);
+            if (loaded != null) return loaded;
+            foreach (var dir in pluginDirs)
+                foreach (var ext in new[] { ".dll", ".exe" })
+                    if (File.Exists(Path.Combine(dir, name + ext))) return Assembly.LoadFrom(Path.Combine(dir, name + ext));
+            return null;
+        }
+
+        private static string A(XElement el, string name, string def = null) => (string)el.Attribute(name) ?? def;
+
+        private static double D(XElement el, string name) => double.Parse(A(el, name), ci);
+
+        /// <summary>A path relative to the input file's folder or to one of the folders above it.</summary>
+        public static string FindPath(HostRun run, string path, bool mustExist = true)
+        {
+            if (Path.IsPathRooted(path)) return path;
+            for (var dir = new DirectoryInfo(run.BaseDir); dir != null; dir = dir.Parent)
+            {
+                var p = Path.Combine(dir.FullName, path);
+                if (File.Exists(p) || Directory.Exists(p)) return p;
+            }
+            if (mustExist) throw new FileNotFoundException("Not found from " + run.BaseDir + ": " + path);
+            return Path.Combine(run.BaseDir, path);
+        }
+
+        private static void Step(HostRun run, XElement el)
+        {
+            var fs = run.Flowsheet;
+            var su = (Units)fs.FlowsheetOptions.SelectedUnitSystem;
+            switch (el.Name.LocalName)
+            {
+                case "Plugin":
+                    var file = FindPath(run, el.Value.Trim());
+                    pluginDirs.Add(Path.GetDirectoryName(file));
+                    run.Plugins.Add(Assembly.LoadFrom(file));
+                    break;
+                case "UnitSystem":
+                    fs.FlowsheetOptions.SelectedUnitSystem = Units.Get(el.Value.Trim());
+                    break;
+                case "Compounds":
+                    foreach (var c in el.Value.Split(',')) fs.AddCompound(c.Trim());
+                    break;
+                case "PropertyPackage":
+                    var pp = (IPropertyPackage)Activator.CreateInstance(FindType(run, A(el, "type", "RaoultPropertyPackage")));
+                    pp.ComponentName = pp.Tag = A(el, "name", pp.ComponentName);
+                    pp.UniqueID = A(el, "name", pp.UniqueID);
+                    foreach (var s in el.Elements("Set")) SetPath(run, pp, A(s, "path"), A(s, "value"));
+                    fs.AddPropertyPackage(pp);
+                    break;
+                case "MaterialStream":
+                    AddStream(run, el);
+                    break;
+                case "EnergyStream":
+                    var es = new EnergyStream();
+                    fs.AddObject(es, A(el, "name"));
+                    if (A(el, "flow") != null) es.EnergyFlow = D(el, "flow");
+                    break;
+                case "UnitOperation":
+                    var uo = (ISimulationObject)Activator.CreateInstance(FindType(run, A(el, "type")));
+                    fs.AddObject(uo, A(el, "name"), float.Parse(A(el, "x", "0"), ci), float.Parse(A(el, "y", "0"), ci));
+                    foreach (var c in el.Elements()) Step(run, new XElement(c.Name, new XAttribute("object", A(el, "name")), c.Attributes(), c.Nodes()));
+                    break;
+                case "Connect":
+                    fs.ConnectObjects(fs.GraphicObjects[A(el, "from")], fs.GraphicObjects[A(el, "to")],
+                        int.Parse(A(el, "fromPort", "0"), ci), int.Parse(A(el, "toPort", "0"), ci));
+                    break;
+                case "Property":
+                    var target = Obj(run, A(el, "object"));
+                    if (!target.SetPropertyValue(A(el, "name"), A(el, "value"), su))
+                        throw new InvalidOperationException(A(el, "object") + ": SetPropertyValue(\"" + A(el, "name") + "\") returned false.");
+                    break;
+                case "Set":
+                    SetPath(run, Target(run, el), A(el, "path"), A(el, "value"));
+                    break;
+                case "Invoke":
+                    Invoke(run, el);
+                    break;
+                case "Calculate":
+                    Calculate(run, el);
+                    break;
+                case "Extension":
+                    RunExtension(run, el);
+                    break;
+                case "Extender":
+                    RunExtender(run, el);
+                    break;
+                case "Editor":
+                    Editors.Open(run, el, Target(run, el));
+                    break;
+                case "EditorInput":
+                    Editors.Input(run, el);
+                    break;
+                case "CloseEditors":
+                    Editors.CloseAll(run);
+                    break;
+                case "Save":
+                    var data = new XElement("Data", Obj(run, A(el, "object")).SaveData());
+                    if (A(el, "file") == null) run.Out.WriteLine(data);
+                    else { data.Save(FindPath(run, A(el, "file"), false)); run.Out.WriteLine("Saved " + A(el, "object") + " to " + A(el, "file")); }
+                    break;
+                case "Load":
+                    var loaded = XElement.Load(FindPath(run, A(el, "file")));
+                    run.Out.WriteLine("LoadData(" + A(el, "object") + ") = " + Obj(run, A(el, "object")).LoadData(loaded.Elements().ToList()));
+                    break;
+                case "Print":
+                    Printer.Print(run, A(el, "object"));
+                    break;
+                default:
+                    throw new ArgumentException("Unknown element <" + el.Name + ">");
+            }
+        }
+
+        public static ISimulationObject Obj(HostRun run, string name)
+        {
+            ISimulationObject o;
+            if (name == null || !run.Flowsheet.SimulationObjects.TryGetValue(name, out o)) throw new ArgumentException("No object named " + name);
+            return o;
+        }
+
+        /// <summary>The element's object, package (package="name") or the flowsheet (neither given).</summary>
+        private static object Target(HostRun run, XElement el)
+        {
+            if (A(el, "package") != null) return run.Flowsheet.PropertyPackages[A(el, "package")];
+            if (A(el, "object") != null) return Obj(run, A(el, "object"));
+            return run.Flowsheet;
+        }
+
+        public static Type FindType(HostRun run, string name)
+        {
+            var t = run.Plugins.Concat(new[] { typeof(Flowsheet).Assembly }).SelectMany(a => a.GetTypes())
+                .FirstOrDefault(x => x.FullName == name || x.Name == name);
+            if (t == null) throw new ArgumentException("No type named " + name + " in the loaded assemblies");
+            return t;
+        }
+
+        private static void AddStream(HostRun run, XElement el)
+        {
+            var ms = new MaterialStream();
+            run.Flowsheet.AddObject(ms, A(el, "name"));
+            if (A(el, "package") != null) ms.PropertyPackage = (PropertyPackage)run.Flowsheet.PropertyPackages[A(el, "package")];
+            if (A(el, "T") != null) ms.SetTemperature(D(el, "T"));
+            if (A(el, "P") != null) ms.SetPressure(D(el, "P"));
+            if (A(el, "H") != null) ms.SetMassEnthalpy(D(el, "H"));
+            if (A(el, "S") != null) ms.SetMassEntropy(D(el, "S"));
+            if (A(el, "VF") != null) ms.SetVaporFraction(D(el, "VF"));
+            ms.SetFlashSpec(A(el, "spec", "PT"));
+            if (A(el, "composition") != null)
+            {
+                var z = new double[ms.Phases[0].Compounds.Count];
+                var names = ms.Phases[0].Compounds.Keys.ToList();
+                foreach (var part in A(el, "composition").Split(','))
+                {
+                    var kv = part.Split(':');
+                    int i = names.FindIndex(n => string.Equals(n, kv[0].Trim(), StringComparison.OrdinalIgnoreCase));
+                    if (i < 0) throw new ArgumentException(A(el, "name") + ": compound not selected: " + kv[0]);
+                    z[i] = double.Parse(kv[1], ci);
+                }
+                ms.SetOverallComposition(z);
+            }
+            if (A(el, "massflow") != null) ms.SetMassFlow(D(el, "massflow"));
+            if (A(el, "molarflow") != null) ms.SetMolarFlow(D(el, "molarflow"));
+        }
+
+        private static void Calculate(HostRun run, XElement el)
+        {
+            var fs = run.Flowsheet;
+            if (A(el, "object") != null)
+            {
+                Obj(run, A(el, "object")).Calculate();
+                run.Out.WriteLine("Calculated " + A(el, "object"));
+                return;
+            }
+            int before = fs.Messages.Count;
+            fs.RequestCalculation();
+            int failed = fs.Messages.Skip(before).Count(m => m.Item1 == IFlowsheet.MessageType.GeneralError);
+            run.Out.WriteLine("Flowsheet calculated: " + fs.SimulationObjects.Values.Count(o => o.Calculated) + " of " + fs.SimulationObjects.Count + " objects");
+            if (failed > 0) throw new Exception(failed + " object(s) failed to calculate (messages above).");
+        }
+
+        // ------------------------------------------------------------------ reflection helpers
+
+        /// <summary>Sets a member path such as "Config.BedLength" on an object to a value given as text.</summary>
+        public static void SetPath(HostRun run, object target, string path, string value)
+        {
+            var parts = path.Split('.');
+            for (int i = 0; i < parts.Length - 1; i++) target = GetMember(target, parts[i]);
+            var t = target.GetType();
+            var p = t.GetProperty(parts.Last(), BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
+            if (p != null) { p.SetValue(target, ConvertText(run, value, p.PropertyType)); return; }
+            var f = t.GetField(parts.Last(), BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
+            if (f == null) throw new MissingMemberException(t.Name, parts.Last());
+            f.SetValue(target, ConvertText(run, value, f.FieldType));
+        }
+
+        public static object GetMember(object target, string name)
+        {
+            var t = target.GetType();
+            var p = t.GetProperty(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
+            if (p != null) return p.GetValue(target);
+            var f = t.GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
+            if (f == null) throw new MissingMemberException(t.Name, name);
+            return f.GetValue(target);
+        }
+
+        /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet.</summary>
+        public static object ConvertText(HostRun run, string s, Type t)
+        {
+            if (s != null && s.StartsWith("@")) return s == "@flowsheet" ? run.Flowsheet : (object)Obj(run, s.Substring(1));
+            var u = Nullable.GetUnderlyingType(t);
+            if (u != null) return string.IsNullOrEmpty(s) ? null : ConvertText(run, s, u);
+            if (t == typeof(string) || t == typeof(object)) return s;
+            if (t.IsEnum) return Enum.Parse(t, s);
+            return Convert.ChangeType(s, t, ci);
+        }
+
+        /// <summary>Calls a method (by name, with Arg children as its arguments) on an object or on the
+        /// member at path; prints what it returns.</summary>
+        private static void Invoke(HostRun run, XElement el)
+        {
+            object target = Target(run, el);
+            if (A(el, "path") != null) foreach (var part in A(el, "path").Split('.')) target = GetMember(target, part);
+            var args = el.Elements("Arg").Select(a => a.Value).ToList();
+            var name = A(el, "method");
+            foreach (var m in target.GetType().GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)
+                .Where(m => m.Name == name && m.GetParameters().Length >= args.Count &&
+                            m.GetParameters().Skip(args.Count).All(p => p.IsOptional)))
+            {
+                object[] values;
+                try
+                {
+                    values = m.GetParameters().Select((p, i) => i < args.Count ? ConvertText(run, args[i], p.ParameterType) : p.DefaultValue).ToArray();
+                }
+                catch (FormatException) { continue; }
+                var result = m.Invoke(target, values);
+                if (m.ReturnType != typeof(void)) run.Out.WriteLine(name + " -> " + Printer.Show(result));
+                return;
+            }
+            throw new MissingMethodException(target.GetType().Name, name);
+        }
+
+        /// <summary>Runs a unit-operation extension (a class with Run(unit operation)) on an object.</summary>
+        private static void RunExtension(HostRun run, XElement el)
+        {
+            var ext = Activator.CreateInstance(FindType(run, A(el, "type")));
+            var obj = Obj(run, A(el, "object"));
+            var m = ext.GetType().GetMethods().First(x => x.Name == "Run" && x.GetParameters().Length == 1);
+            m.Invoke(ext, new object[] { obj });
+            run.Out.WriteLine("Extension " + ext.GetType().Name + " ran on " + obj.Name);
+        }
+
+        /// <summary>Runs an extender menu item: the type itself, or the item of its Collection whose ID or
+        /// DisplayText is given; SetFlowsheet first, then Run().</summary>
+        private static void RunExtender(HostRun run, XElement el)
+        {
+            object ext = Activator.CreateInstance(FindType(run, A(el, "type")));
+            var coll = ext.GetType().GetProperty("Collection");
+            if (coll != null && A(el, "item") != null)
+                ext = ((System.Collections.IEnumerable)coll.GetValue(ext)).Cast<object>().First(x =>
+                    new[] { "ID", "DisplayText" }.Any(p => x.GetType().GetProperty(p)?.GetValue(x) as string == A(el, "item")));
+            ext.GetType().GetMethod("SetFlowsheet")?.Invoke(ext, new object[] { run.Flowsheet });
+            ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null);
+            run.Out.WriteLine("Extender " + ext.GetType().Name + " ran");
+        }
+    }
+}

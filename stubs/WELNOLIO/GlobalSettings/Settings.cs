@@ -1,0 +1,12 @@
+// Stand-in for the host simulator: global settings. OldUI is true: editors open as Windows Forms here.
+namespace WELNOLIO.GlobalSettings
+{
+    public static class Settings
+    {
+        public static bool OldUI = true;
+        public static bool DrawingAntiAlias = true;
+        public static bool CallSolverOnEditorPropertyChanged = true;
+        /// <summary>A WeifenLuo.WinFormsUI.Docking.DockState, as an int.</summary>
+        public static int DefaultEditFormLocation = (int)WeifenLuo.WinFormsUI.Docking.DockState.DockRight;
+    }
+}

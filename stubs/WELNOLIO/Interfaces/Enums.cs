@@ -1,0 +1,32 @@
+// Stand-in for the host simulator: enums of WELNOLIO.Interfaces.Enums, written from the plug-ins' call sites.
+namespace WELNOLIO.Interfaces.Enums
+{
+    public enum SimulationObjectClass
+    {
+        Streams, MixersSplitters, PressureChangers, Exchangers, HeatExchangers, FurnacesAndExchangers,
+        Separators, SeparationEquipment, Columns, Reactors, Switches, Logical, UserModels, CAPEOPEN, Other
+    }
+
+    public enum PropertyType { RO = 0, RW = 1, WR = 2, ALL = 3 }
+
+    public enum FlashCalculationType
+    {
+        PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction
+    }
+}
+
+namespace WELNOLIO.Interfaces.Enums.GraphicObjects
+{
+    public enum ConType { ConIn, ConOut, ConEn }
+
+    public enum ConDir { Up, Down, Left, Right }
+
+    public enum ObjectType
+    {
+        MaterialStream, EnergyStream, External, CustomUO, FlowsheetUO, Heater, Cooler, HeatExchanger, AirCooler2,
+        Pipe, Pump, Compressor, Expander, Valve, OrificePlate, Tank, Vessel, Filter, ComponentSeparator, SolidSeparator,
+        ShortcutColumn, DistillationColumn, AbsorptionColumn, ReboiledAbsorber, RefluxedAbsorber,
+        RCT_Conversion, RCT_Equilibrium, RCT_Gibbs, RCT_GibbsReaktoro, RCT_CSTR, RCT_PFR,
+        PEMFC_Amphlett, WaterElectrolyzer, SolarPanel, WindTurbine, HydroelectricTurbine
+    }
+}

@@ -1,0 +1,31 @@
+// Stand-in for the host simulator: the flowsheet as plug-ins see it (FlowsheetBase.Flowsheet implements it).
+using System.Collections.Generic;
+
+namespace WELNOLIO.Interfaces
+{
+    public interface IFlowsheet
+    {
+        enum MessageType { Information, Warning, GeneralError, Tip, Other }
+
+        Dictionary<string, ISimulationObject> SimulationObjects { get; }
+        Dictionary<string, IGraphicObject> GraphicObjects { get; }
+        Dictionary<string, IPropertyPackage> PropertyPackages { get; }
+        Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }
+        IFlowsheetOptions FlowsheetOptions { get; }
+        void ShowMessage(string text, MessageType mtype);
+        void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
+        void DisplayForm(object form);
+        void ConnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto, int fidx, int tidx);
+        void DisconnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto);
+        string GetTranslatedString(string text);
+        void UpdateInterface();
+        void UpdateOpenEditForms();
+    }
+
+    public interface IFlowsheetOptions
+    {
+        IUnitsOfMeasure SelectedUnitSystem { get; set; }
+        string NumberFormat { get; set; }
+        string FractionNumberFormat { get; set; }
+    }
+}

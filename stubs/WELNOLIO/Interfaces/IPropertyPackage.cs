@@ -1,0 +1,21 @@
+// Stand-in for the host simulator: a property package as flowsheet objects see it.
+namespace WELNOLIO.Interfaces
+{
+    public interface IPropertyPackage
+    {
+        string Name { get; set; }
+        string Tag { get; set; }
+        string UniqueID { get; set; }
+        string ComponentName { get; set; }
+        void DisplayEditingForm();
+        IFlashCalculationResult CalculateEquilibrium2(Enums.FlashCalculationType calctype, double val1, double val2, double initialestimate);
+    }
+
+    public interface IFlashCalculationResult
+    {
+        double? CalculatedTemperature { get; set; }
+        double? CalculatedPressure { get; set; }
+        double GetVaporPhaseMoleFraction();
+        double GetLiquidPhase1MoleFraction();
+    }
+}

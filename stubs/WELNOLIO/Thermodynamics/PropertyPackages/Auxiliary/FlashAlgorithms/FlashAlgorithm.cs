@@ -1,0 +1,193 @@
+// Stand-in for the host simulator: vapour-liquid flashes (PT, PH, PS, P-VF, T-VF) by Rachford-Rice over the
+// package's K-values (PropertyPackage.DW_CalcKvalue), so a package that overrides its K-values or
+// fugacity coefficients is what runs. Results are object arrays:
+//   PT:             { L, V, x, y, iterations, L2, x2, S, xs, K, K2 }
+//   PH, PS, PV:     { L, V, x, y, T, iterations, K, L2, x2, S, xs }
+//   TV:             { L, V, x, y, P, iterations, K, L2, x2, S, xs }
+using System;
+using System.Linq;
+
+namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
+{
+    [Serializable]
+    public abstract class FlashAlgorithm
+    {
+        public int MaxIterations = 100;
+        public double Tolerance = 1e-10;
+
+        public virtual object Flash_PT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
+        {
+            int n = Vz.Length;
+            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : PP.DW_CalcKvalue(Vz, Vz, T, P);
+            double V = 0.5;
+            var x = (double[])Vz.Clone();
+            var y = (double[])Vz.Clone();
+            int it = 0;
+            for (; it < MaxIterations; it++)
+            {
+                V = RachfordRice(Vz, K, V);
+                Compositions(Vz, K, V, x, y);
+                var Knew = PP.DW_CalcKvalue(x, y, T, P);
+                double err = 0;
+                for (int i = 0; i < n; i++) err += Math.Abs(Knew[i] - K[i]) / (Math.Abs(K[i]) + 1e-20);
+                K = Knew;
+                if (err < 1e-8) break;
+            }
+            V = RachfordRice(Vz, K, V);
+            Compositions(Vz, K, V, x, y);
+            var nul = new double[n];
+            return new object[] { 1 - V, V, x, y, it + 1, 0.0, nul, 0.0, nul, K, nul };
+        }
+
+        public virtual object Flash_PH(double[] Vz, double P, double H, double Tref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
+        {
+            return SolveForT(Vz, P, H, Tref, PP, (x, T, st) => PP.DW_CalcEnthalpy(x, T, P, st));
+        }
+
+        public virtual object Flash_PS(double[] Vz, double P, double S, double Tref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
+        {
+            return SolveForT(Vz, P, S, Tref, PP, (x, T, st) => PP.DW_CalcEntropy(x, T, P, st));
+        }
+
+        public virtual object Flash_PV(double[] Vz, double P, double V, double Tref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
+        {
+            // The Rachford-Rice residual at the target vapour fraction rises with T.
+            Func<double, double> g = T => Residual(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V);
+            double lo = 1.0, hi = 6000.0;
+            int it = 0;
+            for (; it < 200 && hi - lo > 1e-7; it++)
+            {
+                double T = Math.Sqrt(lo * hi);
+                if (g(T) > 0) hi = T; else lo = T;
+            }
+            double Ts = 0.5 * (lo + hi);
+            var r = Fixed(Vz, (object[])Flash_PT(Vz, P, Ts, PP), V);
+            return new object[] { r[0], r[1], r[2], r[3], Ts, it, r[9], 0.0, r[6], 0.0, r[8] };
+        }
+
+        public virtual object Flash_TV(double[] Vz, double T, double V, double Pref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
+        {
+            // The residual falls as P rises; bisection on ln P between 1 Pa and 1e9 Pa.
+            Func<double, double> g = P => Residual(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V);
+            double lo = 0.0, hi = Math.Log(1e9);
+            int it = 0;
+            for (; it < 200 && hi - lo > 1e-12; it++)
+            {
+                double m = 0.5 * (lo + hi);
+                if (g(Math.Exp(m)) > 0) lo = m; else hi = m;
+            }
+            double Ps = Math.Exp(0.5 * (lo + hi));
+            var r = Fixed(Vz, (object[])Flash_PT(Vz, Ps, T, PP), V);
+            return new object[] { r[0], r[1], r[2], r[3], Ps, it, r[9], 0.0, r[6], 0.0, r[8] };
+        }
+
+        /// <summary>Finds T where the flashed mixture's mass property (enthalpy or entropy) meets the target:
+        /// Newton steps kept inside a bracket, bisection when they leave it. Where the property jumps at
+        /// one temperature (a pure compound boiling), the vapour fraction is taken from the jump.</summary>
+        private object SolveForT(double[] Vz, double P, double target, double Tref, PropertyPackage PP, Func<double[], double, State, double> prop)
+        {
+            Func<double, object[]> flash = T => (object[])Flash_PT(Vz, P, T, PP);
+            Func<double, double> f = T => MixtureValue(Vz, flash(T), T, PP, prop) - target;
+            double Tx = Tref > 0 && !double.IsNaN(Tref) ? Tref : 298.15;
+            double lo = double.NaN, hi = double.NaN, tol = 1e-7 * Math.Max(1.0, Math.Abs(target));
+            int it = 0;
+            for (; it < 300; it++)
+            {
+                double fx = f(Tx);
+                if (Math.Abs(fx) < tol) break;
+                if (fx < 0) lo = Tx; else hi = Tx;
+                if (!double.IsNaN(lo) && !double.IsNaN(hi) && hi - lo < 1e-9) break;
+                double d = (f(Tx + 0.01) - fx) / 0.01;
+                double Tn = d > 0 ? Tx - fx / d : double.NaN;
+                if (!double.IsNaN(lo) && !double.IsNaN(hi))
+                {
+                    if (double.IsNaN(Tn) || Tn <= lo || Tn >= hi) Tn = 0.5 * (lo + hi);
+                }
+                else
+                {
+                    double step = double.IsNaN(Tn) ? (fx < 0 ? 50 : -50) : Math.Max(-100, Math.Min(100, Tn - Tx));
+                    Tn = Math.Max(Tx + step, 0.5 * Tx);
+                }
+                Tx = Tn;
+            }
+            var r = flash(Tx);
+            if (Math.Abs(MixtureValue(Vz, r, Tx, PP, prop) - target) > 1e-4 * Math.Max(1.0, Math.Abs(target)))
+            {
+                double mw = PP.AUX_MMM(Vz);
+                double hl = prop(Vz, Tx, State.Liquid), hv = prop(Vz, Tx, State.Vapor);
+                double V = Math.Max(0, Math.Min(1, (target - hl) / (hv - hl)));
+                r = Fixed(Vz, r, V);
+            }
+            return new object[] { r[0], r[1], r[2], r[3], Tx, it, r[9], 0.0, r[6], 0.0, r[8] };
+        }
+
+        /// <summary>Mass-weighted value of the two phases (kJ/kg or kJ/(kg K)) for a PT result.</summary>
+        protected static double MixtureValue(double[] Vz, object[] r, double T, PropertyPackage PP, Func<double[], double, State, double> prop)
+        {
+            double L = (double)r[0], V = (double)r[1];
+            var x = (double[])r[2];
+            var y = (double[])r[3];
+            double mwz = PP.AUX_MMM(Vz), sum = 0;
+            if (L > 0) sum += L * PP.AUX_MMM(x) * prop(x, T, State.Liquid);
+            if (V > 0) sum += V * PP.AUX_MMM(y) * prop(y, T, State.Vapor);
+            return sum / mwz;
+        }
+
+        /// <summary>A result with the vapour fraction fixed and both phases at the feed composition.</summary>
+        private static object[] Fixed(double[] Vz, object[] r, double V)
+        {
+            if (Math.Abs((double)r[1] - V) < 1e-9) return r;
+            var copy = (object[])r.Clone();
+            copy[0] = 1 - V; copy[1] = V; copy[2] = Vz.Clone(); copy[3] = Vz.Clone();
+            return copy;
+        }
+
+        private static double Residual(double[] z, double[] K, double V)
+        {
+            double s = 0;
+            for (int i = 0; i < z.Length; i++) s += z[i] * (K[i] - 1) / (1 + V * (K[i] - 1));
+            return s;
+        }
+
+        /// <summary>Vapour fraction from the Rachford-Rice equation, 0 or 1 outside the two-phase region.</summary>
+        public static double RachfordRice(double[] z, double[] K, double Vguess = 0.5)
+        {
+            if (Residual(z, K, 0) <= 0) return 0;
+            if (Residual(z, K, 1) >= 0) return 1;
+            double lo = 0, hi = 1, V = Math.Max(1e-12, Math.Min(1 - 1e-12, Vguess));
+            for (int it = 0; it < 200; it++)
+            {
+                double f = Residual(z, K, V);
+                if (f > 0) lo = V; else hi = V;
+                double d = 0;
+                for (int i = 0; i < z.Length; i++) { double t = 1 + V * (K[i] - 1); d -= z[i] * (K[i] - 1) * (K[i] - 1) / (t * t); }
+                double Vn = V - f / d;
+                if (Vn <= lo || Vn >= hi || double.IsNaN(Vn)) Vn = 0.5 * (lo + hi);
+                if (Math.Abs(Vn - V) < 1e-14) { V = Vn; break; }
+                V = Vn;
+            }
+            return V;
+        }
+
+        private static void Compositions(double[] z, double[] K, double V, double[] x, double[] y)
+        {
+            for (int i = 0; i < z.Length; i++)
+            {
+                x[i] = z[i] / (1 + V * (K[i] - 1));
+                y[i] = K[i] * x[i];
+            }
+            double sx = x.Sum(), sy = y.Sum();
+            for (int i = 0; i < z.Length; i++) { x[i] /= sx; y[i] /= sy; }
+            if (V <= 0) Array.Clear(y, 0, y.Length);
+            if (V >= 1) Array.Clear(x, 0, x.Length);
+        }
+    }
+
+    /// <summary>The host's default flash.</summary>
+    [Serializable]
+    public class NestedLoops : FlashAlgorithm { }
+
+    /// <summary>The host's flash with a solid phase; here the same vapour-liquid flash.</summary>
+    [Serializable]
+    public class NestedLoopsSVLLE : NestedLoops { }
+}

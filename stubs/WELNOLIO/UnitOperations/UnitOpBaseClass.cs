@@ -1,0 +1,59 @@
+// Stand-in for the host simulator: the base class of every unit operation, the plug-ins' ones included.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Xml.Linq;
+using System.Xml.Serialization;
+using Newtonsoft.Json;
+using WELNOLIO.Interfaces;
+using WELNOLIO.SharedClasses.UnitOperations;
+using WELNOLIO.Thermodynamics.Streams;
+
+namespace WELNOLIO.UnitOperations.UnitOperations
+{
+    [Serializable]
+    public abstract class UnitOpBaseClass : BaseClass
+    {
+        [NonSerialized] private IPropertyPackage _pp;
+
+        /// <summary>The package set on this object, else the flowsheet's first one.</summary>
+        [XmlIgnore, JsonIgnore]
+        public IPropertyPackage PropertyPackage
+        {
+            get => _pp ?? FlowSheet?.PropertyPackages.Values.FirstOrDefault();
+            set => _pp = value;
+        }
+
+        public virtual bool MobileCompatible => false;
+
+        public virtual double GetPreferredGraphicObjectWidth() => 40;
+        public virtual double GetPreferredGraphicObjectHeight() => 40;
+
+        public virtual object GetIconBitmap() => null;
+        public virtual byte[] GetIconBitmapBytes() => null;
+
+        public virtual object CloneJSON()
+        {
+            return JsonConvert.DeserializeObject(JsonConvert.SerializeObject(this), GetType());
+        }
+
+        public virtual object CloneXML()
+        {
+            var copy = (UnitOpBaseClass)Activator.CreateInstance(GetType());
+            copy.LoadData(SaveData());
+            return copy;
+        }
+
+        public MaterialStream GetInletMaterialStream(int index) => Attached(GraphicObject.InputConnectors, index, true) as MaterialStream;
+        public MaterialStream GetOutletMaterialStream(int index) => Attached(GraphicObject.OutputConnectors, index, false) as MaterialStream;
+        public EnergyStream GetInletEnergyStream(int index) => Attached(GraphicObject.InputConnectors, index, true) as EnergyStream;
+        public EnergyStream GetOutletEnergyStream(int index) => Attached(GraphicObject.OutputConnectors, index, false) as EnergyStream;
+
+        private ISimulationObject Attached(List<IConnectionPoint> cons, int index, bool inlet)
+        {
+            if (index >= cons.Count || !cons[index].IsAttached) return null;
+            var other = inlet ? cons[index].AttachedConnector.AttachedFrom : cons[index].AttachedConnector.AttachedTo;
+            return FlowSheet.SimulationObjects[other.Name];
+        }
+    }
+}
