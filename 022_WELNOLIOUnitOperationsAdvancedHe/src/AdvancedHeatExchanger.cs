@@ -473,7 +473,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             var container = WELNOLIO.UI.Shared.Common.GetDefaultContainer();
 
             WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(container, "Heat Balance");
-            WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Heat Duty", General.ConvertFromSI(Q, su.heatflow).ToString(nf) + " " + su.heatflow);
+            WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Heat Duty", General.ConvertFromSI(Q / 1000.0, su.heatflow).ToString(nf) + " " + su.heatflow);
             WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Hot Side Outlet T", General.ConvertFromSI(HotSideOutletTemperature, su.temperature).ToString(nf) + " " + su.temperature);
             WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Cold Side Outlet T", General.ConvertFromSI(ColdSideOutletTemperature, su.temperature).ToString(nf) + " " + su.temperature);
             WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "LMTD", General.ConvertFromSI(LMTD, su.deltaT).ToString(nf) + " " + su.deltaT);
@@ -953,7 +953,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
 
             double T_hot_out = T_hot_out_est;
             double T_cold_out = T_cold_out_est;
-            double Q_prev = 0.0;
+            double Q_prev = Qmax;
 
             double Q_cum = 0.0;
             double ShellPD = 0.0;
@@ -982,9 +982,12 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 hShell_sum = 0.0;
                 hTube_sum = 0.0;
                 // Every pass restarts from the inlet enthalpies and temperatures. The outlet
-                // values are therefore those of the last pass only.
+                // values are therefore those of the last pass only. In counter-current flow the
+                // march starts where the cold stream leaves, so the cold side starts from its
+                // inlet enthalpy plus the previous pass's duty and gives up each increment's duty.
                 hIn_h = inStream0.Phases[0].Properties.enthalpy.GetValueOrDefault();
-                hIn_c = inStream1.Phases[0].Properties.enthalpy.GetValueOrDefault();
+                hIn_c = inStream1.Phases[0].Properties.enthalpy.GetValueOrDefault() +
+                    (FlowDir == FlowDirection.CounterCurrent ? Q_prev / (m1 * 1000.0 + 1e-30) : 0.0);
 
                 tem = t0;
                 tField1 = t1;
@@ -1008,6 +1011,20 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                             t1 + ratio * (T_cold_out_est - t1);
                     }
                 }
+                else if (FlowDir == FlowDirection.CounterCurrent)
+                {
+                    try
+                    {
+                        inStream1.AssignSelfToPP();
+                        TemperatureProfileCold[0] = inStream1.PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureEnthalpy, p1, hIn_c, TemperatureProfileCold[0]).CalculatedTemperature.GetValueOrDefault();
+                    }
+                    catch
+                    {
+                        TemperatureProfileCold[0] = t1 + Q_prev / (m1 * cpCold + 1e-30);
+                    }
+                }
+                if (FlowDir == FlowDirection.CounterCurrent)
+                    tField1 = TemperatureProfileCold[0];
 
                 for (int inc = 0; inc < incs; inc++)
                 {
@@ -1213,11 +1230,18 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                         double muL_c = muT, muV_c = muT * 0.01;
                         try
                         {
-                            (shellSideHot ? coldS : hotS).PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureTemperature, pTube, tTube, 0.0);
-                            if (flashClone.GetPhase("OverallLiquid").Properties.density.HasValue) rhoL_c = flashClone.GetPhase("OverallLiquid").Properties.density.GetValueOrDefault();
-                            if (flashClone.GetPhase("Vapor").Properties.density.HasValue) rhoV_c = flashClone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
-                            if (flashClone.GetPhase("OverallLiquid").Properties.viscosity.HasValue) muL_c = flashClone.GetPhase("OverallLiquid").Properties.viscosity.GetValueOrDefault();
-                            if (flashClone.GetPhase("Vapor").Properties.viscosity.HasValue) muV_c = flashClone.GetPhase("Vapor").Properties.viscosity.GetValueOrDefault();
+                            var psTubeFlash = shellSideHot ? coldS : hotS;
+                            var tubeClone = (WELNOLIO.Thermodynamics.Streams.MaterialStream)psTubeFlash.Clone();
+                            tubeClone.PropertyPackage = psTubeFlash.PropertyPackage;
+                            tubeClone.SetPressure(pTube);
+                            tubeClone.SetTemperature(tTube);
+                            tubeClone.SetFlashSpec("PT");
+                            tubeClone.AssignSelfToPP();
+                            tubeClone.Calculate(null);
+                            if (tubeClone.GetPhase("OverallLiquid").Properties.density.HasValue) rhoL_c = tubeClone.GetPhase("OverallLiquid").Properties.density.GetValueOrDefault();
+                            if (tubeClone.GetPhase("Vapor").Properties.density.HasValue) rhoV_c = tubeClone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
+                            if (tubeClone.GetPhase("OverallLiquid").Properties.viscosity.HasValue) muL_c = tubeClone.GetPhase("OverallLiquid").Properties.viscosity.GetValueOrDefault();
+                            if (tubeClone.GetPhase("Vapor").Properties.viscosity.HasValue) muV_c = tubeClone.GetPhase("Vapor").Properties.viscosity.GetValueOrDefault();
                         }
                         catch { }
                         hTube = TwoPhaseCorrelations.TubeSideCondensation(hTube, VF_tube, rhoL_c, rhoV_c, muL_c, muV_c);
@@ -1259,7 +1283,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     double dH_hot = Q_loc / (m0 * 1000.0 + 1e-30);
                     double dH_cold = Q_loc / (m1 * 1000.0 + 1e-30);
                     hIn_h -= dH_hot;
-                    hIn_c += dH_cold;
+                    hIn_c += FlowDir == FlowDirection.CounterCurrent ? -dH_cold : dH_cold;
 
                     try
                     {
@@ -1276,7 +1300,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     {
                         // This fallback runs only when the PH flash throws; the temperature is
                         // then stepped from a sensible-heat estimate.
-                        tem = tem - Q_loc / (m0 * cpHot / 1000.0 + 1e-30);
+                        tem = tem - Q_loc / (m0 * cpHot + 1e-30);
                     }
                     // A non-physical temperature stops the rating here rather than carrying into
                     // later increments and the outlet streams.
@@ -1295,7 +1319,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     }
                     catch
                     {
-                        tField1 = tField1 + Q_loc / (m1 * cpCold / 1000.0 + 1e-30);
+                        tField1 = tField1 + (FlowDir == FlowDirection.CounterCurrent ? -Q_loc : Q_loc) / (m1 * cpCold + 1e-30);
                     }
                     if (tField1 <= 0.0 || double.IsNaN(tField1) || double.IsInfinity(tField1))
                         throw new Exception(string.Format("Cold-side temperature became invalid ({0} K) at increment {1}. Check stream conditions and geometry.", tField1, inc + 1));
@@ -1303,23 +1327,19 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     TemperatureProfileHot[inc + 1] = tem;
                     VaporFractionProfileHot[inc + 1] = vf_hot_prev;
                     VaporFractionProfileCold[inc] = vf_cold_prev;
-                    // In co-current flow the cold temperature is written at the outlet end of the
-                    // increment, together with the hot one. In counter-current flow it is written
-                    // at the start index, which is the end nearer the cold outlet.
-                    if (FlowDir == FlowDirection.CoCurrent)
-                        TemperatureProfileCold[inc + 1] = tField1;
-                    else
-                        TemperatureProfileCold[inc] = tField1;
+                    // The cold temperature is written at the far end of the increment, together
+                    // with the hot one.
+                    TemperatureProfileCold[inc + 1] = tField1;
                     // DutyProfile[0] stays 0, so the profile is cumulative from index 0.
                     DutyProfile[inc + 1] = Q_cum;
 
                     if (Re_T > 0.0)
                     {
-                        // This is a Blasius-type friction term over one increment length L/incs,
+                        // This is a Blasius friction term (Darcy form) over one increment length L/incs,
                         // multiplied by the pass count. Summed over all increments it covers the
                         // tube length once per pass. It is skipped when Re_T is zero, where
                         // Re^-0.25 would be infinite.
-                        double f = 0.079 * Math.Pow(Re_T, -0.25) * (L / (double)incs) / Di * rhoT * Vt * Vt / 2.0 * passes;
+                        double f = 0.316 * Math.Pow(Re_T, -0.25) * (L / (double)incs) / Di * rhoT * Vt * Vt / 2.0 * passes;
                         TubePD += f;
                     }
                 }
@@ -1330,7 +1350,9 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 hTube_sum /= incs;
 
                 T_hot_out = tem;
-                T_cold_out = tField1;
+                T_cold_out = FlowDir == FlowDirection.CounterCurrent ? TemperatureProfileCold[0] : tField1;
+                if (FlowDir == FlowDirection.CounterCurrent)
+                    hIn_c = inStream1.Phases[0].Properties.enthalpy.GetValueOrDefault() + Q_cum / (m1 * 1000.0 + 1e-30);
 
                 // In counter-current flow the cold inlet end is pinned back to the true inlet
                 // temperature, so the next pass reads the correct boundary value.
@@ -1550,10 +1572,11 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             // Two passes use 0.9, four or more use 0.85, and any other count uses 0.93.
             double passFactor = STProperties.Tube_PassesPerShell == 2 ? 0.9 : (STProperties.Tube_PassesPerShell >= 4 ? 0.85 : 0.93);
 
-            // Bundle diameter reduces to Pt × sqrt(Kl / passFactor × Nt). For example, 112 tubes
-            // on a 23.75 mm triangular pitch with one pass give sqrt(0.87/0.93 × 112) ≈ 10.24, so
-            // about 0.243 m before the clearance is added.
-            double Dotl = Do * Math.Sqrt(Kl / passFactor * Nt * Pt * Pt / (Do * Do));
+            // Bundle diameter reduces to Pt × sqrt(Kl / passFactor × Nt / (π/4)), the tube count that
+            // ValidateGeometry allows for it. For example, 112 tubes on a 23.75 mm triangular pitch
+            // with one pass give sqrt(0.87/0.93 × 112 / 0.7854) ≈ 11.55, so about 0.274 m before
+            // the clearance is added.
+            double Dotl = Do * Math.Sqrt(Kl / passFactor * Nt * Pt * Pt / (Do * Do) / (Math.PI / 4.0));
             double newDs = Dotl + STProperties.Shell_BaffleDiametralClearance / 1000.0;
             STProperties.Shell_Di = newDs * 1000.0;
 
@@ -1578,7 +1601,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 // Adjust tube count
                 Nt = Math.Max(4, (int)Math.Ceiling(STProperties.Tube_NumberPerShell * (Q_duty / (Q_actual + 1e-30))));
                 STProperties.Tube_NumberPerShell = Nt;
-                Dotl = Do * Math.Sqrt(Kl / passFactor * Nt * Pt * Pt / (Do * Do));
+                Dotl = Do * Math.Sqrt(Kl / passFactor * Nt * Pt * Pt / (Do * Do) / (Math.PI / 4.0));
                 newDs = Dotl + STProperties.Shell_BaffleDiametralClearance / 1000.0;
                 STProperties.Shell_Di = newDs * 1000.0;
 
@@ -1622,8 +1645,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             double hOut0 = h0 - Q / (mdot0 * 1000.0 + 1e-30);
             double hOut1 = h1 + Q / (mdot1 * 1000.0 + 1e-30);
 
-            double hotPout = p0 - ShellSidePressureDrop;
-            double coldPout = p1 - TubeSidePressureDrop;
+            double hotPout = p0 - (STProperties.Shell_Fluid == 0 ? ShellSidePressureDrop : TubeSidePressureDrop);
+            double coldPout = p1 - (STProperties.Shell_Fluid == 0 ? TubeSidePressureDrop : ShellSidePressureDrop);
 
             if (hotPout <= 0)
                 throw new Exception(string.Format("Hot-side outlet pressure is non-positive ({0:F0} Pa). Pressure drop ({1:F0} Pa) exceeds inlet pressure ({2:F0} Pa).", hotPout, ShellSidePressureDrop, p0));
@@ -1635,12 +1658,14 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             {
                 // Outlet temperatures come from PH flashes at the new pressures. If a flash
                 // throws, the temperature from the rating pass stays.
+                inStream0.AssignSelfToPP();
                 var res = inStream0.PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureEnthalpy, hotPout, hOut0, 0.0);
                 HotSideOutletTemperature = res.CalculatedTemperature.GetValueOrDefault();
             }
             catch { }
             try
             {
+                inStream1.AssignSelfToPP();
                 var res1 = inStream1.PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureEnthalpy, coldPout, hOut1, 0.0);
                 ColdSideOutletTemperature = res1.CalculatedTemperature.GetValueOrDefault();
             }
@@ -1696,10 +1721,19 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             var prevT_Fouling = STProperties.Tube_Fouling;
             STProperties.Shell_Fouling = 0.0;
             STProperties.Tube_Fouling = 0.0;
-            CalculateRating();
-            double Utot = OverallCoefficientCalc;
-            STProperties.Shell_Fouling = prevSh_Fouling;
-            STProperties.Tube_Fouling = prevT_Fouling;
+            double Utot;
+            try
+            {
+                CalculateRating();
+                Utot = OverallCoefficientCalc;
+            }
+            finally
+            {
+                STProperties.Shell_Fouling = prevSh_Fouling;
+                STProperties.Tube_Fouling = prevT_Fouling;
+            }
+            // The clean rating wrote its own duty; the outlets carry the duty of the specs.
+            Q = m0 * cpHot * (t0 - T_hot_out_spec);
 
             if (Uact > 0 && Utot > 0)
             {
@@ -1846,7 +1880,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 case "Tube Inlet Nozzle Diameter": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.diameter, p.Nozzle_TubeIn_Di / 1000.0);
                 case "Tube Outlet Nozzle Diameter": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.diameter, p.Nozzle_TubeOut_Di / 1000.0);
                 // Read-only
-                case "Heat Duty": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.heatflow, Q);
+                case "Heat Duty": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.heatflow, Q / 1000.0);
                 // Efficiency is returned as a percentage, matching the "%" unit.
                 case "Thermal Efficiency": return ThermalEfficiency * 100.0;
                 case "Hot Side Outlet Temperature": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.temperature, HotSideOutletTemperature);
