@@ -43,17 +43,28 @@ namespace WELNOLIO.Host
         }
 
         /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,
-        /// the item's text for combo boxes, true/false for check boxes.</summary>
+        /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
+        /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.</summary>
         public static void Input(HostRun run, XElement el)
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
             var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
-            if (c is ComboBox cb) cb.SelectedItem = cb.Items.Cast<object>().First(x => x.ToString() == value);
+            if (c is DataGridView grid)
+                grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[1].Value = value;
+            else if (c is TabControl tabs)
+                tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(t => t.Text == value);
+            else if (c is ComboBox cb) cb.SelectedItem = cb.Items.Cast<object>().First(x => x.ToString() == value);
             else if (c is CheckBox chk) chk.Checked = bool.Parse(value);
             else c.Text = value;
             Pump();
-            run.Out.WriteLine("Editor input: " + name + " = " + value);
+            run.Out.WriteLine("Editor input: " + name + " " + (string)el.Attribute("row") + " = " + value);
+            var png = (string)el.Attribute("png");
+            if (png != null)
+            {
+                Screenshot(c.FindForm()).Save(Program.FindPath(run, png, false), ImageFormat.Png);
+                run.Out.WriteLine("Screenshot: " + png);
+            }
         }
 
         public static void CloseAll(HostRun run)
@@ -68,10 +79,14 @@ namespace WELNOLIO.Host
             for (int i = 0; i < 10; i++) { Application.DoEvents(); Thread.Sleep(20); }
         }
 
+        /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out).</summary>
         private static Bitmap Screenshot(Form f)
         {
-            var bmp = new Bitmap(f.Width, f.Height);
-            f.DrawToBitmap(bmp, new Rectangle(0, 0, f.Width, f.Height));
+            f.Activate();
+            Pump();
+            var r = f.RectangleToScreen(f.ClientRectangle);
+            var bmp = new Bitmap(r.Width, r.Height);
+            using (var g = Graphics.FromImage(bmp)) g.CopyFromScreen(r.Location, Point.Empty, r.Size);
             return bmp;
         }
     }

@@ -24,6 +24,8 @@ namespace WELNOLIO.Host
                 case double d: return d.ToString("G6", ci);
                 case float f: return f.ToString("G6", ci);
                 case string s: return s;
+                case byte[] bytes: return "byte[" + bytes.Length + "]";
+                case System.Drawing.Image img: return img.GetType().Name + " " + img.Width + "x" + img.Height;
                 case IDictionary dict: return "{" + string.Join(", ", dict.Keys.Cast<object>().Select(k => Show(k) + ": " + Show(dict[k]))) + "}";
                 case IEnumerable seq: return "[" + string.Join(", ", seq.Cast<object>().Select(Show)) + "]";
                 case IFormattable fo: return fo.ToString(null, ci);

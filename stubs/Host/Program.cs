@@ -173,6 +173,9 @@ namespace WELNOLIO.Host
                 case "CloseEditors":
                     Editors.CloseAll(run);
                     break;
+                case "Draw":
+                    Draw(run, el);
+                    break;
                 case "Save":
                     var data = new XElement("Data", Obj(run, A(el, "object")).SaveData());
                     if (A(el, "file") == null) run.Out.WriteLine(data);
@@ -239,6 +242,25 @@ namespace WELNOLIO.Host
             }
             if (A(el, "massflow") != null) ms.SetMassFlow(D(el, "massflow"));
             if (A(el, "molarflow") != null) ms.SetMolarFlow(D(el, "molarflow"));
+        }
+
+        /// <summary>Draws an object's graphic object (in its DrawMode, or `mode`) on a SkiaSharp canvas of its
+        /// size and writes the PNG.</summary>
+        private static void Draw(HostRun run, XElement el)
+        {
+            var go = Obj(run, A(el, "object")).GraphicObject;
+            if (A(el, "mode") != null) go.DrawMode = int.Parse(A(el, "mode"), ci);
+            using (var surface = SkiaSharp.SKSurface.Create(new SkiaSharp.SKImageInfo(go.Width, go.Height)))
+            {
+                surface.Canvas.Clear(SkiaSharp.SKColors.White);
+                surface.Canvas.Translate(-go.X, -go.Y);
+                go.Draw(surface.Canvas);
+                using (var img = surface.Snapshot())
+                using (var data = img.Encode(SkiaSharp.SKEncodedImageFormat.Png, 100))
+                using (var f = File.Create(FindPath(run, A(el, "png"), false)))
+                    data.SaveTo(f);
+            }
+            run.Out.WriteLine("Drew " + A(el, "object") + " (mode " + go.DrawMode + ", " + go.Width + "x" + go.Height + ") to " + A(el, "png"));
         }
 
         private static void Calculate(HostRun run, XElement el)

@@ -96,7 +96,10 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger.Editor
             Loaded = true;
         }
 
-        private string Format(object v) => v is double d ? d.ToString(nf) : v?.ToString() ?? "";
+        /// <summary>
+        /// Small values use exponent format, so that a tolerance of 1E-06 stays readable.
+        /// </summary>
+        private string Format(object v) => v is double d ? (d != 0 && Math.Abs(d) < 1e-3 ? d.ToString("E3") : d.ToString(nf)) : v?.ToString() ?? "";
 
         private void gridInput_CellValueChanged(object sender, DataGridViewCellEventArgs e)
         {
@@ -144,6 +147,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger.Editor
             this.Label11 = new System.Windows.Forms.Label();
             this.Label12 = new System.Windows.Forms.Label();
             this.tabControl1 = new System.Windows.Forms.TabControl();
+            this.tabControl1.Name = "tabControl1";
             this.tabPage1 = new System.Windows.Forms.TabPage();
             this.tabPageParams = new System.Windows.Forms.TabPage();
             this.tabPageResults = new System.Windows.Forms.TabPage();

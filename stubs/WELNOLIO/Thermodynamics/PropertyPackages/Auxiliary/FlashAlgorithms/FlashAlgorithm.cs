@@ -133,10 +133,11 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             return sum / mwz;
         }
 
-        /// <summary>A result with the vapour fraction fixed and both phases at the feed composition.</summary>
+        /// <summary>A result with the vapour fraction fixed and both phases at the feed composition, where
+        /// the flash's own fraction misses it (a pure compound boiling at one temperature).</summary>
         private static object[] Fixed(double[] Vz, object[] r, double V)
         {
-            if (Math.Abs((double)r[1] - V) < 1e-9) return r;
+            if (Math.Abs((double)r[1] - V) < 1e-4) return r;
             var copy = (object[])r.Clone();
             copy[0] = 1 - V; copy[1] = V; copy[2] = Vz.Clone(); copy[3] = Vz.Clone();
             return copy;
