@@ -30,7 +30,7 @@ Namespace Services
             _welnolioFolder = Directory.GetParent(_welnolioFolder).FullName
 
             ' Track our own executable name so the extractor can skip it safely
-            _updaterFileName = Path.GetFileName(Process.GetCurrentProcess().MainModule.FileName)
+            _updaterFileName = Path.GetFileName(Reflection.Assembly.GetEntryAssembly().Location)
         End Sub
 
         ''' <summary>
@@ -83,7 +83,7 @@ Namespace Services
         End Sub
 
         ''' <summary>Format byte count as a human-readable string.</summary>
-        Private Shared Function FormatBytes(bytes As Long) As String
+        Friend Shared Function FormatBytes(bytes As Long) As String
             If bytes >= 1073741824 Then Return $"{bytes / 1073741824.0:F1} GB"
             If bytes >= 1048576 Then Return $"{bytes / 1048576.0:F1} MB"
             If bytes >= 1024 Then Return $"{bytes / 1024.0:F1} KB"
