@@ -34,19 +34,21 @@ Public Class F025WelnolioUpdaterTests
         Directory.Delete(_root, True)
     End Sub
 
-    ''' <summary>Writes appsettings.json beside the exe and starts it (under script for a terminal, given a width).</summary>
-    Private Function Start(url As String, bucket As String, Optional terminal As Boolean = False) As Process
+    ''' <summary>
+    ''' Writes appsettings.json beside the exe and starts it in a terminal (script, given a size)
+    ''' whose input stays open and empty until the test types.
+    ''' </summary>
+    Private Function Start(url As String, bucket As String) As Process
         File.WriteAllText(Path.Combine(_updater, "appsettings.json"),
             $"{{""SupabaseUrl"":""{url}"",""SupabaseAnonKey"":""k1"",""BucketName"":""{bucket}"",""BucketIsPublic"":true," &
             """WelnolioExecutableName"":""WELNOLIO.exe"",""TempFolderName"":""_tmp"",""AutoUpdateCountdownSeconds"":2}")
-        Dim cmd = $"mono ""{Path.Combine(_updater, "WelnolioUpdater.exe")}"""
-        Return Process.Start(New ProcessStartInfo(If(terminal, "script", "mono"),
-            If(terminal, $"-qec 'stty cols 100 rows 40; {cmd}' /dev/null", cmd.Substring(5))) With {
+        Return Process.Start(New ProcessStartInfo("script",
+            $"-qec 'stty cols 100 rows 40; mono ""{Path.Combine(_updater, "WelnolioUpdater.exe")}""' /dev/null") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True})
     End Function
 
-    Private Function Run(url As String, bucket As String, Optional terminal As Boolean = False) As (Code As Integer, Output As String)
-        Using p = Start(url, bucket, terminal)
+    Private Function Run(url As String, bucket As String) As (Code As Integer, Output As String)
+        Using p = Start(url, bucket)
             Dim output = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
             Return (p.ExitCode, output)
@@ -65,7 +67,7 @@ Public Class F025WelnolioUpdaterTests
     <Fact>
     Public Sub NewerVersionIsDownloadedAndExtractedSkippingOwnExe()
         File.Copy(Path.Combine(_bin, "TestData", "025-update.7z"), Path.Combine(_bucket, "WELNOLIO.99.0.7z"))
-        Dim r = Run(_url, "releases", terminal:=True) ' no key pressed: the countdown runs out
+        Dim r = Run(_url, "releases") ' no key pressed: the countdown runs out
         Assert.Equal(0, r.Code)
         Assert.Contains("Starting in  1s", r.Output)
         Assert.Contains("100%", r.Output)
@@ -80,7 +82,7 @@ Public Class F025WelnolioUpdaterTests
     <Fact>
     Public Sub KeyCancelsCountdown()
         File.Copy(Path.Combine(_bin, "TestData", "025-update.7z"), Path.Combine(_bucket, "WELNOLIO.99.0.7z"))
-        Using p = Start(_url, "releases", terminal:=True)
+        Using p = Start(_url, "releases")
             Do
             Loop Until p.StandardOutput.ReadLine().Contains("Starting in")
             p.StandardInput.Write("n")
