@@ -15,7 +15,6 @@ namespace neqsim.thermo.system
         private readonly bool[] present = { true, false };
         private double temperature = 298.15;
         private double pressure = 1.01325;
-        private double beta = 1.0;
         private int numberOfComponents;
 
         protected SystemThermo(PhaseInterface gas, PhaseInterface liquid)
@@ -50,10 +49,6 @@ namespace neqsim.thermo.system
         public PhaseInterface getGasPhase() => present[0] ? phaseArray[0] : null;
         public PhaseInterface getLiquidPhase() => present[1] ? phaseArray[1] : null;
 
-        /// <summary>Gas fraction of the total moles.</summary>
-        public double getBeta() => beta;
-        public void setBeta(double beta) => this.beta = beta;
-
         public double getTotalNumberOfMoles()
         {
             double n = 0.0;
@@ -84,7 +79,6 @@ namespace neqsim.thermo.system
         /// </summary>
         public void setPhases(double beta, double[] y, double[] x, bool gasPresent, bool liquidPresent)
         {
-            this.beta = beta;
             present[0] = gasPresent;
             present[1] = liquidPresent;
             double b = Math.Min(Math.Max(beta, 1.0e-12), 1.0 - 1.0e-12);
@@ -103,17 +97,6 @@ namespace neqsim.thermo.system
             phase.setTemperature(temperature);
             phase.setPressure(pressure);
             phase.init(n, numberOfComponents, 1, p == 0 ? 1 : 0, phaseBeta);
-        }
-
-        /// <summary>Initialises both phases at their present compositions.</summary>
-        public void init(int type)
-        {
-            for (int p = 0; p < 2; p++)
-            {
-                phaseArray[p].setTemperature(temperature);
-                phaseArray[p].setPressure(pressure);
-                phaseArray[p].init(getTotalNumberOfMoles(), numberOfComponents, type, p == 0 ? 1 : 0, phaseArray[p].getBeta());
-            }
         }
     }
 

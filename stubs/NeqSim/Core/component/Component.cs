@@ -89,7 +89,6 @@ namespace neqsim.thermo.component
         }
 
         public virtual string getName() => componentName;
-        public virtual string getComponentName() => componentName;
         public virtual int getComponentNumber() => componentNumber;
         public virtual double getx() => x;
         public virtual double getNumberOfmoles() => numberOfMoles;

@@ -54,10 +54,8 @@ namespace neqsim.thermo.component
             aT = a * alpha(temperature);
         }
 
-        public virtual double geta() => a;
         public virtual double getb() => b;
         public virtual double getaT() => aT;
-        public virtual double getAi() => Ai;
         public virtual double getBi() => Bi;
         public virtual void setAi(double Ai) => this.Ai = Ai;
         public virtual void setBi(double Bi) => this.Bi = Bi;

@@ -152,9 +152,6 @@ namespace neqsim.thermo.component
             }
         }
 
-        public virtual double getr() => r;
-        public virtual double getq() => q;
-
         public virtual double getGamma(PhaseInterface phase, int numberOfComponents, double temperature, double pressure, int phasetype) => throw Unmodelled();
 
         public override double getGamma(PhaseInterface phase, int numberOfComponents, double temperature, double pressure, int phasetype, double[][] HValpha, double[][] HVgij, double[][] intparam, string[][] mixRule)

@@ -7,7 +7,6 @@ namespace neqsim.thermo.component
     public interface ComponentInterface
     {
         string getName();
-        string getComponentName();
         int getComponentNumber();
         double getx();
         double getNumberOfmoles();
@@ -29,11 +28,7 @@ namespace neqsim.thermo.component
 
     public interface ComponentEosInterface : ComponentInterface
     {
-        double geta();
-        double getb();
-        double getaT();
         double getBi();
-        double getAi();
     }
 
     public interface ComponentGEInterface : ComponentInterface

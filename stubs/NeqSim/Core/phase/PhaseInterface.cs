@@ -27,17 +27,13 @@ namespace neqsim.thermo.phase
         void setTemperature(double temperature);
         double getPressure();
         void setPressure(double pressure);
-        double getBeta();
         double getA();
         double getB();
         double getZ();
-        double getMolarVolume();
         double getTotalVolume();
-        double getMolarMass();
         double[] getMolarComposition();
         double getFlowRate(string flowunit);
         string getPhaseTypeName();
-        double getActivityCoefficient(int k);
     }
 
     public interface PhaseEosInterface : PhaseInterface
