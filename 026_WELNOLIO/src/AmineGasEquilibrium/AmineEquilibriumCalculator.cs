@@ -130,11 +130,10 @@ namespace AmineGasEquilibrium
                 // Objective (log difference)
                 double F = Math.Log(num) - Math.Log(den);
 
-                // Derivative dF/dlnH  (analytical)
-                double dxh_dlnH = 1.0 + xh / H * (1.0 - 1.0 / denomReg);
-                // Every anion term scales as 1/H, so d(den)/d(lnH) is -den; dividing by H as well
-                // gives a different value, and the step size depends on it.
-                double dden_dlnH = -(w + x + 2.0 * y + z + yc) / H;
+                // Derivative dF/dlnH  (analytical): d(num)/dlnH = H + xh*(1 - dln(denomReg)/dlnH)
+                double dxh_dlnH = H + xh * (1.0 - (H / Kp - cCarb) / denomReg);
+                // Every anion term scales as 1/H, so d(den)/d(lnH) is -den.
+                double dden_dlnH = -(w + x + 2.0 * y + z + yc);
 
                 double dF_dlnH = dxh_dlnH / num - dden_dlnH / den;
 

@@ -218,7 +218,7 @@ namespace EquilibriumSolver
             // Reação 4: CaCO₃(s) ⇌ Ca²⁺ + CO₃²⁻ (precipitação)
             sys.AddReaction(new Reaction("Ksp-CaCO3", ReactionType.Precipitation, -8.48, -11000.0)
             {
-                Stoich = { ["CaCO3(s)"] = +1, ["Ca+2"] = -1, ["CO3-2"] = -1 }
+                Stoich = { ["CaCO3(s)"] = -1, ["Ca+2"] = +1, ["CO3-2"] = +1 }
             });
             // Reação 5: Ca²⁺ + HCO₃⁻ ⇌ CaHCO₃⁺ (complexação)
             sys.AddReaction(new Reaction("Kf-CaHCO3", ReactionType.Complexation, +1.26, -5000.0)

@@ -12,7 +12,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
     ///   Alpha  = non-randomness parameter of the pair
     ///
     /// Lookup convention:
-    ///   - Pairs are stored under an order-independent key (CAS numbers sorted ordinally).
+    ///   - Pairs are stored under the key (i, j) in the order written; a lookup in the other
+    ///     order gets the record swapped.
     /// </summary>
     public static class GlycolBIPDatabase
     {
@@ -76,9 +77,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
 
         /// <summary>
         /// Every entry must go through Key. A pair listed twice makes the initializer's Add throw
-        /// when the class is first used. A record's i direction is the CAS number that sorts first,
-        /// not the first argument written. For example, Key(Water, EG) is stored as ("107-21-1",
-        /// "7732-18-5"), so its A_ij/B_ij apply with EG as i.
+        /// when the class is first used. A record's i direction is the first argument written:
+        /// Key(Water, EG) applies its A_ij/B_ij with Water as i.
         /// </summary>
         private static readonly Dictionary<(string, string), BIPRecord> _db =
             new Dictionary<(string, string), BIPRecord>
@@ -240,9 +240,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
         /// </summary>
         public static BIPRecord? GetBIP(string cas_i, string cas_j)
         {
-            // Key sorts its arguments, so this finds the record whichever order the CAS numbers
-            // are passed in. The record comes back in stored orientation; GetParameters gives
-            // values oriented to the caller.
+            // A record stored in the other order comes back swapped, so the record is always
+            // oriented with cas_i as i.
             var key = Key(cas_i, cas_j);
             if (_db.TryGetValue(key, out var r)) return r;
             var keyRev = Key(cas_j, cas_i);
@@ -252,7 +251,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
 
         /// <summary>
         /// Returns Tau_ij, Tau_ji at temperature <paramref name="T"/> and alpha for the pair (cas_i, cas_j).
-        /// The stored i direction is the component that sorts first; parameters are swapped otherwise.
+        /// GetBIP has already oriented the record with cas_i as i.
         /// Returns (0,0,0) if pair not in database.
         /// </summary>
         public static (double Tau_ij, double Tau_ji, double Alpha)
@@ -263,8 +262,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
             // adds no non-ideality.
             if (!bip.HasValue) return (0.0, 0.0, 0.0);
             var key = Key(cas_i, cas_j);
-            // True when cas_i is the stored i side, or when both CAS numbers are equal. Otherwise
-            // the taus are exchanged so Tau_ij always runs from the caller's i to j.
+            // Key keeps the order, so cas_i is always the i side of the record GetBIP returned.
             bool normal = key.Item1 == cas_i;
             return normal
                 ? (bip.Value.Tau_ij(T), bip.Value.Tau_ji(T), bip.Value.Alpha)
@@ -274,7 +272,6 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
         /// <summary>True if the binary pair (cas_i, cas_j) has BIP data in either direction.</summary>
         public static bool HasBIP(string cas_i, string cas_j)
         {
-            // Both calls build the same sorted key.
             return _db.ContainsKey(Key(cas_i, cas_j)) || _db.ContainsKey(Key(cas_j, cas_i));
         }
 
@@ -282,15 +279,11 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
         public static IEnumerable<(string, string)> AllPairs => _db.Keys;
 
         /// <summary>
-        /// The comparison is ordinal and character by character, not numeric: "107-21-1" sorts
-        /// before "7732-18-5" because '1' &lt; '7'. Equal strings keep (a, b).
+        /// The pair key in the order given, so a record keeps the i/j direction it was written in.
         /// </summary>
         private static (string, string) Key(string a, string b)
         {
-            // Ordinal ordering to avoid duplicate entries for (a,b) and (b,a)
-            return string.Compare(a, b, StringComparison.Ordinal) <= 0
-                ? (a, b)
-                : (b, a);
+            return (a, b);
         }
 
         /// <summary>Returns the reversed record: i and j swapped, Alpha and Source preserved.</summary>
