@@ -12,7 +12,7 @@ using WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms;
 using WELNOLIO.GlobalSettings;
 using WELNOLIO.Thermodynamics;
 
-using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Activity.NRTL;
+using SpeciesPhase = EquilibriumSolver.Phase;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Equilibrium;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Viscosity;
 

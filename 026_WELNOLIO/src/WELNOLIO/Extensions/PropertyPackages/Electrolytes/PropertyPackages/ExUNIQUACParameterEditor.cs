@@ -1,5 +1,5 @@
 using System;
-using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACData;
+using ExUNIQUACData;
 
 namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
 {

@@ -69,6 +69,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
             this.btnSaveJson = new Button();
             this.btnReset    = new Button();
             this.btnApply    = new Button();
+            this.btnOK       = new Button();
             this.btnCancel   = new Button();
 
             // suspend
@@ -425,6 +426,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
             this.pnlBottom.Controls.Add(this.btnSaveJson);
             this.pnlBottom.Controls.Add(this.btnReset);
             this.pnlBottom.Controls.Add(this.btnApply);
+            this.pnlBottom.Controls.Add(this.btnOK);
             this.pnlBottom.Controls.Add(this.btnCancel);
             this.pnlBottom.Dock     = DockStyle.Bottom;
             this.pnlBottom.Location = new System.Drawing.Point(0, 556);
@@ -462,9 +464,17 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
             this.btnApply.Text     = "Apply";
             this.btnApply.Click    += new System.EventHandler(this.btnApply_Click);
 
+            this.btnOK.Anchor   = AnchorStyles.Top | AnchorStyles.Right;
+            this.btnOK.Location = new System.Drawing.Point(612, 7);
+            this.btnOK.Name     = "btnOK";
+            this.btnOK.Size     = new System.Drawing.Size(80, 26);
+            this.btnOK.TabIndex = 4;
+            this.btnOK.Text     = "OK";
+            this.btnOK.Click    += new System.EventHandler(this.btnOK_Click);
+
             this.btnCancel.Anchor      = AnchorStyles.Top | AnchorStyles.Right;
             this.btnCancel.DialogResult = DialogResult.Cancel;
-            this.btnCancel.Location    = new System.Drawing.Point(1458, 7);
+            this.btnCancel.Location    = new System.Drawing.Point(698, 7);
             this.btnCancel.Name        = "btnCancel";
             this.btnCancel.Size        = new System.Drawing.Size(80, 26);
             this.btnCancel.TabIndex    = 5;
@@ -545,6 +555,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
         private Button btnSaveJson;
         private Button btnReset;
         private Button btnApply;
+        private Button btnOK;
         private Button btnCancel;
     }
 }
