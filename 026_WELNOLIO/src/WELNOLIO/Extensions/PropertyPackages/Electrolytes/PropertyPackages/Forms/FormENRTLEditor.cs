@@ -245,7 +245,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
             finally { _loading = false; }
         }
 
-        private ENRTLData.ENRTLDatabaseRoot LoadDefaultDatabase()
+        internal static ENRTLData.ENRTLDatabaseRoot LoadDefaultDatabase()
         {
             string path = FindDefaultJsonPath();
             // With no default file found, the editor opens with all three grids empty.

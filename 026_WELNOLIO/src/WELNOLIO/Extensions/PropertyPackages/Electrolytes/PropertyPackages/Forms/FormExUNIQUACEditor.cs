@@ -65,7 +65,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
                 AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill, MinimumWidth = 80
             };
 
-        private static ExUNIQUACDatabase LoadDefaultDatabase()
+        internal static ExUNIQUACDatabase LoadDefaultDatabase()
         {
             string dir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) ?? "";
             string path = new[]
