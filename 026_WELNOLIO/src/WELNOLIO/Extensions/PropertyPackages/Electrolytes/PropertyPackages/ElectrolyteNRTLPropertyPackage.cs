@@ -214,11 +214,25 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
                 for (int k = 0; k <= n; k++)
                     x[k] = sol_mass > 0.0 ? (double)Vx.GetValue(k) / sol_mass : 0.0;
 
-                // Coefficients come from Model.Species, which holds the stream composition
-                // captured in RunPostMaterialStreamSetRoutine, not from Vx; they are returned as
-                // ln(gamma) keyed by species name.
-                var gc = Model.CalculateActivityCoefficients(T);
+                // The model takes this call's composition (Vx) and the package's parameters: α, ε,
+                // density and the salts' taus at T. Coefficients come back as ln(gamma) keyed by
+                // species name.
                 var cnames = ConstProps.Select(s => s.Name).ToList();
+                foreach (var sp in Model.Species)
+                    sp.MoleFraction = (double)Vx.GetValue(cnames.IndexOf(sp.Name));
+                Model.Alpha = ModelAlpha;
+                Model.DielectricConstant = ModelDielectricConstant;
+                Model.SolventDensity = ModelSolventDensity;
+                foreach (var pair in _equilDb != null ? _equilTauPairs : new List<ResolvedTauPair>())
+                {
+                    var tr = _equilDb.GetTauAtT(pair.Salt, T);
+                    foreach (var ion in new[] { pair.CationName, pair.AnionName })
+                    {
+                        Model.SetTau(pair.SolventName, ion, tr.TauWaterCa);
+                        Model.SetTau(ion, pair.SolventName, tr.TauCaWater);
+                    }
+                }
+                var gc = Model.CalculateActivityCoefficients(T);
                 // Starts from all ones, so compounds the model does not cover (neutral
                 // non-solvents) keep gamma = 1.
                 auto_i = RET_UnitaryVector();

@@ -187,7 +187,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
 			try { customDb = ExUNIQUACJsonHelper.LoadFromJson(this.Parameters().ToJson()); } catch { }
 
 			// Populate model properties
-			Model.Species = new List<ExtendedUNIQUAC.Species>();
+			Model = new ExtendedUNIQUACModel();
 			// Water is matched by name, ignoring case, and is checked before charge.
 			var waterNames = new HashSet<string>(StringComparer.OrdinalIgnoreCase) { "Water", "H2O" };
 
@@ -236,6 +236,13 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
 
 			// Build equilibrium cache
 			BuildEquilibriumCache();
+
+			// The fugacity model takes the same resolved interaction parameters (u⁰, uᵀ).
+			foreach (var ia in _equilInteractions)
+			{
+				int i = Model.Species.FindIndex(s => s.Name == ia.Name1), k = Model.Species.FindIndex(s => s.Name == ia.Name2);
+				if (i >= 0 && k >= 0) Model.Interactions.Set(i, k, ia.U0, ia.UT);
+			}
 		}
 
 		public override double[] DW_CalcFugCoeff(Array Vx, double T, double P, WELNOLIO.Thermodynamics.PropertyPackages.State st)
@@ -278,8 +285,14 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
 					xsolv[i] = Wsolv > 0 ? (double)Vx.GetValue(i) / Wsolv : 0;
 				}
 
-				// Activity coefficients are in stream order, one per entry of Vx.
-				xs = Model.CalcActivityCoefficients(T, (double[])Vx, null).OfType<double>().ToArray();
+				// Activity coefficients are in stream order, one per entry of Vx; the model holds no
+				// salt compounds, so it gets the other fractions renormalised and salts keep 1.
+				var names = comps.Select(c => c.Name).ToList();
+				var xm = Model.Species.Select(s => (double)Vx.GetValue(names.IndexOf(s.Name))).ToArray();
+				double sumXm = xm.Sum();
+				var gm = Model.CalcActivityCoefficients(T, xm.Select(v => v / sumXm).ToArray(), null);
+				xs = Enumerable.Repeat(1.0, n + 1).ToArray();
+				for (int k = 0; k < xm.Length; k++) xs[names.IndexOf(Model.Species[k].Name)] = (double)gm.GetValue(k);
 
 				for (int i = 0; i <= n; i++)
 				{
