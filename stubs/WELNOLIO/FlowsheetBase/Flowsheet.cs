@@ -47,6 +47,7 @@ namespace WELNOLIO.FlowsheetBase
         {
             if (string.IsNullOrEmpty(pp.UniqueID)) pp.UniqueID = Guid.NewGuid().ToString();
             PropertyPackages[pp.UniqueID] = pp;
+            if (pp is Thermodynamics.PropertyPackages.PropertyPackage p) p.Flowsheet = this;
         }
 
         /// <summary>Adds an object with a new graphic object at (x, y); an external unit operation
@@ -103,6 +104,10 @@ namespace WELNOLIO.FlowsheetBase
             Messages.Add(Tuple.Create(mtype, text));
             Log?.WriteLine("[" + mtype + "] " + text);
         }
+
+        public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID) => ShowMessage(text, mtype);
+
+        public Dictionary<string, IReaction> Reactions { get; } = new Dictionary<string, IReaction>();
 
         public string GetTranslatedString(string text) => text;
         public void UpdateInterface() { }

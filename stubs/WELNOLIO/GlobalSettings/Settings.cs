@@ -4,6 +4,8 @@ namespace WELNOLIO.GlobalSettings
     public static class Settings
     {
         public static bool OldUI = true;
+        /// <summary>Running as a CAPE-OPEN thermo server (never here).</summary>
+        public static bool CAPEOPENMode = false;
         public static bool DrawingAntiAlias = true;
         public static bool CallSolverOnEditorPropertyChanged = true;
         /// <summary>A WeifenLuo.WinFormsUI.Docking.DockState, as an int.</summary>

@@ -30,3 +30,11 @@ namespace WELNOLIO.Interfaces.Enums.GraphicObjects
         PEMFC_Amphlett, WaterElectrolyzer, SolarPanel, WindTurbine, HydroelectricTurbine
     }
 }
+
+namespace WELNOLIO.Interfaces.Enums
+{
+    public enum ReactionType { Equilibrium, Kinetic, Heterogeneous_Catalytic, Conversion }
+
+    /// <summary>How a reaction's equilibrium constant is given.</summary>
+    public enum KOpt { Constant, Expression, Gibbs }
+}

@@ -11,7 +11,12 @@ namespace WELNOLIO.Interfaces
         double Critical_Pressure { get; set; }
         double Acentric_Factor { get; set; }
         double Normal_Boiling_Point { get; set; }
-        double Charge { get; set; }
+        int Charge { get; set; }
+        bool IsHydratedSalt { get; set; }
+        double TemperatureOfFusion { get; set; }
+        double EnthalpyOfFusionAtTf { get; set; }
+        double IG_Gibbs_Energy_of_Formation_25C { get; set; }
+        System.Collections.IDictionary Elements { get; }
         bool IsIon { get; set; }
         bool IsSalt { get; set; }
     }

@@ -13,6 +13,8 @@ namespace WELNOLIO.Interfaces
         Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }
         IFlowsheetOptions FlowsheetOptions { get; }
         void ShowMessage(string text, MessageType mtype);
+        void ShowMessage(string text, MessageType mtype, string exceptionID);
+        Dictionary<string, IReaction> Reactions { get; }
         void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
         void DisplayForm(object form);
         void ConnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto, int fidx, int tidx);

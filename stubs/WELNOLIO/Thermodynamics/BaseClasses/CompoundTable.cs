@@ -45,7 +45,7 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
                         IG_Cp_Coefficients = new[] { num("CpA"), num("CpB"), num("CpC"), num("CpD") },
                         IG_Enthalpy_of_Formation_25C = num("Hf_kJmol"), IG_Gibbs_Energy_of_Formation_25C = num("Gf_kJmol"),
                         Liquid_Density = num("LiqDensity"), Liquid_Viscosity_A = num("ViscA"), Liquid_Viscosity_B = num("ViscB"),
-                        Charge = num("Charge"), IsIon = bool.Parse(v("IsIon")), IsSalt = bool.Parse(v("IsSalt")),
+                        Charge = (int)num("Charge"), IsIon = bool.Parse(v("IsIon")), IsSalt = bool.Parse(v("IsSalt")),
                         Elements = v("Elements").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)
                             .Select(e => e.Split(':')).ToDictionary(e => e[0], e => int.Parse(e[1], ci)),
                     };

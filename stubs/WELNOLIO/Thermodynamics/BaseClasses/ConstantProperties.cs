@@ -30,10 +30,15 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
         /// <summary>ln(mu / Pa.s) = A + B / T.</summary>
         public double Liquid_Viscosity_A { get; set; }
         public double Liquid_Viscosity_B { get; set; }
-        public double Charge { get; set; }
+        public int Charge { get; set; }
+        public bool IsHydratedSalt { get; set; }
+        /// <summary>Melting point, K, and heat of fusion there, kJ/mol (0 where not in the table).</summary>
+        public double TemperatureOfFusion { get; set; }
+        public double EnthalpyOfFusionAtTf { get; set; }
         public bool IsIon { get; set; }
         public bool IsSalt { get; set; }
-        public Dictionary<string, int> Elements { get; set; } = new Dictionary<string, int>();
+        /// <summary>Element symbol → atoms per molecule (a Dictionary&lt;string, int&gt;).</summary>
+        public System.Collections.IDictionary Elements { get; set; } = new Dictionary<string, int>();
 
         public ConstantProperties Clone() => (ConstantProperties)MemberwiseClone();
     }

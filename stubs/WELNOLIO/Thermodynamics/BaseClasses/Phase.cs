@@ -19,7 +19,7 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
     }
 
     [Serializable]
-    public class Compound
+    public class Compound : WELNOLIO.Interfaces.ICompound
     {
         public string Name { get; set; } = "";
         public double? MoleFraction { get; set; } = 0;
@@ -31,6 +31,13 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
 
         [XmlIgnore, JsonIgnore]
         public ConstantProperties ConstantProperties { get; set; }
+        WELNOLIO.Interfaces.ICompoundConstantProperties WELNOLIO.Interfaces.ICompound.ConstantProperties => ConstantProperties;
+        public double? ActivityCoeff { get; set; }
+        public double? FugacityCoeff { get; set; }
+        public double? PartialVolume { get; set; }
+        public double? PartialPressure { get; set; }
+        /// <summary>m3/s</summary>
+        public double? VolumetricFlow { get; set; }
 
         public Compound() { }
 
@@ -45,6 +52,9 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
         public double? temperature, pressure, molarfraction, massfraction, molarflow, massflow, volumetric_flow;
         public double? density, molecularWeight, enthalpy, entropy, molar_enthalpy, molar_entropy, enthalpyF, entropyF;
         public double? heatCapacityCp, heatCapacityCv, viscosity, kinematic_viscosity, thermalConductivity, compressibilityFactor;
+        /// <summary>Electrolyte properties: N/m, kJ/kg, kJ/(kg K), K, mol/kg.</summary>
+        public double? surfaceTension, excessEnthalpy, excessEntropy, molar_enthalpyF, molar_entropyF;
+        public double? osmoticCoefficient, freezingPoint, freezingPointDepression, pH, ionicStrength;
 
         public void Clear()
         {

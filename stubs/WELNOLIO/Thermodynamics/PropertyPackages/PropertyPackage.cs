@@ -19,7 +19,7 @@ using WELNOLIO.Thermodynamics.Streams;
 namespace WELNOLIO.Thermodynamics.PropertyPackages
 {
     [Serializable]
-    public abstract class PropertyPackage : IPropertyPackage
+    public abstract partial class PropertyPackage : IPropertyPackage
     {
         public const double R = 8.314462618;
 

@@ -151,7 +151,8 @@ namespace WELNOLIO.Thermodynamics.Streams
             if (Phases[0].Compounds.Count == 0) throw new InvalidOperationException(ComponentName + ": no compounds.");
             UpdateFlows();
             AssignSelfToPP();
-            PropertyPackage.DW_CalcEquilibrium(FlashSpec);
+            var specs = PropertyPackage.FlashSpecPair(FlashSpec);
+            PropertyPackage.DW_CalcEquilibrium(specs[0], specs[1]);
             AtEquilibrium = true;
             Calculated = true;
             LastUpdated = DateTime.Now;
