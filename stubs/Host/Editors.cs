@@ -20,26 +20,48 @@ namespace WELNOLIO.Host
         {
             var before = Application.OpenForms.Cast<Form>().ToList();
             int shown = run.Flowsheet.Forms.Count;
-            if (target is IPropertyPackage pp) pp.DisplayEditingForm();
+            int modal = 0;
+            if (target is IPropertyPackage pp)
+            {
+                // A package editor may be modal (ShowDialog): it is shot and closed from the dialog's own loop.
+                EventHandler idle = null;
+                idle = (s, e) =>
+                {
+                    var d = Application.OpenForms.Cast<Form>().Except(before).FirstOrDefault(x => x.Modal && x.Visible);
+                    if (d == null) return;
+                    Application.Idle -= idle;
+                    Show(run, el, d, modal++);
+                    d.Close();
+                };
+                Application.Idle += idle;
+                pp.DisplayEditingForm();
+                Application.Idle -= idle;
+            }
             else ((ISimulationObject)target).DisplayEditForm();
             var forms = Application.OpenForms.Cast<Form>().Except(before).Union(run.Flowsheet.Forms.Skip(shown)).ToList();
-            if (forms.Count == 0) throw new InvalidOperationException("No Windows Forms editor opened.");
+            if (forms.Count == 0 && modal == 0) throw new InvalidOperationException("No Windows Forms editor opened.");
             Pump();
             for (int i = 0; i < forms.Count; i++)
             {
                 var f = forms[i];
-                run.Out.WriteLine("Editor opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
-                var png = (string)el.Attribute("png");
-                if (png != null)
-                {
-                    if (i > 0) png = System.IO.Path.ChangeExtension(png, null) + "-" + i + ".png";
-                    png = Program.FindPath(run, png, false);
-                    Screenshot(f).Save(png, ImageFormat.Png);
-                    run.Out.WriteLine("Screenshot: " + png);
-                }
+                Show(run, el, f, i);
                 if ((string)el.Attribute("keepOpen") == "true") open.Add(f); else f.Close();
             }
             Pump();
+        }
+
+        /// <summary>Reports an editor and writes its screenshot (png, numbered from the second on).</summary>
+        private static void Show(HostRun run, XElement el, Form f, int i)
+        {
+            run.Out.WriteLine("Editor opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
+            var png = (string)el.Attribute("png");
+            if (png != null)
+            {
+                if (i > 0) png = System.IO.Path.ChangeExtension(png, null) + "-" + i + ".png";
+                png = Program.FindPath(run, png, false);
+                Screenshot(f).Save(png, ImageFormat.Png);
+                run.Out.WriteLine("Screenshot: " + png);
+            }
         }
 
         /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,

@@ -78,13 +78,21 @@ namespace WELNOLIO.Host
             foreach (var kv in ms.Phases)
             {
                 var p = kv.Value.Properties;
-                if (kv.Key == 3 || !(p.molarfraction > 0)) continue;
+                if ((kv.Key == 3 && ms.Phases[1].Properties.molarfraction > 0) || !(p.molarfraction > 0)) continue;
                 w.WriteLine(string.Format(ci, "  phase {0} {1}: mole fraction {2:G6}, mass fraction {3:G6}, {4:G6} kg/s, T {5:G6} K, P {6:G6} Pa, " +
                     "rho {7:G6} kg/m3, h {8:G6} kJ/kg, s {9:G6} kJ/[kg.K], Cp {10:G6} kJ/[kg.K], mu {11:G6} Pa.s, k {12:G6} W/[m.K]",
                     kv.Key, kv.Value.Name, p.molarfraction, p.massfraction, p.massflow, p.temperature, p.pressure,
                     p.density, p.enthalpy, p.entropy, p.heatCapacityCp, p.viscosity, p.thermalConductivity));
                 w.WriteLine("    x: " + string.Join(", ", kv.Value.Compounds.Values.Select(c => c.Name + " " + c.MoleFraction.GetValueOrDefault().ToString("G6", ci))));
+                if (p.pH.HasValue || p.ionicStrength.HasValue)
+                    w.WriteLine(string.Format(ci, "    pH {0:G6}, ionic strength {1:G6} mol/kg, osmotic coefficient {2:G6}, freezing point {3:G6} K",
+                        p.pH, p.ionicStrength, p.osmoticCoefficient, p.freezingPoint));
             }
+            var vap = ms.Phases[2].Compounds.Values.ToList();
+            var liq = ms.Phases[3].Compounds.Values.ToList();
+            if (ms.Phases[2].Properties.molarfraction > 0 && ms.Phases[3].Properties.molarfraction > 0)
+                w.WriteLine("  K (y/x): " + string.Join(", ", vap.Select((c, i) => c.Name + " " +
+                    (liq[i].MoleFraction > 0 ? (c.MoleFraction.GetValueOrDefault() / liq[i].MoleFraction.Value).ToString("G6", ci) : "-"))));
             PrintExtra(run, ms);
         }
     }

@@ -130,6 +130,17 @@ namespace WELNOLIO.Host
                 case "MaterialStream":
                     AddStream(run, el);
                     break;
+                case "Reaction":
+                    // An equilibrium reaction of the flowsheet: stoichiometry "Name:coeff, ..." and ln K = A + B/T + C ln T + D T.
+                    var rx = new WELNOLIO.Thermodynamics.BaseClasses.Reaction { Name = A(el, "name") };
+                    foreach (var c in A(el, "stoich").Split(','))
+                    {
+                        var kv = c.Split(':');
+                        rx.Components[kv[0].Trim()] = new WELNOLIO.Thermodynamics.BaseClasses.ReactionStoichBase(kv[0].Trim(), double.Parse(kv[1], ci));
+                    }
+                    rx.A = D(el, "A"); rx.B = A(el, "B") != null ? D(el, "B") : 0; rx.C = A(el, "C") != null ? D(el, "C") : 0; rx.D = A(el, "D") != null ? D(el, "D") : 0;
+                    fs.Reactions[rx.ID] = rx;
+                    break;
                 case "EnergyStream":
                     var es = new EnergyStream();
                     fs.AddObject(es, A(el, "name"));

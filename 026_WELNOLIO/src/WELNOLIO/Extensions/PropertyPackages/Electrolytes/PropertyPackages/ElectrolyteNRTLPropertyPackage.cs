@@ -605,7 +605,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
                     Phase = phase,
                     Charge = charge,
                     MolarWeight = cp.Molar_Weight,
-                    DeltaGf0 = cp.IG_Gibbs_Energy_of_Formation_25C,
+                    DeltaGf0 = cp.IG_Gibbs_Energy_of_Formation_25C * 1000.0,   // host kJ/mol to J/mol
                     Amount = Math.Max(moles, 1e-20)
                 };
                 _equilSpecies.Add(rs);
