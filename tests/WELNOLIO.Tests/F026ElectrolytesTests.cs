@@ -1,0 +1,129 @@
+using System;
+using System.IO;
+using System.Linq;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.HCl;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages;
+using WELNOLIO.Host;
+using WELNOLIO.Thermodynamics.Streams;
+using Xunit;
+
+namespace WELNOLIO.Tests
+{
+    public class F026ElectrolytesTests
+    {
+        /// <summary>Starts a 026 program (built beside the tests) as its start command does, and returns what it printed.</summary>
+        static string RunProgram(string exe)
+        {
+            var dir = Path.GetDirectoryName(typeof(F026ElectrolytesTests).Assembly.Location);
+            var psi = new System.Diagnostics.ProcessStartInfo("mono", Path.Combine(dir, exe))
+            { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardInput = true, WorkingDirectory = dir };
+            using (var p = System.Diagnostics.Process.Start(psi))
+            {
+                p.StandardInput.Close();
+                string output = p.StandardOutput.ReadToEnd();
+                p.WaitForExit();
+                return output;
+            }
+        }
+
+        [Fact]
+        public void AmineProgramSolvesThePh()
+        {
+            var calc = new AmineGasEquilibrium.AmineEquilibriumCalculator();
+            var r = calc.Calculate(40.0, AmineGasEquilibrium.AmineType.MEA, 30.0, 0.10, 0.0, AmineGasEquilibrium.AcidGasType.CO2);
+            Assert.InRange(r.pH, 8.0, 10.0);
+            Assert.NotEqual(9.000, Math.Round(r.pH, 3));
+            // Charge balance at the solution: H+ + AmineH+ = OH- + HCO3- + 2 CO3= + carbamate.
+            var s = r.Species;
+            double pos = s["H+"] + s["AmineH+"], neg = s["OH-"] + s["HCO3-"] + 2 * s["CO3(2-)"] + s["Carbamate"];
+            Assert.True(Math.Abs(pos - neg) / pos < 1e-6);
+            var curve = calc.EquilibriumCurve(40.0, AmineGasEquilibrium.AmineType.MEA, 30.0, AmineGasEquilibrium.AcidGasType.CO2, new[] { 0.01, 0.1, 1.0 });
+            Assert.True(curve[0].Item2 < curve[1].Item2 && curve[1].Item2 < curve[2].Item2);
+        }
+
+        [Fact]
+        public void PitzerHClMatchesRobinsonStokes()
+        {
+            // HCl(aq) at 25 °C: γ± 0.796 (0.1 m), 0.809 (1 m), 1.316 (3 m).
+            Assert.Equal(0.796, PitzerHCl.MeanActivityCoefficient(0.1, 298.15), 2);
+            Assert.Equal(0.809, PitzerHCl.MeanActivityCoefficient(1.0, 298.15), 2);
+            Assert.Equal(1.316, PitzerHCl.MeanActivityCoefficient(3.0, 298.15), 1);
+            Assert.InRange(PitzerHCl.HClPartialPressure(1.0, 298.15), 0.01, 0.1); // Pa
+        }
+
+        [Fact]
+        public void GlycolRecordsApplyInTheWrittenOrder()
+        {
+            // Key(Water, TEG): tau(Water→TEG) = -0.7681 + 271.14/T.
+            var p = GlycolBIPDatabase.GetParameters(GlycolBIPDatabase.Water, GlycolBIPDatabase.TEG, 300.0);
+            Assert.Equal(-0.7681 + 271.14 / 300.0, p.Tau_ij, 9);
+            var q = GlycolBIPDatabase.GetParameters(GlycolBIPDatabase.TEG, GlycolBIPDatabase.Water, 300.0);
+            Assert.Equal(p.Tau_ij, q.Tau_ji, 12);
+        }
+
+        [Fact]
+        public void EquilibriumSolverProgramPrintsCalciteUndersaturated()
+        {
+            var output = RunProgram("EquilibriumSolver.exe");
+            Assert.Contains("Ksp-CaCO3           : SI = -1.8", output);
+        }
+
+        [Fact]
+        public void ENRTLDataProgramReadsTheShippedDatabase()
+        {
+            var output = RunProgram("ENRTLData.exe");
+            Assert.Contains("H₂O–electrolyte pairs   : 6", output);
+            Assert.Contains("NaCl       | tau(w,ca)=  8.8850  tau(ca,w)= -4.5490", output);
+        }
+
+        static HostRun Flowsheet(string package, string steps) =>
+            Program.Run("<Host><Plugin>" + typeof(ElectrolyteNRTLPropertyPackage).Assembly.Location + "</Plugin>" +
+                "<Compounds>Water, Sodium ion, Chloride ion, Carbon dioxide</Compounds>" +
+                "<PropertyPackage name='PP' type='" + package + "'/>" +
+                "<MaterialStream name='S' T='298.15' P='101325' molarflow='10' composition='Water:0.97, Sodium ion:0.0145, Chloride ion:0.0145, Carbon dioxide:0.001'/>" +
+                steps + "</Host>", Path.GetTempPath(), new StringWriter());
+
+        [Fact]
+        public void ENRTLPackageFlashesBrineOnTheHost()
+        {
+            var run = Flowsheet("ElectrolyteNRTLPropertyPackage", "<Calculate object='S'/>");
+            Assert.Equal(0, run.Errors);
+            var s = (MaterialStream)run.Flowsheet.SimulationObjects["S"];
+            Assert.Equal(1.0, s.Phases[3].Properties.molarfraction.Value, 6);   // all liquid at 25 °C
+            Assert.True(s.Phases[3].Compounds["Sodium ion"].MoleFraction > 0.01);
+        }
+
+        [Fact]
+        public void SaveRefusedCloneAndParametersWork()
+        {
+            var run = Flowsheet("ExtendedUNIQUACPropertyPackage", "<Calculate object='S'/>");
+            var pp = (ExtendedUNIQUACPropertyPackage)run.Flowsheet.PropertyPackages["PP"];
+            var e = Assert.Throws<Exception>(() => pp.SaveData());
+            Assert.Contains("subscription", e.Message);
+            pp.Parameters().SetInteraction("Na+", "Cl-", 80.0, -0.1).Apply();
+            var clone = (ExtendedUNIQUACPropertyPackage)pp.Clone();
+            Assert.NotEqual(pp.UniqueID, clone.UniqueID);
+            Assert.True(clone.UseCustomParameters);
+            Assert.Equal(80.0, clone.Parameters().GetInteraction("Na+", "Cl-").U0);
+        }
+
+        [Fact]
+        public void ExUNIQUACEditorLoadsAndAppliesParameters()
+        {
+            var pp = new ExtendedUNIQUACPropertyPackage();
+            using (var f = new WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.Forms.FormExUNIQUACEditor { PropertyPackage = pp })
+            {
+                f.Show();
+                System.Windows.Forms.Application.DoEvents();
+                Assert.Equal(12, pp.Parameters().Species.Count);
+                var grid = (System.Windows.Forms.DataGridView)f.Controls.Find("dgvSpecies", true).Single();
+                Assert.Equal(12, grid.Rows.Count);   // the Thomsen (1997) species of ExtendedUNIQUAC_Parameters.json
+                f.Controls.Find("btnApply", true).Single().GetType().GetMethod("PerformClick").Invoke(f.Controls.Find("btnApply", true).Single(), null);
+                f.Close();
+            }
+            Assert.True(pp.UseCustomParameters);
+            Assert.Equal(0.1363, pp.Parameters().GetSpecies("H+").R);
+        }
+    }
+}
