@@ -188,9 +188,10 @@ namespace WELNOLIO.Host
                     Draw(run, el);
                     break;
                 case "Save":
-                    var data = new XElement("Data", Obj(run, A(el, "object")).SaveData());
+                    var saved = Target(run, el);
+                    var data = new XElement("Data", saved is WELNOLIO.Thermodynamics.PropertyPackages.PropertyPackage spp ? spp.SaveData() : ((ISimulationObject)saved).SaveData());
                     if (A(el, "file") == null) run.Out.WriteLine(data);
-                    else { data.Save(FindPath(run, A(el, "file"), false)); run.Out.WriteLine("Saved " + A(el, "object") + " to " + A(el, "file")); }
+                    else { data.Save(FindPath(run, A(el, "file"), false)); run.Out.WriteLine("Saved " + (A(el, "object") ?? A(el, "package")) + " to " + A(el, "file")); }
                     break;
                 case "Load":
                     var loaded = XElement.Load(FindPath(run, A(el, "file")));
