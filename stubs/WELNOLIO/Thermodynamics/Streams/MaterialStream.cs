@@ -153,6 +153,10 @@ namespace WELNOLIO.Thermodynamics.Streams
             AssignSelfToPP();
             var specs = PropertyPackage.FlashSpecPair(FlashSpec);
             PropertyPackage.DW_CalcEquilibrium(specs[0], specs[1]);
+            // As the simulator does after a package's own flash: the properties of each phase present.
+            if (PropertyPackage.GetType().GetMethod("DW_CalcEquilibrium", new[] { typeof(PropertyPackages.FlashSpec), typeof(PropertyPackages.FlashSpec) }).DeclaringType != typeof(PropertyPackages.PropertyPackage))
+                foreach (var ph in new[] { PropertyPackages.Phase.Vapor, PropertyPackages.Phase.Liquid1, PropertyPackages.Phase.Solid })
+                    if (Phases[(int)ph].Properties.molarfraction > 0) PropertyPackage.DW_CalcPhaseProps(ph);
             AtEquilibrium = true;
             Calculated = true;
             LastUpdated = DateTime.Now;
