@@ -1096,19 +1096,20 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             }
 
             // The flash result array is laid out as [0] liquid amount, [1] vapor amount, [2]
-            // liquid mole fractions, [3] vapor mole fractions, [4] the solved T or P, [5]
-            // second-liquid amount, [6] second-liquid mole fractions, [7] solid amount, [8] solid
-            // mole fractions.
+            // liquid mole fractions, [3] vapor mole fractions, [4] the solved T or P, then the
+            // second-liquid amount, its mole fractions, the solid amount and its mole fractions:
+            // at [5]..[8] for T/P, at [7]..[10] for the others (iterations and K-values first).
             result = (object[])resultObj;
+            int o = spec1 == FlashSpec.T && spec2 == FlashSpec.P ? 5 : 7;
 
             double nl = Convert.ToDouble(result[0]);
             double nv = Convert.ToDouble(result[1]);
             var xl = (double[])result[2];
             var xv = (double[])result[3];
-            var nl2 = Convert.ToDouble(result[5]);
-            var xl2 = (double[])result[6];
-            var sF = Convert.ToDouble(result[7]);
-            var xs = (double[])result[8];
+            var nl2 = Convert.ToDouble(result[o]);
+            var xl2 = (double[])result[o + 1];
+            var sF = Convert.ToDouble(result[o + 2]);
+            var xs = (double[])result[o + 3];
 
             // The element balance check only reports a warning. The feed side uses the mole
             // fractions Vz, and the phase side uses amount times fraction, so both are per unit of
