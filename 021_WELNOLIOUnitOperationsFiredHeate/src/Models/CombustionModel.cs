@@ -54,8 +54,8 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
         {
             { "Methane", 802300 }, { "Ethane", 1427800 }, { "Propane", 2043900 },
             { "N-butane", 2657300 }, { "Isobutane", 2649000 }, { "N-pentane", 3272100 },
-            { "Isopentane", 3264000 }, { "Hydrogen", 241800 }, { "CarbonMonoxide", 283000 },
-            { "HydrogenSulfide", 518000 }, { "Ethylene", 1323100 }, { "Propylene", 1926400 }
+            { "Isopentane", 3264000 }, { "Hydrogen", 241800 }, { "Carbon monoxide", 283000 },
+            { "Hydrogen sulfide", 518000 }, { "Ethylene", 1323100 }, { "Propylene", 1926400 }
         };
         /// <summary>
         /// Moles of O2 needed per mole of fuel for complete combustion.
@@ -64,7 +64,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
         {
             { "Methane", 2.0 }, { "Ethane", 3.5 }, { "Propane", 5.0 }, { "N-butane", 6.5 },
             { "Isobutane", 6.5 }, { "N-pentane", 8.0 }, { "Isopentane", 8.0 }, { "Hydrogen", 0.5 },
-            { "CarbonMonoxide", 0.5 }, { "HydrogenSulfide", 1.5 }, { "Ethylene", 3.0 }, { "Propylene", 4.5 }
+            { "Carbon monoxide", 0.5 }, { "Hydrogen sulfide", 1.5 }, { "Ethylene", 3.0 }, { "Propylene", 4.5 }
         };
         /// <summary>
         /// Moles of CO2, H2O and SO2 formed per mole of fuel. The middle value counts water
@@ -74,8 +74,8 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
         {
             { "Methane", (1, 2, 0) }, { "Ethane", (2, 3, 0) }, { "Propane", (3, 4, 0) },
             { "N-butane", (4, 5, 0) }, { "Isobutane", (4, 5, 0) }, { "N-pentane", (5, 6, 0) },
-            { "Isopentane", (5, 6, 0) }, { "Hydrogen", (0, 1, 0) }, { "CarbonMonoxide", (1, 0, 0) },
-            { "HydrogenSulfide", (0, 1, 1) }, { "Ethylene", (2, 2, 0) }, { "Propylene", (3, 3, 0) }
+            { "Isopentane", (5, 6, 0) }, { "Hydrogen", (0, 1, 0) }, { "Carbon monoxide", (1, 0, 0) },
+            { "Hydrogen sulfide", (0, 1, 1) }, { "Ethylene", (2, 2, 0) }, { "Propylene", (3, 3, 0) }
         };
 
         private const double MW_CH4 = 0.01604, MW_C2H6 = 0.03007, MW_C3H8 = 0.0441, MW_C4H10 = 0.05812;
@@ -105,7 +105,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 // Inert gases pass straight to the flue gas, and both spellings of each are
                 // accepted.
                 if (component == "Nitrogen" || component == "N2") { totalN2Fuel += molarFlow; continue; }
-                if (component == "CarbonDioxide" || component == "CO2") { totalCO2Fuel += molarFlow; continue; }
+                if (component == "Carbon dioxide" || component == "CO2") { totalCO2Fuel += molarFlow; continue; }
                 if (component == "Water" || component == "H2O") { totalH2OFuel += molarFlow; continue; }
 
                 if (O2Stoich.ContainsKey(component))
@@ -249,10 +249,10 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case "N-butane": case "Isobutane": return MW_C4H10;
                 case "N-pentane": case "Isopentane": return MW_C5H12;
                 case "Hydrogen": return MW_H2;
-                case "CarbonMonoxide": return MW_CO;
-                case "HydrogenSulfide": return MW_H2S;
+                case "Carbon monoxide": return MW_CO;
+                case "Hydrogen sulfide": return MW_H2S;
                 case "Nitrogen": case "N2": return MW_N2;
-                case "CarbonDioxide": case "CO2": return MW_CO2;
+                case "Carbon dioxide": case "CO2": return MW_CO2;
                 case "H2O": case "Water": return MW_H2O;
                 case "Ethylene": return 0.02805;
                 case "Propylene": return 0.04208;

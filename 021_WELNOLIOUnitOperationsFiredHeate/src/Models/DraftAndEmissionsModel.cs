@@ -82,7 +82,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             double totalDraftLoss = convDeltaP + radiantDeltaP + stackDeltaP;
             // For induced draft, the losses are taken from the stack draft. Every other draft type
             // reports a fixed 50 Pa.
-            if (draftType == DraftType.InducedDraft)
+            if (draftType == DraftType.Induced)
             {
                 results.NetDraft = availableDraft - totalDraftLoss;
             }

@@ -93,6 +93,19 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
         public override double GetPreferredGraphicObjectHeight() => 80;
         public override double GetPreferredGraphicObjectWidth() => 50;
 
+        /// <summary>
+        /// The host's entry: takes the streams on inlets 0 (process) and 1 (fuel) and outlets 0
+        /// (process) and 1 (flue gas), then calculates.
+        /// </summary>
+        public override void Calculate(object args = null)
+        {
+            ProcessInlet = GetInletMaterialStream(0);
+            FuelInlet = GetInletMaterialStream(1);
+            ProcessOutlet = GetOutletMaterialStream(0);
+            FlueGasOutlet = GetOutletMaterialStream(1);
+            Calculate();
+        }
+
         public void Calculate()
         {
             ValidateInputs();
@@ -113,16 +126,16 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case Enums.FurnaceSpecMode.OutletTemperature:
                     T_out = SpecifiedOutletTemperature;
                     // Duty needed to bring the inlet to the outlet spec: mass flow times the
-                    // enthalpy rise. Example: 10 kg/s with a 2.0e5 J/kg rise needs 2.0e6 W.
-                    Q_required = ProcessInlet.GetMassFlow() * (ProcessInlet.GetMassEnthalpyAt(T_out, true) - ProcessInlet.GetMassEnthalpy());
+                    // enthalpy rise (kJ/kg). Example: 10 kg/s with a 200 kJ/kg rise needs 2.0e6 W.
+                    Q_required = ProcessInlet.GetMassFlow() * (ProcessInlet.GetMassEnthalpyAt(T_out, true) - ProcessInlet.GetMassEnthalpy()) * 1000;
                     fuelMolFlow = FindRequiredFuelFlow(Q_required);
                     break;
                 case Enums.FurnaceSpecMode.Duty:
                     Q_required = SpecifiedDuty;
                     pOut.PropertyPackage = ProcessInlet.PropertyPackage;
                     // Duty mode fixes the outlet enthalpy at h_in + Q/m and reads T_out from a PH
-                    // flash. Example: 1.0e7 W over 20 kg/s adds 5.0e5 J/kg.
-                    pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + Q_required / ProcessInlet.GetMassFlow());
+                    // flash. Example: 1.0e7 W over 20 kg/s adds 500 kJ/kg.
+                    pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + Q_required / ProcessInlet.GetMassFlow() / 1000);
                     pOut.SetFlashSpec("PH");
                     pOut.AssignSelfToPP();
                     pOut.Calculate();
@@ -156,8 +169,8 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             Results.Combustion = combustion;
             Results.TotalHeatReleased = combustion.HeatReleased;
 
-            Results.FuelConsumption = fuelMolFlow * FuelInlet.GetMassFlow();
-            Results.FuelConsumption = (fuelMolFlow * FuelInlet.GetMassFlow());
+            Results.FuelConsumption = fuelMolFlow * FuelInlet.GetMassFlow() / FuelInlet.GetMolarFlow();
+            Results.FuelConsumption = (fuelMolFlow * FuelInlet.GetMassFlow() / FuelInlet.GetMolarFlow());
 
             if (Config.SpecMode == Enums.FurnaceSpecMode.FuelFlowRate)
             {
@@ -165,7 +178,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 // needs HeatReleased. Q_required is then rebuilt from that temperature so the
                 // section loop has a duty to flash against.
                 T_out = SolveForOutletTemperature(combustion, T_in);
-                Q_required = ProcessInlet.GetMassFlow() * (ProcessInlet.GetMassEnthalpyAt(T_out, true) - ProcessInlet.GetMassEnthalpy());
+                Q_required = ProcessInlet.GetMassFlow() * (ProcessInlet.GetMassEnthalpyAt(T_out, true) - ProcessInlet.GetMassEnthalpy()) * 1000;
             }
 
             double radEff = 0.7;
@@ -207,9 +220,9 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 double newRadEff = radResult.DutyAbsorbed / totalDuty;
 
                 pOut.PropertyPackage = ProcessInlet.PropertyPackage;
-                // Q_required does not change inside the loop, so this flash returns the same
-                // outlet state each pass. Only the section results and radEff move between passes.
-                pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + Q_required / ProcessInlet.GetMassFlow());
+                // The process reaches the crossover having taken the non-radiant share of
+                // Q_required in the convection and shield banks; the flash gives its temperature.
+                pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + (1 - newRadEff) * Q_required / ProcessInlet.GetMassFlow() / 1000);
                 pOut.SetFlashSpec("PH");
                 pOut.AssignSelfToPP();
                 pOut.Calculate();
@@ -249,7 +262,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             if (Config.SpecMode == Enums.FurnaceSpecMode.FuelFlowRate)
             {
                 pOut.PropertyPackage = ProcessInlet.PropertyPackage;
-                pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + Q_required / ProcessInlet.GetMassFlow());
+                pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + Q_required / ProcessInlet.GetMassFlow() / 1000);
                 pOut.SetFlashSpec("PH");
                 pOut.AssignSelfToPP();
                 pOut.Calculate();
@@ -321,7 +334,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             double Q_avail = combustion.HeatReleased * (1 - Config.WallHeatLossFraction) * 0.8;
             var pOut = (MaterialStream)ProcessInlet.Clone();
             pOut.PropertyPackage = ProcessInlet.PropertyPackage;
-            pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + Q_avail / ProcessInlet.GetMassFlow());
+            pOut.SetMassEnthalpy(ProcessInlet.GetMassEnthalpy() + Q_avail / ProcessInlet.GetMassFlow() / 1000);
             pOut.SetFlashSpec("PH");
             pOut.AssignSelfToPP();
             pOut.Calculate();
@@ -346,9 +359,10 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
 
                 double Q_abs = Results.TotalDutyAbsorbed;
                 // Specific enthalpy rise is the absorbed duty divided by process mass flow.
-                // Example: 1.0e7 W over 20 kg/s adds 5.0e5 J/kg.
-                double newH = ProcessInlet.GetMassEnthalpy() + Q_abs / ProcessInlet.GetMassFlow();
+                // Example: 1.0e7 W over 20 kg/s adds 500 kJ/kg.
+                double newH = ProcessInlet.GetMassEnthalpy() + Q_abs / ProcessInlet.GetMassFlow() / 1000;
 
+                ProcessOutlet.Assign(ProcessInlet);
                 ProcessOutlet.SetPressure(P_out);
                 ProcessOutlet.SetMassEnthalpy(newH);
                 ProcessOutlet.SetFlashSpec("PH");
@@ -373,13 +387,14 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
 
                 double n_total = combustion.FlueGasTotalMolarFlow;
                 var (y_CO2, y_H2O, y_N2, y_O2, y_SO2) = combustion.FlueGasMoleFractions;
-                // Only these five compounds are written, by name. The names must match compounds
+                // Only these six compounds are written, by name. The names must match compounds
                 // present in the flue-gas stream's property package.
-                FlueGasOutlet.SetOverallCompoundMolarFlow("Carbon Dioxide", y_CO2 * n_total);
+                FlueGasOutlet.SetOverallCompoundMolarFlow("Carbon dioxide", y_CO2 * n_total);
                 FlueGasOutlet.SetOverallCompoundMolarFlow("Water", y_H2O * n_total);
                 FlueGasOutlet.SetOverallCompoundMolarFlow("Nitrogen", y_N2 * n_total);
                 FlueGasOutlet.SetOverallCompoundMolarFlow("Oxygen", y_O2 * n_total);
-                FlueGasOutlet.SetOverallCompoundMolarFlow("Sulfur Dioxide", y_SO2 * n_total);
+                FlueGasOutlet.SetOverallCompoundMolarFlow("Sulfur dioxide", y_SO2 * n_total);
+                FlueGasOutlet.SetOverallCompoundMolarFlow("Argon", combustion.FlueGas_Ar);
             }
         }
 
@@ -538,7 +553,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             // With fins, the clearance check uses OD plus a fin height on each side. Example:
             // 0.1143 m OD with 0.0254 m fins gives 0.1651 m.
             double finnedTubeDeff = c.TubeOuterDiameter;
-            if (c.FinType != Enums.FinType.None)
+            if (c.FinType != Enums.FinType.Bare)
                 finnedTubeDeff = c.TubeOuterDiameter + 2.0 * c.FinHeight;
             if (c.TransversePitch <= finnedTubeDeff)
                 throw new InvalidOperationException(
@@ -988,8 +1003,8 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 WELNOLIO.ExtensionMethods.General.ConvertFromSI(SpecifiedOutletTemperature, su.temperature),
                 (tb, e) => { if (WELNOLIO.ExtensionMethods.General.IsValidDoubleExpression(tb.Text)) { SpecifiedOutletTemperature = WELNOLIO.ExtensionMethods.General.ConvertToSI(WELNOLIO.ExtensionMethods.General.ParseExpressionToDouble(tb.Text), su.temperature); CallSolverIfNeededFH(); } }, null);
             WELNOLIO.UI.Shared.Common.CreateAndAddTextBoxRow(container, nf, "Specified Duty (" + su.heatflow + ")",
-                WELNOLIO.ExtensionMethods.General.ConvertFromSI(SpecifiedDuty, su.heatflow),
-                (tb, e) => { if (WELNOLIO.ExtensionMethods.General.IsValidDoubleExpression(tb.Text)) { SpecifiedDuty = WELNOLIO.ExtensionMethods.General.ConvertToSI(WELNOLIO.ExtensionMethods.General.ParseExpressionToDouble(tb.Text), su.heatflow); CallSolverIfNeededFH(); } }, null);
+                WELNOLIO.ExtensionMethods.General.ConvertFromSI(SpecifiedDuty / 1000, su.heatflow),
+                (tb, e) => { if (WELNOLIO.ExtensionMethods.General.IsValidDoubleExpression(tb.Text)) { SpecifiedDuty = WELNOLIO.ExtensionMethods.General.ConvertToSI(WELNOLIO.ExtensionMethods.General.ParseExpressionToDouble(tb.Text), su.heatflow) * 1000; CallSolverIfNeededFH(); } }, null);
             WELNOLIO.UI.Shared.Common.CreateAndAddTextBoxRow(container, nf, "Internal HT Coefficient (" + su.heat_transf_coeff + ")",
                 WELNOLIO.ExtensionMethods.General.ConvertFromSI(InternalHeatTransferCoefficient, su.heat_transf_coeff),
                 (tb, e) => { if (WELNOLIO.ExtensionMethods.General.IsValidDoubleExpression(tb.Text)) { InternalHeatTransferCoefficient = WELNOLIO.ExtensionMethods.General.ConvertToSI(WELNOLIO.ExtensionMethods.General.ParseExpressionToDouble(tb.Text), su.heat_transf_coeff); CallSolverIfNeededFH(); } }, null);
@@ -1087,9 +1102,9 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
 
             WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(container, "Global");
             WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Total Duty Absorbed",
-                WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.TotalDutyAbsorbed, su.heatflow).ToString(nf) + " " + su.heatflow);
+                WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.TotalDutyAbsorbed / 1000, su.heatflow).ToString(nf) + " " + su.heatflow);
             WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Total Heat Released",
-                WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.TotalHeatReleased, su.heatflow).ToString(nf) + " " + su.heatflow);
+                WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.TotalHeatReleased / 1000, su.heatflow).ToString(nf) + " " + su.heatflow);
             WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Thermal Efficiency (%)",
                 (Results.ThermalEfficiency * 100).ToString(nf));
             WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Fuel Consumption",
@@ -1103,7 +1118,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             {
                 WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(container, "Radiant Section");
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Duty Absorbed",
-                    WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.RadiantSection.DutyAbsorbed, su.heatflow).ToString(nf) + " " + su.heatflow);
+                    WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.RadiantSection.DutyAbsorbed / 1000, su.heatflow).ToString(nf) + " " + su.heatflow);
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Bridgewall T",
                     WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.RadiantSection.BridgewallTemperature, su.temperature).ToString(nf) + " " + su.temperature);
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Max Tube Skin T",
@@ -1116,7 +1131,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             {
                 WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(container, "Convection Section");
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Duty Absorbed",
-                    WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.ConvectionSection.DutyAbsorbed, su.heatflow).ToString(nf) + " " + su.heatflow);
+                    WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.ConvectionSection.DutyAbsorbed / 1000, su.heatflow).ToString(nf) + " " + su.heatflow);
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Gas Outlet T",
                     WELNOLIO.ExtensionMethods.General.ConvertFromSI(Results.ConvectionSection.FlueGasOutletTemperature, su.temperature).ToString(nf) + " " + su.temperature);
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Overall U (W/m²K)",
@@ -1311,7 +1326,30 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
         private Units ResolveUnits(Interfaces.IUnitsOfMeasure su)
             => su as Units ?? FlowSheet?.FlowsheetOptions?.SelectedUnitSystem as Units;
 
+        /// <summary>
+        /// Properties the switches below return and store in SI as held; Get/SetPropertyValue
+        /// convert them with the unit GetPropertyUnit gives.
+        /// </summary>
+        private static readonly HashSet<string> _siProps = new HashSet<string> {
+            "Internal Heat Transfer Coefficient", "Radiant Chamber Length", "Radiant Chamber Width", "Radiant Chamber Height",
+            "Radiant Tube Outer Diameter", "Radiant Tube Wall Thickness", "Radiant Tube Effective Length", "Radiant Tube Pitch",
+            "Radiant Tube-to-Wall Distance", "Radiant Tube Thermal Conductivity", "Radiant Refractory Thickness",
+            "Radiant Refractory Conductivity", "Convection Tube Outer Diameter", "Convection Tube Wall Thickness",
+            "Convection Tube Effective Length", "Convection Transverse Pitch", "Convection Longitudinal Pitch",
+            "Convection Tube Thermal Conductivity", "Convection Fin Height", "Convection Fin Thickness",
+            "Convection Fin Thermal Conductivity", "Convection Duct Width", "Convection Duct Height",
+            "Shield Tube Outer Diameter", "Shield Tube Effective Length", "Stack Height", "Stack Inner Diameter",
+            "Mean Beam Length", "Convection LMTD", "Overall Heat Transfer Coefficient", "External Heat Transfer Coefficient",
+            "Stack Velocity", "Stack Volumetric Flow"
+        };
+
         public override object GetPropertyValue(string prop, Interfaces.IUnitsOfMeasure su = null)
+        {
+            var v = GetPropertyValueSI(prop, su);
+            return v is double d && _siProps.Contains(prop) ? d.ConvertFromSI(GetPropertyUnit(prop, su)) : v;
+        }
+
+        private object GetPropertyValueSI(string prop, Interfaces.IUnitsOfMeasure su)
         {
             var u = ResolveUnits(su);
             var cfg = Config;
@@ -1323,7 +1361,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case "Draft Type": return cfg.DraftType.ToString();
                 case "Specification Mode": return cfg.SpecMode.ToString();
                 case "Specified Outlet Temperature": return SpecifiedOutletTemperature.ConvertFromSI(u.temperature);
-                case "Specified Duty": return SpecifiedDuty.ConvertFromSI(u.heatflow);
+                case "Specified Duty": return (SpecifiedDuty / 1000).ConvertFromSI(u.heatflow);
                 case "Internal Heat Transfer Coefficient": return InternalHeatTransferCoefficient;
                 // Stored as a fraction, exposed in percent. Example: 0.15 reads as 15.
                 case "Excess Air": return cfg.ExcessAir * 100;
@@ -1382,14 +1420,14 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                     if (r == null) return 0.0;
                     switch (prop)
                     {
-                        case "Total Duty Absorbed": return r.TotalDutyAbsorbed.ConvertFromSI(u.heatflow);
-                        case "Total Heat Released": return r.TotalHeatReleased.ConvertFromSI(u.heatflow);
+                        case "Total Duty Absorbed": return (r.TotalDutyAbsorbed / 1000).ConvertFromSI(u.heatflow);
+                        case "Total Heat Released": return (r.TotalHeatReleased / 1000).ConvertFromSI(u.heatflow);
                         case "Thermal Efficiency": return r.ThermalEfficiency * 100;
                         case "Fuel Consumption": return r.FuelConsumption.ConvertFromSI(u.massflow);
                         case "Process Outlet Temperature": return r.ProcessOutletTemperature.ConvertFromSI(u.temperature);
                         case "Flue Gas Outlet Temperature": return r.FlueGasOutletTemperature.ConvertFromSI(u.temperature);
                         case "Adiabatic Flame Temperature": return r.Combustion != null ? r.Combustion.AdiabaticFlameTemperature.ConvertFromSI(u.temperature) : 0.0;
-                        // Divided by 1e6 and not passed through the unit converter.
+                        // Divided by 1e6 to MJ/kg, the unit GetPropertyUnit gives.
                         case "Fuel LHV (mass)": return (r.Combustion?.LHVMass ?? 0) / 1e6;
                         case "Air Mass Flow": return r.Combustion != null ? r.Combustion.ActualAirMassFlow.ConvertFromSI(u.massflow) : 0.0;
                         case "Flue Gas Total Mass Flow": return r.Combustion != null ? r.Combustion.FlueGasTotalMassFlow.ConvertFromSI(u.massflow) : 0.0;
@@ -1402,7 +1440,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                         // Item3 is N2 in the (CO2, H2O, N2, O2, SO2) tuple.
                         case "Flue Gas N2 Mole Fraction": return (r.Combustion?.FlueGasMoleFractions.Item3 ?? 0) * 100;
                         // Radiant results
-                        case "Radiant Duty Absorbed": return r.RadiantSection != null ? r.RadiantSection.DutyAbsorbed.ConvertFromSI(u.heatflow) : 0.0;
+                        case "Radiant Duty Absorbed": return r.RadiantSection != null ? (r.RadiantSection.DutyAbsorbed / 1000).ConvertFromSI(u.heatflow) : 0.0;
                         case "Radiant Fraction of Total Duty": return (r.RadiantSection?.FractionOfTotalDuty ?? 0) * 100;
                         case "Bridgewall Temperature": return r.RadiantSection != null ? r.RadiantSection.BridgewallTemperature.ConvertFromSI(u.temperature) : 0.0;
                         case "Radiant Average Heat Flux": return r.RadiantSection?.AverageHeatFlux ?? 0;
@@ -1413,10 +1451,10 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                         case "Exchange Factor": return r.RadiantSection?.ExchangeFactor ?? 0;
                         case "Mean Beam Length": return r.RadiantSection?.MeanBeamLength ?? 0;
                         // Shield results
-                        case "Shield Duty Absorbed": return r.ShieldSection != null ? r.ShieldSection.DutyAbsorbed.ConvertFromSI(u.heatflow) : 0.0;
+                        case "Shield Duty Absorbed": return r.ShieldSection != null ? (r.ShieldSection.DutyAbsorbed / 1000).ConvertFromSI(u.heatflow) : 0.0;
                         case "Shield Gas Outlet Temperature": return r.ShieldSection != null ? r.ShieldSection.GasOutletTemperature.ConvertFromSI(u.temperature) : 0.0;
                         // Convection results
-                        case "Convection Duty Absorbed": return r.ConvectionSection != null ? r.ConvectionSection.DutyAbsorbed.ConvertFromSI(u.heatflow) : 0.0;
+                        case "Convection Duty Absorbed": return r.ConvectionSection != null ? (r.ConvectionSection.DutyAbsorbed / 1000).ConvertFromSI(u.heatflow) : 0.0;
                         case "Convection LMTD": return r.ConvectionSection?.LMTD ?? 0;
                         case "Overall Heat Transfer Coefficient": return r.ConvectionSection?.OverallHeatTransferCoefficient ?? 0;
                         case "External Heat Transfer Coefficient": return r.ConvectionSection?.ExternalHeatTransferCoefficient ?? 0;
@@ -1451,7 +1489,6 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case "Specified Outlet Temperature": return u.temperature;
                 case "Stack Ambient Temperature": return u.temperature;
                 case "Specified Duty": return u.heatflow;
-                case "Internal Heat Transfer Coefficient":
                 case "Radiant Tube Thermal Conductivity":
                 case "Radiant Refractory Conductivity":
                 case "Convection Tube Thermal Conductivity":
@@ -1460,7 +1497,6 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case "Excess Air":
                 case "Stack Ambient Relative Humidity":
                 case "Wall Heat Loss Fraction":
-                case "Shield Radiant Fraction":
                     return "%";
                 case "Stack Height":
                 case "Radiant Tube Pitch":
@@ -1495,6 +1531,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case "Shield Number of Rows":
                 case "Radiant Number of Passes":
                 case "Convection Number of Tubes":
+                case "Shield Radiant Fraction":
                     return "";
                 case "Convection Fin Density": return "fins/m";
                 case "Stack Ambient Pressure": return u.pressure;
@@ -1516,10 +1553,11 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case "Shield Gas Outlet Temperature": case "Process Outlet Temperature":
                     return u.temperature;
                 case "Fuel LHV (mass)":
-                    return u.enthalpy;
+                    return "MJ/kg";
                 case "Radiant Average Heat Flux": return "W/m²";
                 case "Radiant Maximum Heat Flux": return "W/m²";
                 case "Overall Heat Transfer Coefficient":
+                case "Internal Heat Transfer Coefficient":
                     return u.heat_transf_coeff;
                 case "External Heat Transfer Coefficient":
                     return u.heat_transf_coeff;
@@ -1544,6 +1582,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             // A missing or unparsable value leaves d at 0, and the numeric cases below then store
             // 0. Parsing uses the invariant culture, so the decimal separator is always a dot.
             double.TryParse(propval?.ToString(), System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out d);
+            if (_siProps.Contains(prop)) d = d.ConvertToSI(GetPropertyUnit(prop, su));
 
             switch (prop)
             {
@@ -1565,14 +1604,14 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                     cfg.ShieldSection.Enabled = propval?.ToString()?.Equals("Yes", StringComparison.OrdinalIgnoreCase) == true
                         || propval?.ToString()?.Equals("True", StringComparison.OrdinalIgnoreCase) == true; return true;
                 case "Specified Outlet Temperature": SpecifiedOutletTemperature = d.ConvertToSI(u.temperature); return true;
-                case "Specified Duty": SpecifiedDuty = d.ConvertToSI(u.heatflow); return true;
+                case "Specified Duty": SpecifiedDuty = d.ConvertToSI(u.heatflow) * 1000; return true;
                 case "Stack Ambient Temperature": cfg.Stack.AmbientTemperature = d.ConvertToSI(u.temperature); return true;
                 case "Stack Ambient Pressure": cfg.Stack.AmbientPressure = d.ConvertToSI(u.pressure); return true;
                 case "Internal Heat Transfer Coefficient": InternalHeatTransferCoefficient = d; return true;
                 // Percent in, fraction stored. Example: 15 becomes 0.15.
                 case "Excess Air": cfg.ExcessAir = d / 100; return true;
                 case "Wall Heat Loss Fraction": cfg.WallHeatLossFraction = d / 100; return true;
-                // Geometry values are stored as given, with no unit conversion.
+                // Geometry values arrive converted to SI (_siProps).
                 case "Radiant Chamber Length": cfg.RadiantSection.Length = d; return true;
                 case "Radiant Chamber Width": cfg.RadiantSection.Width = d; return true;
                 case "Radiant Chamber Height": cfg.RadiantSection.Height = d; return true;

@@ -1,5 +1,6 @@
 using System;
 using WELNOLIO.Interfaces;
+using WELNOLIO.UnitOperations.FiredHeater.Enums;
 using XMLSerializer;
 
 namespace WELNOLIO.UnitOperations.FiredHeater.Models
@@ -195,11 +196,11 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
     /// </summary>
     public class FiredHeaterConfiguration : ICustomXMLSerialization
     {
-        public DraftType DraftType { get; set; } = DraftType.InducedDraft;
+        public DraftType DraftType { get; set; } = DraftType.Induced;
         public FurnaceType FurnaceType { get; set; } = FurnaceType.BoxVertical;
         public double ExcessAir { get; set; } = 0.15;
         public double WallHeatLossFraction { get; set; } = 0.02;
-        public FurnaceSpecMode SpecMode { get; set; } = FurnaceSpecMode.DutyGiven;
+        public FurnaceSpecMode SpecMode { get; set; } = FurnaceSpecMode.Duty;
 
         public RadiantSectionGeometry RadiantSection { get; set; } = new RadiantSectionGeometry();
         public ConvectionSectionGeometry ConvectionSection { get; set; } = new ConvectionSectionGeometry();

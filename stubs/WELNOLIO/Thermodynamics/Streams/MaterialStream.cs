@@ -75,6 +75,17 @@ namespace WELNOLIO.Thermodynamics.Streams
         public double GetVolumetricFlow() => Phases[0].Properties.volumetric_flow.GetValueOrDefault();
         public double GetMassEnthalpy() => Phases[0].Properties.enthalpy.GetValueOrDefault();
         public double GetMassEntropy() => Phases[0].Properties.entropy.GetValueOrDefault();
+
+        /// <summary>Mass enthalpy (kJ/kg) at temperature T and the stream's pressure: a PT flash of a
+        /// copy (the stand-in always flashes; callers pass equilibrium = true).</summary>
+        public double GetMassEnthalpyAt(double T, bool equilibrium)
+        {
+            var copy = (MaterialStream)Clone();
+            copy.SetTemperature(T);
+            copy.SetFlashSpec("PT");
+            copy.Calculate();
+            return copy.GetMassEnthalpy();
+        }
         public double[] GetOverallComposition() => Phases[0].Compounds.Values.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray();
 
         public void SetTemperature(double value) { Phases[0].Properties.temperature = value; }

@@ -18,7 +18,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         public virtual object Flash_PT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
             int n = Vz.Length;
-            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : PP.DW_CalcKvalue(Vz, Vz, T, P);
+            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Capped(PP.DW_CalcKvalue(Vz, Vz, T, P));
             double V = 0.5;
             var x = (double[])Vz.Clone();
             var y = (double[])Vz.Clone();
@@ -27,7 +27,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             {
                 V = RachfordRice(Vz, K, V);
                 Compositions(Vz, K, V, x, y);
-                var Knew = PP.DW_CalcKvalue(x, y, T, P);
+                var Knew = Capped(PP.DW_CalcKvalue(x, y, T, P));
                 double err = 0;
                 for (int i = 0; i < n; i++) err += Math.Abs(Knew[i] - K[i]) / (Math.Abs(K[i]) + 1e-20);
                 K = Knew;
@@ -142,6 +142,10 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             copy[0] = 1 - V; copy[1] = V; copy[2] = Vz.Clone(); copy[3] = Vz.Clone();
             return copy;
         }
+
+        /// <summary>K-values that overflow (a compound far above its critical temperature, even one absent from
+        /// the mixture) held at 1e100, so that they weigh as infinite and still multiply to 0 by a zero fraction.</summary>
+        private static double[] Capped(double[] K) => K.Select(k => Math.Min(k, 1e100)).ToArray();
 
         private static double Residual(double[] z, double[] K, double V)
         {
