@@ -788,7 +788,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 case FurnaceSpecMode.OutletTemperature:
                     sb.AppendLine(Row("Specified Outlet T",  F(fh.SpecifiedOutletTemperature, su.temperature)));
                     break;
-                case FurnaceSpecMode.DutyAbsorbed:
+                case FurnaceSpecMode.Duty:
                     sb.AppendLine(Row("Specified Duty",      F(fh.SpecifiedDuty, su.heatflow)));
                     break;
             }
