@@ -167,7 +167,12 @@ namespace WELNOLIO.Thermodynamics.Streams
             // As the simulator does after a package's own flash: the properties of each phase present.
             if (PropertyPackage.GetType().GetMethod("DW_CalcEquilibrium", new[] { typeof(PropertyPackages.FlashSpec), typeof(PropertyPackages.FlashSpec) }).DeclaringType != typeof(PropertyPackages.PropertyPackage))
                 foreach (var ph in new[] { PropertyPackages.Phase.Vapor, PropertyPackages.Phase.Liquid1, PropertyPackages.Phase.Solid })
-                    if (Phases[(int)ph].Properties.molarfraction > 0) PropertyPackage.DW_CalcPhaseProps(ph);
+                    if (Phases[(int)ph].Properties.molarfraction > 0)
+                    {
+                        Phases[(int)ph].Properties.temperature = Phases[0].Properties.temperature;
+                        Phases[(int)ph].Properties.pressure = Phases[0].Properties.pressure;
+                        PropertyPackage.DW_CalcPhaseProps(ph);
+                    }
             AtEquilibrium = true;
             Calculated = true;
             LastUpdated = DateTime.Now;

@@ -39,12 +39,12 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary
             return cp;
         }
 
-        /// <summary>Liquid enthalpy relative to the ideal-gas reference: Cp (T − 298.15), kJ/kg.</summary>
-        public double LiquidEnthalpy(double T, Array Vx, List<ICompoundConstantProperties> cprops, double[] activcoeff, double[] dactivcoeffdT) =>
-            HeatCapacityCp(T, Vx, cprops) * (T - 298.15);
+        /// <summary>The electrolyte term of the liquid enthalpy, kJ/kg: what the packages take off the ideal
+        /// gas less the heat of vaporisation (the mixing heat of the ions). An ideal solution has none.</summary>
+        public double LiquidEnthalpy(double T, Array Vx, List<ICompoundConstantProperties> cprops, double[] activcoeff, double[] dactivcoeffdT) => 0.0;
 
-        public double SolidEnthalpy(double T, Array Vx, List<ICompoundConstantProperties> cprops) =>
-            HeatCapacityCp(T, Vx, cprops) * (T - 298.15);
+        /// <summary>The solid's own term beyond the heat of fusion, kJ/kg: none in an ideal solution.</summary>
+        public double SolidEnthalpy(double T, Array Vx, List<ICompoundConstantProperties> cprops) => 0.0;
 
         /// <summary>Osmotic coefficient of an ideal solution: 1.</summary>
         public double OsmoticCoeff(Array Vx, double[] activcoeff, List<ICompoundConstantProperties> cprops) => 1.0;

@@ -15,7 +15,12 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         public int MaxIterations = 100;
         public double Tolerance = 1e-10;
 
-        public virtual object Flash_PT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
+        public virtual object Flash_PT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null) =>
+            NestedLoopsPT(Vz, P, T, PP, ReuseKI, PrevKi);
+
+        /// <summary>The nested-loop PT flash on the package's K-values; P-VF and T-VF run on it even where a
+        /// subclass overrides Flash_PT.</summary>
+        private object NestedLoopsPT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
             int n = Vz.Length;
             var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Capped(PP.DW_CalcKvalue(Vz, Vz, T, P));
@@ -52,7 +57,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         public virtual object Flash_PV(double[] Vz, double P, double V, double Tref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
             // The Rachford-Rice residual at the target vapour fraction rises with T.
-            Func<double, double> g = T => Residual(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V);
+            Func<double, double> g = T => Residual(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V);
             double lo = 1.0, hi = 6000.0;
             int it = 0;
             for (; it < 200 && hi - lo > 1e-7; it++)
@@ -61,14 +66,14 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 if (g(T) > 0) hi = T; else lo = T;
             }
             double Ts = 0.5 * (lo + hi);
-            var r = Fixed(Vz, (object[])Flash_PT(Vz, P, Ts, PP), V);
+            var r = Fixed(Vz, (object[])NestedLoopsPT(Vz, P, Ts, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ts, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
 
         public virtual object Flash_TV(double[] Vz, double T, double V, double Pref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
             // The residual falls as P rises; bisection on ln P between 1 Pa and 1e9 Pa.
-            Func<double, double> g = P => Residual(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V);
+            Func<double, double> g = P => Residual(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V);
             double lo = 0.0, hi = Math.Log(1e9);
             int it = 0;
             for (; it < 200 && hi - lo > 1e-12; it++)
@@ -77,7 +82,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 if (g(Math.Exp(m)) > 0) lo = m; else hi = m;
             }
             double Ps = Math.Exp(0.5 * (lo + hi));
-            var r = Fixed(Vz, (object[])Flash_PT(Vz, Ps, T, PP), V);
+            var r = Fixed(Vz, (object[])NestedLoopsPT(Vz, Ps, T, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ps, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
 
