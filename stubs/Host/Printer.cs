@@ -78,7 +78,7 @@ namespace WELNOLIO.Host
             foreach (var kv in ms.Phases)
             {
                 var p = kv.Value.Properties;
-                if ((kv.Key == 3 && ms.Phases[1].Properties.molarfraction > 0) || !(p.molarfraction > 0)) continue;
+                if ((kv.Key == 3 && ms.Phases[1].Properties.molarfraction > 0 && !p.pH.HasValue) || !(p.molarfraction > 0)) continue;
                 w.WriteLine(string.Format(ci, "  phase {0} {1}: mole fraction {2:G6}, mass fraction {3:G6}, {4:G6} kg/s, T {5:G6} K, P {6:G6} Pa, " +
                     "rho {7:G6} kg/m3, h {8:G6} kJ/kg, s {9:G6} kJ/[kg.K], Cp {10:G6} kJ/[kg.K], mu {11:G6} Pa.s, k {12:G6} W/[m.K]",
                     kv.Key, kv.Value.Name, p.molarfraction, p.massfraction, p.massflow, p.temperature, p.pressure,

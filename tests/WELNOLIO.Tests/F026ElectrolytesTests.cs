@@ -94,6 +94,46 @@ namespace WELNOLIO.Tests
             Assert.True(s.Phases[3].Compounds["Sodium ion"].MoleFraction > 0.01);
         }
 
+        /// <summary>Runs examples/NAME on the Host as its start command does; returns the error count and the print.</summary>
+        static (int Errors, string Output) Example(string name)
+        {
+            var dir = Path.GetDirectoryName(typeof(F026ElectrolytesTests).Assembly.Location);
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            var output = new StringWriter();
+            return (Program.RunFile(Path.Combine(dir, "examples", name), output).Errors, output.ToString());
+        }
+
+        /// <summary>The first number after a regex's match in the output of the step whose stream spec is given.</summary>
+        static double After(string output, string spec, string pattern)
+        {
+            var block = output.Substring(output.IndexOf("spec " + spec + ")"));
+            return double.Parse(System.Text.RegularExpressions.Regex.Match(block, pattern + @" ([-0-9.E+]+)").Groups[1].Value,
+                System.Globalization.CultureInfo.InvariantCulture);
+        }
+
+        [Fact]
+        public void ENRTLExampleRunsEveryFlashSpec()
+        {
+            var (errors, output) = Example("026-electrolyte-nrtl.xml");
+            Assert.Equal(0, errors);
+            Assert.InRange(After(output, "PH", "Temperature ="), 298.0, 298.3);   // the PT flash's enthalpy gives its T back
+            Assert.InRange(After(output, "PS", "Temperature ="), 298.0, 298.3);
+            Assert.InRange(After(output, "TVF", "Pressure ="), 5e3, 5e4);     // bubble point of the brine with its CO2
+            Assert.InRange(After(output, "PT", "pH"), 5.5, 6.5);              // CO2/HCO3- at 3:2
+        }
+
+        [Theory]
+        [InlineData("026-extended-uniquac.xml", "PT", "pH", 9.3, 9.9)]                     // carbonate/bicarbonate 1:1 at I = 1
+        [InlineData("026-hcl.xml", "PVF", "Temperature =", 374.0, 380.0)]                 // 10 wt% HCl boils near 104 C
+        [InlineData("026-sour-water.xml", "PT", "pH", 8.5, 9.2)]                          // NH3-rich sour water
+        [InlineData("026-glycol.xml", "PT", @"Vapor: [^\n]*\n    x: Water", 1e-5, 2e-4)] // water left in the gas
+        public void PackageExamplesFlashOnTheHost(string example, string spec, string pattern, double lo, double hi)
+        {
+            var (errors, output) = Example(example);
+            Assert.Equal(0, errors);
+            Assert.InRange(After(output, spec, pattern), lo, hi);
+        }
+
         [Fact]
         public void SaveRefusedCloneAndParametersWork()
         {
