@@ -17,13 +17,102 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Inventory
         private readonly UtilityEmissions _utilEmissions;
 
         /// <summary>
-        /// Neither dependency is checked for null here. _utilEmissions is stored but not read by
-        /// any method in this class.
+        /// Neither dependency is checked for null here. _utilEmissions gives Build its utility
+        /// factors.
         /// </summary>
         public InventoryBuilder(EmissionFactorDatabase efDb, UtilityEmissions utilEmissions)
         {
             _efDb = efDb;
             _utilEmissions = utilEmissions;
+        }
+
+        /// <summary>
+        /// Builds the plant inventory: feed streams as raw materials, product streams as one
+        /// Product item per stream (named by its tag), utilities of the unit operations and the
+        /// direct emissions. The include flags and the boundary drop whole flow types at the end;
+        /// Gate-to-Gate leaves out the upstream (raw material) items.
+        /// </summary>
+        public List<InventoryItem> Build(IFlowsheet flowsheet, LCASettings settings)
+        {
+            var inventory = new List<InventoryItem>();
+            double hours = settings.OperatingHoursPerYear;
+            var elecFactor = _utilEmissions.GetElectricityFactor(settings.GridMixRegion);
+            var heatFactor = UtilityEmissions.GetHeatingFactor();
+            var coolFactor = _utilEmissions.GetCoolingFactor(settings.GridMixRegion);
+
+            foreach (var obj in flowsheet.SimulationObjects.Values)
+            {
+                var type = obj.GraphicObject.ObjectType;
+                string tag = obj.GraphicObject.Tag;
+                if (type == ObjectType.MaterialStream)
+                {
+                    // Feed: no inlet, connected outlet. Product: connected inlet, no outlet.
+                    bool hasIn = obj.GraphicObject.InputConnectors[0].IsAttached;
+                    bool hasOut = obj.GraphicObject.OutputConnectors[0].IsAttached;
+                    var ms = (IMaterialStream)obj;
+                    if (!hasIn && hasOut)
+                        AddCompoundItems(inventory, ms, tag, InventoryFlowType.RawMaterial, hours);
+                    else if (hasIn && !hasOut)
+                    {
+                        double flow = ms.Phases[0].Properties.massflow.GetValueOrDefault();
+                        if (flow >= 1e-12)
+                            inventory.Add(new InventoryItem
+                            {
+                                Name = tag,
+                                FlowType = InventoryFlowType.Product,
+                                FlowRate = flow,
+                                AnnualAmount = flow * 3600.0 * hours,
+                                SourceUnitOp = tag
+                            });
+                    }
+                    continue;
+                }
+                if (type == ObjectType.EnergyStream) continue;
+
+                AnalyzeBioOpEnergy(obj, tag, obj.GetType().Name, inventory, hours, elecFactor, heatFactor, coolFactor);
+                if (type == ObjectType.External)
+                {
+                    try { AnalyzeExternalEnergy(obj, tag, inventory, hours, elecFactor, heatFactor, coolFactor); } catch { }
+                    continue;
+                }
+
+                // Built-in unit operations: shaft work is electricity, heater/cooler duties are
+                // heating or cooling by their sign (kW, so kWh per operating hour).
+                double duty;
+                try { duty = GetDuty((IUnitOperation)obj, type); } catch { continue; }
+                if (Math.Abs(duty) <= 1e-10) continue;
+                InventoryFlowType flowType;
+                EmissionFactor factor;
+                if (type == ObjectType.Compressor || type == ObjectType.Pump)
+                { flowType = InventoryFlowType.Electricity; factor = elecFactor; }
+                else if (type == ObjectType.Heater || type == ObjectType.Cooler)
+                {
+                    bool heating = (type == ObjectType.Heater) == (duty > 0);
+                    flowType = heating ? InventoryFlowType.Heating : InventoryFlowType.Cooling;
+                    factor = heating ? heatFactor : coolFactor;
+                }
+                else continue;
+                double q = Math.Abs(duty);
+                inventory.Add(new InventoryItem
+                {
+                    Name = $"{tag} - {flowType}",
+                    FlowType = flowType,
+                    FlowRate = q,
+                    AnnualAmount = q * hours,
+                    SourceUnitOp = tag,
+                    MatchedFactor = factor
+                });
+            }
+
+            AddReactorEmissions(inventory, flowsheet, hours);
+
+            bool upstream = settings.IncludeUpstreamImpacts && settings.Boundary == SystemBoundary.CradleToGate;
+            inventory.RemoveAll(i =>
+                (i.FlowType == InventoryFlowType.RawMaterial && !upstream) ||
+                (i.FlowType == InventoryFlowType.DirectEmission && !settings.IncludeDirectEmissions) ||
+                ((i.FlowType == InventoryFlowType.Electricity || i.FlowType == InventoryFlowType.Heating ||
+                  i.FlowType == InventoryFlowType.Cooling) && !settings.IncludeUtilityEmissions));
+            return inventory;
         }
 
         /// <summary>
