@@ -27,6 +27,7 @@ namespace WELNOLIO.FlowsheetBase
         public Dictionary<string, IPropertyPackage> PropertyPackages { get; } = new Dictionary<string, IPropertyPackage>();
         public Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; } = new Dictionary<string, ICompoundConstantProperties>();
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
+        public dynamic ExtraProperties { get; set; } = new System.Dynamic.ExpandoObject();
 
         /// <summary>Messages shown, in order, with their type.</summary>
         public List<Tuple<IFlowsheet.MessageType, string>> Messages { get; } = new List<Tuple<IFlowsheet.MessageType, string>>();

@@ -4,6 +4,8 @@ namespace WELNOLIO.GlobalSettings
     public static class Settings
     {
         public static bool OldUI = true;
+        /// <summary>Screen scale factor (1 = 96 dpi).</summary>
+        public static double DpiScale = 1.0;
         public static bool DrawingAntiAlias = true;
         public static bool CallSolverOnEditorPropertyChanged = true;
         /// <summary>A WeifenLuo.WinFormsUI.Docking.DockState, as an int.</summary>

@@ -12,6 +12,8 @@ namespace WELNOLIO.Interfaces
         Dictionary<string, IPropertyPackage> PropertyPackages { get; }
         Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }
         IFlowsheetOptions FlowsheetOptions { get; }
+        /// <summary>Values plug-ins keep with the flowsheet (an ExpandoObject: IDictionary&lt;string, object&gt;).</summary>
+        dynamic ExtraProperties { get; set; }
         void ShowMessage(string text, MessageType mtype);
         void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
         void DisplayForm(object form);

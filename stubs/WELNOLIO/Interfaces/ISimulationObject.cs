@@ -18,6 +18,7 @@ namespace WELNOLIO.Interfaces
         IFlowsheet GetFlowsheet();
         void SetFlowsheet(IFlowsheet fs);
         string GetDisplayName();
+        string GetDisplayDescription();
         string[] GetProperties(PropertyType proptype);
         object GetPropertyValue(string prop, IUnitsOfMeasure su = null);
         string GetPropertyUnit(string prop, IUnitsOfMeasure su = null);

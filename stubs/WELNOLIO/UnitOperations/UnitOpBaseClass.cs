@@ -12,7 +12,7 @@ using WELNOLIO.Thermodynamics.Streams;
 namespace WELNOLIO.UnitOperations.UnitOperations
 {
     [Serializable]
-    public abstract class UnitOpBaseClass : BaseClass
+    public abstract class UnitOpBaseClass : BaseClass, IUnitOperation
     {
         [NonSerialized] private IPropertyPackage _pp;
 
@@ -25,6 +25,8 @@ namespace WELNOLIO.UnitOperations.UnitOperations
         }
 
         public virtual bool MobileCompatible => false;
+        public virtual string Prefix => "";
+        public virtual bool IsPremium => false;
 
         public virtual double GetPreferredGraphicObjectWidth() => 40;
         public virtual double GetPreferredGraphicObjectHeight() => 40;

@@ -22,11 +22,12 @@ namespace WELNOLIO.Thermodynamics.Streams
 
         public override string[] GetProperties(PropertyType proptype) => new[] { "Energy Flow" };
 
+        /// <summary>"PROP_ES_0" is the host's code for the energy flow.</summary>
         public override object GetPropertyValue(string prop, IUnitsOfMeasure su = null) =>
-            prop == "Energy Flow" && EnergyFlow.HasValue ? SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(GetPropertyUnit(prop, su), EnergyFlow.Value) : (object)null;
+            (prop == "Energy Flow" || prop == "PROP_ES_0") && EnergyFlow.HasValue ? SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(GetPropertyUnit(prop, su), EnergyFlow.Value) : (object)null;
 
         public override string GetPropertyUnit(string prop, IUnitsOfMeasure su = null) =>
-            prop == "Energy Flow" ? (su as SharedClasses.SystemsOfUnits.Units ?? new SharedClasses.SystemsOfUnits.SI()).heatflow : "";
+            prop == "Energy Flow" || prop == "PROP_ES_0" ? (su as SharedClasses.SystemsOfUnits.Units ?? new SharedClasses.SystemsOfUnits.SI()).heatflow : "";
 
         public override bool SetPropertyValue(string prop, object propval, IUnitsOfMeasure su = null)
         {

@@ -16,7 +16,7 @@ using WELNOLIO.Thermodynamics.PropertyPackages;
 namespace WELNOLIO.Thermodynamics.Streams
 {
     [Serializable]
-    public class MaterialStream : BaseClass
+    public class MaterialStream : BaseClass, IMaterialStream
     {
         public static readonly string[] PhaseNames = { "Mixture", "OverallLiquid", "Vapor", "Liquid1", "Liquid2", "Liquid3", "Aqueous", "Solid" };
 

@@ -74,6 +74,20 @@ namespace WELNOLIO.UI.Shared
             return tb;
         }
 
+        public static NumericStepper CreateAndAddNumericEditorRow(DynamicLayout container, string text, double value,
+            double minvalue, double maxvalue, int decimalplaces, Action<NumericStepper, EventArgs> command)
+        {
+            var ns = new NumericStepper { MinValue = minvalue, MaxValue = maxvalue, DecimalPlaces = decimalplaces, Value = value };
+            if (command != null) ns.ValueChanged += (s, e) => command((NumericStepper)s, e);
+            container.AddRow(new Label { Text = text }, null, ns);
+            return ns;
+        }
+
+        public static void CreateAndAddEmptySpace(DynamicLayout container)
+        {
+            container.AddRow(new Label { Text = "", Height = 10 });
+        }
+
         public static CheckBox CreateAndAddCheckBoxRow(DynamicLayout container, string text, bool value,
             Action<CheckBox, EventArgs> command, Action tooltip = null)
         {

@@ -1,0 +1,32 @@
+// Stand-in for the host simulator: the heater. Heats its inlet to OutletTemperature (K) with a pressure
+// drop DeltaP (Pa); DeltaQ is the heat added (kW), DeltaT the temperature rise (K).
+using System;
+using WELNOLIO.Interfaces.Enums.GraphicObjects;
+
+namespace WELNOLIO.UnitOperations.UnitOperations
+{
+    [Serializable]
+    public class Heater : HostUnitOperation
+    {
+        protected override ObjectType HostObjectType => ObjectType.Heater;
+
+        public double OutletTemperature { get; set; } = 298.15;
+        public double DeltaP { get; set; }
+        public double? DeltaQ { get; set; }
+        public double? DeltaT { get; set; }
+
+        public override void Calculate(object args = null)
+        {
+            var inlet = GetInletMaterialStream(0);
+            var outlet = GetOutletMaterialStream(0);
+            outlet.Assign(inlet);
+            outlet.SetTemperature(OutletTemperature);
+            outlet.SetPressure(inlet.GetPressure() - DeltaP);
+            outlet.SetFlashSpec("PT");
+            outlet.Calculate();
+            DeltaT = OutletTemperature - inlet.GetTemperature();
+            DeltaQ = inlet.GetMassFlow() * (outlet.GetMassEnthalpy() - inlet.GetMassEnthalpy());
+            SetEnergyStream(DeltaQ.Value);
+        }
+    }
+}
