@@ -69,7 +69,7 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment
             // written before the failure stay in place.
             try
             {
-                var ep = flowsheet.ExtraProperties;
+                var ep = (IDictionary<string, object>)flowsheet.ExtraProperties;
                 ep["LCA_FunctionalUnit"] = result.FunctionalUnit;
                 ep["LCA_AnnualProductionFU"] = result.AnnualProductionFU;
 

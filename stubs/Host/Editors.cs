@@ -80,7 +80,7 @@ namespace WELNOLIO.Host
         }
 
         /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out).</summary>
-        private static Bitmap Screenshot(Form f)
+        internal static Bitmap Screenshot(Form f)
         {
             f.Activate();
             Pump();

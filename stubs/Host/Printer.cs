@@ -42,6 +42,11 @@ namespace WELNOLIO.Host
                 if (o is MaterialStream ms) PrintStream(run, ms);
                 else PrintObject(run, o);
             }
+            if (name == null && fs.ExtraProperties is IDictionary<string, object> extra && extra.Count > 0)
+            {
+                run.Out.WriteLine("== Flowsheet");
+                foreach (var kv in extra) run.Out.WriteLine("  Extra " + kv.Key + " = " + Show(kv.Value));
+            }
         }
 
         private static void PrintObject(HostRun run, ISimulationObject o)

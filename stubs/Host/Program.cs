@@ -319,11 +319,13 @@ namespace WELNOLIO.Host
         /// member at path; prints what it returns.</summary>
         private static void Invoke(HostRun run, XElement el)
         {
-            object target = Target(run, el);
+            // type= names a class whose static method is called (a plug-in's API).
+            object target = A(el, "type") != null ? null : Target(run, el);
             if (A(el, "path") != null) foreach (var part in A(el, "path").Split('.')) target = GetMember(target, part);
+            var type = target?.GetType() ?? FindType(run, A(el, "type"));
             var args = el.Elements("Arg").Select(a => a.Value).ToList();
             var name = A(el, "method");
-            foreach (var m in target.GetType().GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)
+            foreach (var m in type.GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static)
                 .Where(m => m.Name == name && m.GetParameters().Length >= args.Count &&
                             m.GetParameters().Skip(args.Count).All(p => p.IsOptional)))
             {
@@ -337,7 +339,7 @@ namespace WELNOLIO.Host
                 if (m.ReturnType != typeof(void)) run.Out.WriteLine(name + " -> " + Printer.Show(result));
                 return;
             }
-            throw new MissingMethodException(target.GetType().Name, name);
+            throw new MissingMethodException(type.Name, name);
         }
 
         /// <summary>Runs a unit-operation extension (a class with Run(unit operation)) on an object.</summary>
@@ -360,7 +362,8 @@ namespace WELNOLIO.Host
                 ext = ((System.Collections.IEnumerable)coll.GetValue(ext)).Cast<object>().First(x =>
                     new[] { "ID", "DisplayText" }.Any(p => x.GetType().GetProperty(p)?.GetValue(x) as string == A(el, "item")));
             ext.GetType().GetMethod("SetFlowsheet")?.Invoke(ext, new object[] { run.Flowsheet });
-            ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null);
+            // A modal dialog the item opens is answered as the element says (Dialogs.Answer).
+            Dialogs.Answer(run, el, () => ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null));
             run.Out.WriteLine("Extender " + ext.GetType().Name + " ran");
         }
     }

@@ -110,7 +110,7 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Analysis
         }
 
         /// <summary>
-        /// Builds one entry per source unit operation from its non-product items, plus a leading
+        /// Builds one entry per source unit operation from its utility and emission items, plus a leading
         /// upstream entry for raw materials.
         /// </summary>
         private List<UnitOpImpact> BuildUnitOpBreakdown(
@@ -120,9 +120,10 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Analysis
         {
             var breakdown = new List<UnitOpImpact>();
 
-            // Group inventory items by source unit op
+            // Group inventory items by source unit op; raw materials go to the upstream entry below
             var grouped = inventory
-                .Where(i => !string.IsNullOrEmpty(i.SourceUnitOp) && i.FlowType != InventoryFlowType.Product)
+                .Where(i => !string.IsNullOrEmpty(i.SourceUnitOp) && i.FlowType != InventoryFlowType.Product &&
+                            i.FlowType != InventoryFlowType.RawMaterial)
                 .GroupBy(i => i.SourceUnitOp);
 
             foreach (var group in grouped)
