@@ -147,35 +147,11 @@ namespace WELNOLIO.Extensions.TEALCAIntegration
         }
 
         /// <summary>
-        /// Runs TEA and LCA with this extension's saved defaults.
+        /// Runs LCA, then TEA, with this extension's saved defaults; TEA's carbon cost reads the
+        /// per-unit GWP values that LCA writes.
         /// </summary>
         private void RunIntegration()
         {
-            if (_settings.EnableTEA)
-            {
-                // Each analysis has its own try, so a TEA failure does not stop LCA from running.
-                try
-                {
-                    var s = new TechnoEconomicAnalysis.Models.TEASettings()
-                    {
-                        DiscountRate = _settings.DiscountRate,
-                        PlantLifeYears = _settings.PlantLifeYears,
-                        TaxRate = _settings.TaxRate,
-                        ConstructionPeriodYears = _settings.ConstructionPeriodYears,
-                        WorkingCapitalFraction = _settings.WorkingCapitalFraction,
-                        OperatingHoursPerYear = _settings.OperatingHoursPerYear,
-                        ProductSellingPricePerKg = _settings.ProductSellingPricePerKg,
-                        AnnualProductionKgPerYear = _settings.AnnualProductionKgPerYear,
-                        ProductStreamName = _settings.ProductStreamName,
-                        DepreciationYears = _settings.DepreciationYears,
-                        SalvageValueFraction = _settings.SalvageValueFraction,
-                        CarbonTaxPerTonneCO2 = _settings.CarbonTaxPerTonneCO2
-                    };
-                    TechnoEconomicAnalysis.TEAApi.Analyze(_flowsheet, s);
-                }
-                catch { }
-            }
-
             if (_settings.EnableLCA)
             {
                 try
@@ -194,6 +170,31 @@ namespace WELNOLIO.Extensions.TEALCAIntegration
                         IncludeUtilityEmissions = _settings.IncludeUtilityEmissions
                     };
                     LifeCycleAssessment.LCAApi.Analyze(_flowsheet, s);
+                }
+                catch { }
+            }
+
+            if (_settings.EnableTEA)
+            {
+                // Each analysis has its own try, so an LCA failure does not stop TEA from running.
+                try
+                {
+                    var s = new TechnoEconomicAnalysis.Models.TEASettings()
+                    {
+                        DiscountRate = _settings.DiscountRate,
+                        PlantLifeYears = _settings.PlantLifeYears,
+                        TaxRate = _settings.TaxRate,
+                        ConstructionPeriodYears = _settings.ConstructionPeriodYears,
+                        WorkingCapitalFraction = _settings.WorkingCapitalFraction,
+                        OperatingHoursPerYear = _settings.OperatingHoursPerYear,
+                        ProductSellingPricePerKg = _settings.ProductSellingPricePerKg,
+                        AnnualProductionKgPerYear = _settings.AnnualProductionKgPerYear,
+                        ProductStreamName = _settings.ProductStreamName,
+                        DepreciationYears = _settings.DepreciationYears,
+                        SalvageValueFraction = _settings.SalvageValueFraction,
+                        CarbonTaxPerTonneCO2 = _settings.CarbonTaxPerTonneCO2
+                    };
+                    TechnoEconomicAnalysis.TEAApi.Analyze(_flowsheet, s);
                 }
                 catch { }
             }

@@ -36,9 +36,9 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Economics
             double cumDiscounted = 0;
             double paybackYears = -1;
 
-            // Construction years
+            // Construction years (none: the whole investment is spent in year 0)
             double constrCashPerYear = tci / Math.Max(constrYears, 1);
-            for (int yr = -constrYears; yr < 0; yr++)
+            for (int yr = -constrYears; yr < (constrYears > 0 ? 0 : 1); yr++)
             {
                 double cf = -constrCashPerYear;
                 cumulative += cf;
