@@ -36,11 +36,11 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
 
             var tabs = new TabControl { Dock = DockStyle.Fill };
             tabs.TabPages.Add(Page("Settings", BuildSettingsTab()));
-            _gvInventory = Grid("Name", "Type", "Source", "Flow Rate", "Annual Amount", "Emission Factor");
+            _gvInventory = Grid("gvInventory", "Name", "Type", "Source", "Flow Rate", "Annual Amount", "Emission Factor");
             tabs.TabPages.Add(Page("Inventory", _gvInventory));
-            _gvImpacts = Grid("Category", "Full Name", "Unit", "Per FU", "Annual");
+            _gvImpacts = Grid("gvImpacts", "Category", "Full Name", "Unit", "Per FU", "Annual");
             tabs.TabPages.Add(Page("Impact Results", _gvImpacts));
-            _gvContributions = Grid("Unit Op", "Type", "GWP (kg CO2e)", "Contribution %", "Dominant");
+            _gvContributions = Grid("gvContributions", "Unit Op", "Type", "GWP (kg CO2e)", "Contribution %", "Dominant");
             _chart = new Panel { Dock = DockStyle.Fill, BackColor = Color.White };
             _chart.Paint += DrawChart;
             var split = new TableLayoutPanel { Dock = DockStyle.Fill, RowCount = 2, ColumnCount = 1 };
@@ -51,12 +51,13 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
             tabs.TabPages.Add(Page("Contribution Analysis", split));
             _report = new TextBox
             {
+                Name = "txtReport",
                 Dock = DockStyle.Fill, Multiline = true, ReadOnly = true, WordWrap = false,
                 ScrollBars = ScrollBars.Both, Font = new Font(FontFamily.GenericMonospace, 9)
             };
             tabs.TabPages.Add(Page("Report", _report));
 
-            _lblSummary = new Label { Dock = DockStyle.Bottom, Height = 26, Padding = new Padding(6, 4, 6, 4), Text = "Ready." };
+            _lblSummary = new Label { Name = "lblSummary", Dock = DockStyle.Bottom, Height = 26, Padding = new Padding(6, 4, 6, 4), Text = "Ready." };
             Controls.Add(tabs);
             Controls.Add(_lblSummary);
         }
@@ -69,10 +70,11 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
             return page;
         }
 
-        private static DataGridView Grid(params string[] headers)
+        private static DataGridView Grid(string name, params string[] headers)
         {
             var gv = new DataGridView
             {
+                Name = name,
                 ReadOnly = true, AllowUserToAddRows = false, AllowUserToDeleteRows = false, RowHeadersVisible = false,
                 AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells, BackgroundColor = SystemColors.Window
             };

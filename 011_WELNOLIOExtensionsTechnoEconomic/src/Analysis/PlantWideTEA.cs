@@ -288,9 +288,9 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
             // 1. Update cost correction factors
             UpdateFactors(ccase);
 
-            // 2. Map equipments and streams
-            MapEquipments(flowsheet, ccase, ccase.CompositeCorrectionEquipment);
-            MapStreams(flowsheet, ccase, settings);
+            // 2. Map equipments and streams, unless already mapped (edits made in the grids stay)
+            if (ccase.Equipments.Count == 0) MapEquipments(flowsheet, ccase, ccase.CompositeCorrectionEquipment);
+            if (ccase.Materials.Count == 0 && ccase.Utilities.Count == 0) MapStreams(flowsheet, ccase, settings);
 
             // 3. CAPEX
             ProductionCostCalculator.CalculateCAPEX(ccase, ccase.CompositeCorrectionEquipment);

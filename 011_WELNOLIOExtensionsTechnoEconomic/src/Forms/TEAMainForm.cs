@@ -43,7 +43,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
 
             var tabs = new TabControl { Dock = DockStyle.Fill };
             tabs.TabPages.Add(Page("Settings", BuildSettingsTab()));
-            _gvEquipment = Grid(Col("Name", "Name"), Check("Active", "Active"), Col("Equipment Type", "EqType"),
+            _gvEquipment = Grid("gvEquipment", Col("Name", "Name"), Check("Active", "Active"), Col("Equipment Type", "EqType"),
                 Col("Capacity Type", "CapType"), Col("Sizing", "Capacity", true), Col("Units", "CapUnit"),
                 Col("Base Price ($)", "BasePrice"), Col("Correction", "Correction", true),
                 Col("Corrected Price ($)", "CorrectedPrice"), Col("Override ($)", "Override", true),
@@ -51,7 +51,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
             tabs.TabPages.Add(Page("Equipment", _gvEquipment));
             var matNames = new List<string> { "—" };
             matNames.AddRange(_engine.Materials.OrderBy(m => m.Name).Select(m => m.Name));
-            _gvMaterials = Grid(Col("Stream", "Name"), Check("Use", "Use"),
+            _gvMaterials = Grid("gvMaterials", Col("Stream", "Name"), Check("Use", "Use"),
                 Combo("Type", "TypeStr", new List<string> { "Raw Material", "Product" }), Col("Main Component", "MainComp"),
                 Combo("Material", "MaterialName", matNames), Col("Flow (kg/s)", "Flow"),
                 Col("Unit Price ($/kg)", "UnitPrice", true), Col("Annual Cost ($)", "AnnualCost"),
@@ -59,21 +59,22 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
             tabs.TabPages.Add(Page("Materials", _gvMaterials));
             var utilNames = new List<string> { "—" };
             utilNames.AddRange(_engine.Utilities.OrderBy(u => u.Name).Select(u => u.Name));
-            _gvUtilities = Grid(Col("Stream", "Name"), Check("Active", "Active"), Combo("Utility Type", "UtilType", utilNames),
+            _gvUtilities = Grid("gvUtilities", Col("Stream", "Name"), Check("Active", "Active"), Combo("Utility Type", "UtilType", utilNames),
                 Col("Amount (kW)", "Amount"), Col("Unit Price", "UnitPrice", true), Col("Annual Cost ($)", "AnnualCost"),
                 Col("Correction", "Correction", true), Col("Corrected ($)", "CorrectedCost"), Col("Comments", "Comments", true));
             tabs.TabPages.Add(Page("Utilities", _gvUtilities));
-            _gvCashFlow = Grid(Col("Year", ""), Col("Revenue ($)", ""), Col("OPEX ($)", ""), Col("Depreciation ($)", ""),
+            _gvCashFlow = Grid("gvCashFlow", Col("Year", ""), Col("Revenue ($)", ""), Col("OPEX ($)", ""), Col("Depreciation ($)", ""),
                 Col("Tax ($)", ""), Col("Net CF ($)", ""), Col("Discounted CF ($)", ""), Col("Cumulative CF ($)", ""));
             tabs.TabPages.Add(Page("Cash Flow", _gvCashFlow));
             _report = new TextBox
             {
+                Name = "txtReport",
                 Multiline = true, ReadOnly = true, WordWrap = false, ScrollBars = ScrollBars.Both,
                 Font = new Font(FontFamily.GenericMonospace, 9)
             };
             tabs.TabPages.Add(Page("Report", _report));
 
-            _lblSummary = new Label { Dock = DockStyle.Bottom, Height = 26, Padding = new Padding(6, 4, 6, 4), Text = "Ready." };
+            _lblSummary = new Label { Name = "lblSummary", Dock = DockStyle.Bottom, Height = 26, Padding = new Padding(6, 4, 6, 4), Text = "Ready." };
             Controls.Add(tabs);
             Controls.Add(_lblSummary);
         }
@@ -99,10 +100,11 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
         /// A grid over row objects; after an edit the row is repainted so that the derived
         /// columns (prices, costs) show the new values.
         /// </summary>
-        private static DataGridView Grid(params DataGridViewColumn[] cols)
+        private static DataGridView Grid(string name, params DataGridViewColumn[] cols)
         {
             var gv = new DataGridView
             {
+                Name = name,
                 AutoGenerateColumns = false, AllowUserToAddRows = false, AllowUserToDeleteRows = false,
                 RowHeadersVisible = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells,
                 BackgroundColor = SystemColors.Window

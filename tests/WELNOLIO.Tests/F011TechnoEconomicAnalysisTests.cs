@@ -1,0 +1,106 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using System.Windows.Forms;
+using WELNOLIO.Extensions.TechnoEconomicAnalysis;
+using WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis;
+using WELNOLIO.Extensions.TechnoEconomicAnalysis.CostEstimation;
+using WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms;
+using WELNOLIO.Extensions.TechnoEconomicAnalysis.Models;
+using WELNOLIO.Host;
+using WELNOLIO.Interfaces;
+using WELNOLIO.Thermodynamics.Streams;
+using Xunit;
+
+namespace WELNOLIO.Tests
+{
+    public class F011TechnoEconomicAnalysisTests
+    {
+        static HostRun Plant(StringWriter output = null) =>
+            F004LifeCycleAssessmentTests.Example("011-techno-economic-analysis.xml", typeof(TEAApi).Assembly, output);
+
+        const double Cepci = 806.9 / 550.8;
+
+        [Fact]
+        public void MenuItemAndHookRefuseAndThePlantWideAnalysisRunsBehindThem()
+        {
+            var output = new StringWriter();
+            var r = Plant(output);
+            Assert.Equal(2, r.Errors);
+            Assert.Equal(2, Regex.Matches(output.ToString(), "ERROR in <Exten\\w+>: Exception: Unable to retrieve").Count);
+
+            // Per-unit costing: the pump at its feed's flow in L/s, A + B S^N (2010) corrected by CEPCI.
+            var ep = F004LifeCycleAssessmentTests.Extra(r.Flowsheet);
+            var p1 = F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects["P1"]);
+            double flow = ((MaterialStream)r.Flowsheet.SimulationObjects["EtOH-Feed"]).GetVolumetricFlow() * 1000;
+            Assert.Equal((8000 + 240 * Math.Pow(flow, 0.9)) * Cepci, (double)p1["TEA_P1_Price_USD"], 1);
+            Assert.Equal("kW", F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects["C1"])["TEA_C1_CapacityUnit"]);
+
+            // Plant-wide: CAPEX from the four units, OPEX, revenue of both products at their prices.
+            var res = TEAApi.Analyze(r.Flowsheet);
+            Assert.Equal(4, res.Equipment.Count);
+            Assert.Equal(res.Equipment.Sum(e => e.CorrectedPriceUSD) * Cepci, res.TotalEquipmentCostUSD, 3);
+            Assert.Equal((3 * 0.37 + 1 * 0.05) * 8000 * 3600, res.AnnualRevenueUSD, 3);
+            Assert.Equal(res.TotalCapitalCostUSD * 1.15, res.TotalCapitalInvestmentUSD, 3);
+            Assert.Equal(22, res.CashFlow.Count);
+            Assert.Equal(res.CashFlow.Sum(c => c.DiscountedCashFlow), res.NPVUSD, 3);
+            Assert.Equal(res.NPVUSD, (double)ep["TEA_NPV_USD"], 3);
+            Assert.Contains("## Economic Indicators", (string)ep["TEA_MarkdownReport"]);
+        }
+
+        [Fact]
+        public void ZeroConstructionYearsBookTheInvestmentAndCarbonCostReadsTheUnitsGwp()
+        {
+            var fs = Plant().Flowsheet;
+            // No construction period: the investment is spent in year 0.
+            var res = TEAApi.Analyze(fs, new TEASettings { ConstructionPeriodYears = 0 });
+            Assert.Equal(0, res.CashFlow[0].Year);
+            Assert.Equal(-res.TotalCapitalInvestmentUSD, res.CashFlow[0].CashFlow, 3);
+
+            var s = new TEASettings { CarbonTaxPerTonneCO2 = 50 };
+            var before = TEAApi.Analyze(fs, s).AnnualOperatingCostsUSD;
+            // The carbon cost reads each unit's LCA GWP in kg CO2-eq per second.
+            F004LifeCycleAssessmentTests.Extra(fs.SimulationObjects["C1"])["LCA_C1_GWP_kgCO2eq"] = 0.01;
+            Assert.Equal(before + 0.01 * 8000 * 3600 / 1000 * 50, TEAApi.Analyze(fs, s).AnnualOperatingCostsUSD, 3);
+        }
+
+        [Fact]
+        public void WindowKeepsGridEditsRunsTheAnalysisAndShowsTheResults()
+        {
+            var fs = Plant().Flowsheet;
+            using (var form = new TEAMainForm(fs))
+            {
+                form.Show();
+                ((Button)form.Controls.Find("btnPopulate", true)[0]).PerformClick();
+                var grid = (DataGridView)form.Controls.Find("gvEquipment", true)[0];
+                Assert.Equal(4, grid.Rows.Count);
+                // Switch the compressor off in the grid, then run.
+                var row = grid.Rows.Cast<DataGridViewRow>().First(x => x.Cells[0].Value.ToString().Contains("C1"));
+                row.Cells[1].Value = false;
+                ((Button)form.Controls.Find("btnRun", true)[0]).PerformClick();
+                var summary = form.Controls.Find("lblSummary", true)[0];
+                var until = DateTime.Now.AddSeconds(60);
+                while (!summary.Text.StartsWith("NPV") && DateTime.Now < until) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+                Assert.StartsWith("NPV: $", summary.Text);
+                var report = form.Controls.Find("txtReport", true)[0].Text;
+                Assert.DoesNotContain("Compressor - C1", report);
+                Assert.Contains("Pump - P1", report);
+                Assert.Equal(22, ((DataGridView)form.Controls.Find("gvCashFlow", true)[0]).Rows.Count);
+                var tabs = form.Controls.OfType<TabControl>().First();
+                foreach (var page in new[] { 0, 1, 4 })
+                {
+                    tabs.SelectedIndex = page;
+                    Application.DoEvents();
+                    using (var bmp = new Bitmap(form.Width, form.Height))
+                    {
+                        form.DrawToBitmap(bmp, new Rectangle(0, 0, form.Width, form.Height));
+                        bmp.Save(Path.Combine(Path.GetTempPath(), "011-tea-window-" + page + ".png"), ImageFormat.Png);
+                    }
+                }
+            }
+        }
+    }
+}
