@@ -130,6 +130,17 @@ namespace WELNOLIO.Host
                 case "MaterialStream":
                     AddStream(run, el);
                     break;
+                case "Reaction":
+                    // An equilibrium reaction of the flowsheet: stoichiometry "Name:coeff, ..." and ln K = A + B/T + C ln T + D T.
+                    var rx = new WELNOLIO.Thermodynamics.BaseClasses.Reaction { Name = A(el, "name") };
+                    foreach (var c in A(el, "stoich").Split(','))
+                    {
+                        var kv = c.Split(':');
+                        rx.Components[kv[0].Trim()] = new WELNOLIO.Thermodynamics.BaseClasses.ReactionStoichBase(kv[0].Trim(), double.Parse(kv[1], ci));
+                    }
+                    rx.A = D(el, "A"); rx.B = A(el, "B") != null ? D(el, "B") : 0; rx.C = A(el, "C") != null ? D(el, "C") : 0; rx.D = A(el, "D") != null ? D(el, "D") : 0;
+                    fs.Reactions[rx.ID] = rx;
+                    break;
                 case "EnergyStream":
                     var es = new EnergyStream();
                     fs.AddObject(es, A(el, "name"));
@@ -177,9 +188,10 @@ namespace WELNOLIO.Host
                     Draw(run, el);
                     break;
                 case "Save":
-                    var data = new XElement("Data", Obj(run, A(el, "object")).SaveData());
+                    var saved = Target(run, el);
+                    var data = new XElement("Data", saved is WELNOLIO.Thermodynamics.PropertyPackages.PropertyPackage spp ? spp.SaveData() : ((ISimulationObject)saved).SaveData());
                     if (A(el, "file") == null) run.Out.WriteLine(data);
-                    else { data.Save(FindPath(run, A(el, "file"), false)); run.Out.WriteLine("Saved " + A(el, "object") + " to " + A(el, "file")); }
+                    else { data.Save(FindPath(run, A(el, "file"), false)); run.Out.WriteLine("Saved " + (A(el, "object") ?? A(el, "package")) + " to " + A(el, "file")); }
                     break;
                 case "Load":
                     var loaded = XElement.Load(FindPath(run, A(el, "file")));

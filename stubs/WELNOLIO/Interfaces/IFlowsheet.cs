@@ -15,6 +15,8 @@ namespace WELNOLIO.Interfaces
         /// <summary>Values plug-ins keep with the flowsheet (an ExpandoObject: IDictionary&lt;string, object&gt;).</summary>
         dynamic ExtraProperties { get; set; }
         void ShowMessage(string text, MessageType mtype);
+        void ShowMessage(string text, MessageType mtype, string exceptionID);
+        Dictionary<string, IReaction> Reactions { get; }
         void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
         void DisplayForm(object form);
         void ConnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto, int fidx, int tidx);
