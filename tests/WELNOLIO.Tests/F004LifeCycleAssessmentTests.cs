@@ -34,6 +34,24 @@ namespace WELNOLIO.Tests
         internal static IDictionary<string, object> Extra(object o) =>
             (IDictionary<string, object>)(o is IFlowsheet fs ? fs.ExtraProperties : ((ISimulationObject)o).ExtraProperties);
 
+        /// <summary>Screenshots of the given tabs of a window (from the screen, as the Host takes them).</summary>
+        internal static void Shots(Form form, string name, params int[] pages)
+        {
+            var tabs = form.Controls.OfType<TabControl>().First();
+            foreach (var page in pages)
+            {
+                tabs.SelectedIndex = page;
+                form.Activate();
+                for (int i = 0; i < 10; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+                var rect = form.RectangleToScreen(form.ClientRectangle);
+                using (var bmp = new Bitmap(rect.Width, rect.Height))
+                {
+                    using (var g = Graphics.FromImage(bmp)) g.CopyFromScreen(rect.Location, Point.Empty, rect.Size);
+                    bmp.Save(Path.Combine(Path.GetTempPath(), name + "-" + page + ".png"), ImageFormat.Png);
+                }
+            }
+        }
+
         static HostRun Plant(StringWriter output = null) =>
             Example("004-life-cycle-assessment.xml", typeof(LCAApi).Assembly, output);
 
@@ -114,17 +132,7 @@ namespace WELNOLIO.Tests
                 Assert.Contains("Hotspots: Upstream (Raw Materials), K-101, E-101", summary.Text);
                 Assert.Equal(10, ((DataGridView)form.Controls.Find("gvInventory", true)[0]).Rows.Count);
                 Assert.Equal(7, ((DataGridView)form.Controls.Find("gvImpacts", true)[0]).Rows.Count);
-                var tabs = form.Controls.OfType<TabControl>().First();
-                foreach (var page in new[] { 0, 3 })
-                {
-                    tabs.SelectedIndex = page;
-                    Application.DoEvents();
-                    using (var bmp = new Bitmap(form.Width, form.Height))
-                    {
-                        form.DrawToBitmap(bmp, new Rectangle(0, 0, form.Width, form.Height));
-                        bmp.Save(Path.Combine(Path.GetTempPath(), "004-lca-window-" + page + ".png"), ImageFormat.Png);
-                    }
-                }
+                Shots(form, "004-lca-window", 0, 3);
             }
         }
     }

@@ -1,6 +1,4 @@
 using System;
-using System.Drawing;
-using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
@@ -89,17 +87,7 @@ namespace WELNOLIO.Tests
                 Assert.DoesNotContain("Compressor - C1", report);
                 Assert.Contains("Pump - P1", report);
                 Assert.Equal(22, ((DataGridView)form.Controls.Find("gvCashFlow", true)[0]).Rows.Count);
-                var tabs = form.Controls.OfType<TabControl>().First();
-                foreach (var page in new[] { 0, 1, 4 })
-                {
-                    tabs.SelectedIndex = page;
-                    Application.DoEvents();
-                    using (var bmp = new Bitmap(form.Width, form.Height))
-                    {
-                        form.DrawToBitmap(bmp, new Rectangle(0, 0, form.Width, form.Height));
-                        bmp.Save(Path.Combine(Path.GetTempPath(), "011-tea-window-" + page + ".png"), ImageFormat.Png);
-                    }
-                }
+                F004LifeCycleAssessmentTests.Shots(form, "011-tea-window", 0, 1, 4);
             }
         }
     }
