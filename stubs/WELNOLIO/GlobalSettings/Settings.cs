@@ -4,6 +4,8 @@ namespace WELNOLIO.GlobalSettings
     public static class Settings
     {
         public static bool OldUI = true;
+        /// <summary>Screen scale factor (1 = 96 dpi).</summary>
+        public static double DpiScale = 1.0;
         /// <summary>Running as a CAPE-OPEN thermo server (never here).</summary>
         public static bool CAPEOPENMode = false;
         public static bool DrawingAntiAlias = true;
