@@ -209,9 +209,13 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
 
         public Array AUX_CONVERT_MOL_TO_MASS(Array Vz) => AUX_CONVERT_MOL_TO_MASS(Vz.Cast<double>().ToArray());
 
-        /// <summary>Mass fraction of a compound in a phase.</summary>
-        public double AUX_CONVERT_MOL_TO_MASS(string name, int phaseIndex) =>
-            CurrentMaterialStream.Phases[phaseIndex].Compounds[name].MassFraction.GetValueOrDefault();
+        /// <summary>Mass fraction of a compound in a phase, from the phase's mole fractions.</summary>
+        public double AUX_CONVERT_MOL_TO_MASS(string name, int phaseIndex)
+        {
+            var comps = CurrentMaterialStream.Phases[phaseIndex].Compounds;
+            double mw = comps.Values.Sum(c => c.MoleFraction.GetValueOrDefault() * c.ConstantProperties.Molar_Weight);
+            return mw > 0 ? comps[name].MoleFraction.GetValueOrDefault() * comps[name].ConstantProperties.Molar_Weight / mw : 0;
+        }
 
         // ---------------------------------------------------------------- mixture helpers (ideal models)
 
