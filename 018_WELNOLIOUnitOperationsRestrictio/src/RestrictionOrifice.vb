@@ -249,8 +249,8 @@ Public Class RestrictionOrifice
 
         Else
 
-            ' A zero flow is replaced by half the feed. That value only feeds Reynolds, which
-            ' then stays fixed, and it is overwritten after the loop.
+            ' A zero flow is replaced by half the feed. That value is only the first guess for
+            ' Reynolds; each pass takes the flow of the pass before.
             If MassFlowRate = 0 Then MassFlowRate = Inlet.GetMassFlow * 0.5
             ' This is the volumetric flow at inlet density (m3/s), the quantity the loop
             ' iterates on.
@@ -287,15 +287,14 @@ Public Class RestrictionOrifice
                     Y = 1 - (1 - Me.PressureRatio) / s * (0.41 + 0.35 * Me.Beta ^ 4)
                 End If
 
-                ' This is Q = (pi d^2 / 4) * Y * C * sqrt(2 * dP / rho). Here d is fixed and
-                ' MassFlowRate is not updated inside the loop, so Beta, Reynolds, C, Y and
-                ' PressureDrop repeat on every pass. The second pass therefore reproduces the
-                ' first and ends the loop.
+                ' This is Q = (pi d^2 / 4) * Y * C * sqrt(2 * dP / rho). Here d is fixed; the
+                ' flow feeds Reynolds, and so C, on the next pass, until the flow settles.
                 NewValue = (Me.OrificeDiameter ^ 2 / (InDensity / (2 * Me.PressureDrop)) ^ 0.5) * (PI * Me.Y * Me.C) / 4
 
                 [Error] = AbsFlow - NewValue
 
                 AbsFlow = NewValue
+                MassFlowRate = AbsFlow * InDensity
 
                 'Loop checks
                 IterationCounter += 1

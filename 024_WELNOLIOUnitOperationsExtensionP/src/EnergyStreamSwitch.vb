@@ -63,8 +63,8 @@ Public Class EnergyStreamSwitch
 
     Public Property Expression As String = ""
 
-    <System.NonSerialized()> Protected CompiledExpression As Ciloci.Flee.IGenericExpression(Of Boolean)
-    <System.NonSerialized()> Protected m_eopt As Ciloci.Flee.ExpressionContext
+    <System.NonSerialized()> Protected CompiledExpression As Flee.PublicTypes.IGenericExpression(Of Boolean)
+    <System.NonSerialized()> Protected m_eopt As Flee.PublicTypes.ExpressionContext
 
     Public Overrides ReadOnly Property MobileCompatible As Boolean = False
 
@@ -143,7 +143,7 @@ Public Class EnergyStreamSwitch
                 ImagePath = Path.GetTempFileName()
                 My.Resources.switch_energy.Save(ImagePath)
                 Using fs As New FileStream(ImagePath, FileMode.Open)
-                    Using sKBitmap = SKBitmap.Decode(fs)
+                    Using sKBitmap = SkiaSharp.SKBitmap.Decode(fs)
                         Image = SKImage.FromBitmap(sKBitmap)
                     End Using
                 End Using
@@ -279,7 +279,7 @@ Public Class EnergyStreamSwitch
         ' here on first use. Importing System.Math lets expressions call its functions, such
         ' as Abs or Sqrt.
         If m_eopt Is Nothing Then
-            m_eopt = New Ciloci.Flee.ExpressionContext()
+            m_eopt = New Flee.PublicTypes.ExpressionContext()
             m_eopt.Imports.AddType(GetType(System.Math))
         End If
 

@@ -122,7 +122,9 @@ namespace WELNOLIO.Host
                     break;
                 case "PropertyPackage":
                     var pp = (IPropertyPackage)Activator.CreateInstance(FindType(run, A(el, "type", "RaoultPropertyPackage")));
-                    pp.ComponentName = pp.Tag = A(el, "name", pp.ComponentName);
+                    pp.Tag = A(el, "name", pp.ComponentName);
+                    // The type names its model (e.g. "NRTL"); the user's name is the tag.
+                    if (string.IsNullOrEmpty(pp.ComponentName)) pp.ComponentName = pp.Tag;
                     pp.UniqueID = A(el, "name", pp.UniqueID);
                     foreach (var s in el.Elements("Set")) SetPath(run, pp, A(s, "path"), A(s, "value"));
                     fs.AddPropertyPackage(pp);

@@ -104,6 +104,8 @@ namespace WELNOLIO.FlowsheetBase
             Log?.WriteLine("[" + mtype + "] " + text);
         }
 
+        public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID) => ShowMessage(text, mtype);
+
         public string GetTranslatedString(string text) => text;
         public void UpdateInterface() { }
         public void UpdateOpenEditForms() { foreach (var o in SimulationObjects.Values.OfType<SharedClasses.UnitOperations.BaseClass>()) o.UpdateEditForm(); }

@@ -8,5 +8,12 @@ namespace WELNOLIO.GlobalSettings
         public static bool CallSolverOnEditorPropertyChanged = true;
         /// <summary>A WeifenLuo.WinFormsUI.Docking.DockState, as an int.</summary>
         public static int DefaultEditFormLocation = (int)WeifenLuo.WinFormsUI.Docking.DockState.DockRight;
+
+        public enum Platform { Windows, Linux, Mac }
+
+        /// <summary>Mono reports Unix on macOS too; its system folder tells the two apart.</summary>
+        public static Platform RunningPlatform() =>
+            System.Environment.OSVersion.Platform == System.PlatformID.Win32NT ? Platform.Windows :
+            System.IO.Directory.Exists("/System/Library/CoreServices") ? Platform.Mac : Platform.Linux;
     }
 }

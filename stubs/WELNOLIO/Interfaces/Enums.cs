@@ -9,6 +9,15 @@ namespace WELNOLIO.Interfaces.Enums
 
     public enum PropertyType { RO = 0, RW = 1, WR = 2, ALL = 3 }
 
+    /// <summary>What a material stream's flash holds fixed (MaterialStream.SpecType).</summary>
+    public enum StreamSpec
+    {
+        Temperature_and_Pressure, Pressure_and_Enthalpy, Pressure_and_Entropy, Pressure_and_VaporFraction, Temperature_and_VaporFraction
+    }
+
+    /// <summary>A phase of a material stream; the value is its index in MaterialStream.Phases.</summary>
+    public enum PhaseLabel { Mixture, OverallLiquid, Vapor, Liquid1, Liquid2, Liquid3, Aqueous, Solid }
+
     public enum FlashCalculationType
     {
         PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction

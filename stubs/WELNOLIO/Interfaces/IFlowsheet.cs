@@ -13,6 +13,8 @@ namespace WELNOLIO.Interfaces
         Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }
         IFlowsheetOptions FlowsheetOptions { get; }
         void ShowMessage(string text, MessageType mtype);
+        /// <summary>A message about an exception kept in ExceptionProcessing.ExceptionList under that id.</summary>
+        void ShowMessage(string text, MessageType mtype, string exceptionID);
         void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
         void DisplayForm(object form);
         void ConnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto, int fidx, int tidx);

@@ -8,6 +8,8 @@ namespace WELNOLIO.Interfaces
         string UniqueID { get; set; }
         string ComponentName { get; set; }
         void DisplayEditingForm();
+        /// <summary>The package's model object (its binary parameters), or null.</summary>
+        object GetModel();
         IFlashCalculationResult CalculateEquilibrium2(Enums.FlashCalculationType calctype, double val1, double val2, double initialestimate);
     }
 

@@ -12,7 +12,7 @@ using WELNOLIO.Thermodynamics.Streams;
 namespace WELNOLIO.UnitOperations.UnitOperations
 {
     [Serializable]
-    public abstract class UnitOpBaseClass : BaseClass
+    public abstract class UnitOpBaseClass : BaseClass, IUnitOperation
     {
         [NonSerialized] private IPropertyPackage _pp;
 
@@ -25,6 +25,26 @@ namespace WELNOLIO.UnitOperations.UnitOperations
         }
 
         public virtual bool MobileCompatible => false;
+
+        /// <summary>Starts the names of new objects of this kind on the flowsheet.</summary>
+        public virtual string Prefix => "UO-";
+
+        public virtual bool IsPremium => false;
+
+        /// <summary>Clears what a previous calculation left (a new object on the flowsheet).</summary>
+        public void CreateNew()
+        {
+            Calculated = false;
+            ErrorMessage = "";
+            LastUpdated = DateTime.Now;
+        }
+
+        public virtual void Validate() { }
+
+        public virtual void PerformPostCalcValidation() { }
+
+        /// <summary>The Windows Forms editor docked in the host's window, where the object has one.</summary>
+        public virtual System.Windows.Forms.Form GetEditingForm() => null;
 
         public virtual double GetPreferredGraphicObjectWidth() => 40;
         public virtual double GetPreferredGraphicObjectHeight() => 40;

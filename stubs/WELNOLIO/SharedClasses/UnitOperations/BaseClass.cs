@@ -15,7 +15,7 @@ namespace WELNOLIO.SharedClasses.UnitOperations
     [Serializable]
     public abstract class BaseClass : ISimulationObject
     {
-        public string ComponentName { get; set; } = "";
+        public virtual string ComponentName { get; set; } = "";
 
         [XmlIgnore, JsonIgnore]
         public string Name { get => ComponentName; set => ComponentName = value; }
@@ -57,6 +57,7 @@ namespace WELNOLIO.SharedClasses.UnitOperations
         public virtual string[] GetProperties(PropertyType proptype) => new string[0];
         public virtual object GetPropertyValue(string prop, IUnitsOfMeasure su = null) => null;
         public virtual string GetPropertyUnit(string prop, IUnitsOfMeasure su = null) => "";
+        public virtual string GetPropertyDescription(string p) => p;
         public virtual bool SetPropertyValue(string prop, object propval, IUnitsOfMeasure su = null) => false;
 
         public virtual void DisplayEditForm() { }

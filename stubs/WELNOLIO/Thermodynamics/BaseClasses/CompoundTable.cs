@@ -13,6 +13,14 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
 
         public static Dictionary<string, ConstantProperties> All => _all ?? (_all = Load());
 
+        /// <summary>One entry per pair of compounds in the table (the first before the second in table order),
+        /// as binary-parameter models hold them: made by make, so zero where no data is known.</summary>
+        public static Dictionary<string, Dictionary<string, T>> Pairs<T>(Func<T> make)
+        {
+            var names = All.Keys.ToList();
+            return names.ToDictionary(a => a, a => names.Skip(names.IndexOf(a) + 1).ToDictionary(b => b, b => make()));
+        }
+
         /// <summary>The compound of that name (case-insensitive); throws when the table lacks it.</summary>
         public static ConstantProperties Get(string name)
         {

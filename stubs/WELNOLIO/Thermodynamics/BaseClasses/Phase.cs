@@ -44,7 +44,7 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
     {
         public double? temperature, pressure, molarfraction, massfraction, molarflow, massflow, volumetric_flow;
         public double? density, molecularWeight, enthalpy, entropy, molar_enthalpy, molar_entropy, enthalpyF, entropyF;
-        public double? heatCapacityCp, heatCapacityCv, viscosity, kinematic_viscosity, thermalConductivity, compressibilityFactor;
+        public double? heatCapacityCp, heatCapacityCv, idealGasHeatCapacityRatio, viscosity, kinematic_viscosity, thermalConductivity, compressibilityFactor;
 
         public void Clear()
         {

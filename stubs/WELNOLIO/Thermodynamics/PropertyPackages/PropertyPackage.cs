@@ -61,6 +61,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             f.Show();
         }
 
+        /// <summary>The model that holds the package's binary parameters; the ideal package has none.</summary>
+        public virtual object GetModel() => null;
+
         // ---------------------------------------------------------------- compound data
 
         /// <summary>Constant properties in the current stream's compound order.</summary>
@@ -359,6 +362,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             pr.entropyF = pr.entropy;
             pr.heatCapacityCp = DW_CalcCp(x, T, P, st);
             pr.heatCapacityCv = st == State.Vapor ? pr.heatCapacityCp - R / mw : pr.heatCapacityCp;
+            double cpig = 0;
+            for (int i = 0; i < cs.Count; i++) cpig += x[i] * AUX_CPi(i, T);
+            pr.idealGasHeatCapacityRatio = cpig / (cpig - R);
             pr.viscosity = DW_CalcViscosity(x, T, P, st);
             pr.kinematic_viscosity = pr.viscosity / pr.density;
             pr.thermalConductivity = DW_CalcThermalConductivity(x, T, P, st);

@@ -30,6 +30,15 @@ namespace WELNOLIO.Thermodynamics.Streams
 
         public bool AtEquilibrium { get; set; }
 
+        private static readonly string[] specs = { "PT", "PH", "PS", "PVF", "TVF" };
+
+        /// <summary>FlashSpec as the enum.</summary>
+        [XmlIgnore, JsonIgnore]
+        public StreamSpec SpecType { get => (StreamSpec)Array.IndexOf(specs, FlashSpec); set => FlashSpec = specs[(int)value]; }
+
+        /// <summary>Kept for the host's single-compound flash choice; the stand-in's flash is the same either way.</summary>
+        public bool OverrideSingleCompoundFlashBehavior { get; set; }
+
         [NonSerialized] private PropertyPackage _pp;
 
         [XmlIgnore, JsonIgnore]
@@ -87,6 +96,9 @@ namespace WELNOLIO.Thermodynamics.Streams
         public void SetMassFlow(double value) { Phases[0].Properties.massflow = value; FlowSpec = "Mass"; UpdateFlows(); }
         public void SetMolarFlow(double value) { Phases[0].Properties.molarflow = value; FlowSpec = "Molar"; UpdateFlows(); }
 
+        /// <summary>m3/s at the stream's own conditions: Calculate() scales the flows to it after the flash.</summary>
+        public void SetVolumetricFlow(double value) { Phases[0].Properties.volumetric_flow = value; FlowSpec = "Volumetric"; }
+
         /// <summary>Overall mole fractions in compound order (normalised).</summary>
         public void SetOverallComposition(double[] z)
         {
@@ -106,6 +118,11 @@ namespace WELNOLIO.Thermodynamics.Streams
             FlowSpec = "Molar";
             UpdateFlows();
         }
+
+        public void SetOverallCompoundMassFlow(string name, double value) =>
+            SetOverallCompoundMolarFlow(name, value / Phases[0].Compounds[name].ConstantProperties.Molar_Weight * 1000);
+
+        public double GetCompoundMassFlow(string name) => Phases[0].Compounds[name].MassFlow.GetValueOrDefault();
 
         /// <summary>Mass fractions, molar mass and the flow not given, from the mole fractions.</summary>
         private void UpdateFlows()
@@ -149,9 +166,17 @@ namespace WELNOLIO.Thermodynamics.Streams
         public override void Calculate(object args = null)
         {
             if (Phases[0].Compounds.Count == 0) throw new InvalidOperationException(ComponentName + ": no compounds.");
+            double? volume = FlowSpec == "Volumetric" ? Phases[0].Properties.volumetric_flow : null;
+            if (volume.HasValue && GetMassFlow() <= 0) SetMassFlow(1);
             UpdateFlows();
             AssignSelfToPP();
             PropertyPackage.DW_CalcEquilibrium(FlashSpec);
+            if (volume.HasValue)
+            {
+                SetMassFlow(GetMassFlow() * volume.Value / GetVolumetricFlow());
+                PropertyPackage.DW_CalcEquilibrium(FlashSpec);
+                FlowSpec = "Volumetric";
+            }
             AtEquilibrium = true;
             Calculated = true;
             LastUpdated = DateTime.Now;
@@ -185,6 +210,20 @@ namespace WELNOLIO.Thermodynamics.Streams
             FlowSpec = other.FlowSpec;
             AtEquilibrium = other.AtEquilibrium;
             if (_pp == null) _pp = other._pp;
+        }
+
+        /// <summary>Takes one phase of another stream as this stream's whole (compounds, state, spec), its flows
+        /// only when copyFlows is set; the other phases are left for this stream's own flash.</summary>
+        public void AssignFromPhase(PhaseLabel phase, MaterialStream other, bool copyFlows)
+        {
+            Assign(other);
+            var p = Phases[0] = CopyPhases(new Dictionary<int, BaseClasses.Phase> { { 0, other.Phases[(int)phase] } })[0];
+            p.Name = PhaseNames[0];
+            ClearAllProps();
+            AtEquilibrium = false;
+            if (copyFlows) return;
+            p.Properties.massflow = p.Properties.molarflow = p.Properties.volumetric_flow = null;
+            foreach (var c in p.Compounds.Values) { c.MolarFlow = 0; c.MassFlow = 0; }
         }
 
         public object Clone()
