@@ -64,11 +64,13 @@ namespace WELNOLIO.SharedClasses.UnitOperations
         public virtual void UpdateEditForm() { }
         public virtual void CloseEditForm() { }
 
-        /// <summary>Writes the members declared by the host's classes; a plug-in adds its own.</summary>
+        /// <summary>Writes the members declared by the host's classes; a plug-in that overrides SaveData adds
+        /// its own, one that does not has them written here too.</summary>
         public virtual List<XElement> SaveData()
         {
             var host = typeof(BaseClass).Assembly;
-            return XMLSerializer.XMLSerializer.SerializeMembers(this, m => m.DeclaringType.Assembly == host);
+            bool own = GetType().GetMethod(nameof(SaveData), Type.EmptyTypes).DeclaringType.Assembly != host;
+            return XMLSerializer.XMLSerializer.SerializeMembers(this, m => !own || m.DeclaringType.Assembly == host);
         }
 
         public virtual bool LoadData(List<XElement> data)
