@@ -5,8 +5,10 @@ Imports WELNOLIO.UnitOperations.RestrictionOrifice
 
 ''' <summary>
 ''' 018: the Restriction Orifice through the Host on a natural-gas feed (10 bar, 300 K, 1 kg/s) in a 2-inch
-''' line with a 2 bar permanent drop, as in examples/018-restriction-orifice.xml.
+''' line with a 2 bar permanent drop, as in examples/018-restriction-orifice.xml. The classes whose tests
+''' open editors share one collection: the Host's editors and Windows Forms run one at a time.
 ''' </summary>
+<Collection("Windows Forms")>
 Public Class F018RestrictionOrificeTests
 
     Private Shared Function Run(settings As String, Optional steps As String = "<Calculate/>", Optional feed As String = "Methane:0.9, Ethane:0.1, Water:0") As HostRun
