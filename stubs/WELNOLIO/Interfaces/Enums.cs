@@ -18,6 +18,12 @@ namespace WELNOLIO.Interfaces.Enums
     /// <summary>A phase of a material stream; the value is its index in MaterialStream.Phases.</summary>
     public enum PhaseLabel { Mixture, OverallLiquid, Vapor, Liquid1, Liquid2, Liquid3, Aqueous, Solid }
 
+    /// <summary>The menu an extender collection goes into.</summary>
+    public enum ExtenderCategory { Analyser, Edit, Optimization, Tools, Utilities, Other }
+
+    /// <summary>The window an extender collection belongs to.</summary>
+    public enum ExtenderLevel { MainWindow, FlowsheetWindow, Environment, ElectrolytePackage }
+
     public enum FlashCalculationType
     {
         PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction
@@ -38,4 +44,12 @@ namespace WELNOLIO.Interfaces.Enums.GraphicObjects
         RCT_Conversion, RCT_Equilibrium, RCT_Gibbs, RCT_GibbsReaktoro, RCT_CSTR, RCT_PFR,
         PEMFC_Amphlett, WaterElectrolyzer, SolarPanel, WindTurbine, HydroelectricTurbine
     }
+}
+
+namespace WELNOLIO.Interfaces.Enums
+{
+    public enum ReactionType { Equilibrium, Kinetic, Heterogeneous_Catalytic, Conversion }
+
+    /// <summary>How a reaction's equilibrium constant is given.</summary>
+    public enum KOpt { Constant, Expression, Gibbs }
 }

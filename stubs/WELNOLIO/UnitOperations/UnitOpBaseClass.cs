@@ -25,10 +25,7 @@ namespace WELNOLIO.UnitOperations.UnitOperations
         }
 
         public virtual bool MobileCompatible => false;
-
-        /// <summary>Starts the names of new objects of this kind on the flowsheet.</summary>
-        public virtual string Prefix => "UO-";
-
+        public virtual string Prefix => "";
         public virtual bool IsPremium => false;
 
         /// <summary>Clears what a previous calculation left (a new object on the flowsheet).</summary>

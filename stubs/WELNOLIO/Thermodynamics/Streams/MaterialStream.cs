@@ -16,7 +16,7 @@ using WELNOLIO.Thermodynamics.PropertyPackages;
 namespace WELNOLIO.Thermodynamics.Streams
 {
     [Serializable]
-    public class MaterialStream : BaseClass
+    public class MaterialStream : BaseClass, IMaterialStream
     {
         public static readonly string[] PhaseNames = { "Mixture", "OverallLiquid", "Vapor", "Liquid1", "Liquid2", "Liquid3", "Aqueous", "Solid" };
 
@@ -84,6 +84,17 @@ namespace WELNOLIO.Thermodynamics.Streams
         public double GetVolumetricFlow() => Phases[0].Properties.volumetric_flow.GetValueOrDefault();
         public double GetMassEnthalpy() => Phases[0].Properties.enthalpy.GetValueOrDefault();
         public double GetMassEntropy() => Phases[0].Properties.entropy.GetValueOrDefault();
+
+        /// <summary>Mass enthalpy (kJ/kg) at temperature T and the stream's pressure: a PT flash of a
+        /// copy (the stand-in always flashes; callers pass equilibrium = true).</summary>
+        public double GetMassEnthalpyAt(double T, bool equilibrium)
+        {
+            var copy = (MaterialStream)Clone();
+            copy.SetTemperature(T);
+            copy.SetFlashSpec("PT");
+            copy.Calculate();
+            return copy.GetMassEnthalpy();
+        }
         public double[] GetOverallComposition() => Phases[0].Compounds.Values.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray();
 
         public void SetTemperature(double value) { Phases[0].Properties.temperature = value; }
@@ -170,12 +181,19 @@ namespace WELNOLIO.Thermodynamics.Streams
             if (volume.HasValue && GetMassFlow() <= 0) SetMassFlow(1);
             UpdateFlows();
             AssignSelfToPP();
-            PropertyPackage.DW_CalcEquilibrium(FlashSpec);
+            var specs = PropertyPackage.FlashSpecPair(FlashSpec);
+            PropertyPackage.DW_CalcEquilibrium(specs[0], specs[1]);
+            // As the simulator does after a package's own flash: the properties of each phase present.
+            if (PropertyPackage.GetType().GetMethod("DW_CalcEquilibrium", new[] { typeof(PropertyPackages.FlashSpec), typeof(PropertyPackages.FlashSpec) }).DeclaringType != typeof(PropertyPackages.PropertyPackage))
+                foreach (var ph in new[] { PropertyPackages.Phase.Vapor, PropertyPackages.Phase.Liquid1, PropertyPackages.Phase.Solid })
+                    if (Phases[(int)ph].Properties.molarfraction > 0) PropertyPackage.DW_CalcPhaseProps(ph);
             if (volume.HasValue)
             {
+                // Again with the mass flow that has the volume asked for.
                 SetMassFlow(GetMassFlow() * volume.Value / GetVolumetricFlow());
-                PropertyPackage.DW_CalcEquilibrium(FlashSpec);
+                Calculate();
                 FlowSpec = "Volumetric";
+                return;
             }
             AtEquilibrium = true;
             Calculated = true;
