@@ -108,6 +108,8 @@ namespace WELNOLIO.FlowsheetBase
         public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID) => ShowMessage(text, mtype);
 
         public Dictionary<string, IReaction> Reactions { get; } = new Dictionary<string, IReaction>();
+        public Dictionary<string, IReactionSet> ReactionSets { get; } = new Dictionary<string, IReactionSet>();
+        public void AddReactionSet(IReactionSet rs) => ReactionSets[rs.ID] = rs;
 
         public string GetTranslatedString(string text) => text;
         public void UpdateInterface() { }

@@ -9,6 +9,12 @@ namespace WELNOLIO.Interfaces.Enums
 
     public enum PropertyType { RO = 0, RW = 1, WR = 2, ALL = 3 }
 
+    /// <summary>The menu an extender collection goes into.</summary>
+    public enum ExtenderCategory { Analyser, Edit, Optimization, Tools, Utilities, Other }
+
+    /// <summary>The window an extender collection belongs to.</summary>
+    public enum ExtenderLevel { MainWindow, FlowsheetWindow, Environment, ElectrolytePackage }
+
     public enum FlashCalculationType
     {
         PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction
@@ -34,6 +40,8 @@ namespace WELNOLIO.Interfaces.Enums.GraphicObjects
 namespace WELNOLIO.Interfaces.Enums
 {
     public enum ReactionType { Equilibrium, Kinetic, Heterogeneous_Catalytic, Conversion }
+
+    public enum ReactionPhase { Vapor, Liquid, Mixture }
 
     /// <summary>How a reaction's equilibrium constant is given.</summary>
     public enum KOpt { Constant, Expression, Gibbs }

@@ -15,6 +15,8 @@ namespace WELNOLIO.Interfaces
         void ShowMessage(string text, MessageType mtype);
         void ShowMessage(string text, MessageType mtype, string exceptionID);
         Dictionary<string, IReaction> Reactions { get; }
+        Dictionary<string, IReactionSet> ReactionSets { get; }
+        void AddReactionSet(IReactionSet rs);
         void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
         void DisplayForm(object form);
         void ConnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto, int fidx, int tidx);

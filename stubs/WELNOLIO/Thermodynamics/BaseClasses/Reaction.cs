@@ -13,6 +13,9 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
     {
         public string CompName { get; set; } = "";
         public double StoichCoeff { get; set; }
+        public bool IsBaseReactant { get; set; }
+        public double DirectOrder { get; set; }
+        public double ReverseOrder { get; set; }
         public ReactionStoichBase() { }
         public ReactionStoichBase(string name, double coeff) { CompName = name; StoichCoeff = coeff; }
     }
@@ -23,6 +26,21 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
         public string Name { get; set; } = "";
         public ReactionType ReactionType { get; set; } = ReactionType.Equilibrium;
         public Dictionary<string, IReactionStoichBase> Components { get; } = new Dictionary<string, IReactionStoichBase>();
+        public ReactionPhase ReactionPhase { get; set; } = ReactionPhase.Vapor;
+        public string BaseReactant { get; set; } = "";
+        public string Equation { get; set; } = "";
+        public string Description { get; set; } = "";
+        public double Tmin { get; set; }
+        public double Tmax { get; set; }
+        public double A_Forward { get; set; }
+        public double E_Forward { get; set; }
+        public double A_Reverse { get; set; }
+        public double E_Reverse { get; set; }
+        public string ConcUnit { get; set; } = "";
+        public string VelUnit { get; set; } = "";
+        public string RateEquationNumerator { get; set; } = "";
+        public string RateEquationDenominator { get; set; } = "";
+        public string Expression { get; set; } = "";
         public KOpt KExprType { get; set; } = KOpt.Expression;
         public double ConstantKeqValue { get; set; } = 1.0;
         public double A { get; set; }

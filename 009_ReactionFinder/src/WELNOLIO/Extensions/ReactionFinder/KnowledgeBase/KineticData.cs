@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 using WELNOLIO.Extensions.ReactionFinder.Logic;
 using WELNOLIO.Interfaces.Enums;
 
@@ -30,14 +31,15 @@ namespace WELNOLIO.Extensions.ReactionFinder.KnowledgeBase
             },
             new ReactionTemplate
             {
-                Name = "Cumene alkylation", Category = SuggestionCategory.Kinetic,
-                Reactants = new[] { "Propylene", "Benzene" }, Products = new[] { "Cumene" },
+                Name = "Toluene hydrodealkylation", Category = SuggestionCategory.Kinetic,
+                Reactants = new[] { "Toluene", "Hydrogen" }, Products = new[] { "Benzene", "Methane" },
                 Fill = r =>
                 {
                     r.ReactionType = ReactionType.Kinetic; r.ReactionPhase = ReactionPhase.Vapor;
-                    r.A_Forward = 2.8E7; r.E_Forward = 104174;
+                    r.A_Forward = 3.0E6; r.E_Forward = 25616 * 8.314;
+                    r.Components.Values.ElementAt(1).DirectOrder = 0.5; // hydrogen, the second reactant
                     r.ConcUnit = "kmol/m3"; r.VelUnit = "kmol/[m3.s]";
-                    r.Description = "Vapour-phase alkylation of benzene, first order in each reactant (Luyben, 2010).";
+                    r.Description = "Thermal HDA, rate = k C(toluene) C(hydrogen)^0.5 (Turton et al., HDA process).";
                 }
             },
             new ReactionTemplate

@@ -23,7 +23,7 @@ namespace WELNOLIO.Extensions.ReactionFinder.KnowledgeBase
             {
                 Name = c.Name,
                 Elements = ParseFormula(c.Formula),
-                Charge = (int)Math.Round(c.Charge),
+                Charge = c.Charge,
                 IsSalt = c.IsSalt
             }).Where(s => s.Elements.Count > 0).ToList();
         }

@@ -23,8 +23,10 @@ namespace WELNOLIO.Extensions.ReactionFinder.Logic
             for (int i = 0; i < all.Count; i++)
             {
                 bool reactant = i < reactants.Count;
-                r.Components[all[i].Name] = new ReactionStoichBase(all[i].Name, coeffs[i], i == 0,
-                    reactant ? -coeffs[i] : 0, reactant ? 0 : coeffs[i]);
+                r.Components[all[i].Name] = new ReactionStoichBase(all[i].Name, coeffs[i])
+                {
+                    IsBaseReactant = i == 0, DirectOrder = reactant ? -coeffs[i] : 0, ReverseOrder = reactant ? 0 : coeffs[i]
+                };
             }
             return r;
         }
