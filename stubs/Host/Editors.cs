@@ -66,13 +66,24 @@ namespace WELNOLIO.Host
 
         /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,
         /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
-        /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.</summary>
+        /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.
+        /// Tool strip items: a combo box takes the item's text, a button is clicked (a dialog it opens is
+        /// answered, Dialogs.Answer). Tree views: the node whose text holds the value is selected (and
+        /// checked or unchecked by `check`).</summary>
         public static void Input(HostRun run, XElement el)
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
-            var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
+            var item = open.Where(f => !f.IsDisposed).SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
+            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
-            if (c is DataGridView grid)
+            if (item is ToolStripComboBox tcb) tcb.SelectedItem = tcb.Items.Cast<object>().First(x => x.ToString() == value);
+            else if (item != null) Dialogs.Answer(run, el, item.PerformClick);
+            else if (c is TreeView tree)
+            {
+                tree.SelectedNode = Nodes(tree.Nodes).First(n => n.Text.Contains(value));
+                if (el.Attribute("check") != null) tree.SelectedNode.Checked = (bool)el.Attribute("check");
+            }
+            else if (c is DataGridView grid)
                 grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[1].Value = value;
             else if (c is TabControl tabs)
                 tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(t => t.Text == value);
@@ -88,6 +99,21 @@ namespace WELNOLIO.Host
                 run.Out.WriteLine("Screenshot: " + png);
             }
         }
+
+        /// <summary>Windows an extender menu item left open: reported and kept for EditorInput and CloseEditors.</summary>
+        public static void Keep(HostRun run, List<Form> forms)
+        {
+            Pump();
+            foreach (var f in forms.Where(f => !f.IsDisposed && f.Visible))
+            {
+                run.Out.WriteLine("Window opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
+                open.Add(f);
+            }
+        }
+
+        private static IEnumerable<Control> All(Control root) => root.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
+
+        private static IEnumerable<TreeNode> Nodes(TreeNodeCollection nodes) => nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(Nodes(n.Nodes)));
 
         public static void CloseAll(HostRun run)
         {

@@ -47,6 +47,18 @@ namespace WELNOLIO.Host
                 run.Out.WriteLine("== Flowsheet");
                 foreach (var kv in extra) run.Out.WriteLine("  Extra " + kv.Key + " = " + Show(kv.Value));
             }
+            if (name == null) PrintReactions(run);
+        }
+
+        private static void PrintReactions(HostRun run)
+        {
+            var fs = run.Flowsheet;
+            foreach (var r in fs.Reactions.Values)
+                run.Out.WriteLine("== Reaction " + r.Name + " (" + r.ReactionType + "): " +
+                    string.Join(", ", r.Components.Values.Select(c => c.CompName + " " + Show(c.StoichCoeff))));
+            foreach (var rs in fs.ReactionSets.Values)
+                run.Out.WriteLine("== Reaction set " + rs.Name + ": " +
+                    string.Join(", ", rs.Reactions.Values.Select(e => fs.Reactions.TryGetValue(e.ReactionID, out var r) ? r.Name : e.ReactionID)));
         }
 
         private static void PrintObject(HostRun run, ISimulationObject o)

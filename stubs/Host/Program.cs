@@ -374,9 +374,11 @@ namespace WELNOLIO.Host
                 ext = ((System.Collections.IEnumerable)coll.GetValue(ext)).Cast<object>().First(x =>
                     new[] { "ID", "DisplayText" }.Any(p => x.GetType().GetProperty(p)?.GetValue(x) as string == A(el, "item")));
             ext.GetType().GetMethod("SetFlowsheet")?.Invoke(ext, new object[] { run.Flowsheet });
+            var before = Application.OpenForms.Cast<Form>().ToList();
             // A modal dialog the item opens is answered as the element says (Dialogs.Answer).
             Dialogs.Answer(run, el, () => ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null));
             run.Out.WriteLine("Extender " + ext.GetType().Name + " ran");
+            Editors.Keep(run, Application.OpenForms.Cast<Form>().Except(before).ToList());
         }
     }
 }

@@ -31,15 +31,17 @@ namespace WELNOLIO.Extensions.ReactionFinder.KnowledgeBase
             },
             new ReactionTemplate
             {
-                Name = "Toluene hydrodealkylation", Category = SuggestionCategory.Kinetic,
-                Reactants = new[] { "Toluene", "Hydrogen" }, Products = new[] { "Benzene", "Methane" },
+                Name = "Methane oxidation (single step)", Category = SuggestionCategory.Kinetic,
+                Reactants = new[] { "Methane", "Oxygen" }, Products = new[] { "Carbon dioxide", "Water" },
                 Fill = r =>
                 {
                     r.ReactionType = ReactionType.Kinetic; r.ReactionPhase = ReactionPhase.Vapor;
-                    r.A_Forward = 3.0E6; r.E_Forward = 25616 * 8.314;
-                    r.Components.Values.ElementAt(1).DirectOrder = 0.5; // hydrogen, the second reactant
+                    // Orders -0.3 in methane and 1.3 in oxygen sum to 1, so A (1/s) holds in any concentration unit.
+                    r.A_Forward = 1.3E8; r.E_Forward = 48400 * 4.184;
+                    r.Components.Values.ElementAt(0).DirectOrder = -0.3;
+                    r.Components.Values.ElementAt(1).DirectOrder = 1.3;
                     r.ConcUnit = "kmol/m3"; r.VelUnit = "kmol/[m3.s]";
-                    r.Description = "Thermal HDA, rate = k C(toluene) C(hydrogen)^0.5 (Turton et al., HDA process).";
+                    r.Description = "Global rate for flames (Westbrook and Dryer, 1981).";
                 }
             },
             new ReactionTemplate
