@@ -50,6 +50,8 @@ namespace WELNOLIO.Interfaces.Enums
 {
     public enum ReactionType { Equilibrium, Kinetic, Heterogeneous_Catalytic, Conversion }
 
+    public enum ReactionPhase { Vapor, Liquid, Mixture }
+
     /// <summary>How a reaction's equilibrium constant is given.</summary>
     public enum KOpt { Constant, Expression, Gibbs }
 }
