@@ -284,8 +284,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
                 _cboAnion.Items.Clear();
                 foreach (var s in _baselineDb.Species.OrderBy(x => x.Formula))
                 {
-                    if (s.Type == "cation") _cboCation.Items.Add(s.Formula);
-                    else if (s.Type == "anion") _cboAnion.Items.Add(s.Formula);
+                    if (s.Type == "ion" && s.Charge > 0) _cboCation.Items.Add(s.Formula);
+                    else if (s.Type == "ion" && s.Charge < 0) _cboAnion.Items.Add(s.Formula);
                 }
 
                 Log($"Loaded DB: {_baselineDb.Species.Count} species, {_baselineDb.Interactions.Count} pairs");

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 
-using static ElectrolyteNRTL;
+using ElectrolyteNRTL;
 
 namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ENRTL
 {

@@ -12,6 +12,7 @@ using WELNOLIO.ExtensionMethods;
 using WELNOLIO.Thermodynamics.PropertyPackages;
 using OxyPlot;
 using OxyPlot.WindowsForms;
+using VerticalAlignment = Eto.Forms.VerticalAlignment;
 
 namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram.FormsEto
 {

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting;
-using static WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExtendedUNIQUAC;
+using ExtendedUNIQUAC;
 
 namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ExUNIQUAC
 {
@@ -68,7 +68,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ExUNIQUAC
         ExtendedUNIQUACModel BuildModel(double[] paramValues)
         {
             var m = new ExtendedUNIQUACModel { Species = new List<Species>() };
-            int iW = m.AddSpecies(System.SolventName, SpeciesType.Solvent, 0, System.SolventR, System.SolventQ);
+            int iW = m.AddSpecies(System.SolventName, SpeciesType.Water, 0, System.SolventR, System.SolventQ);
             int iC = m.AddSpecies(System.CationName, SpeciesType.Cation, System.CationCharge, System.CationR, System.CationQ);
             int iA = m.AddSpecies(System.AnionName, SpeciesType.Anion, System.AnionCharge, System.AnionR, System.AnionQ);
 

@@ -29,10 +29,10 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         public string ComponentName { get; set; } = "";
         public string ComponentDescription { get; set; } = "";
 
-        [NonSerialized] private MaterialStream _ms;
+        [NonSerialized] private IMaterialStream _ms;
 
         [XmlIgnore, JsonIgnore]
-        public MaterialStream CurrentMaterialStream
+        public IMaterialStream CurrentMaterialStream
         {
             get => _ms;
             set { _ms = value; RunPostMaterialStreamSetRoutine(); }
