@@ -64,17 +64,21 @@ namespace WELNOLIO.Host
             }
         }
 
-        /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,
-        /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
-        /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.
-        /// Tool strip items: a combo box takes the item's text, a button is clicked (a dialog it opens is
-        /// answered, Dialogs.Answer). Tree views: the node whose text holds the value is selected (and
-        /// checked or unchecked by `check`).</summary>
+        /// <summary>Types a value into a control (by Name, else as a dialog finds it: text, label) of the
+        /// editors kept open: text for text boxes, the item's text for combo boxes, true/false for check
+        /// boxes, the page's text for tab controls, the value column of the row named `row` for grids;
+        /// `png` takes a screenshot. Tool strip items: a combo box takes the item's text, a button is
+        /// clicked (a dialog it opens is answered, Dialogs.Answer). Tree views: the node whose text holds
+        /// the value is selected (and checked or unchecked by `check`). Buttons are clicked (a dialog
+        /// answered); a value other than "click" is the item to pick in the menu the button shows; while
+        /// the button stays disabled (a background run) the Host waits.</summary>
         public static void Input(HostRun run, XElement el)
         {
-            string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
-            var item = open.Where(f => !f.IsDisposed).SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
-            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
+            string name = (string)el.Attribute("control"), value = Dialogs.Value(run, el);
+            var forms = open.Where(f => !f.IsDisposed && f.Visible).ToList();
+            var item = forms.SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
+            var c = item?.Owner ?? forms.SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
+                ?? forms.Select(f => Dialogs.Find(f, name)).FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
             if (item is ToolStripComboBox tcb) tcb.SelectedItem = tcb.Items.Cast<object>().First(x => x.ToString() == value);
             else if (item != null) Dialogs.Answer(run, el, item.PerformClick);
@@ -87,9 +91,13 @@ namespace WELNOLIO.Host
                 grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[1].Value = value;
             else if (c is TabControl tabs)
                 tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(t => t.Text == value);
-            else if (c is ComboBox cb) cb.SelectedItem = cb.Items.Cast<object>().First(x => x.ToString() == value);
-            else if (c is CheckBox chk) chk.Checked = bool.Parse(value);
-            else c.Text = value;
+            else if (c is Button b)
+            {
+                Dialogs.Answer(run, el, b.PerformClick);
+                if (value != "click") Dialogs.Answer(run, el, MenuItems().First(x => x.Text == value).PerformClick);
+                for (var t0 = DateTime.Now; !b.Enabled && !b.IsDisposed && DateTime.Now - t0 < TimeSpan.FromMinutes(10);) Pump();
+            }
+            else Dialogs.Set(c, value);
             Pump();
             run.Out.WriteLine("Editor input: " + name + " " + (string)el.Attribute("row") + " = " + value);
             var png = (string)el.Attribute("png");
@@ -110,6 +118,11 @@ namespace WELNOLIO.Host
                 open.Add(f);
             }
         }
+
+        /// <summary>The items of the menus shown (Mono keeps the tool strips it made in ToolStripManager).</summary>
+        private static IEnumerable<ToolStripItem> MenuItems() =>
+            ((List<WeakReference>)typeof(ToolStripManager).GetField("toolstrips", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).GetValue(null))
+            .Select(w => w.Target).OfType<ToolStripDropDown>().Where(t => t.Visible).SelectMany(t => t.Items.Cast<ToolStripItem>());
 
         private static IEnumerable<Control> All(Control root) => root.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 

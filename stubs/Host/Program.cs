@@ -58,21 +58,24 @@ namespace WELNOLIO.Host
             run.Flowsheet.Log = output;
             AppDomain.CurrentDomain.AssemblyResolve -= Resolve;
             AppDomain.CurrentDomain.AssemblyResolve += Resolve;
-            foreach (var el in XDocument.Parse(xml).Root.Elements())
-            {
-                try
-                {
-                    Step(run, el);
-                }
-                catch (Exception ex)
-                {
-                    while (ex is TargetInvocationException && ex.InnerException != null) ex = ex.InnerException;
-                    run.Errors++;
-                    output.WriteLine("ERROR in <" + el.Name + ">: " + ex.GetType().Name + ": " + ex.Message);
-                }
-            }
+            foreach (var el in XDocument.Parse(xml).Root.Elements()) RunStep(run, el);
             output.Flush();
             return run;
+        }
+
+        /// <summary>Runs one step; an error is printed and counted.</summary>
+        internal static void RunStep(HostRun run, XElement el)
+        {
+            try
+            {
+                Step(run, el);
+            }
+            catch (Exception ex)
+            {
+                while (ex is TargetInvocationException && ex.InnerException != null) ex = ex.InnerException;
+                run.Errors++;
+                run.Out.WriteLine("ERROR in <" + el.Name + ">: " + ex.GetType().Name + ": " + ex.Message);
+            }
         }
 
         private static Assembly Resolve(object sender, ResolveEventArgs args)
@@ -142,6 +145,13 @@ namespace WELNOLIO.Host
                     }
                     rx.A = D(el, "A"); rx.B = A(el, "B") != null ? D(el, "B") : 0; rx.C = A(el, "C") != null ? D(el, "C") : 0; rx.D = A(el, "D") != null ? D(el, "D") : 0;
                     fs.Reactions[rx.ID] = rx;
+                    break;
+                case "ReactionSet":
+                    // A reaction set of the flowsheet holding the named reactions, active.
+                    var set = new WELNOLIO.Thermodynamics.BaseClasses.ReactionSet { Name = A(el, "name") };
+                    foreach (var r in A(el, "reactions").Split(',').Select(n => fs.Reactions.Values.First(x => x.Name == n.Trim())))
+                        set.Reactions[r.ID] = new WELNOLIO.Thermodynamics.BaseClasses.ReactionSetBase(r.ID, set.Reactions.Count, true);
+                    fs.AddReactionSet(set);
                     break;
                 case "EnergyStream":
                     var es = new EnergyStream();

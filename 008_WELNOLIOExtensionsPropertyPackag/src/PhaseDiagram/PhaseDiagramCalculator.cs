@@ -1109,9 +1109,6 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram
                         y[iAn1] += n1A / tot;
                         y[iCat2] += n2C / tot;  // ...or an anion
                         y[iAn2] += n2A / tot;
-                        // The solid species get a small fixed trace that is not included in tot.
-                        if (iSalt1 >= 0) y[iSalt1] = 1e-15;
-                        if (iSalt2 >= 0) y[iSalt2] = 1e-15;
 
                         // Suppress precipitation so the solution's γ and IAP reflect the true
                         // composition rather than whatever the flash drops out first.
