@@ -34,7 +34,7 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
     /// Supports capacity-based and Wheeler-Jonas calculation modes with
     /// Langmuir/Freundlich isotherms for predicting Hg removal and guard-bed lifetime.
     /// </summary>
-    public class CopperBedMercuryAdsorberUnitOperation : UnitOperations.UnitOperations.UnitOpBaseClass, IExternalUnitOperation
+    public class CopperBedMercuryAdsorberUnitOperation : UnitOpBaseClass, IExternalUnitOperation
     {
         /// <summary>
         /// Stream references are excluded from every serializer and re-resolved on each Calculate.

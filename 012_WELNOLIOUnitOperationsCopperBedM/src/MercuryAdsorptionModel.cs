@@ -192,7 +192,7 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
 
             double q_e_molkg, q_e_mgg, q_e_ugg;
 
-            if (cfg.OperationMode == CopperBedOperationMode.Stoichiometric)
+            if (cfg.OperationMode == CopperBedOperationMode.CapacityBased)
             {
                 q_e_molkg = cfg.MaxHgCapacity / M_Hg;
             }
@@ -216,7 +216,7 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
             double t_s = 0.0, delta_t = 0.0;
             double C_out;
 
-            if (cfg.OperationMode == CopperBedOperationMode.Stoichiometric)
+            if (cfg.OperationMode == CopperBedOperationMode.CapacityBased)
             {
                 // This equals t_s in WheelerJonasBreakthroughTime, computed as µg/g × kg × 1e3
                 // g/kg.

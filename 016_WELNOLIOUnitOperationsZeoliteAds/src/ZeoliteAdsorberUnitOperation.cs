@@ -22,7 +22,6 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
     using System.Drawing;
     using System.Linq;
     using System.Xml.Linq;
-    using XMLSerializer;
 
     /// <summary>
     /// Splits one feed into a raffinate on outlet 0 and a desorbate on outlet 1. The stream

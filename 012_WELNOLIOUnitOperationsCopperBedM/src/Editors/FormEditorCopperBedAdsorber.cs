@@ -222,68 +222,68 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
             bool isLang = cfg.IsothermModel == HgIsothermModel.Langmuir;
 
             // --- model selection ---
-            AddSectionHeader(gridInput, "Model Selection");
-            AddComboRow(gridInput, "Operation Mode",      new[] { "CapacityBased", "WheelerJonas" }, cfg.OperationMode.ToString(), "", P_OP_MODE);
-            AddComboRow(gridInput, "Sorbent Preset",      new[] { "Custom", "CuSOnAlumina", "CopperOnActivatedCarbon", "SulphurImpregnatedCarbon" }, cfg.SorbentPreset.ToString(), "", P_PRESET);
-            AddComboRow(gridInput, "Isotherm Model (WJ mode)", new[] { "Langmuir", "Freundlich" }, cfg.IsothermModel.ToString(), "", P_ISO_MODEL);
+            EditorGridHelpers.AddSectionHeader(gridInput, "Model Selection");
+            EditorGridHelpers.AddComboRow(gridInput, "Operation Mode",      new[] { "CapacityBased", "WheelerJonas" }, cfg.OperationMode.ToString(), "", P_OP_MODE);
+            EditorGridHelpers.AddComboRow(gridInput, "Sorbent Preset",      new[] { "Custom", "CuSOnAlumina", "CopperOnActivatedCarbon", "SulphurImpregnatedCarbon" }, cfg.SorbentPreset.ToString(), "", P_PRESET);
+            EditorGridHelpers.AddComboRow(gridInput, "Isotherm Model (WJ mode)", new[] { "Langmuir", "Freundlich" }, cfg.IsothermModel.ToString(), "", P_ISO_MODEL);
 
             // --- bed ---
-            AddSectionHeader(gridInput, "Bed");
-            AddTextRow(gridInput, "Sorbent Mass",   cfg.Bed.SorbentMass.ConvertFromSI(units.mass).ToString(nf),   units.mass,   P_MASS);
-            AddTextRow(gridInput, "Bulk Density",   cfg.Bed.BulkDensity.ConvertFromSI(units.density).ToString(nf), units.density, P_BDEN);
-            AddTextRow(gridInput, "Void Fraction",  cfg.Bed.VoidFraction.ToString(nf),                             "–",        P_VOID);
+            EditorGridHelpers.AddSectionHeader(gridInput, "Bed");
+            EditorGridHelpers.AddTextRow(gridInput, "Sorbent Mass",   cfg.Bed.SorbentMass.ConvertFromSI(units.mass).ToString(nf),   units.mass,   P_MASS);
+            EditorGridHelpers.AddTextRow(gridInput, "Bulk Density",   cfg.Bed.BulkDensity.ConvertFromSI(units.density).ToString(nf), units.density, P_BDEN);
+            EditorGridHelpers.AddTextRow(gridInput, "Void Fraction",  cfg.Bed.VoidFraction.ToString(nf),                             "–",        P_VOID);
 
             // --- vessel sizing ---
-            AddSectionHeader(gridInput, "Vessel Sizing (Pressure Drop)");
-            AddTextRow(gridInput, "Vessel Inner Diameter",  cfg.Bed.VesselDiameter.ConvertFromSI(units.diameter).ToString(nf),    units.diameter, P_VDIA);
+            EditorGridHelpers.AddSectionHeader(gridInput, "Vessel Sizing (Pressure Drop)");
+            EditorGridHelpers.AddTextRow(gridInput, "Vessel Inner Diameter",  cfg.Bed.VesselDiameter.ConvertFromSI(units.diameter).ToString(nf),    units.diameter, P_VDIA);
             // Bed length is converted with the diameter unit, so it reads in the same length unit
             // as the vessel and particle diameters.
-            AddTextRow(gridInput, "Bed Length",             cfg.Bed.BedLength.ConvertFromSI(units.diameter).ToString(nf),         units.diameter, P_BLEN);
-            AddTextRow(gridInput, "Particle Diameter",      cfg.Bed.ParticleDiameter.ConvertFromSI(units.diameter).ToString(nf),  units.diameter, P_PDIA);
-            AddTextRow(gridInput, "Particle Sphericity",    cfg.Bed.ParticleSphericity.ToString(nf),                              "–",           P_PSPH);
+            EditorGridHelpers.AddTextRow(gridInput, "Bed Length",             cfg.Bed.BedLength.ConvertFromSI(units.diameter).ToString(nf),         units.diameter, P_BLEN);
+            EditorGridHelpers.AddTextRow(gridInput, "Particle Diameter",      cfg.Bed.ParticleDiameter.ConvertFromSI(units.diameter).ToString(nf),  units.diameter, P_PDIA);
+            EditorGridHelpers.AddTextRow(gridInput, "Particle Sphericity",    cfg.Bed.ParticleSphericity.ToString(nf),                              "–",           P_PSPH);
 
             // --- capacity ---
-            AddSectionHeader(gridInput, "Capacity-Based Parameters");
+            EditorGridHelpers.AddSectionHeader(gridInput, "Capacity-Based Parameters");
             // This row is shown in both operation modes.
-            AddTextRow(gridInput, "Max Hg Capacity",    cfg.MaxHgCapacity.ToString(nf),                                       "mg Hg/g",      P_MAXCAP);
+            EditorGridHelpers.AddTextRow(gridInput, "Max Hg Capacity",    cfg.MaxHgCapacity.ToString(nf),                                       "mg Hg/g",      P_MAXCAP);
 
             // --- Wheeler-Jonas ---
             if (isWJ)
             {
-                AddSectionHeader(gridInput, "Isotherm Parameters (Wheeler-Jonas)");
+                EditorGridHelpers.AddSectionHeader(gridInput, "Isotherm Parameters (Wheeler-Jonas)");
                 if (isLang)
                 {
-                    AddTextRow(gridInput, "  qSat  [mol/kg]",    cfg.qSat.ToString(nf),                                           "mol/kg",            P_QSAT);
+                    EditorGridHelpers.AddTextRow(gridInput, "  qSat  [mol/kg]",    cfg.qSat.ToString(nf),                                           "mol/kg",            P_QSAT);
                     // b0 and k_v use exponent format so that very small values stay readable. For
                     // example, 0.00001234 shows as "1.234E-005".
-                    AddTextRow(gridInput, "  b0  [Pa⁻¹]",        cfg.b0.ToString("E3"),                                           "Pa⁻¹",             P_B0);
-                    AddTextRow(gridInput, "  dH  [J/mol]",       cfg.dH.ToString(nf),                                             "J/mol",             P_DH);
+                    EditorGridHelpers.AddTextRow(gridInput, "  b0  [Pa⁻¹]",        cfg.b0.ToString("E3"),                                           "Pa⁻¹",             P_B0);
+                    EditorGridHelpers.AddTextRow(gridInput, "  dH  [J/mol]",       cfg.dH.ToString(nf),                                             "J/mol",             P_DH);
                 }
                 else
                 {
-                    AddTextRow(gridInput, "  K_F  [mol/(kg·Pa^(1/n))]", cfg.K_F.ToString(nf),                                     "mol/kg/Pa^(1/n)",  P_KF);
-                    AddTextRow(gridInput, "  n_F  [–]",                cfg.n_F.ToString(nf),                                      "–",                P_NF);
+                    EditorGridHelpers.AddTextRow(gridInput, "  K_F  [mol/(kg·Pa^(1/n))]", cfg.K_F.ToString(nf),                                     "mol/kg/Pa^(1/n)",  P_KF);
+                    EditorGridHelpers.AddTextRow(gridInput, "  n_F  [–]",                cfg.n_F.ToString(nf),                                      "–",                P_NF);
                 }
-                AddSectionHeader(gridInput, "Wheeler-Jonas Parameters");
-                AddTextRow(gridInput, "  k_v  [s⁻¹]",        cfg.k_v.ToString("E3"),                                          "s⁻¹",              P_KV);
-                AddTextRow(gridInput, "  Bed Age",           cfg.BedAgeHours.ToString(nf),                                     "h",                 P_BAGE);
+                EditorGridHelpers.AddSectionHeader(gridInput, "Wheeler-Jonas Parameters");
+                EditorGridHelpers.AddTextRow(gridInput, "  k_v  [s⁻¹]",        cfg.k_v.ToString("E3"),                                          "s⁻¹",              P_KV);
+                EditorGridHelpers.AddTextRow(gridInput, "  Bed Age",           cfg.BedAgeHours.ToString(nf),                                     "h",                 P_BAGE);
             }
 
             // --- operating conditions ---
-            AddSectionHeader(gridInput, "Operating Conditions");
+            EditorGridHelpers.AddSectionHeader(gridInput, "Operating Conditions");
             // The combo texts here are the literal values compared in ApplyParameterChange.
-            AddComboRow(gridInput, "Temperature Source",    new[] { "Inlet Stream", "Specified" }, cfg.UseInletTemperature ? "Inlet Stream" : "Specified", "", P_USE_T);
-            AddTextRow(gridInput, "Operating Temperature",  cfg.OperatingTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_OPT);
+            EditorGridHelpers.AddComboRow(gridInput, "Temperature Source",    new[] { "Inlet Stream", "Specified" }, cfg.UseInletTemperature ? "Inlet Stream" : "Specified", "", P_USE_T);
+            EditorGridHelpers.AddTextRow(gridInput, "Operating Temperature",  cfg.OperatingTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_OPT);
 
             // --- mercury spec ---
-            AddSectionHeader(gridInput, "Mercury Specification");
-            AddComboRow(gridInput, "Hg Concentration Source", new[] { "From Stream", "Specified" }, cfg.UseStreamHgConcentration ? "From Stream" : "Specified", "", P_USE_HG);
-            AddTextRow(gridInput, "  Hg Compound Name",         cfg.HgCompoundName,                                           "–",   P_HG_COMP);
-            AddTextRow(gridInput, "  Inlet Hg  [µg/Nm³]",       cfg.InletHgConcentrationNm3.ToString(nf),                     "µg/Nm³", P_C_IN);
-            AddTextRow(gridInput, "  Breakthrough Spec  [µg/Nm³]", cfg.BreakthroughConcentrationNm3.ToString(nf),               "µg/Nm³", P_C_B);
+            EditorGridHelpers.AddSectionHeader(gridInput, "Mercury Specification");
+            EditorGridHelpers.AddComboRow(gridInput, "Hg Concentration Source", new[] { "From Stream", "Specified" }, cfg.UseStreamHgConcentration ? "From Stream" : "Specified", "", P_USE_HG);
+            EditorGridHelpers.AddTextRow(gridInput, "  Hg Compound Name",         cfg.HgCompoundName,                                           "–",   P_HG_COMP);
+            EditorGridHelpers.AddTextRow(gridInput, "  Inlet Hg  [µg/Nm³]",       cfg.InletHgConcentrationNm3.ToString(nf),                     "µg/Nm³", P_C_IN);
+            EditorGridHelpers.AddTextRow(gridInput, "  Breakthrough Spec  [µg/Nm³]", cfg.BreakthroughConcentrationNm3.ToString(nf),               "µg/Nm³", P_C_B);
 
             ApplyConditionalStyles();
-            ApplyTooltips(gridInput, _tooltipParams);
+            EditorGridHelpers.ApplyTooltips(gridInput, _tooltipParams);
         }
 
         /// <summary>
@@ -317,43 +317,43 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
             // With no results yet, the results grid is left empty.
             if (r == null) return;
 
-            AddResultHeader(gridOutput, "Gas Flow");
-            AddResultRow(gridOutput, "Feed Molar Flow",      r.FeedMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),   units.molarflow);
-            AddResultRow(gridOutput, "Gas Flow (Nm³/h)",     r.StandardVolumetricFlowNm3h.ToString("F1"),                     "Nm³/h");
+            EditorGridHelpers.AddResultHeader(gridOutput, "Gas Flow");
+            EditorGridHelpers.AddResultRow(gridOutput, "Feed Molar Flow",      r.FeedMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),   units.molarflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Gas Flow (Nm³/h)",     r.StandardVolumetricFlowNm3h.ToString("F1"),                     "Nm³/h");
 
-            AddResultHeader(gridOutput, "Mercury Concentrations");
-            AddResultRow(gridOutput, "Inlet Hg",             r.InletHgConcentrationNm3.ToString("F3"),                        "µg/Nm³");
-            AddResultRow(gridOutput, "Outlet Hg",            r.OutletHgConcentrationNm3.ToString("F3"),                       "µg/Nm³");
+            EditorGridHelpers.AddResultHeader(gridOutput, "Mercury Concentrations");
+            EditorGridHelpers.AddResultRow(gridOutput, "Inlet Hg",             r.InletHgConcentrationNm3.ToString("F3"),                        "µg/Nm³");
+            EditorGridHelpers.AddResultRow(gridOutput, "Outlet Hg",            r.OutletHgConcentrationNm3.ToString("F3"),                       "µg/Nm³");
             // The efficiency is stored as a fraction. For example, 0.9875 is shown as 98.75 %.
-            AddResultRow(gridOutput, "Removal Efficiency",   (r.HgRemovalEfficiency * 100.0).ToString("F2"),                  "%");
-            AddResultRow(gridOutput, "Hg Removed",           r.HgRemovedMassFlow.ToString("F2"),                              "µg/s");
+            EditorGridHelpers.AddResultRow(gridOutput, "Removal Efficiency",   (r.HgRemovalEfficiency * 100.0).ToString("F2"),                  "%");
+            EditorGridHelpers.AddResultRow(gridOutput, "Hg Removed",           r.HgRemovedMassFlow.ToString("F2"),                              "µg/s");
 
-            AddResultHeader(gridOutput, "Sorbent State");
-            AddResultRow(gridOutput, "Equilibrium Capacity", r.EquilibriumCapacity.ToString("F2"),                            "mg Hg/g");
+            EditorGridHelpers.AddResultHeader(gridOutput, "Sorbent State");
+            EditorGridHelpers.AddResultRow(gridOutput, "Equilibrium Capacity", r.EquilibriumCapacity.ToString("F2"),                            "mg Hg/g");
             // Bed capacity is stored in kg and shown in g. For example, 0.125 kg is shown as
             // 125.00.
-            AddResultRow(gridOutput, "Total Bed Capacity",   (r.TotalBedCapacityKg * 1000.0).ToString("F2"),                  "g Hg");
-            AddResultRow(gridOutput, "Bed Lifetime",         r.BedLifetimeDays.ToString("F1"),                                "days");
+            EditorGridHelpers.AddResultRow(gridOutput, "Total Bed Capacity",   (r.TotalBedCapacityKg * 1000.0).ToString("F2"),                  "g Hg");
+            EditorGridHelpers.AddResultRow(gridOutput, "Bed Lifetime",         r.BedLifetimeDays.ToString("F1"),                                "days");
 
             // Pressure drop and saturation rows appear only when the value is positive, so a zero
             // leaves the row out instead of showing 0.
             if (r.PressureDrop > 0)
-                AddResultRow(gridOutput, "Bed Pressure Drop", r.PressureDrop.ConvertFromSI(units.deltaP).ToString("F4"), units.deltaP);
+                EditorGridHelpers.AddResultRow(gridOutput, "Bed Pressure Drop", r.PressureDrop.ConvertFromSI(units.deltaP).ToString("F4"), units.deltaP);
             if (r.BedSaturationFraction > 0)
-                AddResultRow(gridOutput, "Bed Saturation", (r.BedSaturationFraction * 100).ToString("F1"), "%");
+                EditorGridHelpers.AddResultRow(gridOutput, "Bed Saturation", (r.BedSaturationFraction * 100).ToString("F1"), "%");
             // The diagnostics section appears only when a stoichiometric time was produced.
             if (r.StoichiometricBreakthroughTime > 0)
             {
-                AddResultHeader(gridOutput, "Wheeler-Jonas Diagnostics");
+                EditorGridHelpers.AddResultHeader(gridOutput, "Wheeler-Jonas Diagnostics");
                 // The time is stored in seconds and shown in days. For example, 172800 s is shown
                 // as 2.00 days.
-                AddResultRow(gridOutput, "Stoichiometric t_b",  (r.StoichiometricBreakthroughTime / 86400.0).ToString("F2"), "days");
+                EditorGridHelpers.AddResultRow(gridOutput, "Stoichiometric t_b",  (r.StoichiometricBreakthroughTime / 86400.0).ToString("F2"), "days");
                 // The correction is stored in seconds and shown in hours. For example, 7200 s is
                 // shown as 2.00 h.
-                AddResultRow(gridOutput, "MTC correction",       (r.MassTransferCorrection / 3600.0).ToString("F2"),          "h");
+                EditorGridHelpers.AddResultRow(gridOutput, "MTC correction",       (r.MassTransferCorrection / 3600.0).ToString("F2"),          "h");
             }
 
-            ApplyTooltips(gridOutput, _tooltipResults);
+            EditorGridHelpers.ApplyTooltips(gridOutput, _tooltipResults);
         }
 
         #endregion
@@ -601,114 +601,6 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
             if (tag == null) return;
             var pp = SimObject.FlowSheet.PropertyPackages.Values.FirstOrDefault(x => x.Tag == tag);
             pp?.DisplayEditingForm();
-        }
-        #endregion
-
-        #region DataGridView utility helpers
-
-        private static void ApplyTooltips(DataGridView grid, Dictionary<string, string> tips)
-        {
-            foreach (DataGridViewRow row in grid.Rows)
-            {
-                if (row.Cells.Count == 0) continue;
-                string param = row.Cells[0].Value?.ToString();
-                // Tooltips are matched on the exact label text in column 0. Labels with leading
-                // spaces or unit suffixes, such as the isotherm and Hg rows, therefore get no
-                // tooltip unless a key matches them exactly.
-                if (param != null && tips.TryGetValue(param, out string tip))
-                    row.Cells[0].ToolTipText = tip;
-            }
-        }
-
-        private static void AddTextRow(DataGridView grid, string param, string value, string unit, string tag)
-        {
-            var row  = new DataGridViewRow();
-            var cParam = new DataGridViewTextBoxCell { Value = param };
-            cParam.Style.BackColor = System.Drawing.SystemColors.Control;
-            var cVal   = new DataGridViewTextBoxCell { Value = value };
-            cVal.Style.Alignment = DataGridViewContentAlignment.MiddleRight;
-            var cUnit  = new DataGridViewTextBoxCell { Value = unit };
-            cUnit.Style.BackColor = System.Drawing.SystemColors.Control;
-            row.Cells.Add(cParam); row.Cells.Add(cVal); row.Cells.Add(cUnit);
-            // The change handler switches on this tag, so it must equal one of the P_ constants.
-            row.Tag = tag;
-            grid.Rows.Add(row);
-            cParam.ReadOnly = true; cUnit.ReadOnly = true;
-        }
-
-        /// <summary>Adds a combo box (dropdown) editable parameter row.</summary>
-        private static void AddComboRow(DataGridView grid, string param, string[] options, string current, string unit, string tag)
-        {
-            var row    = new DataGridViewRow();
-            var cParam = new DataGridViewTextBoxCell { Value = param };
-            cParam.Style.BackColor = System.Drawing.SystemColors.Control;
-            var cVal   = new DataGridViewComboBoxCell();
-            foreach (var o in options) cVal.Items.Add(o);
-            // The value is set only when it is one of the options. Otherwise the cell stays blank
-            // instead of holding text the combo cannot show.
-            if (options.Contains(current)) cVal.Value = current;
-            cVal.Style.Alignment = DataGridViewContentAlignment.MiddleLeft;
-            var cUnit  = new DataGridViewTextBoxCell { Value = unit };
-            cUnit.Style.BackColor = System.Drawing.SystemColors.Control;
-            row.Cells.Add(cParam); row.Cells.Add(cVal); row.Cells.Add(cUnit);
-            // The tag identifies the row in ApplyParameterChange and ApplyConditionalStyles.
-            row.Tag = tag;
-            grid.Rows.Add(row);
-            cParam.ReadOnly = true; cUnit.ReadOnly = true;
-        }
-
-        /// <summary>
-        /// Header rows span all three cells, and every cell in them is read-only.
-        /// </summary>
-        private static void AddSectionHeader(DataGridView grid, string title)
-        {
-            var row   = new DataGridViewRow();
-            var cTitle= new DataGridViewTextBoxCell { Value = title };
-            cTitle.Style.BackColor = System.Drawing.SystemColors.ControlLight;
-            cTitle.Style.Font      = new System.Drawing.Font(System.Drawing.SystemFonts.MessageBoxFont, System.Drawing.FontStyle.Bold);
-            var cBlank  = new DataGridViewTextBoxCell();
-            cBlank.Style.BackColor  = System.Drawing.SystemColors.ControlLight;
-            var cBlank2 = new DataGridViewTextBoxCell();
-            cBlank2.Style.BackColor = System.Drawing.SystemColors.ControlLight;
-            row.Cells.Add(cTitle); row.Cells.Add(cBlank); row.Cells.Add(cBlank2);
-            row.Tag = null;  // never editable
-            grid.Rows.Add(row);
-            cTitle.ReadOnly = true; cBlank.ReadOnly = true; cBlank2.ReadOnly = true;
-        }
-
-        /// <summary>
-        /// Result headers carry no tag because the results grid is never edited.
-        /// </summary>
-        private static void AddResultHeader(DataGridView grid, string title)
-        {
-            var row    = new DataGridViewRow();
-            var cTitle = new DataGridViewTextBoxCell { Value = title };
-            cTitle.Style.BackColor = System.Drawing.SystemColors.ControlLight;
-            cTitle.Style.Font      = new System.Drawing.Font(System.Drawing.SystemFonts.MessageBoxFont, System.Drawing.FontStyle.Bold);
-            var c2 = new DataGridViewTextBoxCell();
-            c2.Style.BackColor = System.Drawing.SystemColors.ControlLight;
-            var c3 = new DataGridViewTextBoxCell();
-            c3.Style.BackColor = System.Drawing.SystemColors.ControlLight;
-            row.Cells.Add(cTitle); row.Cells.Add(c2); row.Cells.Add(c3);
-            grid.Rows.Add(row);
-            cTitle.ReadOnly = true; c2.ReadOnly = true; c3.ReadOnly = true;
-        }
-
-        /// <summary>
-        /// All three cells are read-only, matching the read-only results grid.
-        /// </summary>
-        private static void AddResultRow(DataGridView grid, string param, string value, string unit)
-        {
-            var row    = new DataGridViewRow();
-            var cParam = new DataGridViewTextBoxCell { Value = param };
-            cParam.Style.BackColor = System.Drawing.SystemColors.Control;
-            var cVal   = new DataGridViewTextBoxCell { Value = value };
-            cVal.Style.Alignment = DataGridViewContentAlignment.MiddleRight;
-            var cUnit  = new DataGridViewTextBoxCell { Value = unit };
-            cUnit.Style.BackColor = System.Drawing.SystemColors.Control;
-            row.Cells.Add(cParam); row.Cells.Add(cVal); row.Cells.Add(cUnit);
-            grid.Rows.Add(row);
-            cParam.ReadOnly = true; cVal.ReadOnly = true; cUnit.ReadOnly = true;
         }
         #endregion
 

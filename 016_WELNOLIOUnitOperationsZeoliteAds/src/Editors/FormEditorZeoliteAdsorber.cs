@@ -314,60 +314,60 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             var cfg = SimObject.Config;
 
             // Section: Model selection
-            AddSectionHeader(gridInput, "Model Selection");
-            AddComboRow(gridInput, "Operation Mode",   new[] { "Equilibrium", "PSACycle" },          cfg.OperationMode.ToString(),  "", P_OP_MODE);
-            AddComboRow(gridInput, "Isotherm Model",   new[] { "Langmuir", "DualSiteLangmuir", "Freundlich" }, cfg.IsothermModel.ToString(), "", P_ISO_MODEL);
-            AddComboRow(gridInput, "Regeneration Mode",new[] { "PressureSwing", "TemperatureSwing", "Combined" }, cfg.RegenerationMode.ToString(), "", P_REGEN);
-            AddComboRow(gridInput, "Zeolite Preset",   new[] { "Custom", "Zeolite3A", "Zeolite4A", "Zeolite5A", "Zeolite13X" }, cfg.Preset.ToString(), "", P_PRESET);
+            EditorGridHelpers.AddSectionHeader(gridInput, "Model Selection");
+            EditorGridHelpers.AddComboRow(gridInput, "Operation Mode",   new[] { "Equilibrium", "PSACycle" },          cfg.OperationMode.ToString(),  "", P_OP_MODE);
+            EditorGridHelpers.AddComboRow(gridInput, "Isotherm Model",   new[] { "Langmuir", "DualSiteLangmuir", "Freundlich" }, cfg.IsothermModel.ToString(), "", P_ISO_MODEL);
+            EditorGridHelpers.AddComboRow(gridInput, "Regeneration Mode",new[] { "PressureSwing", "TemperatureSwing", "Combined" }, cfg.RegenerationMode.ToString(), "", P_REGEN);
+            EditorGridHelpers.AddComboRow(gridInput, "Zeolite Preset",   new[] { "Custom", "Zeolite3A", "Zeolite4A", "Zeolite5A", "Zeolite13X" }, cfg.Preset.ToString(), "", P_PRESET);
 
             // Section: adsorption conditions
-            AddSectionHeader(gridInput, "Adsorption Conditions");
-            AddComboRow(gridInput, "Temperature Source", new[] { "Inlet Stream", "Specified" },
+            EditorGridHelpers.AddSectionHeader(gridInput, "Adsorption Conditions");
+            EditorGridHelpers.AddComboRow(gridInput, "Temperature Source", new[] { "Inlet Stream", "Specified" },
                         cfg.UseInletTemperature ? "Inlet Stream" : "Specified", "", P_USE_T);
-            AddTextRow(gridInput, "Adsorption Temperature",
+            EditorGridHelpers.AddTextRow(gridInput, "Adsorption Temperature",
                        cfg.AdsorptionTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_ADS_T);
 
             // Section: desorption
-            AddSectionHeader(gridInput, "Desorption / Regeneration");
-            AddTextRow(gridInput, "Desorption Pressure",
+            EditorGridHelpers.AddSectionHeader(gridInput, "Desorption / Regeneration");
+            EditorGridHelpers.AddTextRow(gridInput, "Desorption Pressure",
                        cfg.DesorptionPressure.ConvertFromSI(units.pressure).ToString(nf), units.pressure, P_DES_P);
-            AddTextRow(gridInput, "Desorption Temperature",
+            EditorGridHelpers.AddTextRow(gridInput, "Desorption Temperature",
                        cfg.DesorptionTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_DES_T);
 
             // Section: bed
-            AddSectionHeader(gridInput, "Bed");
-            AddTextRow(gridInput, "Adsorbent Mass",
+            EditorGridHelpers.AddSectionHeader(gridInput, "Bed");
+            EditorGridHelpers.AddTextRow(gridInput, "Adsorbent Mass",
                        cfg.Bed.AdsorbentMass.ConvertFromSI(units.mass).ToString(nf), units.mass, P_MASS);
-            AddTextRow(gridInput, "Void Fraction",
+            EditorGridHelpers.AddTextRow(gridInput, "Void Fraction",
                        cfg.Bed.VoidFraction.ToString(nf), "-", P_VOID);
-            AddTextRow(gridInput, "Bulk Density",
+            EditorGridHelpers.AddTextRow(gridInput, "Bulk Density",
                        cfg.Bed.BulkDensity.ConvertFromSI(units.density).ToString(nf), units.density, P_BDEN);
-            AddTextRow(gridInput, "Number of Beds",
+            EditorGridHelpers.AddTextRow(gridInput, "Number of Beds",
                        cfg.Bed.NumberOfBeds.ToString(), "-", P_BEDS);
 
             // Section: vessel geometry (Ergun)
-            AddSectionHeader(gridInput, "Vessel Sizing (Pressure Drop)");
-            AddTextRow(gridInput, "Vessel Inner Diameter",
+            EditorGridHelpers.AddSectionHeader(gridInput, "Vessel Sizing (Pressure Drop)");
+            EditorGridHelpers.AddTextRow(gridInput, "Vessel Inner Diameter",
                        cfg.Bed.VesselDiameter.ConvertFromSI(units.diameter).ToString(nf), units.diameter, P_VDIA);
-            AddTextRow(gridInput, "Bed Length",
+            EditorGridHelpers.AddTextRow(gridInput, "Bed Length",
                        cfg.Bed.BedLength.ConvertFromSI(units.diameter).ToString(nf), units.diameter, P_BLEN);
-            AddTextRow(gridInput, "Particle Diameter",
+            EditorGridHelpers.AddTextRow(gridInput, "Particle Diameter",
                        cfg.Bed.ParticleDiameter.ConvertFromSI(units.diameter).ToString(nf), units.diameter, P_PDIA);
-            AddTextRow(gridInput, "Particle Sphericity",
+            EditorGridHelpers.AddTextRow(gridInput, "Particle Sphericity",
                        cfg.Bed.ParticleSphericity.ToString(nf), "-", P_PSPH);
 
             // Section: cycle
-            AddSectionHeader(gridInput, "Cycle");
-            AddTextRow(gridInput, "Cycle Time",
+            EditorGridHelpers.AddSectionHeader(gridInput, "Cycle");
+            EditorGridHelpers.AddTextRow(gridInput, "Cycle Time",
                        cfg.CycleTime.ToString(nf), "s", P_CYCLE);
-            AddTextRow(gridInput, "Purge Fraction",
+            EditorGridHelpers.AddTextRow(gridInput, "Purge Fraction",
                        cfg.PurgeFraction.ToString(nf), "-", P_PURGE);
-            AddTextRow(gridInput, "Pressurisation Fraction",
+            EditorGridHelpers.AddTextRow(gridInput, "Pressurisation Fraction",
                        cfg.PressurisationTimeFraction.ToString(nf), "-", P_PRESF);
 
             // Gray the adsorption-temperature row when using inlet stream
             ApplyTemperatureRowStyle();
-            ApplyTooltips(gridInput, _tooltipParams);
+            EditorGridHelpers.ApplyTooltips(gridInput, _tooltipParams);
         }
 
         private void ApplyTemperatureRowStyle()
@@ -441,54 +441,54 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             // Without results the grid stays empty, and no headers are drawn.
             if (r == null) return;
 
-            AddResultHeader(gridOutput, "Streams");
-            AddResultRow(gridOutput, "Feed Molar Flow",      r.FeedMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),      units.molarflow);
-            AddResultRow(gridOutput, "Raffinate Molar Flow", r.RaffinateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),  units.molarflow);
-            AddResultRow(gridOutput, "Desorbate Molar Flow", r.DesorbateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),  units.molarflow);
+            EditorGridHelpers.AddResultHeader(gridOutput, "Streams");
+            EditorGridHelpers.AddResultRow(gridOutput, "Feed Molar Flow",      r.FeedMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),      units.molarflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Raffinate Molar Flow", r.RaffinateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),  units.molarflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Desorbate Molar Flow", r.DesorbateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),  units.molarflow);
 
-            AddResultHeader(gridOutput, "Separation Performance");
-            AddResultRow(gridOutput, "Key Component",         r.KeyComponentName,                                    "");
+            EditorGridHelpers.AddResultHeader(gridOutput, "Separation Performance");
+            EditorGridHelpers.AddResultRow(gridOutput, "Key Component",         r.KeyComponentName,                                    "");
             // Results hold fractions, so 0.953 prints as "95.30".
-            AddResultRow(gridOutput, "Recovery",              (r.KeyComponentRecovery * 100).ToString("F2"),         "%");
-            AddResultRow(gridOutput, "Purity – Desorbate",    (r.KeyComponentPurityDesorbate  * 100).ToString("F2"), "mol%");
-            AddResultRow(gridOutput, "Purity – Raffinate",    (r.KeyComponentPurityRaffinate  * 100).ToString("F2"), "mol%");
-            AddResultRow(gridOutput, "Heat of Adsorption",    r.HeatOfAdsorption.ConvertFromSI(units.heatflow).ToString("F3"), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Recovery",              (r.KeyComponentRecovery * 100).ToString("F2"),         "%");
+            EditorGridHelpers.AddResultRow(gridOutput, "Purity – Desorbate",    (r.KeyComponentPurityDesorbate  * 100).ToString("F2"), "mol%");
+            EditorGridHelpers.AddResultRow(gridOutput, "Purity – Raffinate",    (r.KeyComponentPurityRaffinate  * 100).ToString("F2"), "mol%");
+            EditorGridHelpers.AddResultRow(gridOutput, "Heat of Adsorption",    r.HeatOfAdsorption.ConvertFromSI(units.heatflow).ToString("F3"), units.heatflow);
 
             // The pressure drop and purge flow rows appear only for positive values, so a zero
             // result is hidden rather than shown as 0.
             if (r.PressureDrop > 0)
-                AddResultRow(gridOutput, "Bed Pressure Drop", r.PressureDrop.ConvertFromSI(units.deltaP).ToString("F4"), units.deltaP);
+                EditorGridHelpers.AddResultRow(gridOutput, "Bed Pressure Drop", r.PressureDrop.ConvertFromSI(units.deltaP).ToString("F4"), units.deltaP);
             if (r.PurgeMolarFlow > 0)
-                AddResultRow(gridOutput, "Purge Molar Flow",  r.PurgeMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"), units.molarflow);
+                EditorGridHelpers.AddResultRow(gridOutput, "Purge Molar Flow",  r.PurgeMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"), units.molarflow);
 
             if (r.ComponentResults.Count > 0)
             {
-                AddResultHeader(gridOutput, "Per-Component Loadings");
+                EditorGridHelpers.AddResultHeader(gridOutput, "Per-Component Loadings");
                 foreach (var cr in r.ComponentResults)
                 {
-                    AddResultRow(gridOutput, cr.ComponentName + "  q_ads",  cr.LoadingAdsorption.ToString("F4"), "mol/kg");
-                    AddResultRow(gridOutput, cr.ComponentName + "  Δq",      cr.WorkingCapacity.ToString("F4"),   "mol/kg");
-                    AddResultRow(gridOutput, cr.ComponentName + "  F_raff", cr.RaffinateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"), units.molarflow);
-                    AddResultRow(gridOutput, cr.ComponentName + "  F_des",  cr.DesorbateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),  units.molarflow);
+                    EditorGridHelpers.AddResultRow(gridOutput, cr.ComponentName + "  q_ads",  cr.LoadingAdsorption.ToString("F4"), "mol/kg");
+                    EditorGridHelpers.AddResultRow(gridOutput, cr.ComponentName + "  Δq",      cr.WorkingCapacity.ToString("F4"),   "mol/kg");
+                    EditorGridHelpers.AddResultRow(gridOutput, cr.ComponentName + "  F_raff", cr.RaffinateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"), units.molarflow);
+                    EditorGridHelpers.AddResultRow(gridOutput, cr.ComponentName + "  F_des",  cr.DesorbateMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"),  units.molarflow);
                 }
             }
 
             if (r.CycleSteps.Count > 0)
             {
-                AddResultHeader(gridOutput, "PSA Cycle Steps");
+                EditorGridHelpers.AddResultHeader(gridOutput, "PSA Cycle Steps");
                 foreach (var step in r.CycleSteps)
                 {
                     // Duration and end pressure share the value cell with the pressure unit
                     // written inline, for example "30.0 s  |  1.013 " followed by the unit text.
                     // The unit column stays blank.
-                    AddResultRow(gridOutput, step.StepName,
+                    EditorGridHelpers.AddResultRow(gridOutput, step.StepName,
                                  step.Duration.ToString("F1") + " s  |  " +
                                  step.EndPressure.ConvertFromSI(units.pressure).ToString("F3") + " " + units.pressure,
                                  "");
                 }
             }
 
-            ApplyTooltips(gridOutput, _tooltipResults);
+            EditorGridHelpers.ApplyTooltips(gridOutput, _tooltipResults);
         }
 
         // ──────────────────────────────────────────────────────────
@@ -840,139 +840,6 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             if (tag == null) return;
             var pp = SimObject.FlowSheet.PropertyPackages.Values.FirstOrDefault(x => x.Tag == tag);
             pp?.DisplayEditingForm();
-        }
-
-        // ──────────────────────────────────────────────────────────
-        // Grid helper methods
-        // ──────────────────────────────────────────────────────────
-
-        private static void ApplyTooltips(DataGridView grid, Dictionary<string, string> tips)
-        {
-            foreach (DataGridViewRow row in grid.Rows)
-            {
-                if (row.Cells.Count == 0) continue;
-                // Tooltips are matched by the visible text in column 0, so a row label and its
-                // dictionary key must stay identical, including the en dash in the purity rows.
-                // Per-component and cycle-step rows have no key and get no tooltip.
-                string param = row.Cells[0].Value?.ToString();
-                if (param != null && tips.TryGetValue(param, out string tip))
-                    row.Cells[0].ToolTipText = tip;
-            }
-        }
-
-        /// <summary>Editable value row: [param | value | units]</summary>
-        private static void AddTextRow(DataGridView grid, string param, string value, string units, string tag)
-        {
-            var row = new DataGridViewRow();
-
-            var c0 = new DataGridViewTextBoxCell { Value = param };
-            c0.Style.BackColor = SystemColors.Control;
-
-            var c1 = new DataGridViewTextBoxCell { Value = value };
-            c1.Style.Alignment = DataGridViewContentAlignment.MiddleRight;
-
-            var c2 = new DataGridViewTextBoxCell { Value = units };
-            c2.Style.BackColor = SystemColors.Control;
-
-            row.Cells.Add(c0);
-            row.Cells.Add(c1);
-            row.Cells.Add(c2);
-            // The tag is the parameter constant that ApplyParameterChange switches on. The row
-            // label can change freely; the tag cannot.
-            row.Tag = tag;
-            grid.Rows.Add(row);
-
-            // Locked once the row is in the grid, so only the value cell stays editable.
-            c0.ReadOnly = true;
-            c2.ReadOnly = true;
-        }
-
-        /// <summary>Editable choice row: [param | ComboBox | units]</summary>
-        private static void AddComboRow(DataGridView grid, string param, string[] options, string current,
-                                        string units, string tag)
-        {
-            var row = new DataGridViewRow();
-
-            var c0 = new DataGridViewTextBoxCell { Value = param };
-            c0.Style.BackColor = SystemColors.Control;
-
-            var c1 = new DataGridViewComboBoxCell();
-            foreach (var opt in options) c1.Items.Add(opt);
-            // A current value that is not among the options leaves the cell blank; it is not added
-            // to the list.
-            if (options.Contains(current)) c1.Value = current;
-            c1.Style.Alignment = DataGridViewContentAlignment.MiddleLeft;
-
-            var c2 = new DataGridViewTextBoxCell { Value = units };
-            c2.Style.BackColor = SystemColors.Control;
-
-            row.Cells.Add(c0);
-            row.Cells.Add(c1);
-            row.Cells.Add(c2);
-            row.Tag = tag;
-            grid.Rows.Add(row);
-
-            c0.ReadOnly = true;
-            c2.ReadOnly = true;
-        }
-
-        /// <summary>Bold, read-only section header row.</summary>
-        private static void AddSectionHeader(DataGridView grid, string title)
-        {
-            var row = new DataGridViewRow();
-            var cell0 = new DataGridViewTextBoxCell { Value = title };
-            cell0.Style.BackColor = SystemColors.ControlLight;
-            cell0.Style.Font = new System.Drawing.Font(System.Drawing.SystemFonts.MessageBoxFont, FontStyle.Bold);
-            var cell1 = new DataGridViewTextBoxCell();
-            cell1.Style.BackColor = SystemColors.ControlLight;
-            var cell2 = new DataGridViewTextBoxCell();
-            cell2.Style.BackColor = SystemColors.ControlLight;
-            row.Cells.Add(cell0);
-            row.Cells.Add(cell1);
-            row.Cells.Add(cell2);
-            // A null tag makes ApplyParameterChange return at its first check.
-            row.Tag = null;
-            grid.Rows.Add(row);
-            cell0.ReadOnly = true;
-            cell1.ReadOnly = true;
-            cell2.ReadOnly = true;
-        }
-
-        private static void AddResultHeader(DataGridView grid, string title)
-        {
-            var row = new DataGridViewRow();
-            var cell0 = new DataGridViewTextBoxCell { Value = title };
-            cell0.Style.BackColor = SystemColors.ControlLight;
-            cell0.Style.Font = new System.Drawing.Font(System.Drawing.SystemFonts.MessageBoxFont, FontStyle.Bold);
-            var cell1 = new DataGridViewTextBoxCell();
-            cell1.Style.BackColor = SystemColors.ControlLight;
-            var cell2 = new DataGridViewTextBoxCell();
-            cell2.Style.BackColor = SystemColors.ControlLight;
-            row.Cells.Add(cell0);
-            row.Cells.Add(cell1);
-            row.Cells.Add(cell2);
-            grid.Rows.Add(row);
-            cell0.ReadOnly = true;
-            cell1.ReadOnly = true;
-            cell2.ReadOnly = true;
-        }
-
-        private static void AddResultRow(DataGridView grid, string param, string value, string units)
-        {
-            var row = new DataGridViewRow();
-            var c0 = new DataGridViewTextBoxCell { Value = param };
-            c0.Style.BackColor = SystemColors.Control;
-            var c1 = new DataGridViewTextBoxCell { Value = value };
-            c1.Style.Alignment = DataGridViewContentAlignment.MiddleRight;
-            var c2 = new DataGridViewTextBoxCell { Value = units };
-            c2.Style.BackColor = SystemColors.Control;
-            row.Cells.Add(c0);
-            row.Cells.Add(c1);
-            row.Cells.Add(c2);
-            grid.Rows.Add(row);
-            c0.ReadOnly = true;
-            c1.ReadOnly = true;
-            c2.ReadOnly = true;
         }
 
         // ──────────────────────────────────────────────────────────

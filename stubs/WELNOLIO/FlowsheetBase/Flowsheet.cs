@@ -28,6 +28,9 @@ namespace WELNOLIO.FlowsheetBase
         public Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; } = new Dictionary<string, ICompoundConstantProperties>();
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
 
+        /// <summary>The object whose graphic object carries this tag, or null.</summary>
+        public ISimulationObject GetFlowsheetSimulationObject(string tag) => SimulationObjects.Values.FirstOrDefault(o => o.GraphicObject?.Tag == tag);
+
         /// <summary>Messages shown, in order, with their type.</summary>
         public List<Tuple<IFlowsheet.MessageType, string>> Messages { get; } = new List<Tuple<IFlowsheet.MessageType, string>>();
 

@@ -8,6 +8,7 @@ namespace WELNOLIO.Interfaces
         enum MessageType { Information, Warning, GeneralError, Tip, Other }
 
         Dictionary<string, ISimulationObject> SimulationObjects { get; }
+        ISimulationObject GetFlowsheetSimulationObject(string tag);
         Dictionary<string, IGraphicObject> GraphicObjects { get; }
         Dictionary<string, IPropertyPackage> PropertyPackages { get; }
         Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }
