@@ -15,8 +15,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
         /// </summary>
         public double WorkingCapacity    { get => LoadingAdsorption - LoadingDesorption; }
         /// <summary>
-        /// Set by PSACycleModel as feed minus raffinate minus desorbate, without clamping, so it
-        /// can be negative.
+        /// The working capacity taken up per unit time (PSACycleModel: per cycle over the cycle time).
         /// </summary>
         public double AdsorbedMolarFlow   { get; set; }   // mol/s adsorbed
         public double RaffinateMolarFlow  { get; set; }   // mol/s in raffinate

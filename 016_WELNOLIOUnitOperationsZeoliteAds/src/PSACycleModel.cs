@@ -119,14 +119,14 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             // Adsorbed moles are not capped by the feed; nRaff below is clamped at zero when this
             // exceeds the fed amount.
             for (int i = 0; i < n; i++)
-                nAds[i] = dQ[i] * mAds * tAds;      // moles adsorbed per component
+                nAds[i] = dQ[i] * mAds * (1.0 - tPres);  // the rest of the working capacity (blowdown and purge release all of it)
             double nAdsTotal = 0.0;
             foreach (var qt in nAds) nAdsTotal += qt;
 
             double[] nThrough = new double[n];
-            // Counts feed admitted only during the feed step, not over the whole cycle.
+            // The feed is continuous: over a cycle all of it passes the beds in their feed steps.
             for (int i = 0; i < n; i++)
-                nThrough[i] = feedMolarFlows[i] * dt_ads;
+                nThrough[i] = feedMolarFlows[i] * t_cycle;
 
             // Outlet stream at adsorption pressure: outlet = feed - adsorbed.
             double[] nRaff = new double[n];
@@ -237,14 +237,14 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             // Per-component results at cycle-average conditions
             for (int i = 0; i < n; i++)
             {
-                // AdsorbedMolarFlow closes the balance by difference, so it absorbs any mismatch
-                // between the step models.
+                // AdsorbedMolarFlow is the working capacity taken up and released per cycle, as in
+                // the equilibrium model.
                 results.ComponentResults.Add(new ComponentLoadingResult
                 {
                     ComponentName     = componentData[i].ComponentName,
                     LoadingAdsorption = qAds[i],
                     LoadingDesorption = qDes[i],
-                    AdsorbedMolarFlow  = feedMolarFlows[i] - raffinateFlows[i] - desorbateFlows[i],
+                    AdsorbedMolarFlow  = dQ[i] * mAds / t_cycle,
                     RaffinateMolarFlow = raffinateFlows[i],
                     DesorbateMolarFlow = desorbateFlows[i]
                 });

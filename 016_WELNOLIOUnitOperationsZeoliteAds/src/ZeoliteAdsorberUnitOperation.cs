@@ -1414,7 +1414,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
                 case "Key Component Purity (Raffinate)":
                     return r != null ? r.KeyComponentPurityRaffinate * 100.0 : 0.0;
                 case "Heat of Adsorption":
-                    return r != null ? Converter.ConvertFromSI(su_.heatflow, r.HeatOfAdsorption) : 0.0;
+                    return r != null ? Converter.ConvertFromSI(su_.heatflow, r.HeatOfAdsorption / 1000.0) : 0.0;
                 case "Purge Molar Flow":
                     return r != null ? Converter.ConvertFromSI(su_.molarflow, r.PurgeMolarFlow) : 0.0;
                 case "Pressure Drop":

@@ -281,7 +281,7 @@ namespace WELNOLIO.Host
 
         // ------------------------------------------------------------------ reflection helpers
 
-        /// <summary>Sets a member path such as "Config.BedLength" on an object to a value given as text.</summary>
+        /// <summary>Sets a member path such as "Config.BedLength" (a number picks a list element) on an object to a value given as text.</summary>
         public static void SetPath(HostRun run, object target, string path, string value)
         {
             var parts = path.Split('.');
@@ -296,6 +296,7 @@ namespace WELNOLIO.Host
 
         public static object GetMember(object target, string name)
         {
+            if (target is System.Collections.IList list && int.TryParse(name, out int index)) return list[index];
             var t = target.GetType();
             var p = t.GetProperty(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
             if (p != null) return p.GetValue(target);

@@ -452,7 +452,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             EditorGridHelpers.AddResultRow(gridOutput, "Recovery",              (r.KeyComponentRecovery * 100).ToString("F2"),         "%");
             EditorGridHelpers.AddResultRow(gridOutput, "Purity – Desorbate",    (r.KeyComponentPurityDesorbate  * 100).ToString("F2"), "mol%");
             EditorGridHelpers.AddResultRow(gridOutput, "Purity – Raffinate",    (r.KeyComponentPurityRaffinate  * 100).ToString("F2"), "mol%");
-            EditorGridHelpers.AddResultRow(gridOutput, "Heat of Adsorption",    r.HeatOfAdsorption.ConvertFromSI(units.heatflow).ToString("F3"), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Heat of Adsorption",    (r.HeatOfAdsorption / 1000.0).ConvertFromSI(units.heatflow).ToString("F3"), units.heatflow);
 
             // The pressure drop and purge flow rows appear only for positive values, so a zero
             // result is hidden rather than shown as 0.
