@@ -11,6 +11,7 @@ using Xunit;
 
 namespace WELNOLIO.Tests
 {
+    [Collection("Windows Forms")]
     public class F017AILabelTests
     {
         [Fact]

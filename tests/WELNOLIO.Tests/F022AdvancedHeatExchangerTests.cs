@@ -22,6 +22,7 @@ namespace WELNOLIO.Tests
         }
     }
 
+    [Collection("Windows Forms")]
     public class F022AdvancedHeatExchangerTests
     {
         /// <summary>Hot water (shell) against cold water-methanol (tube), as in examples/022-….xml, plus steps.</summary>
