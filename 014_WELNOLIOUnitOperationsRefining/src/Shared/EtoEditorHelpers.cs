@@ -94,7 +94,7 @@ namespace WELNOLIO.UnitOperations.Refining.Shared
                 {
                     var names = Enum.GetNames(p.PropertyType).ToList();
                     var current = p.GetValue(cfg)?.ToString() ?? names.FirstOrDefault();
-                    Common.CreateAndAddDropDownRow(layout, FormatName(p.Name), names, current, (dd, e) =>
+                    Common.CreateAndAddDropDownRow(layout, FormatName(p.Name), names, names.IndexOf(current), (dd, e) =>
                     {
                         // SelectedIndex is -1 when nothing is selected; that is ignored rather
                         // than parsed.

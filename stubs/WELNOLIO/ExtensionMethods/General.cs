@@ -12,6 +12,9 @@ namespace WELNOLIO.ExtensionMethods
 
         public static double ConvertToSI(this double value, string units) => Converter.ConvertToSI(units, value);
 
+        /// <summary>The same conversion called on the unit: units.ConvertFromSI(value).</summary>
+        public static double ConvertFromSI(this string units, double value) => Converter.ConvertFromSI(units, value);
+
         /// <summary>A number in the current or the invariant culture.</summary>
         public static bool IsValidDoubleExpression(this string s)
         {

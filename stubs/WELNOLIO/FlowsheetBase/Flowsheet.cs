@@ -15,18 +15,20 @@ namespace WELNOLIO.FlowsheetBase
 {
     public class FlowsheetOptions : IFlowsheetOptions
     {
-        public IUnitsOfMeasure SelectedUnitSystem { get; set; } = new SI();
+        public Units SelectedUnitSystem { get; set; } = new SI();
         public string NumberFormat { get; set; } = "N4";
         public string FractionNumberFormat { get; set; } = "N4";
     }
 
-    public class Flowsheet : IFlowsheet
+    public class Flowsheet : IFlowsheet, IFlowsheetGUI
     {
         public Dictionary<string, ISimulationObject> SimulationObjects { get; } = new Dictionary<string, ISimulationObject>();
         public Dictionary<string, IGraphicObject> GraphicObjects { get; } = new Dictionary<string, IGraphicObject>();
         public Dictionary<string, IPropertyPackage> PropertyPackages { get; } = new Dictionary<string, IPropertyPackage>();
         public Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; } = new Dictionary<string, ICompoundConstantProperties>();
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
+
+        public ISimulationObject GetFlowsheetSimulationObject(string tag) => SimulationObjects.Values.FirstOrDefault(o => o.GraphicObject?.Tag == tag);
 
         /// <summary>Messages shown, in order, with their type.</summary>
         public List<Tuple<IFlowsheet.MessageType, string>> Messages { get; } = new List<Tuple<IFlowsheet.MessageType, string>>();
@@ -98,7 +100,7 @@ namespace WELNOLIO.FlowsheetBase
             }
         }
 
-        public void ShowMessage(string text, IFlowsheet.MessageType mtype)
+        public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID = "")
         {
             Messages.Add(Tuple.Create(mtype, text));
             Log?.WriteLine("[" + mtype + "] " + text);

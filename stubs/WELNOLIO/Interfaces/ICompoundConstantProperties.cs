@@ -11,6 +11,8 @@ namespace WELNOLIO.Interfaces
         double Critical_Pressure { get; set; }
         double Acentric_Factor { get; set; }
         double Normal_Boiling_Point { get; set; }
+        /// <summary>1 for a pseudocomponent (petroleum fraction), else 0.</summary>
+        int IsPF { get; set; }
         double Charge { get; set; }
         bool IsIon { get; set; }
         bool IsSalt { get; set; }

@@ -8,11 +8,13 @@ namespace WELNOLIO.Interfaces
         enum MessageType { Information, Warning, GeneralError, Tip, Other }
 
         Dictionary<string, ISimulationObject> SimulationObjects { get; }
+        /// <summary>The object whose graphic object has this tag; null if none.</summary>
+        ISimulationObject GetFlowsheetSimulationObject(string tag);
         Dictionary<string, IGraphicObject> GraphicObjects { get; }
         Dictionary<string, IPropertyPackage> PropertyPackages { get; }
         Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }
         IFlowsheetOptions FlowsheetOptions { get; }
-        void ShowMessage(string text, MessageType mtype);
+        void ShowMessage(string text, MessageType mtype, string exceptionID = "");
         void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
         void DisplayForm(object form);
         void ConnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto, int fidx, int tidx);
@@ -22,9 +24,15 @@ namespace WELNOLIO.Interfaces
         void UpdateOpenEditForms();
     }
 
+    /// <summary>The flowsheet's window side; the stand-in's flowsheet is its own.</summary>
+    public interface IFlowsheetGUI
+    {
+        void UpdateInterface();
+    }
+
     public interface IFlowsheetOptions
     {
-        IUnitsOfMeasure SelectedUnitSystem { get; set; }
+        SharedClasses.SystemsOfUnits.Units SelectedUnitSystem { get; set; }
         string NumberFormat { get; set; }
         string FractionNumberFormat { get; set; }
     }

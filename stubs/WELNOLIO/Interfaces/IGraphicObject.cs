@@ -14,6 +14,7 @@ namespace WELNOLIO.Interfaces
         int Height { get; set; }
         int DrawMode { get; set; }
         bool Active { get; set; }
+        bool Calculated { get; set; }
         ObjectType ObjectType { get; set; }
         ISimulationObject Owner { get; set; }
         List<IConnectionPoint> InputConnectors { get; set; }

@@ -49,6 +49,15 @@ namespace WELNOLIO.UnitOperations.UnitOperations
         public EnergyStream GetInletEnergyStream(int index) => Attached(GraphicObject.InputConnectors, index, true) as EnergyStream;
         public EnergyStream GetOutletEnergyStream(int index) => Attached(GraphicObject.OutputConnectors, index, false) as EnergyStream;
 
+        /// <summary>The energy stream on the energy connector, whichever way it is joined; null if none.</summary>
+        public EnergyStream GetEnergyStream()
+        {
+            var ec = GraphicObject.EnergyConnector;
+            if (ec == null || !ec.IsAttached) return null;
+            var other = ec.AttachedConnector.AttachedFrom == GraphicObject ? ec.AttachedConnector.AttachedTo : ec.AttachedConnector.AttachedFrom;
+            return FlowSheet.SimulationObjects[other.Name] as EnergyStream;
+        }
+
         private ISimulationObject Attached(List<IConnectionPoint> cons, int index, bool inlet)
         {
             if (index >= cons.Count || !cons[index].IsAttached) return null;

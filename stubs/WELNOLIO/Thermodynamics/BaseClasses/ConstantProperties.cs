@@ -19,6 +19,8 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
         public double Critical_Pressure { get; set; }
         public double Acentric_Factor { get; set; }
         public double Normal_Boiling_Point { get; set; }
+        /// <summary>1 for a pseudocomponent (petroleum fraction), else 0.</summary>
+        public int IsPF { get; set; }
         /// <summary>Ideal-gas Cp = A + B T + C T² + D T³, J/(mol K).</summary>
         public double[] IG_Cp_Coefficients { get; set; } = new double[4];
         /// <summary>Ideal-gas formation enthalpy and Gibbs energy at 298.15 K, kJ/mol.</summary>

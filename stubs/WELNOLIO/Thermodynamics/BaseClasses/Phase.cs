@@ -19,7 +19,7 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
     }
 
     [Serializable]
-    public class Compound
+    public class Compound : Interfaces.ICompound
     {
         public string Name { get; set; } = "";
         public double? MoleFraction { get; set; } = 0;
@@ -31,6 +31,8 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
 
         [XmlIgnore, JsonIgnore]
         public ConstantProperties ConstantProperties { get; set; }
+
+        Interfaces.ICompoundConstantProperties Interfaces.ICompound.ConstantProperties => ConstantProperties;
 
         public Compound() { }
 

@@ -19,6 +19,7 @@ namespace WELNOLIO.Drawing.SkiaSharp.GraphicObjects
         public int Height { get; set; } = 20;
         public int DrawMode { get; set; }
         public bool Active { get; set; } = true;
+        public bool Calculated { get; set; }
         public ObjectType ObjectType { get; set; } = ObjectType.External;
         public ISimulationObject Owner { get; set; }
         public List<IConnectionPoint> InputConnectors { get; set; } = new List<IConnectionPoint>();
