@@ -3,12 +3,15 @@ namespace WELNOLIO.UnitOperations.Refining.Shared
     using System.Collections.Generic;
     using System.Linq;
     using System.Runtime.CompilerServices;
+    using System.Text.RegularExpressions;
     using WELNOLIO.Interfaces;
 
     /// <summary>
-    /// Contaminant and PNA values that ride on a compound of a stream phase (an assay value of a
-    /// pseudocomponent, or what a unit wrote on its outlet), read and written by key. Values are
-    /// per compound object: each stream phase holds its own.
+    /// Contaminant and PNA values that ride on a compound of a stream phase, read and written by key.
+    /// A value set on a compound (an assay value of a pseudocomponent, or what a unit wrote on its
+    /// outlet) belongs to that compound object only: each stream phase holds its own. A real compound
+    /// with no value set carries what its formula gives: its sulfur and nitrogen wt%, and, for a
+    /// hydrocarbon, its PNA class.
     /// </summary>
     public static class ContaminantKeys
     {
@@ -31,23 +34,40 @@ namespace WELNOLIO.UnitOperations.Refining.Shared
             values.GetOrCreateValue(c)[key] = v;
         }
 
-        /// <summary>The value under the key, 0 where the compound carries none.</summary>
+        /// <summary>The value set under the key, else the one the compound's formula gives (0 for most keys).</summary>
         public static double Get(ICompound c, string key)
         {
-            return c != null && values.TryGetValue(c, out var d) && d.TryGetValue(key, out var v) ? v : 0.0;
+            if (c == null) return 0.0;
+            if (values.TryGetValue(c, out var d) && d.TryGetValue(key, out var v)) return v;
+            return FromFormula(c.ConstantProperties, key);
         }
 
-        internal static bool HasAny(ICompound c, string[] keys)
-        {
-            return c != null && values.TryGetValue(c, out var d) && keys.Any(d.ContainsKey);
-        }
-
-        /// <summary>Copies every value of one compound onto another (e.g. feed compound to outlet compound).</summary>
+        /// <summary>Copies every value set on one compound onto another (e.g. feed compound to outlet compound).</summary>
         public static void Propagate(ICompound from, ICompound to)
         {
             if (from == null || to == null || ReferenceEquals(from, to) || !values.TryGetValue(from, out var d)) return;
             var target = values.GetOrCreateValue(to);
             foreach (var kv in d) target[kv.Key] = kv.Value;
+        }
+
+        // A hydrocarbon CnHm is a paraffin for m = 2n+2, an aromatic for m <= 2n-6, else a naphthene.
+        static double FromFormula(ICompoundConstantProperties cp, string key)
+        {
+            if (cp == null || cp.IsPF == 1 || string.IsNullOrEmpty(cp.Formula) || cp.Molar_Weight <= 0) return 0.0;
+            var atoms = Regex.Matches(cp.Formula, @"([A-Z][a-z]?)(\d*)").Cast<Match>().GroupBy(m => m.Groups[1].Value)
+                .ToDictionary(g => g.Key, g => g.Sum(m => m.Groups[2].Value == "" ? 1 : int.Parse(m.Groups[2].Value)));
+            atoms.TryGetValue("C", out int nC);
+            atoms.TryGetValue("H", out int nH);
+            bool hydrocarbon = nC > 0 && nH > 0 && atoms.Count == 2;
+            switch (key)
+            {
+                case "WtPctSulfur": return atoms.TryGetValue("S", out int nS) ? 100.0 * nS * 32.065 / cp.Molar_Weight : 0.0;
+                case "WtPctNitrogen": return atoms.TryGetValue("N", out int nN) ? 100.0 * nN * 14.007 / cp.Molar_Weight : 0.0;
+                case "ParaffinMassFrac": return hydrocarbon && nH == 2 * nC + 2 ? 1.0 : 0.0;
+                case "AromaticMassFrac": return hydrocarbon && nH <= 2 * nC - 6 ? 1.0 : 0.0;
+                case "NaphtheneMassFrac": return hydrocarbon && nH < 2 * nC + 2 && nH > 2 * nC - 6 ? 1.0 : 0.0;
+                default: return 0.0;
+            }
         }
     }
 }
