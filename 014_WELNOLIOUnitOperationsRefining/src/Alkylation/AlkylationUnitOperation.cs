@@ -287,7 +287,7 @@ namespace WELNOLIO.UnitOperations.Refining.Alkylation
                 case "Total Feed Mass":    return r != null ? Converter.ConvertFromSI(units.massflow, r.TotalFeedMass) : 0.0;
                 case "Alkylate Mass Flow": return r != null ? Converter.ConvertFromSI(units.massflow, r.AlkylateMassFlow) : 0.0;
                 case "Purge Mass Flow":    return r != null ? Converter.ConvertFromSI(units.massflow, r.PurgeMassFlow) : 0.0;
-                case "Cooler Duty":        return r != null ? Converter.ConvertFromSI(units.heatflow, r.CoolerDuty) : 0.0;
+                case "Cooler Duty":        return r != null ? Converter.ConvertFromSI(units.heatflow, r.CoolerDuty / 1000.0) : 0.0;
                 default: return base.GetPropertyValue(prop, su);
             }
         }

@@ -322,7 +322,7 @@ namespace WELNOLIO.UnitOperations.Refining.Claus
                 case "Feed Mass Flow": return r != null ? WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(SU.massflow, r.FeedMassFlow) : 0.0;
                 case "Sulfur Mass Flow": return r != null ? WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(SU.massflow, r.SulfurMassFlow) : 0.0;
                 case "Tail Gas Mass Flow": return r != null ? WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(SU.massflow, r.TailGasMassFlow) : 0.0;
-                case "Waste Heat Duty": return r != null ? WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(SU.heatflow, r.WasteHeatDuty) : 0.0;
+                case "Waste Heat Duty": return r != null ? WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(SU.heatflow, r.WasteHeatDuty / 1000.0) : 0.0;
             }
             return base.GetPropertyValue(prop, su);
         }

@@ -507,7 +507,7 @@ namespace WELNOLIO.UnitOperations.Refining.Coker
                 case "Coke Mass Flow":
                     return r != null ? Converter.ConvertFromSI(units.massflow, r.CokeMassFlow) : 0.0;
                 case "Heater Duty":
-                    return r != null ? Converter.ConvertFromSI(units.heatflow, r.HeaterDuty) : 0.0;
+                    return r != null ? Converter.ConvertFromSI(units.heatflow, r.HeaterDuty / 1000.0) : 0.0;
                 case "Ni In Coke":
                     return r != null ? Converter.ConvertFromSI(units.massflow, r.MetalsNiInCokeKgPerS) : 0.0;
                 case "V In Coke":

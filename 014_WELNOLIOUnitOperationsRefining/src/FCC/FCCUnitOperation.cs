@@ -318,7 +318,8 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
                 var unconv = 1.0 - (Config.BaseLCO + Config.BaseSlurry);
                 if (unconv <= 0) { unconv = 0.75; }
                 var fConv = conv / unconv;
-                var fUnconv = (1.0 - conv) / (1.0 - unconv);
+                // A base slate without LCO and slurry has nothing to scale (and 1 − unconv is 0).
+                var fUnconv = unconv < 1.0 ? (1.0 - conv) / (1.0 - unconv) : 0.0;
 
                 yields[0] = Config.BaseDryGas * fConv;
                 yields[1] = Config.BaseLPG * fConv;
@@ -673,7 +674,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
                     // The floor avoids dividing by zero when the feed mass flow is zero.
                     return r != null ? r.CokeMassFlow / Math.Max(1e-30, r.FeedMassFlow) : 0.0;
                 case "Coke Mass Flow": return r != null ? Converter.ConvertFromSI(units.massflow, r.CokeMassFlow) : 0.0;
-                case "Regenerator Duty": return r != null ? Converter.ConvertFromSI(units.heatflow, r.RegeneratorDuty) : 0.0;
+                case "Regenerator Duty": return r != null ? Converter.ConvertFromSI(units.heatflow, r.RegeneratorDuty / 1000.0) : 0.0;
                 case "Ni Deposited": return r != null ? Converter.ConvertFromSI(units.massflow, r.MetalsNiDepositedKgPerS) : 0.0;
                 case "V Deposited": return r != null ? Converter.ConvertFromSI(units.massflow, r.MetalsVDepositedKgPerS) : 0.0;
                 case "Feed xP": return r != null ? (r.FeedPNA?.Available == true ? r.FeedPNA.xP : 0.0) : 0.0;

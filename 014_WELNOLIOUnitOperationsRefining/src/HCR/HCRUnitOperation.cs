@@ -442,7 +442,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR
                 case "H2 Consumption": return r != null ? Converter.ConvertFromSI(u.massflow, r.H2ConsumptionKgPerS) : 0.0;
                 case "H2S Produced": return r != null ? Converter.ConvertFromSI(u.massflow, r.H2SProducedKgPerS) : 0.0;
                 case "NH3 Produced": return r != null ? Converter.ConvertFromSI(u.massflow, r.NH3ProducedKgPerS) : 0.0;
-                case "Reactor Duty": return r != null ? Converter.ConvertFromSI(u.heatflow, r.ReactorDuty) : 0.0;
+                case "Reactor Duty": return r != null ? Converter.ConvertFromSI(u.heatflow, r.ReactorDuty / 1000.0) : 0.0;
                 case "Feed xP": return r?.FeedPNA?.Available == true ? r.FeedPNA.xP : 0.0;
                 case "Feed xN": return r?.FeedPNA?.Available == true ? r.FeedPNA.xN : 0.0;
                 case "Feed xA": return r?.FeedPNA?.Available == true ? r.FeedPNA.xA : 0.0;
@@ -1099,7 +1099,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "H2 consumption:", string.Format("{0:E4} kg/s", Results.H2ConsumptionKgPerS));
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "H2S produced:", string.Format("{0:E4} kg/s", Results.H2SProducedKgPerS));
                 WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "NH3 produced:", string.Format("{0:E4} kg/s", Results.NH3ProducedKgPerS));
-                WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Reactor duty:", string.Format("{0:F2} {1}", ExtensionMethods.General.ConvertFromSI(Results.ReactorDuty, su.heatflow), su.heatflow));
+                WELNOLIO.UI.Shared.Common.CreateAndAddTwoLabelsRow(container, "Reactor duty:", string.Format("{0:F2} {1}", ExtensionMethods.General.ConvertFromSI(Results.ReactorDuty / 1000.0, su.heatflow), su.heatflow));
 
                 foreach (var prod in new[] { Results.LightEnds, Results.Naphtha, Results.Kerosene, Results.Diesel, Results.UCO })
                 {

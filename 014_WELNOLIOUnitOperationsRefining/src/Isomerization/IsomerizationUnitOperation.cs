@@ -154,7 +154,9 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization
                 // linearly, and one with less raises it. For example, xA 0.05, reference 0.02 and
                 // penalty 2 give isoFrac 0.95 × (1 − 0.06) = 0.893.
                 double dA = feedPNA.xA - Config.RefAromaticMassFrac;
-                isoFrac = isoFrac * (1.0 - Config.IsomerateAromaticPenalty * dA);
+                // Clamped to [0, 1]: a feed leaner in aromatics than the reference would otherwise
+                // push the share past 1 and the light ends negative.
+                isoFrac = Math.Max(0.0, Math.Min(1.0, isoFrac * (1.0 - Config.IsomerateAromaticPenalty * dA)));
                 // Light ends are recomputed as the remainder, so the two fractions always sum to 1
                 // and outlet mass equals feed mass.
                 lightFrac = 1.0 - isoFrac;
@@ -397,7 +399,7 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization
                     // feed.
                     return r?.IsomerateRON ?? 0.0;
                 case "Heater Duty":
-                    return r != null ? Converter.ConvertFromSI(u.heatflow, r.HeaterDuty) : 0.0;
+                    return r != null ? Converter.ConvertFromSI(u.heatflow, r.HeaterDuty / 1000.0) : 0.0;
                 case "Feed xP":
                     // PNA fractions read as 0 when the feed PNA was not available.
                     return r?.FeedPNA?.Available == true ? r.FeedPNA.xP : 0.0;
@@ -867,7 +869,7 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization
                 Common.CreateAndAddLabelRow(c, "Overall");
                 Common.CreateAndAddTwoLabelsRow(c, "Feed RON:", string.Format("{0:F2}", Results.FeedRON));
                 Common.CreateAndAddTwoLabelsRow(c, "Isomerate RON:", string.Format("{0:F2}", Results.IsomerateRON));
-                Common.CreateAndAddTwoLabelsRow(c, "Heater duty:", string.Format("{0:F2} {1}", Results.HeaterDuty.ConvertFromSI(su.heatflow), su.heatflow));
+                Common.CreateAndAddTwoLabelsRow(c, "Heater duty:", string.Format("{0:F2} {1}", (Results.HeaterDuty / 1000.0).ConvertFromSI(su.heatflow), su.heatflow));
 
                 foreach (var p in new[] { Results.Isomerate, Results.LightEnds })
                 {

@@ -390,7 +390,7 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer
                 case "Reformate Yield": return r?.Reformate.MassYield ?? 0.0;
                 case "H2 Mass Flow": return r != null ? Converter.ConvertFromSI(units.massflow, r.H2.MassFlow) : 0.0;
                 case "Reformate Mass Flow": return r != null ? Converter.ConvertFromSI(units.massflow, r.Reformate.MassFlow) : 0.0;
-                case "Heater Duty": return r != null ? Converter.ConvertFromSI(units.heatflow, r.HeaterDuty) : 0.0;
+                case "Heater Duty": return r != null ? Converter.ConvertFromSI(units.heatflow, r.HeaterDuty / 1000.0) : 0.0;
                 // PNA fractions read as 0 when the feed PNA could not be determined.
                 case "Feed xP": return (r?.FeedPNA != null && r.FeedPNA.Available) ? r.FeedPNA.xP : 0.0;
                 case "Feed xN": return (r?.FeedPNA != null && r.FeedPNA.Available) ? r.FeedPNA.xN : 0.0;
@@ -833,7 +833,7 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer
                 UI.Shared.Common.CreateAndAddTwoLabelsRow(c, "Severity RON:", string.Format("{0:F2}", Results.SeverityRON));
                 UI.Shared.Common.CreateAndAddTwoLabelsRow(c, "Reformate RON:", string.Format("{0:F2}", Results.ReformateRON));
                 UI.Shared.Common.CreateAndAddTwoLabelsRow(c, "Heater duty:", string.Format("{0:F2} {1}",
-                    Results.HeaterDuty.ConvertFromSI(su.heatflow), su.heatflow));
+                    (Results.HeaterDuty / 1000.0).ConvertFromSI(su.heatflow), su.heatflow));
                 foreach (var p in new[] { Results.H2, Results.LightEnds, Results.Reformate })
                 {
                     // Any product entry that is null is skipped instead of throwing.

@@ -20,7 +20,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
     }
 
     /// <summary>
-    /// For EnergyBalanceDeviation, an H_in of 1000 with outputs summing to 990 gives 0.01.
+    /// For EnergyBalanceDeviation, an H_in of 1000 kW with outputs summing to 990 kW gives -10 kW.
     /// </summary>
     public class ShortcutCDUResults
     {
@@ -41,7 +41,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
         public int RealCompoundCount { get; set; }
 
         /// <summary>
-        /// Relative energy-balance error of the cut solver, |H_in - Sum H_out| / |H_in|.
+        /// Energy balance of the cut solver, Sum H_out - H_in (kW).
         /// </summary>
         public double EnergyBalanceDeviation { get; set; }
     }

@@ -265,7 +265,9 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
                     Contaminants = cutContam
                 });
 
-                outHeatTotal += 0.0;
+                // The cut's heat flow (kJ/kg × kg/s = kW) at its outlet state, which the flash gives.
+                outStream.Calculate();
+                outHeatTotal += outStream.GetMassEnthalpy() * cutMass;
             }
 
             // The energy audit is informational only.

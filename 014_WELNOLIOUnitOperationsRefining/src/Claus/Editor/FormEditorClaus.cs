@@ -177,7 +177,7 @@ namespace WELNOLIO.UnitOperations.Refining.Claus.Editor
             EditorGridHelpers.AddResultRow(gridOutput, "Sulfur Mass Flow", r.SulfurMassFlow.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
             EditorGridHelpers.AddResultRow(gridOutput, "Tail Gas Mass Flow", r.TailGasMassFlow.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
             EditorGridHelpers.AddResultRow(gridOutput, "Recovery Fraction", (r.RecoveryFraction * 100.0).ToString(nf), "%");
-            EditorGridHelpers.AddResultRow(gridOutput, "Waste Heat Duty", r.WasteHeatDuty.ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Waste Heat Duty", (r.WasteHeatDuty / 1000.0).ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
             EditorGridHelpers.ApplyTooltips(gridOutput, new System.Collections.Generic.Dictionary<string, string>
             {
                 { "H2S Fed", "Molar flow of H2S entering the Claus unit from the acid-gas feed." },

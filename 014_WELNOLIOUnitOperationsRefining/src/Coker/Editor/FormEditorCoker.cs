@@ -230,7 +230,7 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
             EditorGridHelpers.AddResultRow(gridOutput, "Coke Mass Flow", r.CokeMassFlow.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
             // CokeYield is a fraction. 0.28 is shown as 28 wt%.
             EditorGridHelpers.AddResultRow(gridOutput, "Coke Yield", (r.CokeYield * 100.0).ToString(nf), "wt%");
-            EditorGridHelpers.AddResultRow(gridOutput, "Heater Duty", r.HeaterDuty.ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Heater Duty", (r.HeaterDuty / 1000.0).ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
 
             EditorGridHelpers.ApplyTooltips(gridOutput, new Dictionary<string, string>
             {

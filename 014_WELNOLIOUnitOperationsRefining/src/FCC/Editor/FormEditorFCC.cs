@@ -285,7 +285,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
             EditorGridHelpers.AddResultRow(gridOutput, "Coke Mass Flow",
                 r.CokeMassFlow.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
             EditorGridHelpers.AddResultRow(gridOutput, "Regenerator Duty",
-                r.RegeneratorDuty.ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
+                (r.RegeneratorDuty / 1000.0).ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
 
             EditorGridHelpers.ApplyTooltips(gridOutput, new Dictionary<string, string>
             {

@@ -197,7 +197,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
             EditorGridHelpers.AddResultRow(gridOutput, "H2 Consumption", r.H2ConsumptionKgPerS.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
             EditorGridHelpers.AddResultRow(gridOutput, "H2S Produced", r.H2SProducedKgPerS.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
             EditorGridHelpers.AddResultRow(gridOutput, "NH3 Produced", r.NH3ProducedKgPerS.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
-            EditorGridHelpers.AddResultRow(gridOutput, "Reactor Duty", r.ReactorDuty.ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Reactor Duty", (r.ReactorDuty / 1000.0).ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
             EditorGridHelpers.ApplyTooltips(gridOutput, new System.Collections.Generic.Dictionary<string, string>
             {
                 {"Conversion", "Achieved fraction of feed converted to products lighter than the feed cut."},

@@ -213,7 +213,7 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
             EditorGridHelpers.AddResultRow(gridOutput, "Isomerate RON", r.IsomerateRON.ToString(nf),"");
 
             EditorGridHelpers.AddResultHeader(gridOutput, "Duty");
-            EditorGridHelpers.AddResultRow(gridOutput, "Heater Duty",   r.HeaterDuty.ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Heater Duty",   (r.HeaterDuty / 1000.0).ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
 
             var rTips = new System.Collections.Generic.Dictionary<string, string>
             {

@@ -163,7 +163,7 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
             AddProd(r.LightEnds);
             AddProd(r.Reformate);
             gridOutput.AddResultHeader("Operation");
-            gridOutput.AddResultRow("Heater Duty", r.HeaterDuty.ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
+            gridOutput.AddResultRow("Heater Duty", (r.HeaterDuty / 1000.0).ConvertFromSI(units.heatflow).ToString(nf), units.heatflow);
             gridOutput.AddResultRow("Severity RON", r.SeverityRON.ToString(nf), "");
 
             gridOutput.ApplyTooltips(new Dictionary<string, string>

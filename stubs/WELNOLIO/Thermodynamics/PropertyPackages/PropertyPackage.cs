@@ -102,6 +102,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         {
             var c = Compounds()[i];
             double Tr = T / c.Critical_Temperature, w = c.Acentric_Factor;
+            // Above Tc the Tr^6 terms overflow (hydrogen at room temperature): ln P goes on along its
+            // slope at Tc, the Clausius-Clapeyron line that AUX_HVAPi's value at Tc gives.
+            if (Tr > 1) return c.Critical_Pressure * Math.Exp((5.82394 + w * 4.83002) * (1 - 1 / Tr));
             double f0 = 5.92714 - 6.09648 / Tr - 1.28862 * Math.Log(Tr) + 0.169347 * Math.Pow(Tr, 6);
             double f1 = 15.2518 - 15.6875 / Tr - 13.4721 * Math.Log(Tr) + 0.43577 * Math.Pow(Tr, 6);
             return c.Critical_Pressure * Math.Exp(f0 + w * f1);
@@ -111,7 +114,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         public virtual double AUX_HVAPi(int i, double T)
         {
             var c = Compounds()[i];
-            double Tr = T / c.Critical_Temperature, w = c.Acentric_Factor;
+            double Tr = Math.Min(T / c.Critical_Temperature, 1.0), w = c.Acentric_Factor;
             double d0 = 6.09648 / (Tr * Tr) - 1.28862 / Tr + 6 * 0.169347 * Math.Pow(Tr, 5);
             double d1 = 15.6875 / (Tr * Tr) - 13.4721 / Tr + 6 * 0.43577 * Math.Pow(Tr, 5);
             return Math.Max(0, R * c.Critical_Temperature * Tr * Tr * (d0 + w * d1));
