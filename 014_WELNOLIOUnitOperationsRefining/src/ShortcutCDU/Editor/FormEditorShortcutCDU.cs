@@ -154,7 +154,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             var cfg = SimObject.Config;
 
             EditorGridHelpers.AddTextRow(gridInput, "Overlap width",
-                cfg.OverlapK.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_OVERLAP);
+                cfg.OverlapK.ConvertFromSI(units.deltaT).ToString(nf), units.deltaT, P_OVERLAP);
             EditorGridHelpers.AddTextRow(gridInput, "Top Pressure",
                 cfg.TopPressure.ConvertFromSI(units.pressure).ToString(nf), units.pressure, P_PTOP);
             EditorGridHelpers.AddTextRow(gridInput, "Bottom Pressure",
@@ -231,7 +231,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             // Unknown tags fall through without changing anything.
             switch (tag)
             {
-                case P_OVERLAP: cfg.OverlapK = d.ConvertToSI(units.temperature); break;
+                case P_OVERLAP: cfg.OverlapK = d.ConvertToSI(units.deltaT); break;
                 case P_PTOP:    cfg.TopPressure = d.ConvertToSI(units.pressure); break;
                 case P_PBOT:    cfg.BottomPressure = d.ConvertToSI(units.pressure); break;
             }
@@ -608,6 +608,9 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             // 
             ConfigureCutsGrid(this.gridCuts, this.colCName, this.colCTBP, this.colCOutP, this.colCOutT);
             this.gridCuts.CellValueChanged += new System.Windows.Forms.DataGridViewCellEventHandler(this.gridCuts_CellValueChanged);
+            // A deleted row changes no cell, so the cut list is rebuilt on the deletion too (not
+            // when the closing form empties the grid).
+            this.gridCuts.RowsRemoved += (s, e) => { if (!this.Disposing) this.gridCuts_CellValueChanged(s, null); };
             this.gridCuts.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.gridAny_DataError);
             // 
             // tabPageParams
