@@ -27,6 +27,7 @@ namespace WELNOLIO.FlowsheetBase
         public Dictionary<string, IPropertyPackage> PropertyPackages { get; } = new Dictionary<string, IPropertyPackage>();
         public Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; } = new Dictionary<string, ICompoundConstantProperties>();
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
+        public dynamic ExtraProperties { get; set; } = new System.Dynamic.ExpandoObject();
 
         public ISimulationObject GetFlowsheetSimulationObject(string tag) => SimulationObjects.Values.FirstOrDefault(o => o.GraphicObject?.Tag == tag);
 
@@ -49,6 +50,7 @@ namespace WELNOLIO.FlowsheetBase
         {
             if (string.IsNullOrEmpty(pp.UniqueID)) pp.UniqueID = Guid.NewGuid().ToString();
             PropertyPackages[pp.UniqueID] = pp;
+            if (pp is Thermodynamics.PropertyPackages.PropertyPackage p) p.Flowsheet = this;
         }
 
         /// <summary>Adds an object with a new graphic object at (x, y); an external unit operation
@@ -100,11 +102,15 @@ namespace WELNOLIO.FlowsheetBase
             }
         }
 
-        public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID = "")
+        public void ShowMessage(string text, IFlowsheet.MessageType mtype)
         {
             Messages.Add(Tuple.Create(mtype, text));
             Log?.WriteLine("[" + mtype + "] " + text);
         }
+
+        public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID) => ShowMessage(text, mtype);
+
+        public Dictionary<string, IReaction> Reactions { get; } = new Dictionary<string, IReaction>();
 
         public string GetTranslatedString(string text) => text;
         public void UpdateInterface() { }

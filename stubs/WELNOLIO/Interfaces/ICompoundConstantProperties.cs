@@ -13,7 +13,12 @@ namespace WELNOLIO.Interfaces
         double Normal_Boiling_Point { get; set; }
         /// <summary>1 for a pseudocomponent (petroleum fraction), else 0.</summary>
         int IsPF { get; set; }
-        double Charge { get; set; }
+        int Charge { get; set; }
+        bool IsHydratedSalt { get; set; }
+        double TemperatureOfFusion { get; set; }
+        double EnthalpyOfFusionAtTf { get; set; }
+        double IG_Gibbs_Energy_of_Formation_25C { get; set; }
+        System.Collections.IDictionary Elements { get; }
         bool IsIon { get; set; }
         bool IsSalt { get; set; }
     }
