@@ -147,7 +147,7 @@ namespace WELNOLIO.Tests
 
         [Theory]
         [MemberData(nameof(Units))]
-        public void SaveIsRefusedAndASerializedConfigurationLoads(string type)
+        public void SaveIsRefusedAndASerializedConfigurationLoadsAndClones(string type)
         {
             var u = Create(type);
             Assert.Contains("subscription", Assert.Throws<Exception>(() => u.SaveData()).Message);
@@ -160,6 +160,8 @@ namespace WELNOLIO.Tests
             Assert.True(copy.LoadData(data));
             Assert.Equal(data.Select(e => e.ToString()), WELNOLIO.XMLSerializer.XMLSerializer.Serialize(copy).Select(e => e.ToString()));
             Assert.Equal(3.0, Convert.ToDouble(num.GetValue(copy.GetType().GetProperty("Config").GetValue(copy))));
+            // So does a JSON clone (copy and paste).
+            Assert.Equal(data.Select(e => e.ToString()), WELNOLIO.XMLSerializer.XMLSerializer.Serialize(u.CloneJSON()).Select(e => e.ToString()));
         }
 
         [Fact]

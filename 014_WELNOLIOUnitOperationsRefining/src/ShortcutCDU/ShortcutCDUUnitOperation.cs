@@ -1049,8 +1049,10 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
         /// Round-trips through JSON. Results carries JsonIgnore and is not copied, so the clone
         /// starts unsolved.
         /// </summary>
+        // Replace: the new object's five default cuts would otherwise stay in front of the copied ones.
         public override object CloneJSON()
-            => JsonConvert.DeserializeObject<ShortcutCDUUnitOperation>(JsonConvert.SerializeObject(this));
+            => JsonConvert.DeserializeObject<ShortcutCDUUnitOperation>(JsonConvert.SerializeObject(this),
+                new JsonSerializerSettings { ObjectCreationHandling = ObjectCreationHandling.Replace });
 
         public override object CloneXML()
         {
