@@ -64,7 +64,7 @@ namespace WELNOLIO.Host
             }
         }
 
-        /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,
+        /// <summary>Types a value into a control (by Name or field name) of the editors kept open: text for text boxes,
         /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
         /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.
         /// Tool strip items: a combo box takes the item's text, a button is clicked (a dialog it opens is
@@ -74,7 +74,11 @@ namespace WELNOLIO.Host
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
             var item = open.Where(f => !f.IsDisposed).SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
-            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
+            // By Name, or by the form's field of that name (designer code that sets no Name).
+            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true).Concat(new[] {
+                f.GetType().GetField(name, System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic |
+                                           System.Reflection.BindingFlags.Instance)?.GetValue(f) as Control }))
+                .FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
             if (item is ToolStripComboBox tcb) tcb.SelectedItem = tcb.Items.Cast<object>().First(x => x.ToString() == value);
             else if (item != null) Dialogs.Answer(run, el, item.PerformClick);
