@@ -245,9 +245,10 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 // volFlowM3s is above 1e-15; the floor only keeps a zero flow from dividing by
                 // zero.
                 double regenFraction = volFlowM3s * regenRatio / Math.Max(volFlowM3s, 1e-15);
-                // Every compound, charged or not, starts the spent stream at 10% of its feed molar
-                // flow.
-                for (int i = 0; i < nComp; i++) spentIonFlow[i] = n_feed_compound[i] * regenFraction;
+                // The spent stream starts as the regenerant inlet (inlet 1) where one is connected;
+                // without one, every compound, charged or not, starts at 10% of its feed molar flow.
+                double[] regen = spentStr?.GetOverallComposition();
+                for (int i = 0; i < nComp; i++) spentIonFlow[i] = regen != null ? regen[i] * spentStr.GetMolarFlow() : n_feed_compound[i] * regenFraction;
 
                 // Ions removed from the feed leave with the spent regenerant.
                 for (int k = 0; k < nIons; k++)

@@ -123,6 +123,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 outlet.SetOverallCompoundMolarFlow(compNames[i], outMoles[i]);
 
             double outT;
+            // The outlet is specified by T and P, but in adiabatic mode by P and H.
+            outlet.SetFlashSpec("PT");
             switch (Config.ThermalMode)
             {
                 case NeutralizationThermalMode.Isothermal:
@@ -193,6 +195,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             // number. In the other modes it stays NaN.
             if (Config.ThermalMode == NeutralizationThermalMode.Isothermal)
             {
+                // The outlet is flashed at its T and P first, so its enthalpy is this solve's.
+                outlet.Calculate();
                 double outH = outlet.GetMassEnthalpy();
                 double inH = totalMassFlow > 0 ? totalEnthalpy : 0;
                 if (!double.IsNaN(outH) && totalMassFlow > 0)
@@ -473,7 +477,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             Common.CreateAndAddLabelRow(container, "Chemistry");
             Common.CreateAndAddTwoLabelsRow(container, "Estimated pH", Results.EstimatedPH.ToString(nf));
             Common.CreateAndAddTwoLabelsRow(container, "Net Charge Excess (meq/L)", Results.NetChargeExcess.ToString(nf));
-            Common.CreateAndAddTwoLabelsRow(container, "Heat Duty", Results.HeatDuty.ConvertFromSI(su.heatflow).ToString(nf) + " " + su.heatflow);
+            Common.CreateAndAddTwoLabelsRow(container, "Heat Duty", (Results.HeatDuty / 1000.0).ConvertFromSI(su.heatflow).ToString(nf) + " " + su.heatflow);
             Common.CreateAndAddTwoLabelsRow(container, "Active Inlets", Results.ActiveInlets.ToString());
 
             var form = Common.GetDefaultEditorForm("Neutralization Reactor — Results", 560, 420, container);
@@ -573,7 +577,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 case "Fixed Pressure": return Converter.ConvertFromSI(u.pressure, Config.FixedPressure);
                 case "Number of Inlets": return Config.NumberOfInlets;
                 case "Estimated pH": return Results?.EstimatedPH ?? double.NaN;
-                case "Heat Duty": return Converter.ConvertFromSI(u.heatflow, Results?.HeatDuty ?? double.NaN);
+                case "Heat Duty": return Converter.ConvertFromSI(u.heatflow, (Results?.HeatDuty ?? double.NaN) / 1000.0);
                 default: return base.GetPropertyValue(prop, su);
             }
         }

@@ -605,7 +605,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         {
             // Reuses the shared CSTR vessel drawing with this unit's colours.
             NeutralizationReactorUnitOperation.DrawCstr(canvas, ox, oy, w, h,
-                new SKColor(175, 135, 140), new SKColor(100, 60, 65), drawFeedLabel: true);
+                new SKColor(175, 135, 140), new SKColor(100, 60, 65), showSettlingZone: true);
         }
 
         // ── Form ──────────────────────────────────────────────────────────────

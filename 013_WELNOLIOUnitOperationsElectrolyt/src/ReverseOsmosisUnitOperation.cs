@@ -199,9 +199,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 for (int i = 0; i < nc; i++)
                 {
                     string name = compNames[i];
-                    double R = Config.GetRejection(name);
+                    double R = soluteIndices.Contains(i) ? Config.GetRejection(name) : 0.0;
                     // Permeate concentration is the unpolarized feed concentration times (1 − R).
-                    // This is applied to every compound, including the solvent.
+                    // The solvent is not rejected: it permeates at its feed concentration.
                     permMolar[i] = c_all[i] * (1.0 - R);
                 }
 
@@ -271,7 +271,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             }
 
             // Brine stream
-            double P_brine_out = Config.PressureSpec == ROPressureSpec.FixedFeedP ? Config.FeedPressure : P_perm_internal - (TMP / 2.0);
+            double P_brine_out = Config.PressureSpec == ROPressureSpec.FixedFeedPressure ? Config.FeedPressure : P_perm_internal - (TMP / 2.0);
             // Brine pressure is never reported below the permeate pressure.
             P_brine_out = Math.Max(P_brine_out, P_perm);
 
@@ -293,7 +293,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             double passFraction = 0;
             for (int i = 0; i < nc; i++)
             {
-                if (c_all[i] > 0)
+                if (c_all[i] > 0 && soluteIndices.Contains(i))
                 {
                     double R = Config.GetRejection(compNames[i]);
                     rejFraction += c_all[i];
@@ -301,7 +301,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 }
             }
             // Concentration-weighted mean of (1 − R) over every compound with positive feed
-            // concentration, solvent included. For example, 500 mol/m³ at R = 0.99 and 100 mol/m³
+            // concentration, solvent left out. For example, 500 mol/m³ at R = 0.99 and 100 mol/m³
             // at R = 0.9 give (5 + 10) / 600 = 0.025.
             double avgSaltPassage = rejFraction > 0 ? passFraction / rejFraction : 0;
 
@@ -963,8 +963,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 case "Recovery": return Results?.Recovery ?? double.NaN;
                 case "Permeate Flow": return Results?.PermeateFlow ?? double.NaN;
                 case "Brine Flow": return Results?.BrineFlow ?? double.NaN;
-                // EnergyConsumption is in W (SI heat flow) and is converted to the flowsheet unit.
-                case "Energy Consumption": return Converter.ConvertFromSI(us.heatflow, Results?.EnergyConsumption ?? double.NaN);
+                // EnergyConsumption is in W; the SI heat flow is kW.
+                case "Energy Consumption": return Converter.ConvertFromSI(us.heatflow, (Results?.EnergyConsumption ?? double.NaN) / 1000.0);
                 default: return base.GetPropertyValue(prop, su);
             }
         }

@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using System.Xml.Linq;
@@ -64,16 +65,17 @@ namespace WELNOLIO.Host
             }
         }
 
-        /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,
+        /// <summary>Types a value into a control (by Name, or the form's field of that name) of the editors kept open: text for text boxes,
         /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
-        /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.</summary>
+        /// controls, the value column (or `column`) of the row named `row` for grids; `png` takes a screenshot.</summary>
         public static void Input(HostRun run, XElement el)
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
-            var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
+            var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
+                ?? open.Where(f => !f.IsDisposed).Select(f => f.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as Control).FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
             if (c is DataGridView grid)
-                grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[1].Value = value;
+                grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[(int?)el.Attribute("column") ?? 1].Value = value;
             else if (c is TabControl tabs)
                 tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(t => t.Text == value);
             else if (c is ComboBox cb) cb.SelectedItem = cb.Items.Cast<object>().First(x => x.ToString() == value);

@@ -253,7 +253,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                 gridOutput.Rows.Add("Net Charge Excess", res.NetChargeExcess.ToString("G4"), "meq/L");
 
             if (!double.IsNaN(res.HeatDuty))
-                Row("Heat Duty", Converter.ConvertFromSI(units.heatflow, res.HeatDuty), units.heatflow);
+                Row("Heat Duty", Converter.ConvertFromSI(units.heatflow, res.HeatDuty / 1000.0), units.heatflow);
 
             // Active Inlets is always shown, even when zero.
             gridOutput.Rows.Add("Active Inlets", res.ActiveInlets.ToString(), "—");
@@ -347,7 +347,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
             // argument.
             SimObject.FlowSheet.ConnectObjects(
                 SimObject.FlowSheet.SimulationObjects.Values.FirstOrDefault(x => x.GraphicObject.Tag == tag)?.GraphicObject,
-                SimObject.GraphicObject, e.RowIndex, 0);
+                SimObject.GraphicObject, 0, e.RowIndex);
         }
 
         private void gridProducts_CellValueChanged(object sender, DataGridViewCellEventArgs e)

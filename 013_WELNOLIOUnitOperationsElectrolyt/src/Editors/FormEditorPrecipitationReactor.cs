@@ -367,7 +367,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
             // source object.
             SimObject.FlowSheet.ConnectObjects(
                 SimObject.FlowSheet.SimulationObjects.Values.FirstOrDefault(x => x.GraphicObject.Tag == tag)?.GraphicObject,
-                SimObject.GraphicObject, e.RowIndex, 0);
+                SimObject.GraphicObject, 0, e.RowIndex);
         }
 
         private void gridProducts_CellValueChanged(object sender, DataGridViewCellEventArgs e)

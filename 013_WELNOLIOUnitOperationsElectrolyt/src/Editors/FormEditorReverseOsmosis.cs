@@ -293,7 +293,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
 
             // "Fixed TMP" must be index 0 here. The handler compares against that exact text, and
             // any other text means fixed feed pressure.
-            bool fixedTMP = SimObject.Config.PressureSpec == ROPressureSpec.FixedTMP;
+            bool fixedTMP = SimObject.Config.PressureSpec == ROPressureSpec.FixedTransmembrane;
 
             AddComboRow(gridInput, "Pressure Spec", P_PSPEC,
                 new[] { "Fixed TMP", "Fixed Feed Pressure" },
@@ -350,7 +350,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
             // Flows are in m³/s and shown in m³/h, so 0.001 becomes 3.6.
             bl("Permeate Flow",           r.PermeateFlow * 3600,  "m³/h");
             bl("Brine Flow",              r.BrineFlow * 3600,     "m³/h");
-            bl("Energy Consumption",      Converter.ConvertFromSI(units.heatflow, r.EnergyConsumption),
+            bl("Energy Consumption",      Converter.ConvertFromSI(units.heatflow, r.EnergyConsumption / 1000.0),
                units.heatflow);
 
             ApplyTooltips(gridOutput, _tooltipResults);
@@ -474,7 +474,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
             SimObject.FlowSheet.ConnectObjects(
                 SimObject.FlowSheet.SimulationObjects.Values
                     .FirstOrDefault(x => x.GraphicObject.Tag == portTag)
-                    ?.GraphicObject, SimObject.GraphicObject, e.RowIndex, 0);
+                    ?.GraphicObject, SimObject.GraphicObject, 0, e.RowIndex);
         }
 
         private void gridProducts_CellValueChanged(object sender, DataGridViewCellEventArgs e)
@@ -514,7 +514,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                     break;
 
                 case P_PSPEC:
-                    SimObject.Config.PressureSpec = val == "Fixed TMP" ? ROPressureSpec.FixedTMP : ROPressureSpec.FixedFeedPressure;
+                    SimObject.Config.PressureSpec = val == "Fixed TMP" ? ROPressureSpec.FixedTransmembrane : ROPressureSpec.FixedFeedPressure;
                     // Refresh the fixed/disabled state of the other pressure rows
                     Loaded = false;
                     PopulateParameters();

@@ -4,7 +4,7 @@ using System.Collections.Generic;
 
 namespace WELNOLIO.SharedClasses.SystemsOfUnits
 {
-    public static class Converter
+    public class Converter
     {
         // unit -> (factor, offset): SI = value * factor + offset
         private static readonly Dictionary<string, double[]> table = new Dictionary<string, double[]>

@@ -21,6 +21,7 @@ namespace WELNOLIO.SharedClasses.UnitOperations
         public string Name { get => ComponentName; set => ComponentName = value; }
 
         public virtual string ComponentDescription { get; set; } = "";
+        public string Annotation { get; set; } = "";
 
         [XmlIgnore, JsonIgnore]
         public IFlowsheet FlowSheet { get; set; }

@@ -15,14 +15,14 @@ namespace WELNOLIO.UI.Shared
             return new DynamicLayout { Padding = new Padding(10), DefaultSpacing = new Size(5, 5) };
         }
 
-        public static Label CreateAndAddLabelRow(DynamicLayout container, string text)
+        public static Label CreateAndAddLabelRow(this DynamicLayout container, string text)
         {
             var l = new Label { Text = text, Font = SystemFonts.Bold() };
             container.AddRow(l);
             return l;
         }
 
-        public static Label CreateAndAddDescriptionRow(DynamicLayout container, string text, bool small = false)
+        public static Label CreateAndAddDescriptionRow(this DynamicLayout container, string text, bool small = false)
         {
             var l = new Label { Text = text, Wrap = WrapMode.Word };
             if (small) l.Font = SystemFonts.Label(SystemFonts.Default().Size - 1);
@@ -30,14 +30,14 @@ namespace WELNOLIO.UI.Shared
             return l;
         }
 
-        public static Label CreateAndAddTwoLabelsRow(DynamicLayout container, string text1, string text2)
+        public static Label CreateAndAddTwoLabelsRow(this DynamicLayout container, string text1, string text2)
         {
             var l2 = new Label { Text = text2 };
             container.AddRow(new Label { Text = text1 }, null, l2);
             return l2;
         }
 
-        public static Button CreateAndAddButtonRow(DynamicLayout container, string text, Image image, Action<Button, EventArgs> command)
+        public static Button CreateAndAddButtonRow(this DynamicLayout container, string text, Image image, Action<Button, EventArgs> command)
         {
             var b = new Button { Text = text, Image = image };
             if (command != null) b.Click += (s, e) => command((Button)s, e);
@@ -45,7 +45,7 @@ namespace WELNOLIO.UI.Shared
             return b;
         }
 
-        public static DropDown CreateAndAddDropDownRow(DynamicLayout container, string text, List<string> options, int position,
+        public static DropDown CreateAndAddDropDownRow(this DynamicLayout container, string text, List<string> options, int position,
             Action<DropDown, EventArgs> command, Action tooltip = null)
         {
             var dd = new DropDown();
@@ -56,7 +56,7 @@ namespace WELNOLIO.UI.Shared
             return dd;
         }
 
-        public static TextBox CreateAndAddTextBoxRow(DynamicLayout container, string numberformat, string text, double value,
+        public static TextBox CreateAndAddTextBoxRow(this DynamicLayout container, string numberformat, string text, double value,
             Action<TextBox, EventArgs> command, Action tooltip = null)
         {
             var tb = new TextBox { Text = value.ToString(numberformat, CultureInfo.CurrentCulture), Width = 120 };
@@ -65,7 +65,7 @@ namespace WELNOLIO.UI.Shared
             return tb;
         }
 
-        public static TextBox CreateAndAddStringEditorRow(DynamicLayout container, string text, string value,
+        public static TextBox CreateAndAddStringEditorRow(this DynamicLayout container, string text, string value,
             Action<TextBox, EventArgs> command, Action tooltip = null)
         {
             var tb = new TextBox { Text = value, Width = 200 };
@@ -74,7 +74,7 @@ namespace WELNOLIO.UI.Shared
             return tb;
         }
 
-        public static CheckBox CreateAndAddCheckBoxRow(DynamicLayout container, string text, bool value,
+        public static CheckBox CreateAndAddCheckBoxRow(this DynamicLayout container, string text, bool value,
             Action<CheckBox, EventArgs> command, Action tooltip = null)
         {
             var chk = new CheckBox { Text = text, Checked = value };
