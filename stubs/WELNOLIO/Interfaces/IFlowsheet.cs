@@ -12,9 +12,13 @@ namespace WELNOLIO.Interfaces
         Dictionary<string, IPropertyPackage> PropertyPackages { get; }
         Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }
         IFlowsheetOptions FlowsheetOptions { get; }
+        /// <summary>Values plug-ins keep with the flowsheet (an ExpandoObject: IDictionary&lt;string, object&gt;).</summary>
+        dynamic ExtraProperties { get; set; }
         void ShowMessage(string text, MessageType mtype);
         void ShowMessage(string text, MessageType mtype, string exceptionID);
         Dictionary<string, IReaction> Reactions { get; }
+        Dictionary<string, IReactionSet> ReactionSets { get; }
+        void AddReactionSet(IReactionSet rs);
         void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false);
         void DisplayForm(object form);
         void ConnectObjects(IGraphicObject gobjfrom, IGraphicObject gobjto, int fidx, int tidx);

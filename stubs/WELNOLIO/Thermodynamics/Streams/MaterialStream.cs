@@ -16,7 +16,7 @@ using WELNOLIO.Thermodynamics.PropertyPackages;
 namespace WELNOLIO.Thermodynamics.Streams
 {
     [Serializable]
-    public class MaterialStream : BaseClass
+    public class MaterialStream : BaseClass, IMaterialStream
     {
         public static readonly string[] PhaseNames = { "Mixture", "OverallLiquid", "Vapor", "Liquid1", "Liquid2", "Liquid3", "Aqueous", "Solid" };
 
@@ -29,6 +29,15 @@ namespace WELNOLIO.Thermodynamics.Streams
         public string FlowSpec { get; set; } = "Mass";
 
         public bool AtEquilibrium { get; set; }
+
+        private static readonly string[] specs = { "PT", "PH", "PS", "PVF", "TVF" };
+
+        /// <summary>FlashSpec as the enum.</summary>
+        [XmlIgnore, JsonIgnore]
+        public StreamSpec SpecType { get => (StreamSpec)Array.IndexOf(specs, FlashSpec); set => FlashSpec = specs[(int)value]; }
+
+        /// <summary>Kept for the host's single-compound flash choice; the stand-in's flash is the same either way.</summary>
+        public bool OverrideSingleCompoundFlashBehavior { get; set; }
 
         [NonSerialized] private PropertyPackage _pp;
 
@@ -98,6 +107,9 @@ namespace WELNOLIO.Thermodynamics.Streams
         public void SetMassFlow(double value) { Phases[0].Properties.massflow = value; FlowSpec = "Mass"; UpdateFlows(); }
         public void SetMolarFlow(double value) { Phases[0].Properties.molarflow = value; FlowSpec = "Molar"; UpdateFlows(); }
 
+        /// <summary>m3/s at the stream's own conditions: Calculate() scales the flows to it after the flash.</summary>
+        public void SetVolumetricFlow(double value) { Phases[0].Properties.volumetric_flow = value; FlowSpec = "Volumetric"; }
+
         /// <summary>Overall mole fractions in compound order (normalised).</summary>
         public void SetOverallComposition(double[] z)
         {
@@ -117,6 +129,11 @@ namespace WELNOLIO.Thermodynamics.Streams
             FlowSpec = "Molar";
             UpdateFlows();
         }
+
+        public void SetOverallCompoundMassFlow(string name, double value) =>
+            SetOverallCompoundMolarFlow(name, value / Phases[0].Compounds[name].ConstantProperties.Molar_Weight * 1000);
+
+        public double GetCompoundMassFlow(string name) => Phases[0].Compounds[name].MassFlow.GetValueOrDefault();
 
         /// <summary>Mass fractions, molar mass and the flow not given, from the mole fractions.</summary>
         private void UpdateFlows()
@@ -160,6 +177,8 @@ namespace WELNOLIO.Thermodynamics.Streams
         public override void Calculate(object args = null)
         {
             if (Phases[0].Compounds.Count == 0) throw new InvalidOperationException(ComponentName + ": no compounds.");
+            double? volume = FlowSpec == "Volumetric" ? Phases[0].Properties.volumetric_flow : null;
+            if (volume.HasValue && GetMassFlow() <= 0) SetMassFlow(1);
             UpdateFlows();
             AssignSelfToPP();
             var specs = PropertyPackage.FlashSpecPair(FlashSpec);
@@ -167,7 +186,20 @@ namespace WELNOLIO.Thermodynamics.Streams
             // As the simulator does after a package's own flash: the properties of each phase present.
             if (PropertyPackage.GetType().GetMethod("DW_CalcEquilibrium", new[] { typeof(PropertyPackages.FlashSpec), typeof(PropertyPackages.FlashSpec) }).DeclaringType != typeof(PropertyPackages.PropertyPackage))
                 foreach (var ph in new[] { PropertyPackages.Phase.Vapor, PropertyPackages.Phase.Liquid1, PropertyPackages.Phase.Solid })
-                    if (Phases[(int)ph].Properties.molarfraction > 0) PropertyPackage.DW_CalcPhaseProps(ph);
+                    if (Phases[(int)ph].Properties.molarfraction > 0)
+                    {
+                        Phases[(int)ph].Properties.temperature = Phases[0].Properties.temperature;
+                        Phases[(int)ph].Properties.pressure = Phases[0].Properties.pressure;
+                        PropertyPackage.DW_CalcPhaseProps(ph);
+                    }
+            if (volume.HasValue)
+            {
+                // Again with the mass flow that has the volume asked for.
+                SetMassFlow(GetMassFlow() * volume.Value / GetVolumetricFlow());
+                Calculate();
+                FlowSpec = "Volumetric";
+                return;
+            }
             AtEquilibrium = true;
             Calculated = true;
             LastUpdated = DateTime.Now;
@@ -201,6 +233,20 @@ namespace WELNOLIO.Thermodynamics.Streams
             FlowSpec = other.FlowSpec;
             AtEquilibrium = other.AtEquilibrium;
             if (_pp == null) _pp = other._pp;
+        }
+
+        /// <summary>Takes one phase of another stream as this stream's whole (compounds, state, spec), its flows
+        /// only when copyFlows is set; the other phases are left for this stream's own flash.</summary>
+        public void AssignFromPhase(PhaseLabel phase, MaterialStream other, bool copyFlows)
+        {
+            Assign(other);
+            var p = Phases[0] = CopyPhases(new Dictionary<int, BaseClasses.Phase> { { 0, other.Phases[(int)phase] } })[0];
+            p.Name = PhaseNames[0];
+            ClearAllProps();
+            AtEquilibrium = false;
+            if (copyFlows) return;
+            p.Properties.massflow = p.Properties.molarflow = p.Properties.volumetric_flow = null;
+            foreach (var c in p.Compounds.Values) { c.MolarFlow = 0; c.MassFlow = 0; }
         }
 
         public object Clone()

@@ -8,6 +8,8 @@ using Eto.Forms;
 
 namespace WELNOLIO.UI.Shared
 {
+    /// <summary>A module as VB sees it: VB plug-ins call these unqualified, as Common.X(...) and as extensions.</summary>
+    [Microsoft.VisualBasic.CompilerServices.StandardModule]
     public static class Common
     {
         public static DynamicLayout GetDefaultContainer()
@@ -65,6 +67,16 @@ namespace WELNOLIO.UI.Shared
             return tb;
         }
 
+        public static TextArea CreateAndAddMultilineTextBoxRow(this DynamicLayout container, string text, bool readOnly, bool autoSized,
+            Action<TextArea, EventArgs> command)
+        {
+            var ta = new TextArea { Text = text, ReadOnly = readOnly, Wrap = true };
+            if (!autoSized) ta.Height = 100;
+            if (command != null) ta.TextChanged += (s, e) => command((TextArea)s, e);
+            container.AddRow(ta);
+            return ta;
+        }
+
         public static TextBox CreateAndAddStringEditorRow(this DynamicLayout container, string text, string value,
             Action<TextBox, EventArgs> command, Action tooltip = null)
         {
@@ -72,6 +84,20 @@ namespace WELNOLIO.UI.Shared
             if (command != null) tb.TextChanged += (s, e) => command((TextBox)s, e);
             container.AddRow(new Label { Text = text }, null, tb);
             return tb;
+        }
+
+        public static NumericStepper CreateAndAddNumericEditorRow(this DynamicLayout container, string text, double value,
+            double minvalue, double maxvalue, int decimalplaces, Action<NumericStepper, EventArgs> command)
+        {
+            var ns = new NumericStepper { MinValue = minvalue, MaxValue = maxvalue, DecimalPlaces = decimalplaces, Value = value };
+            if (command != null) ns.ValueChanged += (s, e) => command((NumericStepper)s, e);
+            container.AddRow(new Label { Text = text }, null, ns);
+            return ns;
+        }
+
+        public static void CreateAndAddEmptySpace(this DynamicLayout container)
+        {
+            container.AddRow(new Label { Text = "", Height = 10 });
         }
 
         public static CheckBox CreateAndAddCheckBoxRow(this DynamicLayout container, string text, bool value,
