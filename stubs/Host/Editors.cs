@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using System.Xml.Linq;
@@ -64,9 +65,9 @@ namespace WELNOLIO.Host
             }
         }
 
-        /// <summary>Types a value into a control (by Name or field name) of the editors kept open: text for text boxes,
+        /// <summary>Types a value into a control (by Name, or the form's field of that name) of the editors kept open: text for text boxes,
         /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
-        /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.
+        /// controls, the value column (or `column`) of the row named `row` for grids; `png` takes a screenshot.
         /// Tool strip items: a combo box takes the item's text, a button is clicked (a dialog it opens is
         /// answered, Dialogs.Answer). Tree views: the node whose text holds the value is selected (and
         /// checked or unchecked by `check`).</summary>
@@ -74,11 +75,8 @@ namespace WELNOLIO.Host
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
             var item = open.Where(f => !f.IsDisposed).SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
-            // By Name, or by the form's field of that name (designer code that sets no Name).
-            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true).Concat(new[] {
-                f.GetType().GetField(name, System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic |
-                                           System.Reflection.BindingFlags.Instance)?.GetValue(f) as Control }))
-                .FirstOrDefault(x => x != null);
+            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
+                ?? open.Where(f => !f.IsDisposed).Select(f => f.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as Control).FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
             if (item is ToolStripComboBox tcb) tcb.SelectedItem = tcb.Items.Cast<object>().First(x => x.ToString() == value);
             else if (item != null) Dialogs.Answer(run, el, item.PerformClick);
@@ -88,7 +86,7 @@ namespace WELNOLIO.Host
                 if (el.Attribute("check") != null) tree.SelectedNode.Checked = (bool)el.Attribute("check");
             }
             else if (c is DataGridView grid)
-                grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[1].Value = value;
+                grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[(int?)el.Attribute("column") ?? 1].Value = value;
             else if (c is TabControl tabs)
                 tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(t => t.Text == value);
             else if (c is ComboBox cb) cb.SelectedItem = cb.Items.Cast<object>().First(x => x.ToString() == value);
