@@ -21,39 +21,72 @@ namespace WELNOLIO.Host
         {
             var before = Application.OpenForms.Cast<Form>().ToList();
             int shown = run.Flowsheet.Forms.Count;
-            if (target is IPropertyPackage pp) pp.DisplayEditingForm();
+            int modal = 0;
+            if (target is IPropertyPackage pp)
+            {
+                // A package editor may be modal (ShowDialog): it is shot and closed from the dialog's own loop.
+                EventHandler idle = null;
+                idle = (s, e) =>
+                {
+                    var d = Application.OpenForms.Cast<Form>().Except(before).FirstOrDefault(x => x.Modal && x.Visible);
+                    if (d == null) return;
+                    Application.Idle -= idle;
+                    Show(run, el, d, modal++);
+                    d.Close();
+                };
+                Application.Idle += idle;
+                pp.DisplayEditingForm();
+                Application.Idle -= idle;
+            }
             else ((ISimulationObject)target).DisplayEditForm();
             var forms = Application.OpenForms.Cast<Form>().Except(before).Union(run.Flowsheet.Forms.Skip(shown)).ToList();
-            if (forms.Count == 0) throw new InvalidOperationException("No Windows Forms editor opened.");
+            if (forms.Count == 0 && modal == 0) throw new InvalidOperationException("No Windows Forms editor opened.");
             Pump();
             for (int i = 0; i < forms.Count; i++)
             {
                 var f = forms[i];
-                run.Out.WriteLine("Editor opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
-                var png = (string)el.Attribute("png");
-                if (png != null)
-                {
-                    if (i > 0) png = System.IO.Path.ChangeExtension(png, null) + "-" + i + ".png";
-                    png = Program.FindPath(run, png, false);
-                    Screenshot(f).Save(png, ImageFormat.Png);
-                    run.Out.WriteLine("Screenshot: " + png);
-                }
+                Show(run, el, f, i);
                 if ((string)el.Attribute("keepOpen") == "true") open.Add(f); else f.Close();
             }
             Pump();
         }
 
+        /// <summary>Reports an editor and writes its screenshot (png, numbered from the second on).</summary>
+        private static void Show(HostRun run, XElement el, Form f, int i)
+        {
+            run.Out.WriteLine("Editor opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
+            var png = (string)el.Attribute("png");
+            if (png != null)
+            {
+                if (i > 0) png = System.IO.Path.ChangeExtension(png, null) + "-" + i + ".png";
+                png = Program.FindPath(run, png, false);
+                Screenshot(f).Save(png, ImageFormat.Png);
+                run.Out.WriteLine("Screenshot: " + png);
+            }
+        }
+
         /// <summary>Types a value into a control (by Name, or the form's field of that name) of the editors kept open: text for text boxes,
         /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
-        /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.</summary>
+        /// controls, the value column (or `column`) of the row named `row` for grids; `png` takes a screenshot.
+        /// Tool strip items: a combo box takes the item's text, a button is clicked (a dialog it opens is
+        /// answered, Dialogs.Answer). Tree views: the node whose text holds the value is selected (and
+        /// checked or unchecked by `check`).</summary>
         public static void Input(HostRun run, XElement el)
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
-            var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
+            var item = open.Where(f => !f.IsDisposed).SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
+            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
                 ?? open.Where(f => !f.IsDisposed).Select(f => f.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as Control).FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
-            if (c is DataGridView grid)
-                grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[1].Value = value;
+            if (item is ToolStripComboBox tcb) tcb.SelectedItem = tcb.Items.Cast<object>().First(x => x.ToString() == value);
+            else if (item != null) Dialogs.Answer(run, el, item.PerformClick);
+            else if (c is TreeView tree)
+            {
+                tree.SelectedNode = Nodes(tree.Nodes).First(n => n.Text.Contains(value));
+                if (el.Attribute("check") != null) tree.SelectedNode.Checked = (bool)el.Attribute("check");
+            }
+            else if (c is DataGridView grid)
+                grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[(int?)el.Attribute("column") ?? 1].Value = value;
             else if (c is TabControl tabs)
                 tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(t => t.Text == value);
             else if (c is ComboBox cb) cb.SelectedItem = cb.Items.Cast<object>().First(x => x.ToString() == value);
@@ -69,6 +102,21 @@ namespace WELNOLIO.Host
             }
         }
 
+        /// <summary>Windows an extender menu item left open: reported and kept for EditorInput and CloseEditors.</summary>
+        public static void Keep(HostRun run, List<Form> forms)
+        {
+            Pump();
+            foreach (var f in forms.Where(f => !f.IsDisposed && f.Visible))
+            {
+                run.Out.WriteLine("Window opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
+                open.Add(f);
+            }
+        }
+
+        private static IEnumerable<Control> All(Control root) => root.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
+
+        private static IEnumerable<TreeNode> Nodes(TreeNodeCollection nodes) => nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(Nodes(n.Nodes)));
+
         public static void CloseAll(HostRun run)
         {
             foreach (var f in open.Where(f => !f.IsDisposed)) f.Close();
@@ -82,7 +130,7 @@ namespace WELNOLIO.Host
         }
 
         /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out).</summary>
-        private static Bitmap Screenshot(Form f)
+        internal static Bitmap Screenshot(Form f)
         {
             f.Activate();
             Pump();

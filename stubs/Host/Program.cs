@@ -122,13 +122,26 @@ namespace WELNOLIO.Host
                     break;
                 case "PropertyPackage":
                     var pp = (IPropertyPackage)Activator.CreateInstance(FindType(run, A(el, "type", "RaoultPropertyPackage")));
-                    pp.ComponentName = pp.Tag = A(el, "name", pp.ComponentName);
+                    pp.Tag = A(el, "name", pp.ComponentName);
+                    // The type names its model (e.g. "NRTL"); the user's name is the tag.
+                    if (string.IsNullOrEmpty(pp.ComponentName)) pp.ComponentName = pp.Tag;
                     pp.UniqueID = A(el, "name", pp.UniqueID);
                     foreach (var s in el.Elements("Set")) SetPath(run, pp, A(s, "path"), A(s, "value"));
                     fs.AddPropertyPackage(pp);
                     break;
                 case "MaterialStream":
                     AddStream(run, el);
+                    break;
+                case "Reaction":
+                    // An equilibrium reaction of the flowsheet: stoichiometry "Name:coeff, ..." and ln K = A + B/T + C ln T + D T.
+                    var rx = new WELNOLIO.Thermodynamics.BaseClasses.Reaction { Name = A(el, "name") };
+                    foreach (var c in A(el, "stoich").Split(','))
+                    {
+                        var kv = c.Split(':');
+                        rx.Components[kv[0].Trim()] = new WELNOLIO.Thermodynamics.BaseClasses.ReactionStoichBase(kv[0].Trim(), double.Parse(kv[1], ci));
+                    }
+                    rx.A = D(el, "A"); rx.B = A(el, "B") != null ? D(el, "B") : 0; rx.C = A(el, "C") != null ? D(el, "C") : 0; rx.D = A(el, "D") != null ? D(el, "D") : 0;
+                    fs.Reactions[rx.ID] = rx;
                     break;
                 case "EnergyStream":
                     var es = new EnergyStream();
@@ -177,9 +190,10 @@ namespace WELNOLIO.Host
                     Draw(run, el);
                     break;
                 case "Save":
-                    var data = new XElement("Data", Obj(run, A(el, "object")).SaveData());
+                    var saved = Target(run, el);
+                    var data = new XElement("Data", saved is WELNOLIO.Thermodynamics.PropertyPackages.PropertyPackage spp ? spp.SaveData() : ((ISimulationObject)saved).SaveData());
                     if (A(el, "file") == null) run.Out.WriteLine(data);
-                    else { data.Save(FindPath(run, A(el, "file"), false)); run.Out.WriteLine("Saved " + A(el, "object") + " to " + A(el, "file")); }
+                    else { data.Save(FindPath(run, A(el, "file"), false)); run.Out.WriteLine("Saved " + (A(el, "object") ?? A(el, "package")) + " to " + A(el, "file")); }
                     break;
                 case "Load":
                     var loaded = XElement.Load(FindPath(run, A(el, "file")));
@@ -320,11 +334,13 @@ namespace WELNOLIO.Host
         /// member at path; prints what it returns.</summary>
         private static void Invoke(HostRun run, XElement el)
         {
-            object target = Target(run, el);
+            // type= names a class whose static method is called (a plug-in's API).
+            object target = A(el, "type") != null ? null : Target(run, el);
             if (A(el, "path") != null) foreach (var part in A(el, "path").Split('.')) target = GetMember(target, part);
+            var type = target?.GetType() ?? FindType(run, A(el, "type"));
             var args = el.Elements("Arg").Select(a => a.Value).ToList();
             var name = A(el, "method");
-            foreach (var m in target.GetType().GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)
+            foreach (var m in type.GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static)
                 .Where(m => m.Name == name && m.GetParameters().Length >= args.Count &&
                             m.GetParameters().Skip(args.Count).All(p => p.IsOptional)))
             {
@@ -338,7 +354,7 @@ namespace WELNOLIO.Host
                 if (m.ReturnType != typeof(void)) run.Out.WriteLine(name + " -> " + Printer.Show(result));
                 return;
             }
-            throw new MissingMethodException(target.GetType().Name, name);
+            throw new MissingMethodException(type.Name, name);
         }
 
         /// <summary>Runs a unit-operation extension (a class with Run(unit operation)) on an object.</summary>
@@ -361,8 +377,11 @@ namespace WELNOLIO.Host
                 ext = ((System.Collections.IEnumerable)coll.GetValue(ext)).Cast<object>().First(x =>
                     new[] { "ID", "DisplayText" }.Any(p => x.GetType().GetProperty(p)?.GetValue(x) as string == A(el, "item")));
             ext.GetType().GetMethod("SetFlowsheet")?.Invoke(ext, new object[] { run.Flowsheet });
-            ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null);
+            var before = Application.OpenForms.Cast<Form>().ToList();
+            // A modal dialog the item opens is answered as the element says (Dialogs.Answer).
+            Dialogs.Answer(run, el, () => ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null));
             run.Out.WriteLine("Extender " + ext.GetType().Name + " ran");
+            Editors.Keep(run, Application.OpenForms.Cast<Form>().Except(before).ToList());
         }
     }
 }

@@ -13,7 +13,6 @@ using Xunit;
 
 namespace WELNOLIO.Tests
 {
-    [Collection("Windows Forms")] // forms and the Host's open editors are shared: one test at a time
     public class F012CopperBedMercuryAdsorberTests
     {
         /// <summary>Natural gas with 5 ppb mercury through a CuS-on-alumina bed, as in examples/012-….xml, plus steps.</summary>

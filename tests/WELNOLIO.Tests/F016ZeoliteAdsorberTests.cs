@@ -10,7 +10,6 @@ using Xunit;
 
 namespace WELNOLIO.Tests
 {
-    [Collection("Windows Forms")]
     public class F016ZeoliteAdsorberTests
     {
         /// <summary>Air on zeolite 5A (the preset's Langmuir values for N2 and O2), as in examples/016-….xml, plus steps.</summary>

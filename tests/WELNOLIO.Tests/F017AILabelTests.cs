@@ -11,7 +11,6 @@ using Xunit;
 
 namespace WELNOLIO.Tests
 {
-    [Collection("Windows Forms")]
     public class F017AILabelTests
     {
         [Fact]

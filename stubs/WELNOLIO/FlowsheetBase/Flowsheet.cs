@@ -15,20 +15,20 @@ namespace WELNOLIO.FlowsheetBase
 {
     public class FlowsheetOptions : IFlowsheetOptions
     {
-        public IUnitsOfMeasure SelectedUnitSystem { get; set; } = new SI();
+        public Units SelectedUnitSystem { get; set; } = new SI();
         public string NumberFormat { get; set; } = "N4";
         public string FractionNumberFormat { get; set; } = "N4";
     }
 
-    public class Flowsheet : IFlowsheet
+    public class Flowsheet : IFlowsheet, IFlowsheetGUI
     {
         public Dictionary<string, ISimulationObject> SimulationObjects { get; } = new Dictionary<string, ISimulationObject>();
         public Dictionary<string, IGraphicObject> GraphicObjects { get; } = new Dictionary<string, IGraphicObject>();
         public Dictionary<string, IPropertyPackage> PropertyPackages { get; } = new Dictionary<string, IPropertyPackage>();
         public Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; } = new Dictionary<string, ICompoundConstantProperties>();
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
+        public dynamic ExtraProperties { get; set; } = new System.Dynamic.ExpandoObject();
 
-        /// <summary>The object whose graphic object carries this tag, or null.</summary>
         public ISimulationObject GetFlowsheetSimulationObject(string tag) => SimulationObjects.Values.FirstOrDefault(o => o.GraphicObject?.Tag == tag);
 
         /// <summary>Messages shown, in order, with their type.</summary>
@@ -50,6 +50,7 @@ namespace WELNOLIO.FlowsheetBase
         {
             if (string.IsNullOrEmpty(pp.UniqueID)) pp.UniqueID = Guid.NewGuid().ToString();
             PropertyPackages[pp.UniqueID] = pp;
+            if (pp is Thermodynamics.PropertyPackages.PropertyPackage p) p.Flowsheet = this;
         }
 
         /// <summary>Adds an object with a new graphic object at (x, y); an external unit operation
@@ -106,6 +107,12 @@ namespace WELNOLIO.FlowsheetBase
             Messages.Add(Tuple.Create(mtype, text));
             Log?.WriteLine("[" + mtype + "] " + text);
         }
+
+        public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID) => ShowMessage(text, mtype);
+
+        public Dictionary<string, IReaction> Reactions { get; } = new Dictionary<string, IReaction>();
+        public Dictionary<string, IReactionSet> ReactionSets { get; } = new Dictionary<string, IReactionSet>();
+        public void AddReactionSet(IReactionSet rs) => ReactionSets[rs.ID] = rs;
 
         public string GetTranslatedString(string text) => text;
         public void UpdateInterface() { }

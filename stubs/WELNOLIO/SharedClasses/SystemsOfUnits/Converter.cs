@@ -4,7 +4,7 @@ using System.Collections.Generic;
 
 namespace WELNOLIO.SharedClasses.SystemsOfUnits
 {
-    public static class Converter
+    public class Converter
     {
         // unit -> (factor, offset): SI = value * factor + offset
         private static readonly Dictionary<string, double[]> table = new Dictionary<string, double[]>
@@ -18,7 +18,7 @@ namespace WELNOLIO.SharedClasses.SystemsOfUnits
             { "mmHg", new[] { 133.322387415, 0 } }, { "kgf/cm2", new[] { 98066.5, 0 } },
             // flows
             { "kg/s", new[] { 1.0, 0 } }, { "kg/h", new[] { 1 / 3600.0, 0 } }, { "t/h", new[] { 1 / 3.6, 0 } }, { "g/s", new[] { 1e-3, 0 } },
-            { "lb/h", new[] { 0.45359237 / 3600, 0 } }, { "lb/s", new[] { 0.45359237, 0 } },
+            { "lb/h", new[] { 0.45359237 / 3600, 0 } }, { "lb/s", new[] { 0.45359237, 0 } }, { "lbm/h", new[] { 0.45359237 / 3600, 0 } },
             { "mol/s", new[] { 1.0, 0 } }, { "kmol/h", new[] { 1000 / 3600.0, 0 } }, { "mol/h", new[] { 1 / 3600.0, 0 } },
             { "kmol/s", new[] { 1000.0, 0 } }, { "lbmol/h", new[] { 453.59237 / 3600, 0 } },
             { "m3/s", new[] { 1.0, 0 } }, { "m3/h", new[] { 1 / 3600.0, 0 } }, { "m3/d", new[] { 1 / 86400.0, 0 } },

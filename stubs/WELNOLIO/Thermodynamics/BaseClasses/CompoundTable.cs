@@ -13,6 +13,14 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
 
         public static Dictionary<string, ConstantProperties> All => _all ?? (_all = Load());
 
+        /// <summary>One entry per pair of compounds in the table (the first before the second in table order),
+        /// as binary-parameter models hold them: made by make, so zero where no data is known.</summary>
+        public static Dictionary<string, Dictionary<string, T>> Pairs<T>(Func<T> make)
+        {
+            var names = All.Keys.ToList();
+            return names.ToDictionary(a => a, a => names.Skip(names.IndexOf(a) + 1).ToDictionary(b => b, b => make()));
+        }
+
         /// <summary>The compound of that name (case-insensitive); throws when the table lacks it.</summary>
         public static ConstantProperties Get(string name)
         {
@@ -45,7 +53,7 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
                         IG_Cp_Coefficients = new[] { num("CpA"), num("CpB"), num("CpC"), num("CpD") },
                         IG_Enthalpy_of_Formation_25C = num("Hf_kJmol"), IG_Gibbs_Energy_of_Formation_25C = num("Gf_kJmol"),
                         Liquid_Density = num("LiqDensity"), Liquid_Viscosity_A = num("ViscA"), Liquid_Viscosity_B = num("ViscB"),
-                        Charge = num("Charge"), IsIon = bool.Parse(v("IsIon")), IsSalt = bool.Parse(v("IsSalt")),
+                        Charge = (int)num("Charge"), IsIon = bool.Parse(v("IsIon")), IsSalt = bool.Parse(v("IsSalt")),
                         Elements = v("Elements").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)
                             .Select(e => e.Split(':')).ToDictionary(e => e[0], e => int.Parse(e[1], ci)),
                     };
