@@ -3,7 +3,6 @@
 namespace WELNOLIO.UnitOperations.Streams { internal static class NamespaceMarker { } }
 namespace WELNOLIO.Drawing.SkiaSharp.GraphicObjects.Process { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.Extras { internal static class NamespaceMarker { } }
-namespace WELNOLIO.ExtensionMethods.Eto { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.Extensions { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.Methods { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.Streams { internal static class NamespaceMarker { } }
