@@ -29,6 +29,8 @@ namespace WELNOLIO.FlowsheetBase
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
         public dynamic ExtraProperties { get; set; } = new System.Dynamic.ExpandoObject();
 
+        public ISimulationObject GetFlowsheetSimulationObject(string tag) => SimulationObjects.Values.FirstOrDefault(o => o.GraphicObject?.Tag == tag);
+
         /// <summary>Messages shown, in order, with their type.</summary>
         public List<Tuple<IFlowsheet.MessageType, string>> Messages { get; } = new List<Tuple<IFlowsheet.MessageType, string>>();
 

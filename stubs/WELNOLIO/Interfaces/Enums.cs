@@ -19,6 +19,8 @@ namespace WELNOLIO.Interfaces.Enums
     {
         PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction
     }
+
+    public enum PhaseName { Liquid, Vapor, Mixture, Solid }
 }
 
 namespace WELNOLIO.Interfaces.Enums.GraphicObjects

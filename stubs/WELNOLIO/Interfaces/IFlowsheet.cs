@@ -8,6 +8,8 @@ namespace WELNOLIO.Interfaces
         enum MessageType { Information, Warning, GeneralError, Tip, Other }
 
         Dictionary<string, ISimulationObject> SimulationObjects { get; }
+        /// <summary>The object whose graphic object has this tag; null if none.</summary>
+        ISimulationObject GetFlowsheetSimulationObject(string tag);
         Dictionary<string, IGraphicObject> GraphicObjects { get; }
         Dictionary<string, IPropertyPackage> PropertyPackages { get; }
         Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; }

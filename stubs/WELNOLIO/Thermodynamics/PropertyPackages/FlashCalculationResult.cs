@@ -7,6 +7,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
     {
         public double? CalculatedTemperature { get; set; }
         public double? CalculatedPressure { get; set; }
+        public double? CalculatedEnthalpy { get; set; }
+        public double? CalculatedEntropy { get; set; }
         public double VaporPhaseMoleFraction { get; set; }
         public double[] VaporPhaseMoleFractions { get; set; }
         public double[] LiquidPhase1MoleFractions { get; set; }

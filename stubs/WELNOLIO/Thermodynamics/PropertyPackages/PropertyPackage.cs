@@ -102,6 +102,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         {
             var c = Compounds()[i];
             double Tr = T / c.Critical_Temperature, w = c.Acentric_Factor;
+            // Above Tc the Tr^6 terms overflow (hydrogen at room temperature): ln P goes on along its
+            // slope at Tc, the Clausius-Clapeyron line that AUX_HVAPi's value at Tc gives.
+            if (Tr > 1) return c.Critical_Pressure * Math.Exp((5.82394 + w * 4.83002) * (1 - 1 / Tr));
             double f0 = 5.92714 - 6.09648 / Tr - 1.28862 * Math.Log(Tr) + 0.169347 * Math.Pow(Tr, 6);
             double f1 = 15.2518 - 15.6875 / Tr - 13.4721 * Math.Log(Tr) + 0.43577 * Math.Pow(Tr, 6);
             return c.Critical_Pressure * Math.Exp(f0 + w * f1);
@@ -111,7 +114,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         public virtual double AUX_HVAPi(int i, double T)
         {
             var c = Compounds()[i];
-            double Tr = T / c.Critical_Temperature, w = c.Acentric_Factor;
+            double Tr = Math.Min(T / c.Critical_Temperature, 1.0), w = c.Acentric_Factor;
             double d0 = 6.09648 / (Tr * Tr) - 1.28862 / Tr + 6 * 0.169347 * Math.Pow(Tr, 5);
             double d1 = 15.6875 / (Tr * Tr) - 13.4721 / Tr + 6 * 0.43577 * Math.Pow(Tr, 5);
             return Math.Max(0, R * c.Critical_Temperature * Tr * Tr * (d0 + w * d1));
@@ -286,6 +289,36 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
                 Kvalues = (double[])r[calctype == FlashCalculationType.PressureTemperature ? 9 : 6],
             };
         }
+
+        /// <summary>Flash of the composition given (in the flowsheet's compound order) on a scratch copy of the
+        /// current stream: enthalpy in J/mol and entropy in J/(mol K), given and returned.</summary>
+        public virtual IFlashCalculationResult CalculateEquilibrium(FlashCalculationType calctype, double val1, double val2, double[] mixmolefrac, object constraints, double initialestimate)
+        {
+            var saved = CurrentMaterialStream;
+            var ms = saved != null ? (MaterialStream)saved.Clone() : new MaterialStream();
+            if (saved == null) ms.SetCompounds(Flowsheet.SelectedCompounds.Values.Select(c => CompoundTable.Get(c.Name)));
+            ms.SetOverallComposition(mixmolefrac);
+            CurrentMaterialStream = ms;
+            try
+            {
+                double mw = AUX_MMM(mixmolefrac);
+                bool molarSpec = calctype == FlashCalculationType.PressureEnthalpy || calctype == FlashCalculationType.PressureEntropy;
+                var r = (FlashCalculationResult)CalculateEquilibrium2(calctype, val1, molarSpec ? val2 / mw : val2, initialestimate);
+                double T = r.CalculatedTemperature.Value, P = r.CalculatedPressure.Value, V = r.VaporPhaseMoleFraction;
+                var x = r.LiquidPhase1MoleFractions;
+                var y = r.VaporPhaseMoleFractions;
+                Func<Func<double[], State, double>, double> molar = prop =>
+                    (V < 1 ? (1 - V) * AUX_MMM(x) * prop(x, State.Liquid) : 0) + (V > 0 ? V * AUX_MMM(y) * prop(y, State.Vapor) : 0);
+                r.CalculatedEnthalpy = molar((v, st) => DW_CalcEnthalpy(v, T, P, st));
+                r.CalculatedEntropy = molar((v, st) => DW_CalcEntropy(v, T, P, st));
+                return r;
+            }
+            finally { _ms = saved; }
+        }
+
+        /// <summary>Compressibility factor of a phase (1 in the ideal gas).</summary>
+        public virtual double AUX_Z(double[] Vx, double T, double P, PhaseName state) =>
+            P * AUX_MMM(Vx) / 1000 / (DW_CalcDensity(Vx, T, P, state == PhaseName.Vapor ? State.Vapor : State.Liquid) * R * T);
 
         /// <summary>Flashes the current stream by its spec and fills its phases.</summary>
         public virtual void DW_CalcEquilibrium(string spec)

@@ -107,6 +107,8 @@ namespace WELNOLIO.Thermodynamics.Streams
             UpdateFlows();
         }
 
+        public void SetOverallMolarComposition(double[] z) => SetOverallComposition(z);
+
         public void SetOverallCompoundMolarFlow(string name, double value)
         {
             var comps = Phases[0].Compounds.Values.ToList();

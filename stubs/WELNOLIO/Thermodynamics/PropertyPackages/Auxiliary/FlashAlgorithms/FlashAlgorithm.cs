@@ -60,7 +60,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 double T = Math.Sqrt(lo * hi);
                 if (g(T) > 0) hi = T; else lo = T;
             }
-            double Ts = 0.5 * (lo + hi);
+            // A bubble (V = 0) or dew (V = 1) point is taken on the side where a PT flash gives that one phase.
+            double Ts = V <= 0 ? lo : V >= 1 ? hi : 0.5 * (lo + hi);
             var r = Fixed(Vz, (object[])Flash_PT(Vz, P, Ts, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ts, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
@@ -76,40 +77,36 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 double m = 0.5 * (lo + hi);
                 if (g(Math.Exp(m)) > 0) lo = m; else hi = m;
             }
-            double Ps = Math.Exp(0.5 * (lo + hi));
+            double Ps = Math.Exp(V <= 0 ? hi : V >= 1 ? lo : 0.5 * (lo + hi));
             var r = Fixed(Vz, (object[])Flash_PT(Vz, Ps, T, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ps, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
 
         /// <summary>Finds T where the flashed mixture's mass property (enthalpy or entropy) meets the target:
-        /// Newton steps kept inside a bracket, bisection when they leave it. Where the property jumps at
-        /// one temperature (a pure compound boiling), the vapour fraction is taken from the jump.</summary>
+        /// Newton steps kept inside a bracket (at first Flash_PV's 1 to 6000 K), bisection when they leave
+        /// it; a target that no temperature there meets is an error. Where the property jumps at one
+        /// temperature (a pure compound boiling), the vapour fraction is taken from the jump.</summary>
         private object SolveForT(double[] Vz, double P, double target, double Tref, PropertyPackage PP, Func<double[], double, State, double> prop)
         {
             Func<double, object[]> flash = T => (object[])Flash_PT(Vz, P, T, PP);
             Func<double, double> f = T => MixtureValue(Vz, flash(T), T, PP, prop) - target;
-            double Tx = Tref > 0 && !double.IsNaN(Tref) ? Tref : 298.15;
-            double lo = double.NaN, hi = double.NaN, tol = 1e-7 * Math.Max(1.0, Math.Abs(target));
+            const double Tmin = 1.0, Tmax = 6000.0;
+            double Tx = Tref > Tmin && Tref < Tmax ? Tref : 298.15;
+            double lo = Tmin, hi = Tmax, tol = 1e-7 * Math.Max(1.0, Math.Abs(target));
             int it = 0;
             for (; it < 300; it++)
             {
                 double fx = f(Tx);
                 if (Math.Abs(fx) < tol) break;
                 if (fx < 0) lo = Tx; else hi = Tx;
-                if (!double.IsNaN(lo) && !double.IsNaN(hi) && hi - lo < 1e-9) break;
+                if (hi - lo < 1e-9) break;
                 double d = (f(Tx + 0.01) - fx) / 0.01;
                 double Tn = d > 0 ? Tx - fx / d : double.NaN;
-                if (!double.IsNaN(lo) && !double.IsNaN(hi))
-                {
-                    if (double.IsNaN(Tn) || Tn <= lo || Tn >= hi) Tn = 0.5 * (lo + hi);
-                }
-                else
-                {
-                    double step = double.IsNaN(Tn) ? (fx < 0 ? 50 : -50) : Math.Max(-100, Math.Min(100, Tn - Tx));
-                    Tn = Math.Max(Tx + step, 0.5 * Tx);
-                }
+                if (double.IsNaN(Tn) || Tn <= lo || Tn >= hi) Tn = 0.5 * (lo + hi);
                 Tx = Tn;
             }
+            if (Tx - Tmin < 1e-6 || Tmax - Tx < 1e-6)
+                throw new Exception("Flash: no temperature between " + Tmin + " and " + Tmax + " K gives " + target + " at " + P + " Pa.");
             var r = flash(Tx);
             if (Math.Abs(MixtureValue(Vz, r, Tx, PP, prop) - target) > 1e-4 * Math.Max(1.0, Math.Abs(target)))
             {
@@ -143,7 +140,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             return copy;
         }
 
-        /// <summary>K-values that overflow (a compound far above its critical temperature, even one absent from
+        /// <summary>K-values that overflow (a package's own model far outside its range, even for a compound absent from
         /// the mixture) held at 1e100, so that they weigh as infinite and still multiply to 0 by a zero fraction.</summary>
         private static double[] Capped(double[] K) => K.Select(k => Math.Min(k, 1e100)).ToArray();
 
