@@ -578,7 +578,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
 
             // The duty must be positive. A heated or unchanged process stream is rejected rather
             // than driving a negative refrigerant flow.
-            double Q_evap_total = processIn.GetMolarFlow() * (h_proc_in - h_proc_out);
+            double Q_evap_total = processIn.GetMassFlow() * 1000.0 * (h_proc_in - h_proc_out); // kg/s × kJ/kg → W
 
             // Reject early if process stream is not cooling or if duty is invalid
             if (Q_evap_total <= 0)
@@ -733,15 +733,18 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
                     // An economizer is placed only if the stage is not the last one. With N = 1
                     // there is never an economizer, and with N = 2 only bit 0 is consulted.
                     double P_econ = InterstagePresssures[stage];
-                    // The liquid reaching this economizer is throttled isenthalpically to the
+                    // The liquid reaching this economizer comes from the one above it (after the
+                    // next stage), else from the condenser, and is throttled isenthalpically to the
                     // interstage pressure. Its vapour fraction is the vapour flow injected per
                     // unit of evaporator flow.
-                    var econPt = CalcFlash(refPP, condInlet, P_econ);
+                    var inletLiquid = stage + 1 < N && HasEconomizerAfterStage(stage + 1)
+                        ? CalcSaturatedLiquid(refPP, InterstagePresssures[stage + 1]) : ptCondLiq;
+                    var econPt = CalcFlash(refPP, inletLiquid, P_econ);
 
                     var econ = new EconomizerResult
                     {
                         Position           = stage,
-                        InletLiquid        = condInlet,
+                        InletLiquid        = inletLiquid,
                         FlashVapor         = CalcSaturatedVapor(refPP, P_econ),
                         FlashLiquid        = CalcSaturatedLiquid(refPP, P_econ),
                         VaporFractionFlash = econPt.VaporFraction,
@@ -750,9 +753,9 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
                         LiquidFlowOut      = 1.0 - econPt.VaporFraction
                     };
                     econs.Add(econ);
-                    // Later economizers and the final expansion start from this saturated liquid,
-                    // not from the condenser outlet.
-                    condInlet = econ.FlashLiquid;
+                    // The final expansion starts from the saturated liquid of the lowest economizer
+                    // (the first one placed), not from the condenser outlet.
+                    if (econs.Count == 1) condInlet = econ.FlashLiquid;
                 }
             }
 
@@ -972,7 +975,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
         }
 
         /// <summary>
-        /// Returns the process outlet enthalpy read from the outlet stream;
+        /// Returns the process fluid's enthalpy at the outlet stream's temperature (the target);
         /// if it cannot be read, the process inlet enthalpy is used.
         /// </summary>
         private double CalcProcessOutletEnthalpy(MaterialStream processIn, MaterialStream processOut)
@@ -980,7 +983,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             try
             {
                 // Any exception while reading the outlet is swallowed here.
-                return processOut.GetMassEnthalpy();  // specific enthalpy [kJ/kg]
+                return processIn.GetMassEnthalpyAt(processOut.Phases[0].Properties.temperature.Value, true);  // specific enthalpy [kJ/kg]
             }
             catch
             {
@@ -1034,10 +1037,10 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
                 throw new Exception(
                     $"VaporCompressionChiller: Cooling fluid molar flow is invalid ({m_dot} mol/s).");
 
-            // The outlet enthalpy is the inlet value plus duty over flow. Example: Q_cond = 60 000
-            // and a flow of 200 add 300 to the inlet value. The flow check above keeps this
+            // The outlet enthalpy is the inlet value plus duty over mass flow. Example: Q_cond = 60 000 W
+            // and 2 kg/s add 30 kJ/kg to the inlet value. The flow check above keeps this
             // division finite.
-            double H_out = hIn + Q_cond / m_dot;
+            double H_out = hIn + Q_cond / 1000.0 / coolingIn.GetMassFlow();
             if (double.IsNaN(H_out) || double.IsInfinity(H_out))
                 throw new Exception(
                     $"VaporCompressionChiller: Cooling fluid outlet enthalpy is invalid ({H_out} kJ/kg). " +
@@ -2240,11 +2243,11 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
 
             Common.CreateAndAddLabelRow(layout, "Overall Performance");
             Common.CreateAndAddTwoLabelsRow(layout, "Total Shaft Power",
-                ((TotalShaftPower).ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
+                ((TotalShaftPower / 1000).ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
             Common.CreateAndAddTwoLabelsRow(layout, "Evaporator Duty",
-                ((EvaporatorDuty).ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
+                ((EvaporatorDuty / 1000).ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
             Common.CreateAndAddTwoLabelsRow(layout, "Condenser Duty",
-                ((CondenserDuty).ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
+                ((CondenserDuty / 1000).ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
             Common.CreateAndAddTwoLabelsRow(layout, "COP", COP.ToString(nf));
             Common.CreateAndAddTwoLabelsRow(layout, "Refrigerant Molar Flow",
                 ((RefrigerantMolarFlow).ConvertFromSI(su.molarflow)).ToString(nf) + " " + su.molarflow);
@@ -2262,7 +2265,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
                 foreach (var s in StageResults)
                 {
                     Common.CreateAndAddTwoLabelsRow(layout, $"Stage {s.StageNumber} - Shaft Power",
-                        (s.ShaftPower.ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
+                        ((s.ShaftPower / 1000).ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
                     Common.CreateAndAddTwoLabelsRow(layout, $"Stage {s.StageNumber} - Isentropic Work",
                         (s.IsentropicWork.ConvertFromSI(su.heatflow)).ToString(nf) + " " + su.heatflow);
                     Common.CreateAndAddTwoLabelsRow(layout, $"Stage {s.StageNumber} - Pressure Ratio",
@@ -2424,9 +2427,9 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
                 case "Mechanical Efficiency Stage 2": return MechanicalEfficiencies[1];
                 case "Mechanical Efficiency Stage 3": return MechanicalEfficiencies[2];
                 case "COP":                        return COP;
-                case "Evaporator Duty":            return EvaporatorDuty.ConvertFromSI(su_.heatflow);
-                case "Condenser Duty":             return CondenserDuty.ConvertFromSI(su_.heatflow);
-                case "Total Shaft Power":          return TotalShaftPower.ConvertFromSI(su_.heatflow);
+                case "Evaporator Duty":            return (EvaporatorDuty / 1000).ConvertFromSI(su_.heatflow);
+                case "Condenser Duty":             return (CondenserDuty / 1000).ConvertFromSI(su_.heatflow);
+                case "Total Shaft Power":          return (TotalShaftPower / 1000).ConvertFromSI(su_.heatflow);
                 case "Refrigerant Molar Flow":     return RefrigerantMolarFlow.ConvertFromSI(su_.molarflow);
             }
 

@@ -64,13 +64,17 @@ namespace WELNOLIO.Host
             }
         }
 
-        /// <summary>Types a value into a control (by Name) of the editors kept open: text for text boxes,
+        /// <summary>Types a value into a control (by Name or field name) of the editors kept open: text for text boxes,
         /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
         /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.</summary>
         public static void Input(HostRun run, XElement el)
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
-            var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
+            // By Name, or by the form's field of that name (designer code that sets no Name).
+            var c = open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true).Concat(new[] {
+                f.GetType().GetField(name, System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic |
+                                           System.Reflection.BindingFlags.Instance)?.GetValue(f) as Control }))
+                .FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
             if (c is DataGridView grid)
                 grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[1].Value = value;

@@ -216,44 +216,44 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             gridInput.Rows.Clear();
 
             // General section header
-            AddSectionHeader(gridInput, "General");
+            EditorGridHelpers.AddSectionHeader(gridInput, "General");
             // The option strings are part of a contract with ApplyParameterChange. Stages are read
             // with int.TryParse, economizers are compared to the literal "Yes", and the spec and
             // type rows are read with Enum.TryParse. Renaming an option here breaks that contract.
-            AddComboRow(gridInput, "Number of Stages", new[] { "1", "2", "3" }, SimObject.NumberOfStages.ToString(), "", P_STAGES);
-            AddComboRow(gridInput, "Economizer after Stage 1", new[] { "Yes", "No" }, SimObject.HasEconomizerAfterStage(1) ? "Yes" : "No", "", P_ECON1);
-            AddComboRow(gridInput, "Economizer after Stage 2", new[] { "Yes", "No" }, SimObject.HasEconomizerAfterStage(2) ? "Yes" : "No", "", P_ECON2);
+            EditorGridHelpers.AddComboRow(gridInput, "Number of Stages", new[] { "1", "2", "3" }, SimObject.NumberOfStages.ToString(), "", P_STAGES);
+            EditorGridHelpers.AddComboRow(gridInput, "Economizer after Stage 1", new[] { "Yes", "No" }, SimObject.HasEconomizerAfterStage(1) ? "Yes" : "No", "", P_ECON1);
+            EditorGridHelpers.AddComboRow(gridInput, "Economizer after Stage 2", new[] { "Yes", "No" }, SimObject.HasEconomizerAfterStage(2) ? "Yes" : "No", "", P_ECON2);
             var propPackNames = SimObject.FlowSheet.PropertyPackages.Values
                 .Select(pp => pp.Tag)
                 .ToArray();
             // When the flowsheet has no property packages, a single empty option is offered so the
             // current value "" can still be matched and shown.
-            AddComboRow(gridInput, "Refrigerant Property Package",
+            EditorGridHelpers.AddComboRow(gridInput, "Refrigerant Property Package",
                 propPackNames.Length > 0 ? propPackNames : new[] { "" },
                 SimObject.RefrigerantPropertyPackage ?? "", "", P_REF_PP);
 
             // Evaporator section
-            AddSectionHeader(gridInput, "Evaporator");
+            EditorGridHelpers.AddSectionHeader(gridInput, "Evaporator");
             // AddComboRow selects the current value only if it appears in this list. An enum value
             // named differently would show as blank.
-            AddComboRow(gridInput, "Spec Mode", new[] { "Temperature", "Pressure" }, SimObject.EvaporatorSpecification.ToString(), "", P_EVAP_SPEC);
-            AddTextRow(gridInput, "Temperature", SimObject.EvaporatorTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_EVAP_T);
-            AddTextRow(gridInput, "Pressure", SimObject.EvaporatorPressure.ConvertFromSI(units.pressure).ToString(nf), units.pressure, P_EVAP_P);
-            AddComboRow(gridInput, "HX Type", new[] { "ShellAndTube", "Plate" }, SimObject.EvaporatorHXType.ToString(), "", P_EVAP_HX);
-            AddTextRow(gridInput, "U Override (0=corr.)", SimObject.EvaporatorU_Override.ToString(nf), "W/m2.K", P_EVAP_U);
-            AddTextRow(gridInput, "Fouling Resistance", SimObject.EvaporatorFoulingResistance.ToString(nf), "m2.K/W", P_EVAP_FOUL);
-            AddTextRow(gridInput, "Process-side h (0=default)", SimObject.EvaporatorProcessSideH_Override.ToString(nf), "W/m2.K", P_EVAP_H);
+            EditorGridHelpers.AddComboRow(gridInput, "Spec Mode", new[] { "Temperature", "Pressure" }, SimObject.EvaporatorSpecification.ToString(), "", P_EVAP_SPEC);
+            EditorGridHelpers.AddTextRow(gridInput, "Temperature", SimObject.EvaporatorTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_EVAP_T);
+            EditorGridHelpers.AddTextRow(gridInput, "Pressure", SimObject.EvaporatorPressure.ConvertFromSI(units.pressure).ToString(nf), units.pressure, P_EVAP_P);
+            EditorGridHelpers.AddComboRow(gridInput, "HX Type", Enum.GetNames(typeof(HeatExchangerType)), SimObject.EvaporatorHXType.ToString(), "", P_EVAP_HX);
+            EditorGridHelpers.AddTextRow(gridInput, "U Override (0=corr.)", SimObject.EvaporatorU_Override.ToString(nf), "W/m2.K", P_EVAP_U);
+            EditorGridHelpers.AddTextRow(gridInput, "Fouling Resistance", SimObject.EvaporatorFoulingResistance.ToString(nf), "m2.K/W", P_EVAP_FOUL);
+            EditorGridHelpers.AddTextRow(gridInput, "Process-side h (0=default)", SimObject.EvaporatorProcessSideH_Override.ToString(nf), "W/m2.K", P_EVAP_H);
 
             // Condenser section
-            AddSectionHeader(gridInput, "Condenser");
-            AddComboRow(gridInput, "Spec Mode", new[] { "FixedTemperature", "FixedPressure", "ApproachDeltaT" }, SimObject.CondenserSpecification.ToString(), "", P_COND_SPEC);
-            AddTextRow(gridInput, "Temperature", SimObject.CondenserTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_COND_T);
-            AddTextRow(gridInput, "Pressure", SimObject.CondenserPressure.ConvertFromSI(units.pressure).ToString(nf), units.pressure, P_COND_P);
-            AddTextRow(gridInput, "Approach DeltaT", SimObject.CondenserApproachDeltaT.ToString(nf), "K", P_COND_DT);
-            AddComboRow(gridInput, "HX Type", new[] { "ShellAndTube", "Plate" }, SimObject.CondenserHXType.ToString(), "", P_COND_HX);
-            AddTextRow(gridInput, "U Override (0=corr.)", SimObject.CondenserU_Override.ToString(nf), "W/m2.K", P_COND_U);
-            AddTextRow(gridInput, "Fouling Resistance", SimObject.CondenserFoulingResistance.ToString(nf), "m2.K/W", P_COND_FOUL);
-            AddTextRow(gridInput, "Cooling-side h (0=auto)", SimObject.CondenserCoolingSideH_Override.ToString(nf), "W/m2.K", P_COND_H);
+            EditorGridHelpers.AddSectionHeader(gridInput, "Condenser");
+            EditorGridHelpers.AddComboRow(gridInput, "Spec Mode", new[] { "FixedTemperature", "FixedPressure", "ApproachDeltaT" }, SimObject.CondenserSpecification.ToString(), "", P_COND_SPEC);
+            EditorGridHelpers.AddTextRow(gridInput, "Temperature", SimObject.CondenserTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature, P_COND_T);
+            EditorGridHelpers.AddTextRow(gridInput, "Pressure", SimObject.CondenserPressure.ConvertFromSI(units.pressure).ToString(nf), units.pressure, P_COND_P);
+            EditorGridHelpers.AddTextRow(gridInput, "Approach DeltaT", SimObject.CondenserApproachDeltaT.ToString(nf), "K", P_COND_DT);
+            EditorGridHelpers.AddComboRow(gridInput, "HX Type", Enum.GetNames(typeof(HeatExchangerType)), SimObject.CondenserHXType.ToString(), "", P_COND_HX);
+            EditorGridHelpers.AddTextRow(gridInput, "U Override (0=corr.)", SimObject.CondenserU_Override.ToString(nf), "W/m2.K", P_COND_U);
+            EditorGridHelpers.AddTextRow(gridInput, "Fouling Resistance", SimObject.CondenserFoulingResistance.ToString(nf), "m2.K/W", P_COND_FOUL);
+            EditorGridHelpers.AddTextRow(gridInput, "Cooling-side h (0=auto)", SimObject.CondenserCoolingSideH_Override.ToString(nf), "W/m2.K", P_COND_H);
 
             // Compressor sections (3 stages)
             var etas    = SimObject.IsentropicEfficiencies;
@@ -272,16 +272,16 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             // array must therefore hold at least three entries.
             for (int i = 0; i < 3; i++)
             {
-                AddSectionHeader(gridInput, $"Compressor Stage {i+1}");
-                AddComboRow(gridInput, "Type",                new[] { "Centrifugal", "Reciprocating" }, types[i].ToString(), "", tagsType[i]);
-                AddTextRow(gridInput, "Isentropic Efficiency", etas[i].ToString(nf),   "-",         tagsEtaIs[i]);
-                AddTextRow(gridInput, "Mechanical Efficiency", mechs[i].ToString(nf),  "-",         tagsEtaM[i]);
-                AddTextRow(gridInput, "Speed",                 speeds[i].ToString(nf), "rpm",       tagsSpeed[i]);
-                AddTextRow(gridInput, "Clearance Ratio",       clears[i].ToString(nf), "-",         tagsClr[i]);
+                EditorGridHelpers.AddSectionHeader(gridInput, $"Compressor Stage {i+1}");
+                EditorGridHelpers.AddComboRow(gridInput, "Type",                new[] { "Centrifugal", "Reciprocating" }, types[i].ToString(), "", tagsType[i]);
+                EditorGridHelpers.AddTextRow(gridInput, "Isentropic Efficiency", etas[i].ToString(nf),   "-",         tagsEtaIs[i]);
+                EditorGridHelpers.AddTextRow(gridInput, "Mechanical Efficiency", mechs[i].ToString(nf),  "-",         tagsEtaM[i]);
+                EditorGridHelpers.AddTextRow(gridInput, "Speed",                 speeds[i].ToString(nf), "rpm",       tagsSpeed[i]);
+                EditorGridHelpers.AddTextRow(gridInput, "Clearance Ratio",       clears[i].ToString(nf), "-",         tagsClr[i]);
             }
 
             // Apply parameter tooltips
-            ApplyTooltips(gridInput, _tooltipParams);
+            EditorGridHelpers.ApplyTooltips(gridInput, _tooltipParams);
         }
 
         // ── Refrigerant tab ───────────────────────────────────────────────
@@ -315,43 +315,43 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
         {
             gridOutput.Rows.Clear();
 
-            AddResultHeader(gridOutput, "Cycle Performance");
-            AddResultRow(gridOutput, "COP", SimObject.COP.ToString("F4"), "-");
-            AddResultRow(gridOutput, "Evaporator Duty",
-                SimObject.EvaporatorDuty.ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
-            AddResultRow(gridOutput, "Condenser Duty",
-                SimObject.CondenserDuty.ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
+            EditorGridHelpers.AddResultHeader(gridOutput, "Cycle Performance");
+            EditorGridHelpers.AddResultRow(gridOutput, "COP", SimObject.COP.ToString("F4"), "-");
+            EditorGridHelpers.AddResultRow(gridOutput, "Evaporator Duty",
+                (SimObject.EvaporatorDuty / 1000).ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Condenser Duty",
+                (SimObject.CondenserDuty / 1000).ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
             // Shaft power is shown in the heat-flow unit, the same as the duties.
-            AddResultRow(gridOutput, "Total Shaft Power",
-                SimObject.TotalShaftPower.ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
-            AddResultRow(gridOutput, "Refrigerant Flow",
+            EditorGridHelpers.AddResultRow(gridOutput, "Total Shaft Power",
+                (SimObject.TotalShaftPower / 1000).ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Refrigerant Flow",
                 SimObject.RefrigerantMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"), units.molarflow);
 
             // One row per entry, labelled by its index: P[0], P[1] and so on.
             if (SimObject.InterstagePresssures?.Length > 0)
             {
-                AddResultHeader(gridOutput, "Pressures");
+                EditorGridHelpers.AddResultHeader(gridOutput, "Pressures");
                 for (int i = 0; i < SimObject.InterstagePresssures.Length; i++)
-                    AddResultRow(gridOutput, $"P[{i}]", SimObject.InterstagePresssures[i].ConvertFromSI(units.pressure).ToString("F4"), units.pressure);
+                    EditorGridHelpers.AddResultRow(gridOutput, $"P[{i}]", SimObject.InterstagePresssures[i].ConvertFromSI(units.pressure).ToString("F4"), units.pressure);
             }
 
             if (SimObject.StageResults?.Count > 0)
             {
                 foreach (var sr in SimObject.StageResults)
                 {
-                    AddResultHeader(gridOutput, $"Compressor Stage {sr.StageNumber}");
-                    AddResultRow(gridOutput, "Suction T",
+                    EditorGridHelpers.AddResultHeader(gridOutput, $"Compressor Stage {sr.StageNumber}");
+                    EditorGridHelpers.AddResultRow(gridOutput, "Suction T",
                         sr.Suction.Temperature.ConvertFromSI(units.temperature).ToString("F2"), units.temperature);
-                    AddResultRow(gridOutput, "Suction P",
+                    EditorGridHelpers.AddResultRow(gridOutput, "Suction P",
                         sr.Suction.Pressure.ConvertFromSI(units.pressure).ToString("F4"), units.pressure);
-                    AddResultRow(gridOutput, "Discharge T",
+                    EditorGridHelpers.AddResultRow(gridOutput, "Discharge T",
                         sr.DischargeActual.Temperature.ConvertFromSI(units.temperature).ToString("F2"), units.temperature);
-                    AddResultRow(gridOutput, "Discharge P",
+                    EditorGridHelpers.AddResultRow(gridOutput, "Discharge P",
                         sr.DischargeActual.Pressure.ConvertFromSI(units.pressure).ToString("F4"), units.pressure);
-                    AddResultRow(gridOutput, "Pressure Ratio",
+                    EditorGridHelpers.AddResultRow(gridOutput, "Pressure Ratio",
                         sr.PressureRatio.ToString("F3"), "-");
-                    AddResultRow(gridOutput, "Shaft Power",
-                        sr.ShaftPower.ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
+                    EditorGridHelpers.AddResultRow(gridOutput, "Shaft Power",
+                        (sr.ShaftPower / 1000).ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
                 }
             }
 
@@ -359,10 +359,10 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             {
                 foreach (var er in SimObject.EconomizerResults)
                 {
-                    AddResultHeader(gridOutput, $"Economizer after Stage {er.Position}");
-                    AddResultRow(gridOutput, "Flash Vapor Fraction",
+                    EditorGridHelpers.AddResultHeader(gridOutput, $"Economizer after Stage {er.Position}");
+                    EditorGridHelpers.AddResultRow(gridOutput, "Flash Vapor Fraction",
                         er.VaporFractionFlash.ToString("F4"), "mol/mol");
-                    AddResultRow(gridOutput, "Vapor Injected",
+                    EditorGridHelpers.AddResultRow(gridOutput, "Vapor Injected",
                         er.VaporFlowInjected.ConvertFromSI(units.molarflow).ToString("F4"), units.molarflow);
                 }
             }
@@ -371,23 +371,23 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             {
                 foreach (var cs in SimObject.CompressorSizing)
                 {
-                    AddResultHeader(gridOutput, $"Sizing Stage {cs.StageNumber} ({cs.Type})");
-                    AddResultRow(gridOutput, "Vol. Flow (suction)",
+                    EditorGridHelpers.AddResultHeader(gridOutput, $"Sizing Stage {cs.StageNumber} ({cs.Type})");
+                    EditorGridHelpers.AddResultRow(gridOutput, "Vol. Flow (suction)",
                         cs.ActualVolumetricFlow.ConvertFromSI(units.volumetricFlow).ToString("F2"), units.volumetricFlow);
-                    AddResultRow(gridOutput, "Suction Density",
+                    EditorGridHelpers.AddResultRow(gridOutput, "Suction Density",
                         cs.SuctionDensity.ConvertFromSI(units.density).ToString("F3"), units.density);
-                    AddResultRow(gridOutput, "Polytropic Index n",  cs.PolytropicIndex.ToString("F4"), "-");
-                    AddResultRow(gridOutput, "Polytropic Head",
-                        cs.PolytropicHead.ConvertFromSI(units.enthalpy).ToString("F2"), units.enthalpy);
-                    AddResultRow(gridOutput, "Polytropic Efficiency", cs.PolytropicEfficiency.ToString("F4"), "-");
+                    EditorGridHelpers.AddResultRow(gridOutput, "Polytropic Index n",  cs.PolytropicIndex.ToString("F4"), "-");
+                    EditorGridHelpers.AddResultRow(gridOutput, "Polytropic Head",
+                        (cs.PolytropicHead / 1000).ConvertFromSI(units.enthalpy).ToString("F2"), units.enthalpy);
+                    EditorGridHelpers.AddResultRow(gridOutput, "Polytropic Efficiency", cs.PolytropicEfficiency.ToString("F4"), "-");
                     // Any type other than Centrifugal gets the volumetric efficiency and
                     // displacement rows.
                     if (cs.Type == CompressorType.Centrifugal)
-                        AddResultRow(gridOutput, "Specific Speed Ns", cs.SpecificSpeed.ToString("F4"), "-");
+                        EditorGridHelpers.AddResultRow(gridOutput, "Specific Speed Ns", cs.SpecificSpeed.ToString("F4"), "-");
                     else
                     {
-                        AddResultRow(gridOutput, "Vol. Efficiency", cs.VolumetricEfficiency.ToString("F4"), "-");
-                        AddResultRow(gridOutput, "Displacement",
+                        EditorGridHelpers.AddResultRow(gridOutput, "Vol. Efficiency", cs.VolumetricEfficiency.ToString("F4"), "-");
+                        EditorGridHelpers.AddResultRow(gridOutput, "Displacement",
                             cs.DisplacementVolume.ConvertFromSI(units.volumetricFlow).ToString("F3"), units.volumetricFlow);
                     }
                 }
@@ -396,31 +396,31 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             AppendHXResults(SimObject.EvaporatorSizing);
             AppendHXResults(SimObject.CondenserSizing);
 
-            ApplyTooltips(gridOutput, _tooltipResults);
+            EditorGridHelpers.ApplyTooltips(gridOutput, _tooltipResults);
         }
 
         private void AppendHXResults(HeatExchangerSizingResult hx)
         {
             // A missing sizing result adds no section.
             if (hx == null) return;
-            AddResultHeader(gridOutput, $"{hx.Name} Sizing ({hx.Type})");
-            AddResultRow(gridOutput, "Duty",
-                hx.Duty.ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
-            AddResultRow(gridOutput, "LMTD",
+            EditorGridHelpers.AddResultHeader(gridOutput, $"{hx.Name} Sizing ({hx.Type})");
+            EditorGridHelpers.AddResultRow(gridOutput, "Duty",
+                (hx.Duty / 1000).ConvertFromSI(units.heatflow).ToString("F2"), units.heatflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "LMTD",
                 hx.LMTD.ConvertFromSI(units.deltaT).ToString("F2"), units.deltaT);
-            AddResultRow(gridOutput, "h refrigerant",
+            EditorGridHelpers.AddResultRow(gridOutput, "h refrigerant",
                 hx.U_refrigerant.ConvertFromSI(units.heat_transf_coeff).ToString("F1"), units.heat_transf_coeff);
-            AddResultRow(gridOutput, "h process/cool",
+            EditorGridHelpers.AddResultRow(gridOutput, "h process/cool",
                 hx.U_processSide.ConvertFromSI(units.heat_transf_coeff).ToString("F1"), units.heat_transf_coeff);
-            AddResultRow(gridOutput, "U overall",
+            EditorGridHelpers.AddResultRow(gridOutput, "U overall",
                 hx.U_overall.ConvertFromSI(units.heat_transf_coeff).ToString("F1") + (hx.U_overridden ? " (override)" : ""), units.heat_transf_coeff);
-            AddResultRow(gridOutput, "Fouling",
+            EditorGridHelpers.AddResultRow(gridOutput, "Fouling",
                 hx.FoulingResistance.ConvertFromSI(units.foulingfactor).ToString("G3"), units.foulingfactor);
-            AddResultRow(gridOutput, "Required Area",
+            EditorGridHelpers.AddResultRow(gridOutput, "Required Area",
                 hx.Area.ConvertFromSI(units.area).ToString("F2"), units.area);
-            AddResultRow(gridOutput, "Ref in/out",
+            EditorGridHelpers.AddResultRow(gridOutput, "Ref in/out",
                 $"{hx.T_ref_in.ConvertFromSI(units.temperature):F1} / {hx.T_ref_out.ConvertFromSI(units.temperature):F1}", units.temperature);
-            AddResultRow(gridOutput, "Fluid in/out",
+            EditorGridHelpers.AddResultRow(gridOutput, "Fluid in/out",
                 $"{hx.T_fluid_in.ConvertFromSI(units.temperature):F1} / {hx.T_fluid_out.ConvertFromSI(units.temperature):F1}", units.temperature);
         }
 
@@ -787,7 +787,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             ["Temperature"] = "Refrigerant saturation temperature inside the heat exchanger (evaporating or condensing).",
             ["Pressure"] = "Refrigerant saturation pressure inside the heat exchanger.",
             ["Approach DeltaT"] = "Temperature difference between the refrigerant condensing temperature and the cooling medium inlet temperature (condenser only).",
-            ["HX Type"] = "Heat exchanger type used for sizing and U-value correlations:\n  ShellAndTube or Plate.",
+            ["HX Type"] = "Heat exchanger type used for sizing and U-value correlations:\n  ShellAndTube, Plate or AirCooled.",
             ["U Override (0=corr.)"] = "Overall heat transfer coefficient [W/m²K]. Enter 0 to use built-in correlations.",
             ["Fouling Resistance"] = "Fouling resistance on the process/cooling side of the heat exchanger [m²K/W].",
             ["Process-side h (0=default)"] = "Process-side convective heat transfer coefficient override [W/m²K]. 0 = use default.",
@@ -817,107 +817,6 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             ["Pressure Ratio"] = "Ratio of discharge to suction absolute pressure for this compressor stage.",
             ["Shaft Power"] = "Actual shaft power consumed by this compressor stage.",
         };
-
-        // ── Helper: apply tooltips to a grid by column-0 value ───────────────
-
-        private static void ApplyTooltips(DataGridView grid, Dictionary<string, string> tips)
-        {
-            // This must run after the rows exist. Each Populate call rebuilds the rows, so each
-            // call reapplies the tooltips.
-            foreach (DataGridViewRow row in grid.Rows)
-            {
-                if (row.Cells.Count == 0) continue;
-                string key = row.Cells[0].Value?.ToString();
-                // Labels shared by several sections, such as "Temperature", "Spec Mode" and
-                // "Type", all get the same tooltip.
-                if (key != null && tips.TryGetValue(key, out string tip))
-                    row.Cells[0].ToolTipText = tip;
-            }
-        }
-
-        // ── Helper: add rows to the grids ────────────────────────────────────
-
-        private static void AddTextRow(DataGridView grid, string param, string value, string units, string tag)
-        {
-            var row = new DataGridViewRow();
-            var c0 = new DataGridViewTextBoxCell { Value = param };
-            c0.Style.BackColor = SystemColors.Control;
-            var c1 = new DataGridViewTextBoxCell { Value = value };
-            c1.Style.Alignment = DataGridViewContentAlignment.MiddleRight;
-            var c2 = new DataGridViewTextBoxCell { Value = units };
-            c2.Style.BackColor = SystemColors.Control;
-            row.Cells.Add(c0); row.Cells.Add(c1); row.Cells.Add(c2);
-            // The tag identifies the parameter in ApplyParameterChange. The label text is not used
-            // for that.
-            row.Tag = tag;
-            grid.Rows.Add(row);
-            // Only the value cell stays editable, which matches the column-1 check in the change
-            // handlers.
-            c0.ReadOnly = true; c2.ReadOnly = true;
-        }
-
-        private static void AddComboRow(DataGridView grid, string param,
-            string[] options, string current, string units, string tag)
-        {
-            var row = new DataGridViewRow();
-            var c0 = new DataGridViewTextBoxCell { Value = param };
-            c0.Style.BackColor = SystemColors.Control;
-            var c1 = new DataGridViewComboBoxCell();
-            foreach (var o in options) c1.Items.Add(o);
-            // If current is not an option, the value is left unset, which avoids a DataError from
-            // an unknown item.
-            if (options.Contains(current)) c1.Value = current;
-            c1.Style.Alignment = DataGridViewContentAlignment.MiddleLeft;
-            var c2 = new DataGridViewTextBoxCell { Value = units };
-            c2.Style.BackColor = SystemColors.Control;
-            row.Cells.Add(c0); row.Cells.Add(c1); row.Cells.Add(c2);
-            row.Tag = tag;
-            grid.Rows.Add(row);
-            c0.ReadOnly = true; c2.ReadOnly = true;
-        }
-
-        private static void AddSectionHeader(DataGridView grid, string title)
-        {
-            var row = new DataGridViewRow();
-            var c0 = new DataGridViewTextBoxCell { Value = title };
-            c0.Style.BackColor = SystemColors.ControlLight;
-            c0.Style.Font = new Font(SystemFonts.MessageBoxFont, FontStyle.Bold);
-            var c1 = new DataGridViewTextBoxCell(); c1.Style.BackColor = SystemColors.ControlLight;
-            var c2 = new DataGridViewTextBoxCell(); c2.Style.BackColor = SystemColors.ControlLight;
-            row.Cells.Add(c0); row.Cells.Add(c1); row.Cells.Add(c2);
-            // A null tag makes ApplyParameterChange ignore this row.
-            row.Tag = null;
-            grid.Rows.Add(row);
-            c0.ReadOnly = true; c1.ReadOnly = true; c2.ReadOnly = true;
-        }
-
-        private static void AddResultHeader(DataGridView grid, string title)
-        {
-            var row = new DataGridViewRow();
-            var c0 = new DataGridViewTextBoxCell { Value = title };
-            c0.Style.BackColor = SystemColors.ControlLight;
-            c0.Style.Font = new Font(SystemFonts.MessageBoxFont, FontStyle.Bold);
-            var c1 = new DataGridViewTextBoxCell(); c1.Style.BackColor = SystemColors.ControlLight;
-            var c2 = new DataGridViewTextBoxCell(); c2.Style.BackColor = SystemColors.ControlLight;
-            row.Cells.Add(c0); row.Cells.Add(c1); row.Cells.Add(c2);
-            grid.Rows.Add(row);
-            // The whole row is read-only, which matches the read-only results grid.
-            c0.ReadOnly = true; c1.ReadOnly = true; c2.ReadOnly = true;
-        }
-
-        private static void AddResultRow(DataGridView grid, string param, string value, string units)
-        {
-            var row = new DataGridViewRow();
-            var c0 = new DataGridViewTextBoxCell { Value = param };
-            c0.Style.BackColor = SystemColors.Control;
-            var c1 = new DataGridViewTextBoxCell { Value = value };
-            c1.Style.Alignment = DataGridViewContentAlignment.MiddleRight;
-            var c2 = new DataGridViewTextBoxCell { Value = units };
-            c2.Style.BackColor = SystemColors.Control;
-            row.Cells.Add(c0); row.Cells.Add(c1); row.Cells.Add(c2);
-            grid.Rows.Add(row);
-            c0.ReadOnly = true; c1.ReadOnly = true; c2.ReadOnly = true;
-        }
 
         // ══════════════════════════════════════════════════════════════════
         //  InitializeComponent — complete layout
