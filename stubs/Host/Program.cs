@@ -122,7 +122,9 @@ namespace WELNOLIO.Host
                     break;
                 case "PropertyPackage":
                     var pp = (IPropertyPackage)Activator.CreateInstance(FindType(run, A(el, "type", "RaoultPropertyPackage")));
-                    pp.ComponentName = pp.Tag = A(el, "name", pp.ComponentName);
+                    pp.Tag = A(el, "name", pp.ComponentName);
+                    // The type names its model (e.g. "NRTL"); the user's name is the tag.
+                    if (string.IsNullOrEmpty(pp.ComponentName)) pp.ComponentName = pp.Tag;
                     pp.UniqueID = A(el, "name", pp.UniqueID);
                     foreach (var s in el.Elements("Set")) SetPath(run, pp, A(s, "path"), A(s, "value"));
                     fs.AddPropertyPackage(pp);
@@ -374,9 +376,11 @@ namespace WELNOLIO.Host
                 ext = ((System.Collections.IEnumerable)coll.GetValue(ext)).Cast<object>().First(x =>
                     new[] { "ID", "DisplayText" }.Any(p => x.GetType().GetProperty(p)?.GetValue(x) as string == A(el, "item")));
             ext.GetType().GetMethod("SetFlowsheet")?.Invoke(ext, new object[] { run.Flowsheet });
+            var before = Application.OpenForms.Cast<Form>().ToList();
             // A modal dialog the item opens is answered as the element says (Dialogs.Answer).
             Dialogs.Answer(run, el, () => ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null));
             run.Out.WriteLine("Extender " + ext.GetType().Name + " ran");
+            Editors.Keep(run, Application.OpenForms.Cast<Form>().Except(before).ToList());
         }
     }
 }

@@ -15,7 +15,7 @@ namespace WELNOLIO.SharedClasses.UnitOperations
     [Serializable]
     public abstract class BaseClass : ISimulationObject
     {
-        public string ComponentName { get; set; } = "";
+        public virtual string ComponentName { get; set; } = "";
 
         [XmlIgnore, JsonIgnore]
         public string Name { get => ComponentName; set => ComponentName = value; }
@@ -57,17 +57,20 @@ namespace WELNOLIO.SharedClasses.UnitOperations
         public virtual string[] GetProperties(PropertyType proptype) => new string[0];
         public virtual object GetPropertyValue(string prop, IUnitsOfMeasure su = null) => null;
         public virtual string GetPropertyUnit(string prop, IUnitsOfMeasure su = null) => "";
+        public virtual string GetPropertyDescription(string p) => p;
         public virtual bool SetPropertyValue(string prop, object propval, IUnitsOfMeasure su = null) => false;
 
         public virtual void DisplayEditForm() { }
         public virtual void UpdateEditForm() { }
         public virtual void CloseEditForm() { }
 
-        /// <summary>Writes the members declared by the host's classes; a plug-in adds its own.</summary>
+        /// <summary>Writes the members declared by the host's classes; a plug-in that overrides SaveData adds
+        /// its own, one that does not has them written here too.</summary>
         public virtual List<XElement> SaveData()
         {
             var host = typeof(BaseClass).Assembly;
-            return XMLSerializer.XMLSerializer.SerializeMembers(this, m => m.DeclaringType.Assembly == host);
+            bool own = GetType().GetMethod(nameof(SaveData), Type.EmptyTypes).DeclaringType.Assembly != host;
+            return XMLSerializer.XMLSerializer.SerializeMembers(this, m => !own || m.DeclaringType.Assembly == host);
         }
 
         public virtual bool LoadData(List<XElement> data)

@@ -51,7 +51,7 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
     {
         public double? temperature, pressure, molarfraction, massfraction, molarflow, massflow, volumetric_flow;
         public double? density, molecularWeight, enthalpy, entropy, molar_enthalpy, molar_entropy, enthalpyF, entropyF;
-        public double? heatCapacityCp, heatCapacityCv, viscosity, kinematic_viscosity, thermalConductivity, compressibilityFactor;
+        public double? heatCapacityCp, heatCapacityCv, idealGasHeatCapacityRatio, viscosity, kinematic_viscosity, thermalConductivity, compressibilityFactor;
         /// <summary>Electrolyte properties: N/m, kJ/kg, kJ/(kg K), K, mol/kg.</summary>
         public double? surfaceTension, excessEnthalpy, excessEntropy, molar_enthalpyF, molar_entropyF;
         public double? osmoticCoefficient, freezingPoint, freezingPointDepression, pH, ionicStrength;
