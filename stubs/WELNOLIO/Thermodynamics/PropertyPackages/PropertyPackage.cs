@@ -294,6 +294,36 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             };
         }
 
+        /// <summary>Flash of the composition given (in the flowsheet's compound order) on a scratch copy of the
+        /// current stream: enthalpy in J/mol and entropy in J/(mol K), given and returned.</summary>
+        public virtual IFlashCalculationResult CalculateEquilibrium(FlashCalculationType calctype, double val1, double val2, double[] mixmolefrac, object constraints, double initialestimate)
+        {
+            var saved = CurrentMaterialStream;
+            var ms = saved != null ? (MaterialStream)saved.Clone() : new MaterialStream();
+            if (saved == null) ms.SetCompounds(Flowsheet.SelectedCompounds.Values.Select(c => CompoundTable.Get(c.Name)));
+            ms.SetOverallComposition(mixmolefrac);
+            CurrentMaterialStream = ms;
+            try
+            {
+                double mw = AUX_MMM(mixmolefrac);
+                bool molarSpec = calctype == FlashCalculationType.PressureEnthalpy || calctype == FlashCalculationType.PressureEntropy;
+                var r = (FlashCalculationResult)CalculateEquilibrium2(calctype, val1, molarSpec ? val2 / mw : val2, initialestimate);
+                double T = r.CalculatedTemperature.Value, P = r.CalculatedPressure.Value, V = r.VaporPhaseMoleFraction;
+                var x = r.LiquidPhase1MoleFractions;
+                var y = r.VaporPhaseMoleFractions;
+                Func<Func<double[], State, double>, double> molar = prop =>
+                    (V < 1 ? (1 - V) * AUX_MMM(x) * prop(x, State.Liquid) : 0) + (V > 0 ? V * AUX_MMM(y) * prop(y, State.Vapor) : 0);
+                r.CalculatedEnthalpy = molar((v, st) => DW_CalcEnthalpy(v, T, P, st));
+                r.CalculatedEntropy = molar((v, st) => DW_CalcEntropy(v, T, P, st));
+                return r;
+            }
+            finally { _ms = saved; }
+        }
+
+        /// <summary>Compressibility factor of a phase (1 in the ideal gas).</summary>
+        public virtual double AUX_Z(double[] Vx, double T, double P, PhaseName state) =>
+            P * AUX_MMM(Vx) / 1000 / (DW_CalcDensity(Vx, T, P, state == PhaseName.Vapor ? State.Vapor : State.Liquid) * R * T);
+
         /// <summary>Flashes the current stream by its spec and fills its phases.</summary>
         public virtual void DW_CalcEquilibrium(string spec)
         {
