@@ -100,8 +100,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
 
         // ---------------------------------------------------------------- pure-compound models
 
-        /// <summary>Lee-Kesler vapour pressure, Pa. The exponent is capped so that far above the critical
-        /// temperature (Tr above about 2.5, where Tr^6 runs away) the value stays finite.</summary>
+        /// <summary>Lee-Kesler vapour pressure, Pa.</summary>
         public virtual double AUX_PVAPi(int i, double T)
         {
             var c = Compounds()[i];
@@ -111,7 +110,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             if (Tr > 1) return c.Critical_Pressure * Math.Exp((5.82394 + w * 4.83002) * (1 - 1 / Tr));
             double f0 = 5.92714 - 6.09648 / Tr - 1.28862 * Math.Log(Tr) + 0.169347 * Math.Pow(Tr, 6);
             double f1 = 15.2518 - 15.6875 / Tr - 13.4721 * Math.Log(Tr) + 0.43577 * Math.Pow(Tr, 6);
-            return c.Critical_Pressure * Math.Exp(Math.Min(f0 + w * f1, 50));
+            return c.Critical_Pressure * Math.Exp(f0 + w * f1);
         }
 
         /// <summary>Heat of vaporisation from the Lee-Kesler slope (Clausius-Clapeyron), J/mol.</summary>
