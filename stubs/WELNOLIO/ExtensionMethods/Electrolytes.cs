@@ -1,4 +1,4 @@
-// Stand-in for the host simulator: extension methods the electrolyte packages (026) call.
+// Stand-in for the host simulator: extension methods the electrolyte packages (026) and 019 call.
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
@@ -24,5 +24,13 @@ namespace WELNOLIO.ExtensionMethods
     {
         /// <summary>Element-wise x / y (0 where y is 0).</summary>
         public static double[] DivideY(this double[] x, double[] y) => x.Select((v, i) => y[i] != 0 ? v / y[i] : 0).ToArray();
+
+        public static double[] MultiplyConstY(this double[] x, double c) => x.Select(v => v * c).ToArray();
+
+        /// <summary>True when the array holds numbers only (no NaN, no infinity).</summary>
+        public static bool IsValid(this double[] x) => x != null && x.All(v => !double.IsNaN(v) && !double.IsInfinity(v));
+
+        /// <summary>"{a, b, c}".</summary>
+        public static string ToArrayString(this string[] x) => "{" + string.Join(", ", x) + "}";
     }
 }

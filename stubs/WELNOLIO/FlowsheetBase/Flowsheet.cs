@@ -20,7 +20,7 @@ namespace WELNOLIO.FlowsheetBase
         public string FractionNumberFormat { get; set; } = "N4";
     }
 
-    public class Flowsheet : IFlowsheet
+    public partial class Flowsheet : IFlowsheet
     {
         public Dictionary<string, ISimulationObject> SimulationObjects { get; } = new Dictionary<string, ISimulationObject>();
         public Dictionary<string, IGraphicObject> GraphicObjects { get; } = new Dictionary<string, IGraphicObject>();

@@ -13,6 +13,9 @@ namespace WELNOLIO.Interfaces.Enums
     {
         PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction
     }
+
+    /// <summary>What a flowsheet snapshot holds.</summary>
+    public enum SnapshotType { ThermodynamicProperties }
 }
 
 namespace WELNOLIO.Interfaces.Enums.GraphicObjects

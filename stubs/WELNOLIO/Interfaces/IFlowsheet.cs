@@ -22,6 +22,9 @@ namespace WELNOLIO.Interfaces
         string GetTranslatedString(string text);
         void UpdateInterface();
         void UpdateOpenEditForms();
+        string SaveToXML();
+        Dictionary<string, List<System.Xml.Linq.XElement>> GetSnapshot(Enums.SnapshotType stype);
+        void RunCodeOnUIThread(System.Action act);
     }
 
     public interface IFlowsheetOptions

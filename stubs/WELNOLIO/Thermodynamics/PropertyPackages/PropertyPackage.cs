@@ -279,12 +279,14 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
                 case FlashCalculationType.TemperatureVaporFraction: T = val1; r = (object[])FlashBase.Flash_TV(z, T, val2, initialestimate, this); P = (double)r[4]; break;
                 default: throw new NotSupportedException(calctype.ToString());
             }
-            return new FlashCalculationResult
+            var res = new FlashCalculationResult
             {
                 CalculatedTemperature = T, CalculatedPressure = P, VaporPhaseMoleFraction = (double)r[1],
                 LiquidPhase1MoleFractions = (double[])r[2], VaporPhaseMoleFractions = (double[])r[3],
                 Kvalues = (double[])r[calctype == FlashCalculationType.PressureTemperature ? 9 : 6],
             };
+            RecordSolverData(calctype, z, val2, res);
+            return res;
         }
 
         /// <summary>Flashes the current stream by its spec and fills its phases.</summary>

@@ -107,6 +107,9 @@ namespace WELNOLIO.Thermodynamics.Streams
             UpdateFlows();
         }
 
+        public void SetOverallCompoundMassFlow(string name, double value) =>
+            SetOverallCompoundMolarFlow(name, value / Phases[0].Compounds[name].ConstantProperties.Molar_Weight * 1000);
+
         /// <summary>Mass fractions, molar mass and the flow not given, from the mole fractions.</summary>
         private void UpdateFlows()
         {

@@ -14,6 +14,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
     {
 
         public int AssistanceLevel { get; set; }
+        IManagerSettings.AssistanceLevels IManagerSettings.AssistanceLevel { get => (IManagerSettings.AssistanceLevels)AssistanceLevel; set => AssistanceLevel = (int)value; }
         public bool AutoUpdateEnabled { get; set; } = true;
         /// <summary>
         /// Five flash thresholds default to 1000, while the four reactor thresholds (GI, GA, EI,
