@@ -248,8 +248,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         public double AUX_VAPVISCm(double T, double rho, double MW) => DW_CalcViscosity(RET_VMOL(Phase.Vapor), T, 101325, State.Vapor);
         public double AUX_CONDTL(double T, int phaseIndex) => DW_CalcThermalConductivity(RET_VMOL((Phase)phaseIndex), T, 101325, State.Liquid);
         public double AUX_CONDTG(double T, double P) => DW_CalcThermalConductivity(RET_VMOL(Phase.Vapor), T, P, State.Vapor);
-        public double AUX_LIQDENS(double T, double P, double Pvp, int phaseIndex) => DW_CalcDensity(RET_VMOL((Phase)phaseIndex), T, P, State.Liquid);
-        public double AUX_VAPDENS(double T, double P) => DW_CalcDensity(RET_VMOL(Phase.Vapor), T, P, State.Vapor);
+        public double AUX_LIQDENS(double T, double P = 101325, double Pvp = 0, int phaseIndex = 1) => DW_CalcDensity(RET_VMOL((Phase)phaseIndex), T, P, State.Liquid);
+        public virtual double AUX_VAPDENS(double T, double P) => DW_CalcDensity(RET_VMOL(Phase.Vapor), T, P, State.Vapor);
 
         /// <summary>Density of the solid phase from the compounds' liquid densities, kg/m3.</summary>
         public double AUX_SOLIDDENS()

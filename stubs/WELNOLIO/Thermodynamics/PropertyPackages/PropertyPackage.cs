@@ -305,6 +305,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
                 default: throw new ArgumentException("Unknown flash spec: " + spec);
             }
             double T = r.CalculatedTemperature.Value, P = r.CalculatedPressure.Value, V = r.VaporPhaseMoleFraction;
+            // The stream's state first (packages read T and P from the mixture phase).
+            p0.temperature = T;
+            p0.pressure = P;
             SetPhase(Phase.Vapor, T, P, V, r.VaporPhaseMoleFractions);
             SetPhase(Phase.Liquid1, T, P, 1 - V, r.LiquidPhase1MoleFractions);
             SetPhase(Phase.Liquid, T, P, 1 - V, r.LiquidPhase1MoleFractions);
@@ -320,6 +323,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             ph.Properties.temperature = T;
             ph.Properties.pressure = P;
             ph.Properties.molarfraction = frac;
+            ph.Properties.massfraction = frac > 0 ? frac * AUX_MMM(x) / AUX_MMM(RET_VMOL(Phase.Mixture)) : 0;
             double ntot = CurrentMaterialStream.Phases[0].Properties.molarflow.GetValueOrDefault();
             var comps = ph.Compounds.Values.ToList();
             double mw = frac > 0 ? AUX_MMM(x) : 0;
@@ -373,7 +377,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             var ms = CurrentMaterialStream;
             var m = ms.Phases[0].Properties;
             var parts = new[] { ms.Phases[2].Properties, ms.Phases[3].Properties }.Where(p => p.molarfraction > 0).ToList();
-            Func<Func<PhaseProperties, double?>, double> massAvg = g => parts.Sum(p => p.massfraction.GetValueOrDefault() * g(p).Value);
+            Func<Func<PhaseProperties, double?>, double> massAvg = g => parts.Sum(p => p.massfraction.GetValueOrDefault() * g(p).GetValueOrDefault());
             m.temperature = parts[0].temperature;
             m.pressure = parts[0].pressure;
             m.molarfraction = 1;

@@ -332,7 +332,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                         vapor = thermoSystem.getGasPhase();
                         liquid = thermoSystem.getLiquidPhase();
 
-                        (result as ConvergenceHelperResponse).Pressure = thermoSystem.getPressure();
+                        (result as ConvergenceHelperResponse).Pressure = thermoSystem.getPressure() * 100000;
 
                         if (vapor != null)
                         {

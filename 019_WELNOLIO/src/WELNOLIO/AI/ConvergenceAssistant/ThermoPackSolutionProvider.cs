@@ -75,10 +75,10 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                     dynamic os = Py.Import("os");
                     // The ThermoPack package and its native library sit beside this assembly.
                     // os.add_dll_directory is needed because Python 3.8+ on Windows no longer
-                    // looks up dependent DLLs through PATH.
+                    // looks up dependent DLLs through PATH; it exists only on Windows.
                     var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                     sys.path.append(path);
-                    os.add_dll_directory(path);
+                    if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                     dynamic model = null;
                     // The "pr" test comes first, so any model name containing "pr" picks
@@ -206,7 +206,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                             dynamic os = Py.Import("os");
                             var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                             sys.path.append(path);
-                            os.add_dll_directory(path);
+                            if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                             dynamic model = null;
                             if ((request.ModelName.ToLower().Contains("pr")))
@@ -254,7 +254,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                             dynamic os = Py.Import("os");
                             var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                             sys.path.append(path);
-                            os.add_dll_directory(path);
+                            if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                             dynamic model = null;
                             if ((request.ModelName.ToLower().Contains("pr")))
@@ -315,7 +315,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                             dynamic os = Py.Import("os");
                             var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                             sys.path.append(path);
-                            os.add_dll_directory(path);
+                            if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                             dynamic model = null;
                             if ((request.ModelName.ToLower().Contains("pr")))

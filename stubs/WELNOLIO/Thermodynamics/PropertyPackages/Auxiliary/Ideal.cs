@@ -1,10 +1,20 @@
-// Stand-in for the host simulator: ideal-mixture property helpers (PROPS holds nothing the plug-ins read).
+// Stand-in for the host simulator: ideal-mixture property helpers and PROPS (pure-compound correlations).
 // Enthalpies kJ/kg, entropies and heat capacities kJ/(kg K); st is "L" or "V".
 using System;
 
 namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary
 {
-    public class PROPS { }
+    public class PROPS
+    {
+        /// <summary>Lee-Kesler vapour pressure, Pa.</summary>
+        public static double Pvp_leekesler(double T, double Tc, double Pc, double w)
+        {
+            double Tr = T / Tc;
+            double f0 = 5.92714 - 6.09648 / Tr - 1.28862 * Math.Log(Tr) + 0.169347 * Math.Pow(Tr, 6);
+            double f1 = 15.2518 - 15.6875 / Tr - 13.4721 * Math.Log(Tr) + 0.43577 * Math.Pow(Tr, 6);
+            return Pc * Math.Exp(f0 + w * f1);
+        }
+    }
 
     public class Ideal
     {

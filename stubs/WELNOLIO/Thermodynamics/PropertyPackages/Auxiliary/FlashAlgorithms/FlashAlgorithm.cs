@@ -18,7 +18,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         public virtual object Flash_PT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
             int n = Vz.Length;
-            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : PP.DW_CalcKvalue(Vz, Vz, T, P);
+            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Wilson(PP, T, P);
             double V = 0.5;
             var x = (double[])Vz.Clone();
             var y = (double[])Vz.Clone();
@@ -26,7 +26,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             for (; it < MaxIterations; it++)
             {
                 V = RachfordRice(Vz, K, V);
-                Compositions(Vz, K, V, x, y);
+                // Both phases' trial compositions (also the one not present), as an equation of state needs them.
+                Compositions(Vz, K, V, x, y, false);
                 var Knew = PP.DW_CalcKvalue(x, y, T, P);
                 double err = 0;
                 for (int i = 0; i < n; i++) err += Math.Abs(Knew[i] - K[i]) / (Math.Abs(K[i]) + 1e-20);
@@ -51,8 +52,10 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
 
         public virtual object Flash_PV(double[] Vz, double P, double V, double Tref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
-            // The Rachford-Rice residual at the target vapour fraction rises with T.
-            Func<double, double> g = T => Residual(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V);
+            // The Rachford-Rice residual at the target vapour fraction rises with T. Where the flash finds one
+            // phase with K = 1 (an equation of state's trivial solution), the side is taken from the Wilson estimate.
+            double Tw = Bisect(T => Residual(Vz, Wilson(PP, T, P), V), 1.0, 6000.0, true);
+            Func<double, double> g = T => Side(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V, T > Tw);
             double lo = 1.0, hi = 6000.0;
             int it = 0;
             for (; it < 200 && hi - lo > 1e-7; it++)
@@ -67,8 +70,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
 
         public virtual object Flash_TV(double[] Vz, double T, double V, double Pref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
-            // The residual falls as P rises; bisection on ln P between 1 Pa and 1e9 Pa.
-            Func<double, double> g = P => Residual(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V);
+            // The residual falls as P rises; bisection on ln P between 1 Pa and 1e9 Pa (trivial solutions as above).
+            double Pw = Bisect(P => Residual(Vz, Wilson(PP, T, P), V), 1.0, 1e9, false);
+            Func<double, double> g = P => Side(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V, P < Pw);
             double lo = 0.0, hi = Math.Log(1e9);
             int it = 0;
             for (; it < 200 && hi - lo > 1e-12; it++)
@@ -170,7 +174,26 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             return V;
         }
 
-        private static void Compositions(double[] z, double[] K, double V, double[] x, double[] y)
+        /// <summary>The residual, or +1/-1 (above) where all K-values are 1.</summary>
+        private static double Side(double[] z, double[] K, double V, bool above) =>
+            K.All(k => Math.Abs(Math.Log(k)) < 1e-6) ? (above ? 1 : -1) : Residual(z, K, V);
+
+        /// <summary>The root of a monotone function by bisection (geometric), rising or falling.</summary>
+        private static double Bisect(Func<double, double> f, double lo, double hi, bool rising)
+        {
+            for (int it = 0; it < 200 && hi / lo > 1 + 1e-12; it++)
+            {
+                double m = Math.Sqrt(lo * hi);
+                if ((f(m) > 0) == rising) hi = m; else lo = m;
+            }
+            return Math.Sqrt(lo * hi);
+        }
+
+        /// <summary>Wilson's K-value estimate from the compounds' critical constants.</summary>
+        private static double[] Wilson(PropertyPackage PP, double T, double P) =>
+            PP.Compounds().Select(c => c.Critical_Pressure / P * Math.Exp(5.373 * (1 + c.Acentric_Factor) * (1 - c.Critical_Temperature / T))).ToArray();
+
+        private static void Compositions(double[] z, double[] K, double V, double[] x, double[] y, bool clear = true)
         {
             for (int i = 0; i < z.Length; i++)
             {
@@ -179,8 +202,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             }
             double sx = x.Sum(), sy = y.Sum();
             for (int i = 0; i < z.Length; i++) { x[i] /= sx; y[i] /= sy; }
-            if (V <= 0) Array.Clear(y, 0, y.Length);
-            if (V >= 1) Array.Clear(x, 0, x.Length);
+            if (clear && V <= 0) Array.Clear(y, 0, y.Length);
+            if (clear && V >= 1) Array.Clear(x, 0, x.Length);
         }
     }
 
