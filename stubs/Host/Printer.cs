@@ -42,6 +42,23 @@ namespace WELNOLIO.Host
                 if (o is MaterialStream ms) PrintStream(run, ms);
                 else PrintObject(run, o);
             }
+            if (name == null && fs.ExtraProperties is IDictionary<string, object> extra && extra.Count > 0)
+            {
+                run.Out.WriteLine("== Flowsheet");
+                foreach (var kv in extra) run.Out.WriteLine("  Extra " + kv.Key + " = " + Show(kv.Value));
+            }
+            if (name == null) PrintReactions(run);
+        }
+
+        private static void PrintReactions(HostRun run)
+        {
+            var fs = run.Flowsheet;
+            foreach (var r in fs.Reactions.Values)
+                run.Out.WriteLine("== Reaction " + r.Name + " (" + r.ReactionType + "): " +
+                    string.Join(", ", r.Components.Values.Select(c => c.CompName + " " + Show(c.StoichCoeff))));
+            foreach (var rs in fs.ReactionSets.Values)
+                run.Out.WriteLine("== Reaction set " + rs.Name + ": " +
+                    string.Join(", ", rs.Reactions.Values.Select(e => fs.Reactions.TryGetValue(e.ReactionID, out var r) ? r.Name : e.ReactionID)));
         }
 
         private static void PrintObject(HostRun run, ISimulationObject o)
@@ -78,7 +95,7 @@ namespace WELNOLIO.Host
             foreach (var kv in ms.Phases)
             {
                 var p = kv.Value.Properties;
-                if ((kv.Key == 3 && ms.Phases[1].Properties.molarfraction > 0) || !(p.molarfraction > 0)) continue;
+                if ((kv.Key == 3 && ms.Phases[1].Properties.molarfraction > 0 && !p.pH.HasValue) || !(p.molarfraction > 0)) continue;
                 w.WriteLine(string.Format(ci, "  phase {0} {1}: mole fraction {2:G6}, mass fraction {3:G6}, {4:G6} kg/s, T {5:G6} K, P {6:G6} Pa, " +
                     "rho {7:G6} kg/m3, h {8:G6} kJ/kg, s {9:G6} kJ/[kg.K], Cp {10:G6} kJ/[kg.K], mu {11:G6} Pa.s, k {12:G6} W/[m.K]",
                     kv.Key, kv.Value.Name, p.molarfraction, p.massfraction, p.massflow, p.temperature, p.pressure,

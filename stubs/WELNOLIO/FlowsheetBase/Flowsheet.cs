@@ -27,6 +27,7 @@ namespace WELNOLIO.FlowsheetBase
         public Dictionary<string, IPropertyPackage> PropertyPackages { get; } = new Dictionary<string, IPropertyPackage>();
         public Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; } = new Dictionary<string, ICompoundConstantProperties>();
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
+        public dynamic ExtraProperties { get; set; } = new System.Dynamic.ExpandoObject();
 
         /// <summary>Messages shown, in order, with their type.</summary>
         public List<Tuple<IFlowsheet.MessageType, string>> Messages { get; } = new List<Tuple<IFlowsheet.MessageType, string>>();
@@ -108,6 +109,8 @@ namespace WELNOLIO.FlowsheetBase
         public void ShowMessage(string text, IFlowsheet.MessageType mtype, string exceptionID) => ShowMessage(text, mtype);
 
         public Dictionary<string, IReaction> Reactions { get; } = new Dictionary<string, IReaction>();
+        public Dictionary<string, IReactionSet> ReactionSets { get; } = new Dictionary<string, IReactionSet>();
+        public void AddReactionSet(IReactionSet rs) => ReactionSets[rs.ID] = rs;
 
         public string GetTranslatedString(string text) => text;
         public void UpdateInterface() { }

@@ -9,6 +9,8 @@ namespace WELNOLIO.GlobalSettings
     public static class Settings
     {
         public static bool OldUI = true;
+        /// <summary>Screen scale factor (1 = 96 dpi).</summary>
+        public static double DpiScale = 1.0;
         /// <summary>Running as a CAPE-OPEN thermo server (never here).</summary>
         public static bool CAPEOPENMode = false;
         public static bool DrawingAntiAlias = true;
@@ -39,5 +41,12 @@ namespace WELNOLIO.GlobalSettings
                 PythonEngine.BeginAllowThreads();
             }
         }
+
+        public enum Platform { Windows, Linux, Mac }
+
+        /// <summary>Mono reports Unix on macOS too; its system folder tells the two apart.</summary>
+        public static Platform RunningPlatform() =>
+            System.Environment.OSVersion.Platform == System.PlatformID.Win32NT ? Platform.Windows :
+            System.IO.Directory.Exists("/System/Library/CoreServices") ? Platform.Mac : Platform.Linux;
     }
 }

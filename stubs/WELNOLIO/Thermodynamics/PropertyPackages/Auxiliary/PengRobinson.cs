@@ -1,11 +1,17 @@
-// Stand-in for the host simulator: the Peng-Robinson routines the packages call (partial molar volumes).
+// Stand-in for the host simulator: the Peng-Robinson model's binary interaction parameters (kij per pair),
+// zero until set (the stand-in's PR package computes as the ideal one), and the partial molar volumes 020 calls.
 using System;
+using System.Collections.Generic;
 using System.Linq;
+using WELNOLIO.Thermodynamics.BaseClasses;
 
 namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary
 {
+    [Serializable]
     public class PengRobinson
     {
+        public Dictionary<string, Dictionary<string, PR_IPData>> InteractionParameters { get; set; } = CompoundTable.Pairs(() => new PR_IPData());
+
         /// <summary>Partial molar volumes (m3/mol) of the compounds in the liquid ("L") or vapour root, by
         /// differentiating the mixture volume n v(n) in the mole numbers (step delta).</summary>
         public double[] CalcPartialVolume(double T, double P, double[] Vx, double[,] Kij, double[] Tc, double[] Pc, double[] w, double[] Tb, string phase, double delta)
@@ -42,5 +48,11 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary
                 return (nV(n) - nV(Vx)) / delta;
             }).ToArray();
         }
+    }
+
+    [Serializable]
+    public class PR_IPData
+    {
+        public double kij;
     }
 }

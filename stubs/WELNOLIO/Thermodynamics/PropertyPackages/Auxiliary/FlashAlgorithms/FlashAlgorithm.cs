@@ -15,10 +15,15 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         public int MaxIterations = 100;
         public double Tolerance = 1e-10;
 
-        public virtual object Flash_PT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
+        public virtual object Flash_PT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null) =>
+            NestedLoopsPT(Vz, P, T, PP, ReuseKI, PrevKi);
+
+        /// <summary>The nested-loop PT flash on the package's K-values; P-VF and T-VF run on it even where a
+        /// subclass overrides Flash_PT.</summary>
+        private object NestedLoopsPT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
             int n = Vz.Length;
-            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Wilson(PP, T, P);
+            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Capped(Wilson(PP, T, P));
             double V = 0.5;
             var x = (double[])Vz.Clone();
             var y = (double[])Vz.Clone();
@@ -28,7 +33,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 V = RachfordRice(Vz, K, V);
                 // Both phases' trial compositions (also the one not present), as an equation of state needs them.
                 Compositions(Vz, K, V, x, y, false);
-                var Knew = PP.DW_CalcKvalue(x, y, T, P);
+                var Knew = Capped(PP.DW_CalcKvalue(x, y, T, P));
                 double err = 0;
                 for (int i = 0; i < n; i++) err += Math.Abs(Knew[i] - K[i]) / (Math.Abs(K[i]) + 1e-20);
                 K = Knew;
@@ -55,7 +60,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             // The Rachford-Rice residual at the target vapour fraction rises with T. Where the flash finds one
             // phase with K = 1 (an equation of state's trivial solution), the side is taken from the Wilson estimate.
             double Tw = Bisect(T => Residual(Vz, Wilson(PP, T, P), V), 1.0, 6000.0, true);
-            Func<double, double> g = T => Side(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V, T > Tw);
+            Func<double, double> g = T => Side(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V, T > Tw);
             double lo = 1.0, hi = 6000.0;
             int it = 0;
             for (; it < 200 && hi - lo > 1e-7; it++)
@@ -64,7 +69,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 if (g(T) > 0) hi = T; else lo = T;
             }
             double Ts = 0.5 * (lo + hi);
-            var r = Fixed(Vz, (object[])Flash_PT(Vz, P, Ts, PP), V);
+            var r = Fixed(Vz, (object[])NestedLoopsPT(Vz, P, Ts, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ts, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
 
@@ -72,7 +77,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         {
             // The residual falls as P rises; bisection on ln P between 1 Pa and 1e9 Pa (trivial solutions as above).
             double Pw = Bisect(P => Residual(Vz, Wilson(PP, T, P), V), 1.0, 1e9, false);
-            Func<double, double> g = P => Side(Vz, (double[])((object[])Flash_PT(Vz, P, T, PP))[9], V, P < Pw);
+            Func<double, double> g = P => Side(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V, P < Pw);
             double lo = 0.0, hi = Math.Log(1e9);
             int it = 0;
             for (; it < 200 && hi - lo > 1e-12; it++)
@@ -81,7 +86,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 if (g(Math.Exp(m)) > 0) lo = m; else hi = m;
             }
             double Ps = Math.Exp(0.5 * (lo + hi));
-            var r = Fixed(Vz, (object[])Flash_PT(Vz, Ps, T, PP), V);
+            var r = Fixed(Vz, (object[])NestedLoopsPT(Vz, Ps, T, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ps, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
 
@@ -146,6 +151,10 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             copy[0] = 1 - V; copy[1] = V; copy[2] = Vz.Clone(); copy[3] = Vz.Clone();
             return copy;
         }
+
+        /// <summary>K-values that overflow (a compound far above its critical temperature, even one absent from
+        /// the mixture) held at 1e100, so that they weigh as infinite and still multiply to 0 by a zero fraction.</summary>
+        private static double[] Capped(double[] K) => K.Select(k => Math.Min(k, 1e100)).ToArray();
 
         private static double Residual(double[] z, double[] K, double V)
         {
