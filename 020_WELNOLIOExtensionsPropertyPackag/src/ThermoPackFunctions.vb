@@ -49,6 +49,11 @@ Public Class ThermoPackFunctions
 
         If eos IsNot Nothing AndAlso eosKey = model.ToString() & "|" & cstring Then Exit Sub
 
+        ' A compound without an identifier: no model (SupportsComponent says so; a calculation throws).
+        eos = Nothing
+        eosKey = ""
+        If cstring.Split(","c).Contains("") Then Exit Sub
+
         WELNOLIO.GlobalSettings.Settings.InitializePythonEnvironment("")
 
         Using Py.GIL()
@@ -102,6 +107,7 @@ Public Class ThermoPackFunctions
     End Function
 
     Private Function Arguments(ByVal Vx As Array, ByVal T As Double, ByVal P As Double, ByVal phase As String) As PyObject()
+        If eos Is Nothing Then Throw New InvalidOperationException("ThermoPack: a compound of the stream has no ThermoPack identifier.")
         Dim x As New PyList(Vx.Cast(Of Double)().Select(Function(v) CType(New PyFloat(v), PyObject)).ToArray())
         Return {New PyFloat(T), New PyFloat(P), x, eos.GetAttr(If(phase = "L", "LIQPH", "VAPPH"))}
     End Function

@@ -23,7 +23,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         private object NestedLoopsPT(double[] Vz, double P, double T, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
             int n = Vz.Length;
-            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Capped(Wilson(PP, T, P));
+            var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Capped(PP.DW_CalcKvalue(Vz, Vz, T, P));
+            // An equation of state gives K = 1 for the feed itself: start from Wilson's estimate then.
+            if (K.All(k => Math.Abs(Math.Log(k)) < 1e-6)) K = Wilson(PP, T, P);
             double V = 0.5;
             var x = (double[])Vz.Clone();
             var y = (double[])Vz.Clone();
