@@ -6,6 +6,12 @@ Imports WELNOLIO.Extensions.PropertyPackages.ThermoPack
 ''' </summary>
 Public Class F020ThermoPackTests
 
+    ' Python started as the host starts it, before the flowsheets (in the test runner it fails when first
+    ' started from inside a Host run).
+    Shared Sub New()
+        WELNOLIO.GlobalSettings.Settings.InitializePythonEnvironment("")
+    End Sub
+
     Private Shared Function Examples() As String
         Dim dir = AppDomain.CurrentDomain.BaseDirectory
         While Not Directory.Exists(Path.Combine(dir, "examples"))
@@ -18,7 +24,7 @@ Public Class F020ThermoPackTests
     <Fact>
     Public Sub ExampleFlashesOpensTheEditorAndSaveIsRefused()
         Dim output As New StringWriter()
-        Dim xml = File.ReadAllText(Path.Combine(Examples(), "020-thermopack.xml")).Replace("020_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/", AppDomain.CurrentDomain.BaseDirectory)
+        Dim xml = File.ReadAllText(Path.Combine(Examples(), "020-thermopack.xml")).Replace("020_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.ThermoPack.dll", GetType(ThermoPackPengRobinsonPropertyPackage).Assembly.Location)
         Dim run = Program.Run(xml, Examples(), output)
         Dim text = output.ToString()
         Assert.Contains("Flowsheet calculated: 2 of 2 objects", text)
@@ -30,24 +36,25 @@ Public Class F020ThermoPackTests
         Assert.Equal(1, run.Errors)
     End Sub
 
-    ' SRK and PR78 give different dew points; a compound with no ThermoPack identifier is not supported and
-    ' its stream does not calculate.
+    ' A compound with no ThermoPack identifier is not supported and its stream does not calculate; SRK gives
+    ' another dew point than PR78 (275.54 K).
     <Fact>
-    Public Sub ModelsDifferAndUnmappedCompoundsAreNotSupported()
-        Dim xml = "<Host><Plugin>" & GetType(ThermoPackSRKPropertyPackage).Assembly.Location & "</Plugin>" &
-            "<Compounds>Methane, Sodium ion, Water, Propane</Compounds>" &
-            "<PropertyPackage name='SRK' type='ThermoPackSRKPropertyPackage' />" &
-            "<MaterialStream name='Dew' P='3000000' VF='1' spec='PVF' molarflow='1' composition='Methane:0.9, Propane:0.1' />" &
-            "<MaterialStream name='Brine' T='300' P='100000' molarflow='1' composition='Methane:0.1, Sodium ion:0.1, Water:0.8' />" &
-            "<Calculate object='Dew' /><Calculate object='Brine' /></Host>"
+    Public Sub UnmappedCompoundIsNotSupportedAndSrkDiffers()
+        Dim head = "<Host><Plugin>" & GetType(ThermoPackSRKPropertyPackage).Assembly.Location & "</Plugin><Compounds>"
         Dim output As New StringWriter()
-        Dim run = Program.Run(xml, Examples(), output)
-        Dim pp = DirectCast(run.Flowsheet.PropertyPackages("SRK"), ThermoPackSRKPropertyPackage)
-        Assert.False(pp.SupportsComponent(Nothing))
+        Dim run = Program.Run(head & "Methane, Sodium ion, Water</Compounds><PropertyPackage name='SRK' type='ThermoPackSRKPropertyPackage' />" &
+            "<MaterialStream name='Brine' T='300' P='100000' molarflow='1' composition='Methane:0.1, Sodium ion:0.1, Water:0.8' /><Calculate object='Brine' /></Host>",
+            Examples(), output)
+        Assert.False(DirectCast(run.Flowsheet.PropertyPackages("SRK"), ThermoPackSRKPropertyPackage).SupportsComponent(Nothing))
         Assert.Contains("no ThermoPack identifier", output.ToString())
         Assert.Equal(1, run.Errors)
+        run = Program.Run(head & "Methane, Ethane, Propane, N-butane</Compounds><PropertyPackage name='SRK' type='ThermoPackSRKPropertyPackage' />" &
+            "<MaterialStream name='Dew' P='3000000' VF='1' spec='PVF' molarflow='1' composition='Methane:0.8, Ethane:0.1, Propane:0.06, N-butane:0.04' />" &
+            "<Calculate object='Dew' /></Host>", Examples(), New StringWriter())
+        Assert.Equal(0, run.Errors)
         Dim dew = DirectCast(run.Flowsheet.SimulationObjects("Dew"), WELNOLIO.Thermodynamics.Streams.MaterialStream).GetTemperature()
-        Assert.InRange(dew, 200, 260)
+        Assert.InRange(dew, 265, 285)
+        Assert.NotInRange(dew, 275.4, 275.7)
     End Sub
 
 End Class
