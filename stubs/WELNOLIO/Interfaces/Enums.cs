@@ -28,6 +28,10 @@ namespace WELNOLIO.Interfaces.Enums
     {
         PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction
     }
+
+    public enum PhaseName { Liquid, Vapor, Mixture, Solid }
+    /// <summary>What a flowsheet snapshot holds.</summary>
+    public enum SnapshotType { ThermodynamicProperties }
 }
 
 namespace WELNOLIO.Interfaces.Enums.GraphicObjects

@@ -105,6 +105,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         {
             var c = Compounds()[i];
             double Tr = T / c.Critical_Temperature, w = c.Acentric_Factor;
+            // Above Tc the Tr^6 terms overflow (hydrogen at room temperature): ln P goes on along its
+            // slope at Tc, the Clausius-Clapeyron line that AUX_HVAPi's value at Tc gives.
+            if (Tr > 1) return c.Critical_Pressure * Math.Exp((5.82394 + w * 4.83002) * (1 - 1 / Tr));
             double f0 = 5.92714 - 6.09648 / Tr - 1.28862 * Math.Log(Tr) + 0.169347 * Math.Pow(Tr, 6);
             double f1 = 15.2518 - 15.6875 / Tr - 13.4721 * Math.Log(Tr) + 0.43577 * Math.Pow(Tr, 6);
             return c.Critical_Pressure * Math.Exp(f0 + w * f1);
@@ -114,7 +117,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         public virtual double AUX_HVAPi(int i, double T)
         {
             var c = Compounds()[i];
-            double Tr = T / c.Critical_Temperature, w = c.Acentric_Factor;
+            double Tr = Math.Min(T / c.Critical_Temperature, 1.0), w = c.Acentric_Factor;
             double d0 = 6.09648 / (Tr * Tr) - 1.28862 / Tr + 6 * 0.169347 * Math.Pow(Tr, 5);
             double d1 = 15.6875 / (Tr * Tr) - 13.4721 / Tr + 6 * 0.43577 * Math.Pow(Tr, 5);
             return Math.Max(0, R * c.Critical_Temperature * Tr * Tr * (d0 + w * d1));
@@ -282,13 +285,45 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
                 case FlashCalculationType.TemperatureVaporFraction: T = val1; r = (object[])FlashBase.Flash_TV(z, T, val2, initialestimate, this); P = (double)r[4]; break;
                 default: throw new NotSupportedException(calctype.ToString());
             }
-            return new FlashCalculationResult
+            var res = new FlashCalculationResult
             {
                 CalculatedTemperature = T, CalculatedPressure = P, VaporPhaseMoleFraction = (double)r[1],
                 LiquidPhase1MoleFractions = (double[])r[2], VaporPhaseMoleFractions = (double[])r[3],
                 Kvalues = (double[])r[calctype == FlashCalculationType.PressureTemperature ? 9 : 6],
             };
+            RecordSolverData(calctype, z, val2, res);
+            return res;
         }
+
+        /// <summary>Flash of the composition given (in the flowsheet's compound order) on a scratch copy of the
+        /// current stream: enthalpy in J/mol and entropy in J/(mol K), given and returned.</summary>
+        public virtual IFlashCalculationResult CalculateEquilibrium(FlashCalculationType calctype, double val1, double val2, double[] mixmolefrac, object constraints, double initialestimate)
+        {
+            var saved = CurrentMaterialStream;
+            var ms = saved != null ? (MaterialStream)((MaterialStream)saved).Clone() : new MaterialStream();
+            if (saved == null) ms.SetCompounds(Flowsheet.SelectedCompounds.Values.Select(c => CompoundTable.Get(c.Name)));
+            ms.SetOverallComposition(mixmolefrac);
+            CurrentMaterialStream = ms;
+            try
+            {
+                double mw = AUX_MMM(mixmolefrac);
+                bool molarSpec = calctype == FlashCalculationType.PressureEnthalpy || calctype == FlashCalculationType.PressureEntropy;
+                var r = (FlashCalculationResult)CalculateEquilibrium2(calctype, val1, molarSpec ? val2 / mw : val2, initialestimate);
+                double T = r.CalculatedTemperature.Value, P = r.CalculatedPressure.Value, V = r.VaporPhaseMoleFraction;
+                var x = r.LiquidPhase1MoleFractions;
+                var y = r.VaporPhaseMoleFractions;
+                Func<Func<double[], State, double>, double> molar = prop =>
+                    (V < 1 ? (1 - V) * AUX_MMM(x) * prop(x, State.Liquid) : 0) + (V > 0 ? V * AUX_MMM(y) * prop(y, State.Vapor) : 0);
+                r.CalculatedEnthalpy = molar((v, st) => DW_CalcEnthalpy(v, T, P, st));
+                r.CalculatedEntropy = molar((v, st) => DW_CalcEntropy(v, T, P, st));
+                return r;
+            }
+            finally { _ms = saved; }
+        }
+
+        /// <summary>Compressibility factor of a phase (1 in the ideal gas).</summary>
+        public virtual double AUX_Z(double[] Vx, double T, double P, PhaseName state) =>
+            P * AUX_MMM(Vx) / 1000 / (DW_CalcDensity(Vx, T, P, state == PhaseName.Vapor ? State.Vapor : State.Liquid) * R * T);
 
         /// <summary>Flashes the current stream by its spec and fills its phases.</summary>
         public virtual void DW_CalcEquilibrium(string spec)
@@ -306,6 +341,9 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
                 default: throw new ArgumentException("Unknown flash spec: " + spec);
             }
             double T = r.CalculatedTemperature.Value, P = r.CalculatedPressure.Value, V = r.VaporPhaseMoleFraction;
+            // The stream's state first (packages read T and P from the mixture phase).
+            p0.temperature = T;
+            p0.pressure = P;
             SetPhase(Phase.Vapor, T, P, V, r.VaporPhaseMoleFractions);
             SetPhase(Phase.Liquid1, T, P, 1 - V, r.LiquidPhase1MoleFractions);
             SetPhase(Phase.Liquid, T, P, 1 - V, r.LiquidPhase1MoleFractions);
@@ -321,6 +359,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             ph.Properties.temperature = T;
             ph.Properties.pressure = P;
             ph.Properties.molarfraction = frac;
+            ph.Properties.massfraction = frac > 0 ? frac * AUX_MMM(x) / AUX_MMM(RET_VMOL(Phase.Mixture)) : 0;
             double ntot = CurrentMaterialStream.Phases[0].Properties.molarflow.GetValueOrDefault();
             var comps = ph.Compounds.Values.ToList();
             double mw = frac > 0 ? AUX_MMM(x) : 0;
@@ -377,7 +416,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             var ms = CurrentMaterialStream;
             var m = ms.Phases[0].Properties;
             var parts = new[] { ms.Phases[2].Properties, ms.Phases[3].Properties }.Where(p => p.molarfraction > 0).ToList();
-            Func<Func<PhaseProperties, double?>, double> massAvg = g => parts.Sum(p => p.massfraction.GetValueOrDefault() * g(p).Value);
+            Func<Func<PhaseProperties, double?>, double> massAvg = g => parts.Sum(p => p.massfraction.GetValueOrDefault() * g(p).GetValueOrDefault());
             m.temperature = parts[0].temperature;
             m.pressure = parts[0].pressure;
             m.molarfraction = 1;

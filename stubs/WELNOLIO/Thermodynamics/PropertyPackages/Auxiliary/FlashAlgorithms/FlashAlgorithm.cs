@@ -24,6 +24,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
         {
             int n = Vz.Length;
             var K = ReuseKI && PrevKi != null && PrevKi.Length == n ? (double[])PrevKi.Clone() : Capped(PP.DW_CalcKvalue(Vz, Vz, T, P));
+            // An equation of state gives K = 1 for the feed itself: start from Wilson's estimate then.
+            if (K.All(k => Math.Abs(Math.Log(k)) < 1e-6)) K = Wilson(PP, T, P);
             double V = 0.5;
             var x = (double[])Vz.Clone();
             var y = (double[])Vz.Clone();
@@ -31,7 +33,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             for (; it < MaxIterations; it++)
             {
                 V = RachfordRice(Vz, K, V);
-                Compositions(Vz, K, V, x, y);
+                // Both phases' trial compositions (also the one not present), as an equation of state needs them.
+                Compositions(Vz, K, V, x, y, false);
                 var Knew = Capped(PP.DW_CalcKvalue(x, y, T, P));
                 double err = 0;
                 for (int i = 0; i < n; i++) err += Math.Abs(Knew[i] - K[i]) / (Math.Abs(K[i]) + 1e-20);
@@ -56,8 +59,10 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
 
         public virtual object Flash_PV(double[] Vz, double P, double V, double Tref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
-            // The Rachford-Rice residual at the target vapour fraction rises with T.
-            Func<double, double> g = T => Residual(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V);
+            // The Rachford-Rice residual at the target vapour fraction rises with T. Where the flash finds one
+            // phase with K = 1 (an equation of state's trivial solution), the side is taken from the Wilson estimate.
+            double Tw = Bisect(T => Residual(Vz, Wilson(PP, T, P), V), 1.0, 6000.0, true);
+            Func<double, double> g = T => Side(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V, T > Tw);
             double lo = 1.0, hi = 6000.0;
             int it = 0;
             for (; it < 200 && hi - lo > 1e-7; it++)
@@ -65,15 +70,17 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 double T = Math.Sqrt(lo * hi);
                 if (g(T) > 0) hi = T; else lo = T;
             }
-            double Ts = 0.5 * (lo + hi);
+            // A bubble (V = 0) or dew (V = 1) point is taken on the side where a PT flash gives that one phase.
+            double Ts = V <= 0 ? lo : V >= 1 ? hi : 0.5 * (lo + hi);
             var r = Fixed(Vz, (object[])NestedLoopsPT(Vz, P, Ts, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ts, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
 
         public virtual object Flash_TV(double[] Vz, double T, double V, double Pref, PropertyPackage PP, bool ReuseKI = false, double[] PrevKi = null)
         {
-            // The residual falls as P rises; bisection on ln P between 1 Pa and 1e9 Pa.
-            Func<double, double> g = P => Residual(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V);
+            // The residual falls as P rises; bisection on ln P between 1 Pa and 1e9 Pa (trivial solutions as above).
+            double Pw = Bisect(P => Residual(Vz, Wilson(PP, T, P), V), 1.0, 1e9, false);
+            Func<double, double> g = P => Side(Vz, (double[])((object[])NestedLoopsPT(Vz, P, T, PP))[9], V, P < Pw);
             double lo = 0.0, hi = Math.Log(1e9);
             int it = 0;
             for (; it < 200 && hi - lo > 1e-12; it++)
@@ -81,40 +88,36 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
                 double m = 0.5 * (lo + hi);
                 if (g(Math.Exp(m)) > 0) lo = m; else hi = m;
             }
-            double Ps = Math.Exp(0.5 * (lo + hi));
+            double Ps = Math.Exp(V <= 0 ? hi : V >= 1 ? lo : 0.5 * (lo + hi));
             var r = Fixed(Vz, (object[])NestedLoopsPT(Vz, Ps, T, PP), V);
             return new object[] { r[0], r[1], r[2], r[3], Ps, it, r[9], 0.0, r[6], 0.0, r[8] };
         }
 
         /// <summary>Finds T where the flashed mixture's mass property (enthalpy or entropy) meets the target:
-        /// Newton steps kept inside a bracket, bisection when they leave it. Where the property jumps at
-        /// one temperature (a pure compound boiling), the vapour fraction is taken from the jump.</summary>
+        /// Newton steps kept inside a bracket (at first Flash_PV's 1 to 6000 K), bisection when they leave
+        /// it; a target that no temperature there meets is an error. Where the property jumps at one
+        /// temperature (a pure compound boiling), the vapour fraction is taken from the jump.</summary>
         private object SolveForT(double[] Vz, double P, double target, double Tref, PropertyPackage PP, Func<double[], double, State, double> prop)
         {
             Func<double, object[]> flash = T => (object[])Flash_PT(Vz, P, T, PP);
             Func<double, double> f = T => MixtureValue(Vz, flash(T), T, PP, prop) - target;
-            double Tx = Tref > 0 && !double.IsNaN(Tref) ? Tref : 298.15;
-            double lo = double.NaN, hi = double.NaN, tol = 1e-7 * Math.Max(1.0, Math.Abs(target));
+            const double Tmin = 1.0, Tmax = 6000.0;
+            double Tx = Tref > Tmin && Tref < Tmax ? Tref : 298.15;
+            double lo = Tmin, hi = Tmax, tol = 1e-7 * Math.Max(1.0, Math.Abs(target));
             int it = 0;
             for (; it < 300; it++)
             {
                 double fx = f(Tx);
                 if (Math.Abs(fx) < tol) break;
                 if (fx < 0) lo = Tx; else hi = Tx;
-                if (!double.IsNaN(lo) && !double.IsNaN(hi) && hi - lo < 1e-9) break;
+                if (hi - lo < 1e-9) break;
                 double d = (f(Tx + 0.01) - fx) / 0.01;
                 double Tn = d > 0 ? Tx - fx / d : double.NaN;
-                if (!double.IsNaN(lo) && !double.IsNaN(hi))
-                {
-                    if (double.IsNaN(Tn) || Tn <= lo || Tn >= hi) Tn = 0.5 * (lo + hi);
-                }
-                else
-                {
-                    double step = double.IsNaN(Tn) ? (fx < 0 ? 50 : -50) : Math.Max(-100, Math.Min(100, Tn - Tx));
-                    Tn = Math.Max(Tx + step, 0.5 * Tx);
-                }
+                if (double.IsNaN(Tn) || Tn <= lo || Tn >= hi) Tn = 0.5 * (lo + hi);
                 Tx = Tn;
             }
+            if (Tx - Tmin < 1e-6 || Tmax - Tx < 1e-6)
+                throw new Exception("Flash: no temperature between " + Tmin + " and " + Tmax + " K gives " + target + " at " + P + " Pa.");
             var r = flash(Tx);
             if (Math.Abs(MixtureValue(Vz, r, Tx, PP, prop) - target) > 1e-4 * Math.Max(1.0, Math.Abs(target)))
             {
@@ -148,7 +151,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             return copy;
         }
 
-        /// <summary>K-values that overflow (a compound far above its critical temperature, even one absent from
+        /// <summary>K-values that overflow (a package's own model far outside its range, even for a compound absent from
         /// the mixture) held at 1e100, so that they weigh as infinite and still multiply to 0 by a zero fraction.</summary>
         private static double[] Capped(double[] K) => K.Select(k => Math.Min(k, 1e100)).ToArray();
 
@@ -179,7 +182,26 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             return V;
         }
 
-        private static void Compositions(double[] z, double[] K, double V, double[] x, double[] y)
+        /// <summary>The residual, or +1/-1 (above) where all K-values are 1.</summary>
+        private static double Side(double[] z, double[] K, double V, bool above) =>
+            K.All(k => Math.Abs(Math.Log(k)) < 1e-6) ? (above ? 1 : -1) : Residual(z, K, V);
+
+        /// <summary>The root of a monotone function by bisection (geometric), rising or falling.</summary>
+        private static double Bisect(Func<double, double> f, double lo, double hi, bool rising)
+        {
+            for (int it = 0; it < 200 && hi / lo > 1 + 1e-12; it++)
+            {
+                double m = Math.Sqrt(lo * hi);
+                if ((f(m) > 0) == rising) hi = m; else lo = m;
+            }
+            return Math.Sqrt(lo * hi);
+        }
+
+        /// <summary>Wilson's K-value estimate from the compounds' critical constants.</summary>
+        private static double[] Wilson(PropertyPackage PP, double T, double P) =>
+            PP.Compounds().Select(c => c.Critical_Pressure / P * Math.Exp(5.373 * (1 + c.Acentric_Factor) * (1 - c.Critical_Temperature / T))).ToArray();
+
+        private static void Compositions(double[] z, double[] K, double V, double[] x, double[] y, bool clear = true)
         {
             for (int i = 0; i < z.Length; i++)
             {
@@ -188,8 +210,8 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary.FlashAlgorithms
             }
             double sx = x.Sum(), sy = y.Sum();
             for (int i = 0; i < z.Length; i++) { x[i] /= sx; y[i] /= sy; }
-            if (V <= 0) Array.Clear(y, 0, y.Length);
-            if (V >= 1) Array.Clear(x, 0, x.Length);
+            if (clear && V <= 0) Array.Clear(y, 0, y.Length);
+            if (clear && V >= 1) Array.Clear(x, 0, x.Length);
         }
     }
 
