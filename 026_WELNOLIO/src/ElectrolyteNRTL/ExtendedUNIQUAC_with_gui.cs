@@ -171,8 +171,7 @@ namespace ElectrolyteNRTL
             else // solvent
             {
                 if (Ix < 1e-30) return 0.0;
-                double lnTerm = 1.0 + b * sqrtIx - 1.0 / (1.0 + b * sqrtIx) - 2.0 * Math.Log(1.0 + b * sqrtIx);
-                return vSolvent * (2.0 * A / (b * b * b)) * SolventMolarMass * lnTerm;
+                return vSolvent * 2.0 * A * Ix * sqrtIx / (1.0 + b * sqrtIx);
             }
         }
 

@@ -105,8 +105,9 @@ namespace EquilibriumSolver
             // Gas Amount is read as a partial pressure here, which SolveVLE sets. Dividing by
             // Pressure gives the fraction of total pressure.
             if (sp.IsGas) return sp.Amount / Pressure;
-            // Solute activity is molality times γ. With no water it is 0, and LogQ then floors it.
-            return (_kgWater > 1e-15 ? sp.Amount / _kgWater : 0.0) * Math.Exp(lnG);
+            // Solute activity is molality times γ on the molality scale, the engines' rational γ times
+            // the water mole fraction. With no water it is 0, and LogQ then floors it.
+            return (_kgWater > 1e-15 ? sp.Amount / _kgWater : 0.0) * Math.Exp(lnG) * Water.Amount / Aqueous.Sum(s => s.Amount);
         }
 
         // ─────────────────────────────────────────────────────────────────────
