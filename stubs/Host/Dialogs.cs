@@ -90,11 +90,12 @@ namespace WELNOLIO.Host
             var c = all.FirstOrDefault(x => x.Name == key) ?? all.FirstOrDefault(x => !(x is Label) && x.Text == key);
             if (c != null) return c;
             var label = all.OfType<Label>().FirstOrDefault(x => x.Text == key);
-            // The first input control (a tab stop) to the right of the label on its row.
+            // The first input (not a label, picture or button) to the right of the label on its row.
+            Func<Control, bool> input = x => !(x is Label || x is PictureBox || x is Button);
             if (label?.Parent is TableLayoutPanel t)
-                return t.Controls.Cast<Control>().Where(x => x.TabStop && t.GetRow(x) == t.GetRow(label) && t.GetColumn(x) > t.GetColumn(label))
+                return t.Controls.Cast<Control>().Where(x => input(x) && t.GetRow(x) == t.GetRow(label) && t.GetColumn(x) > t.GetColumn(label))
                     .OrderBy(t.GetColumn).FirstOrDefault();
-            return label?.Parent.Controls.Cast<Control>().Where(x => x.TabStop && x.Left > label.Left && Math.Abs(x.Top - label.Top) < 8)
+            return label?.Parent.Controls.Cast<Control>().Where(x => input(x) && x.Left > label.Left && Math.Abs(x.Top - label.Top) < 8)
                 .OrderBy(x => x.Left).FirstOrDefault();
         }
 

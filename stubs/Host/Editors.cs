@@ -146,6 +146,8 @@ namespace WELNOLIO.Host
         /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out).</summary>
         internal static Bitmap Screenshot(Form f)
         {
+            // A window placed partly off the screen (cascaded after others) is moved into view first.
+            if (!Screen.PrimaryScreen.Bounds.Contains(f.Bounds)) f.Location = Point.Empty;
             f.Activate();
             Pump();
             var r = f.RectangleToScreen(f.ClientRectangle);

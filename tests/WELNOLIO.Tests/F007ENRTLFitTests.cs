@@ -1,0 +1,41 @@
+using System.IO;
+using System.Text.RegularExpressions;
+using Newtonsoft.Json.Linq;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ENRTL;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.FittingData;
+using Xunit;
+
+namespace WELNOLIO.Tests
+{
+    public class F007ENRTLFitTests
+    {
+        [Fact]
+        public void FitterLoadsTheDatabaseASampleAndACsvThenFitsNaClAndSavesTheSidecar()
+        {
+            const string sidecar = "/tmp/007-enrtl_parameters_user.json";
+            File.Delete(sidecar);
+            var output = new StringWriter();
+            var r = F004LifeCycleAssessmentTests.Example("007-enrtl-fit.xml", typeof(ENRTLFitHandler).Assembly, output);
+            Assert.True(r.Errors == 0, output.ToString());
+            // The window and the two file dialogs, no message box (a failed load, run or save shows one).
+            Assert.Equal(3, Regex.Matches(output.ToString(), "Dialog opened:").Count);
+
+            // chi2 of the database's NaCl taus (Chen et al. 1982) on the CSV's points, where the fit starts.
+            var core = new FittingCoreENRTL { System = new SaltSystem { CationName = "Na+", CationCharge = 1, NuPlus = 1, AnionName = "Cl-", AnionCharge = -1, NuMinus = 1 } };
+            core.Parameters.Add(new FitParameter { Name = "tau_wca" });
+            core.Parameters.Add(new FitParameter { Name = "tau_caw" });
+            foreach (var row in FittingSamples.LoadFile(Path.Combine(r.BaseDir, "007-nacl-25c.csv")))
+                core.Data.Add(new DataPoint { Molality = row.Molality, HasGamma = row.Gamma.HasValue, GammaPm = row.Gamma ?? 0, HasPhi = row.Phi.HasValue, Phi = row.Phi ?? 0, HasSolubility = row.Ksp.HasValue, Ksp = row.Ksp ?? 0 });
+            double start = core.Objective(new[] { 8.885, -4.549 });
+
+            var json = JObject.Parse(File.ReadAllText(sidecar));
+            Assert.Equal("NaCl", (string)json["_metadata"]["salt"]);
+            // Falls, and to ~2 % on gamma+- and phi (with the solvent's long-range term ~1/170 of Chen's
+            // the fit could not follow phi and stayed at 0.13).
+            Assert.InRange((double)json["_metadata"]["chi2"], 0, System.Math.Min(start / 1.5, 0.02));
+            Assert.InRange((double)json["fitted_parameters"]["tau_wca"], 8.5, 9.5);
+            Assert.InRange((double)json["fitted_parameters"]["tau_caw"], -5.0, -4.2);
+        }
+    }
+}

@@ -1,0 +1,31 @@
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using Newtonsoft.Json.Linq;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit;
+using Xunit;
+
+namespace WELNOLIO.Tests
+{
+    public class F027ExUNIQUACFitTests
+    {
+        [Fact]
+        public void FitterTakesTheIonsFromTheDatabaseFitsTheNaClPairsAndSavesTheSidecar()
+        {
+            const string sidecar = "/tmp/027-ExtendedUNIQUAC_Parameters_user.json";
+            File.Delete(sidecar);
+            var output = new StringWriter();
+            var r = F004LifeCycleAssessmentTests.Example("027-exuniquac-fit.xml", typeof(ExUNIQUACFitHandler).Assembly, output);
+            Assert.True(r.Errors == 0, output.ToString());
+            Assert.Equal(3, Regex.Matches(output.ToString(), "Dialog opened:").Count);
+
+            var json = JObject.Parse(File.ReadAllText(sidecar));
+            var pairs = (JObject)json["interaction_parameters"];
+            Assert.Equal(new[] { "H2O|Na+", "H2O|Cl-", "Na+|Cl-" }, pairs.Properties().Select(p => p.Name));
+            Assert.All(pairs.Properties(), p => Assert.NotNull(p.Value["u0"]));
+            // From 4.2 (the database's pairs) to 0.048 with the database's r, q of Na+ and Cl- (picked
+            // from its ions); with the ion lists left empty they stay 1 and the fit ends at 0.074.
+            Assert.InRange((double)json["_metadata"]["chi2"], 0, 0.06);
+        }
+    }
+}
