@@ -122,10 +122,9 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram
                                 rm3.Species.TryGetValue(cationName, out var cR3) &&
                                 rm3.Species.TryGetValue(anionName, out var aR3))
                             {
-                                // LogGamma is exponentiated here with base e, while the activity
-                                // curve treats it as log10. This value is used only in the
-                                // diagnostic string.
-                                gammaPmMid = Math.Sqrt(Math.Exp(cR3.LogGamma) * Math.Exp(aR3.LogGamma));
+                                // LogGamma is log10 on the mole-fraction basis, as in the activity
+                                // curve (1:1 mean, times x_w). Used only in the diagnostic string.
+                                gammaPmMid = Math.Pow(10, 0.5 * (cR3.LogGamma + aR3.LogGamma)) * siAtM3[iWater];
                             }
                         }
                     }

@@ -193,9 +193,9 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram.FormsEt
             _gvAct = MakeGrid();
             _gvAct.Columns.Add(TextCol<ActRow>("Molality [mol/kg]", r => r.M));
             _gvAct.Columns.Add(TextCol<ActRow>("γ", r => r.G));
-            _gvAct.Columns.Add(TextCol<ActRow>("ln γ", r => r.LnG));
+            _gvAct.Columns.Add(TextCol<ActRow>("log γ", r => r.LnG));
             _gvAct.Columns.Add(TextCol<ActRow>("γ±", r => r.Gpm));
-            _gvAct.Columns.Add(TextCol<ActRow>("ln γ±", r => r.LnGpm));
+            _gvAct.Columns.Add(TextCol<ActRow>("log γ±", r => r.LnGpm));
             _gvAct.DataStore = _actRows;
 
             return TabbedPanel(controls, _plotAct, _gvAct);

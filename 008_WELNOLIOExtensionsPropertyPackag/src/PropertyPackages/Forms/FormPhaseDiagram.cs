@@ -499,7 +499,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
 
         private void PopulateActivityGrid(ActivityCurve curve)
         {
-            SetupColumns(dgvAct, "Molality [mol/kg]", "γ", "ln γ", "γ±", "ln γ±");
+            SetupColumns(dgvAct, "Molality [mol/kg]", "γ", "log γ", "γ±", "log γ±");
             if (curve == null) return;
             foreach (var pt in curve.Points)
                 dgvAct.Rows.Add(
