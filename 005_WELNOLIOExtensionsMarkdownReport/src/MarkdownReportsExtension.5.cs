@@ -5,6 +5,7 @@ using System.Text;
 using WELNOLIO.Interfaces;
 using WELNOLIO.SharedClasses;
 using WELNOLIO.UnitOperations.Reactors;
+using SystemsOfUnits = WELNOLIO.SharedClasses.SystemsOfUnits;
 
 namespace WELNOLIO.Extensions.MarkdownReports
 {

@@ -18,8 +18,6 @@ namespace WELNOLIO.Extensions.MarkdownReports
         {
         }
 
-        static readonly System.Globalization.CultureInfo _ci = System.Globalization.CultureInfo.InvariantCulture;
-
         private sealed class ProfileContext
         {
             public IUnitsOfMeasure su;

@@ -318,13 +318,15 @@ namespace WELNOLIO.Host
             return f.GetValue(target);
         }
 
-        /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet.</summary>
+        /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet, "[..."/"{..." JSON.</summary>
         public static object ConvertText(HostRun run, string s, Type t)
         {
             if (s != null && s.StartsWith("@")) return s == "@flowsheet" ? run.Flowsheet : (object)Obj(run, s.Substring(1));
             var u = Nullable.GetUnderlyingType(t);
             if (u != null) return string.IsNullOrEmpty(s) ? null : ConvertText(run, s, u);
             if (t == typeof(string) || t == typeof(object)) return s;
+            // A list, array, dictionary or class member takes its value as JSON ("[400, 380]", "{\"P\": {...}}").
+            if (s != null && (s.StartsWith("[") || s.StartsWith("{"))) return Newtonsoft.Json.JsonConvert.DeserializeObject(s, t);
             if (t.IsEnum) return Enum.Parse(t, s);
             return Convert.ChangeType(s, t, ci);
         }

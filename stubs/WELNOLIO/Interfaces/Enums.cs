@@ -42,7 +42,7 @@ namespace WELNOLIO.Interfaces.Enums.GraphicObjects
         Pipe, Pump, Compressor, Expander, Valve, OrificePlate, Tank, Vessel, Filter, ComponentSeparator, SolidSeparator,
         ShortcutColumn, DistillationColumn, AbsorptionColumn, ReboiledAbsorber, RefluxedAbsorber,
         RCT_Conversion, RCT_Equilibrium, RCT_Gibbs, RCT_GibbsReaktoro, RCT_CSTR, RCT_PFR,
-        PEMFC_Amphlett, WaterElectrolyzer, SolarPanel, WindTurbine, HydroelectricTurbine
+        PEMFC_Amphlett, WaterElectrolyzer, SolarPanel, WindTurbine, HydroelectricTurbine, Mixer, Splitter
     }
 }
 

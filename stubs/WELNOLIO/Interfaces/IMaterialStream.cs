@@ -8,5 +8,8 @@ namespace WELNOLIO.Interfaces
     {
         /// <summary>0 mixture, 1 overall liquid, 2 vapour, 3-5 liquids, 6 aqueous, 7 solid.</summary>
         Dictionary<int, Phase> Phases { get; set; }
+
+        /// <summary>mol/s</summary>
+        double GetMolarFlow();
     }
 }

@@ -1,6 +1,7 @@
 // Stand-in for the host simulator: the compressor. Raises its gas inlet to OutletPressure (Pa) at an
-// adiabatic efficiency (0-1): the isentropic enthalpy rise (PS flash) divided by the efficiency;
-// DeltaQ is the power (kW).
+// adiabatic efficiency (%): the isentropic enthalpy rise (PS flash) divided by the efficiency;
+// DeltaQ is the power (kW). Results: POut (Pa), OutletTemperature (K), DeltaT (K), DeltaP (Pa),
+// PressureRatio, AdiabaticHead (m); the other members (RotatingMachine) hold what the host sets.
 using System;
 using WELNOLIO.Interfaces.Enums.GraphicObjects;
 using WELNOLIO.Thermodynamics.Streams;
@@ -8,13 +9,11 @@ using WELNOLIO.Thermodynamics.Streams;
 namespace WELNOLIO.UnitOperations.UnitOperations
 {
     [Serializable]
-    public class Compressor : HostUnitOperation
+    public class Compressor : RotatingMachine
     {
         protected override ObjectType HostObjectType => ObjectType.Compressor;
 
         public double OutletPressure { get; set; } = 101325;
-        public double AdiabaticEfficiency { get; set; } = 0.75;
-        public double DeltaQ { get; set; }
 
         public override void Calculate(object args = null)
         {
@@ -24,9 +23,16 @@ namespace WELNOLIO.UnitOperations.UnitOperations
             ideal.SetMassEntropy(inlet.GetMassEntropy());
             ideal.SetFlashSpec("PS");
             ideal.Calculate();
-            double dh = (ideal.GetMassEnthalpy() - inlet.GetMassEnthalpy()) / AdiabaticEfficiency;
+            double dhIdeal = ideal.GetMassEnthalpy() - inlet.GetMassEnthalpy();
+            double dh = dhIdeal / (AdiabaticEfficiency / 100);
             DeltaQ = inlet.GetMassFlow() * dh;
-            FlashOutlet(OutletPressure, inlet.GetMassEnthalpy() + dh);
+            var outlet = FlashOutlet(OutletPressure, inlet.GetMassEnthalpy() + dh);
+            POut = OutletPressure;
+            OutletTemperature = outlet.GetTemperature();
+            DeltaT = OutletTemperature - inlet.GetTemperature();
+            DeltaP = OutletPressure - inlet.GetPressure();
+            PressureRatio = OutletPressure / inlet.GetPressure();
+            AdiabaticHead = dhIdeal * 1000 / 9.80665;
             SetEnergyStream(DeltaQ);
         }
     }

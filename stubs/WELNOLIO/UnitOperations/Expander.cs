@@ -1,11 +1,13 @@
-// Stand-in for the host simulator: the expander, with the member plug-ins read (power, kW).
+// Stand-in for the host simulator: the expander (turbine), with the members plug-ins read after the host
+// calculated it (RotatingMachine: power generated kW, outlet state, heads, efficiencies).
 using System;
+using WELNOLIO.Interfaces.Enums.GraphicObjects;
 
 namespace WELNOLIO.UnitOperations.UnitOperations
 {
     [Serializable]
-    public class Expander : UnitOpBaseClass
+    public class Expander : RotatingMachine
     {
-        public double DeltaQ { get; set; }
+        protected override ObjectType HostObjectType => ObjectType.Expander;
     }
 }

@@ -1,5 +1,6 @@
 // Stand-in for the host simulator: the heater. Heats its inlet to OutletTemperature (K) with a pressure
 // drop DeltaP (Pa); DeltaQ is the heat added (kW), DeltaT the temperature rise (K).
+// OutletVaporFraction is the outlet's vapour fraction; CalcMode and Eficiencia (%) hold what the host sets.
 using System;
 using WELNOLIO.Interfaces.Enums.GraphicObjects;
 
@@ -10,8 +11,11 @@ namespace WELNOLIO.UnitOperations.UnitOperations
     {
         protected override ObjectType HostObjectType => ObjectType.Heater;
 
-        public double OutletTemperature { get; set; } = 298.15;
-        public double DeltaP { get; set; }
+        public double? OutletTemperature { get; set; } = 298.15;
+        public double? DeltaP { get; set; }
+        public string CalcMode { get; set; } = "OutletTemperature";
+        public double Eficiencia { get; set; } = 100;
+        public double OutletVaporFraction { get; set; }
         public double? DeltaQ { get; set; }
         public double? DeltaT { get; set; }
 
@@ -20,12 +24,13 @@ namespace WELNOLIO.UnitOperations.UnitOperations
             var inlet = GetInletMaterialStream(0);
             var outlet = GetOutletMaterialStream(0);
             outlet.Assign(inlet);
-            outlet.SetTemperature(OutletTemperature);
-            outlet.SetPressure(inlet.GetPressure() - DeltaP);
+            outlet.SetTemperature(OutletTemperature.Value);
+            outlet.SetPressure(inlet.GetPressure() - DeltaP.GetValueOrDefault());
             outlet.SetFlashSpec("PT");
             outlet.Calculate();
-            DeltaT = OutletTemperature - inlet.GetTemperature();
+            DeltaT = OutletTemperature.Value - inlet.GetTemperature();
             DeltaQ = inlet.GetMassFlow() * (outlet.GetMassEnthalpy() - inlet.GetMassEnthalpy());
+            OutletVaporFraction = outlet.GetPhaseMolarFraction("Vapor");
             SetEnergyStream(DeltaQ.Value);
         }
     }

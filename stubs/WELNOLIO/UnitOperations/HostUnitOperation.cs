@@ -14,13 +14,17 @@ namespace WELNOLIO.UnitOperations.UnitOperations
     {
         protected abstract ObjectType HostObjectType { get; }
 
+        /// <summary>Material inlets and outlets the object's graphic gets.</summary>
+        protected virtual int InletCount => 1;
+        protected virtual int OutletCount => 1;
+
         public override void SetFlowsheet(IFlowsheet fs)
         {
             base.SetFlowsheet(fs);
             if (GraphicObject == null || GraphicObject.InputConnectors.Count > 0) return;
             GraphicObject.ObjectType = HostObjectType;
-            GraphicObject.InputConnectors.Add(new ConnectionPoint { Type = ConType.ConIn });
-            GraphicObject.OutputConnectors.Add(new ConnectionPoint { Type = ConType.ConOut });
+            for (int i = 0; i < InletCount; i++) GraphicObject.InputConnectors.Add(new ConnectionPoint { Type = ConType.ConIn });
+            for (int i = 0; i < OutletCount; i++) GraphicObject.OutputConnectors.Add(new ConnectionPoint { Type = ConType.ConOut });
         }
 
         public override string GetDisplayName() => HostObjectType.ToString();

@@ -1,5 +1,6 @@
 // Stand-in for the host simulator: the pump. Raises its liquid inlet to OutletPressure (Pa) at an
-// efficiency (0-1); DeltaQ is the power (kW) = mass flow x pressure rise / density / efficiency.
+// efficiency (%); DeltaQ is the power (kW) = mass flow x pressure rise / density / efficiency.
+// Results: Pout (Pa), OutletTemperature (K), DeltaT (K), DeltaP (Pa); NPSH (m) is what the host sets.
 using System;
 using WELNOLIO.Interfaces.Enums.GraphicObjects;
 
@@ -11,8 +12,14 @@ namespace WELNOLIO.UnitOperations.UnitOperations
         protected override ObjectType HostObjectType => ObjectType.Pump;
 
         public double OutletPressure { get; set; } = 101325;
-        public double Efficiency { get; set; } = 0.75;
+        public double Efficiency { get; set; } = 75;
         public double? DeltaQ { get; set; }
+        public string CalcMode { get; set; } = "OutletPressure";
+        public double Pout { get; set; }
+        public double OutletTemperature { get; set; }
+        public double DeltaT { get; set; }
+        public double DeltaP { get; set; }
+        public double? NPSH { get; set; }
 
         public override void Calculate(object args = null)
         {
@@ -20,8 +27,12 @@ namespace WELNOLIO.UnitOperations.UnitOperations
             double m = inlet.GetMassFlow();
             double rho = inlet.Phases[0].Properties.density.GetValueOrDefault();
             if (rho <= 0) throw new InvalidOperationException(Name + ": inlet density unknown.");
-            DeltaQ = m * (OutletPressure - inlet.GetPressure()) / rho / Efficiency / 1000.0;
-            FlashOutlet(OutletPressure, inlet.GetMassEnthalpy() + DeltaQ.Value / m);
+            DeltaQ = m * (OutletPressure - inlet.GetPressure()) / rho / (Efficiency / 100) / 1000.0;
+            var outlet = FlashOutlet(OutletPressure, inlet.GetMassEnthalpy() + DeltaQ.Value / m);
+            Pout = OutletPressure;
+            OutletTemperature = outlet.GetTemperature();
+            DeltaT = OutletTemperature - inlet.GetTemperature();
+            DeltaP = OutletPressure - inlet.GetPressure();
             SetEnergyStream(DeltaQ.Value);
         }
     }

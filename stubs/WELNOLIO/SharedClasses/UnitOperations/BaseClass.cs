@@ -32,7 +32,9 @@ namespace WELNOLIO.SharedClasses.UnitOperations
         public DateTime LastUpdated { get; set; } = DateTime.Now;
         public string ErrorMessage { get; set; } = "";
         public virtual SimulationObjectClass ObjectClass { get; set; } = SimulationObjectClass.Other;
-        public dynamic ExtraProperties { get; set; } = new ExpandoObject();
+        /// <summary>Values plug-ins keep with the object: read and written as IDictionary&lt;string, object&gt;
+        /// (cast or conversion) and through the indexer on the dynamic value.</summary>
+        public dynamic ExtraProperties { get; set; } = new Dictionary<string, object>();
 
         public bool IsSpecAttached { get; set; }
         public string AttachedSpecId { get; set; } = "";

@@ -10,7 +10,8 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
     public class Phase
     {
         public string Name { get; set; } = "";
-        public Dictionary<string, Compound> Compounds { get; set; } = new Dictionary<string, Compound>();
+        /// <summary>Keyed by compound name, in any case ("Carbon monoxide" and "Carbon Monoxide" alike).</summary>
+        public Dictionary<string, WELNOLIO.Interfaces.ICompound> Compounds { get; set; } = new Dictionary<string, WELNOLIO.Interfaces.ICompound>(StringComparer.OrdinalIgnoreCase);
         public PhaseProperties Properties { get; set; } = new PhaseProperties();
 
         public Phase() { }

@@ -127,7 +127,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         {
             var ph = CurrentMaterialStream.Phases[phaseIndex];
             double rho = ph.Properties.density.GetValueOrDefault();
-            foreach (var c in ph.Compounds.Values) c.VolumetricFlow = rho > 0 ? c.MassFlow / rho : 0;
+            foreach (Compound c in ph.Compounds.Values) c.VolumetricFlow = rho > 0 ? c.MassFlow / rho : 0;
         }
 
         /// <summary>Overall liquid (phase 1) from liquid 1.</summary>

@@ -70,7 +70,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         public List<ConstantProperties> Compounds()
         {
             if (CurrentMaterialStream == null) throw new InvalidOperationException(ComponentName + ": no current material stream.");
-            return CurrentMaterialStream.Phases[0].Compounds.Values.Select(c => c.ConstantProperties).ToList();
+            return CurrentMaterialStream.Phases[0].Compounds.Values.Select(c => (ConstantProperties)c.ConstantProperties).ToList();
         }
 
         public string[] RET_VNAMES() => Compounds().Select(c => c.Name).ToArray();

@@ -97,6 +97,9 @@ namespace WELNOLIO.Thermodynamics.Streams
         }
         public double[] GetOverallComposition() => Phases[0].Compounds.Values.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray();
 
+        /// <summary>Mole fractions of a phase (index as in Phases) in compound order.</summary>
+        public double[] GetPhaseComposition(int phaseIndex) => Phases[phaseIndex].Compounds.Values.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray();
+
         public void SetTemperature(double value) { Phases[0].Properties.temperature = value; }
         public void SetPressure(double value) { Phases[0].Properties.pressure = value; }
         public void SetMassEnthalpy(double value) { Phases[0].Properties.enthalpy = value; }
@@ -265,7 +268,7 @@ namespace WELNOLIO.Thermodynamics.Streams
                 var ph = new BaseClasses.Phase(kv.Value.Name);
                 foreach (var f in typeof(PhaseProperties).GetFields()) f.SetValue(ph.Properties, f.GetValue(kv.Value.Properties));
                 foreach (var c in kv.Value.Compounds.Values)
-                    ph.Compounds[c.Name] = new Compound(c.Name, c.ConstantProperties)
+                    ph.Compounds[c.Name] = new Compound(c.Name, (ConstantProperties)c.ConstantProperties)
                     { MoleFraction = c.MoleFraction, MassFraction = c.MassFraction, MolarFlow = c.MolarFlow, MassFlow = c.MassFlow };
                 d[kv.Key] = ph;
             }
@@ -336,7 +339,7 @@ namespace WELNOLIO.Thermodynamics.Streams
         {
             bool ok = base.LoadData(data);
             foreach (var ph in Phases.Values)
-                foreach (var c in ph.Compounds.Values) c.ConstantProperties = CompoundTable.Get(c.Name);
+                foreach (var c in ph.Compounds.Values) ((Compound)c).ConstantProperties = CompoundTable.Get(c.Name);
             return ok;
         }
     }
