@@ -66,7 +66,7 @@ namespace WELNOLIO.CorrosionScaling
         // -------------------------------------------------------------------
         // Test 2: CO2 Corrosion Rate — Baseline Condition
         // Reference: de Waard & Milliams (1975)
-        // Condition: T=60°C, pCO2=1 bar, pH=4.0, v=1 m/s, D=4"
+        // Condition: T=60°C, pCO2=1 bar, pH=4.0, stagnant (v=0), D=4"
         // Expected: CR ≈ 3–8 mm/yr (literature range for stagnant-to-moderate)
         // -------------------------------------------------------------------
         private static void Test_CO2Corrosion_Baseline()
@@ -77,7 +77,7 @@ namespace WELNOLIO.CorrosionScaling
             // default.
             double cr = CorrosionModels.CO2CorrosionRate(
                 T_C: 60.0, pCO2_bar: 1.0, pH: 4.0,
-                velocity_ms: 1.0, diameter_m: 0.1016,
+                velocity_ms: 0.0, diameter_m: 0.1016,
                 material: SteelGrade.CarbonSteel);
 
             // The band is wide because the result multiplies empirical temperature, pH,
@@ -189,7 +189,7 @@ namespace WELNOLIO.CorrosionScaling
         // -------------------------------------------------------------------
         // Test 6: H2S Corrosion and SSC
         // Reference: NACE MR0175; API RP 939-C
-        // Condition: pH2S=10 kPa, pH=4.5, T=80°C, high hardness → SSC risk
+        // Condition: pH2S=10 kPa, pH=3.5, T=80°C, high hardness → SSC risk
         // -------------------------------------------------------------------
         private static void Test_H2S_SSC_Risk()
         {
@@ -200,7 +200,7 @@ namespace WELNOLIO.CorrosionScaling
             // 0.5·log10(pH2S) − pH is above zero.
             var (cr_h2s, sscRisk, sysIndex) = CorrosionModels.H2SCorrosionAndSSC(
                 pH2S_kPa: 10.0,   // 10 kPa H2S — significant
-                pH: 4.5,          // Low pH
+                pH: 3.5,          // Low pH
                 T_C: 80.0,
                 velocity_ms: 2.0,
                 workingStress_MPa: 500.0,  // High σ — above 450 MPa

@@ -104,10 +104,10 @@ namespace WELNOLIO.CorrosionScaling.Models
             double T_K = T_C + 273.15;
 
             // De Waard base rate (mm/yr)
-            // logCR = 4.762 - 1710/T(K) + 0.67*log(pCO2_bar)
-            double logBase = 4.762 - 1710.0 / T_K + 0.67 * Math.Log10(pCO2_bar);
-            // Example at 60°C and 1 bar: T = 333.15 K, 1710/333.15 = 5.133, logBase = 4.762 −
-            // 5.133 = −0.371, so CR_base ≈ 0.43 mm/yr before the factors.
+            // logCR = 5.8 - 1710/T(K) + 0.67*log(pCO2_bar)
+            double logBase = 5.8 - 1710.0 / T_K + 0.67 * Math.Log10(pCO2_bar);
+            // Example at 60°C and 1 bar: T = 333.15 K, 1710/333.15 = 5.133, logBase = 5.8 −
+            // 5.133 = 0.667, so CR_base ≈ 4.6 mm/yr before the factors.
             double CR_base = Math.Pow(10.0, logBase);
 
             // Temperature factor (peak corrosion at ~60°C per de Waard)
@@ -157,7 +157,7 @@ namespace WELNOLIO.CorrosionScaling.Models
             double Ka1 = ElectrolyteSpeciation.Ka1_Carbonic(T_K);
             // Half the sum of pKa1-type terms: the pH of a CO2-only solution at this pCO2, with
             // H2CO3 from a Henry constant of 0.034 at 25°C.
-            return 0.5 * (Math.Log10(Ka1) - Math.Log10(H2CO3));
+            return -0.5 * (Math.Log10(Ka1) + Math.Log10(H2CO3));
         }
 
         // Mass transfer / velocity correction (simplified)

@@ -230,7 +230,7 @@ namespace WELNOLIO.CorrosionScaling.Models
 
                 // Newton step for pH
                 double dCharge_dpH =
-                    2.303*H*((C_HCO3) + 4*C_CO3 + C_HS + 4*C_S2 + H + OH) ;
+                    -2.303*((C_HCO3) + 4*C_CO3 + C_HS + 4*C_S2 + H + OH) ;
                 // The Newton step divides by the slope of net charge with respect to pH, so
                 // positive net charge raises pH.
                 double delta = -netCharge / dCharge_dpH;
@@ -317,7 +317,7 @@ namespace WELNOLIO.CorrosionScaling.Models
         public static double Ka1_Carbonic(double T_K)
         {
             // Linear temperature form
-            double logKa1 = -14.84 + 0.033 * (T_K - 298.15) / 10.0;
+            double logKa1 = -6.35 + 0.033 * (T_K - 298.15) / 10.0;
             // Linear in temperature, rising 0.0033 log units per kelvin.
             return Math.Pow(10.0, logKa1);
         }
