@@ -144,9 +144,8 @@ namespace WELNOLIO.CorrosionScaling
             {
                 int secIdx = kv.Key;
                 var section = kv.Value;
-                // Section diameter is in inches here; ×0.0254 gives metres. For example, 4 in
-                // becomes 0.1016 m, the same as the class default.
-                double di_m   = section.DI * 0.0254;
+                // Section diameter is in metres, as the host keeps it.
+                double di_m   = section.DI;
                 double rough  = section.PipeWallRugosity > 0 ? section.PipeWallRugosity : 4.6e-5;
 
                 var increments = new List<IncrementAnalysis>();

@@ -324,8 +324,8 @@ namespace WELNOLIO.CorrosionScaling.Models
 
         public static double Ka2_Carbonic(double T_K)
         {
-            // Harned form: log Ka2 = -10.329 at 25°C
-            double logKa2 = -10.33 - 0.014 * (T_K - 298.15);
+            // Harned form: log Ka2 = -10.329 at 25°C, rising to -10.12 at 80°C
+            double logKa2 = -10.33 + 0.004 * (T_K - 298.15);
             return Math.Pow(10.0, logKa2);
         }
 
