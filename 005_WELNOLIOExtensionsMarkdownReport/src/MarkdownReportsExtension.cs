@@ -20,7 +20,7 @@ namespace WELNOLIO.Extensions.MarkdownReports
         /// profile chart plots.
         /// </summary>
         const string _nf = "N4";
-        const string _cf = "N2";
+        const string _cf = "F2";
         const int _maxChartPts = 30;
         static readonly CultureInfo _ci = CultureInfo.InvariantCulture;
 

@@ -140,6 +140,7 @@ namespace WELNOLIO.Host
                         var kv = c.Split(':');
                         rx.Components[kv[0].Trim()] = new WELNOLIO.Thermodynamics.BaseClasses.ReactionStoichBase(kv[0].Trim(), double.Parse(kv[1], ci));
                     }
+                    rx.ID = A(el, "id", rx.ID);
                     rx.A = D(el, "A"); rx.B = A(el, "B") != null ? D(el, "B") : 0; rx.C = A(el, "C") != null ? D(el, "C") : 0; rx.D = A(el, "D") != null ? D(el, "D") : 0;
                     fs.Reactions[rx.ID] = rx;
                     break;
@@ -318,9 +319,11 @@ namespace WELNOLIO.Host
             return f.GetValue(target);
         }
 
-        /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet, "[..."/"{..." JSON.</summary>
+        /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet, "@units" its unit
+        /// system, "[..."/"{..." JSON.</summary>
         public static object ConvertText(HostRun run, string s, Type t)
         {
+            if (s == "@units") return run.Flowsheet.FlowsheetOptions.SelectedUnitSystem;
             if (s != null && s.StartsWith("@")) return s == "@flowsheet" ? run.Flowsheet : (object)Obj(run, s.Substring(1));
             var u = Nullable.GetUnderlyingType(t);
             if (u != null) return string.IsNullOrEmpty(s) ? null : ConvertText(run, s, u);
@@ -351,7 +354,8 @@ namespace WELNOLIO.Host
                     values = m.GetParameters().Select((p, i) => i < args.Count ? ConvertText(run, args[i], p.ParameterType) : p.DefaultValue).ToArray();
                 }
                 catch (FormatException) { continue; }
-                var result = m.Invoke(target, values);
+                // type= with an instance method: on a new instance of the class (an extension's report builder).
+                var result = m.Invoke(target ?? (m.IsStatic ? null : Activator.CreateInstance(type)), values);
                 if (m.ReturnType != typeof(void)) run.Out.WriteLine(name + " -> " + Printer.Show(result));
                 return;
             }
