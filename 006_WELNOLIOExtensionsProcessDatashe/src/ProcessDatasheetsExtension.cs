@@ -283,11 +283,11 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             // fired-heater profile adds the quotes; numeric stage labels need none.
             sb.AppendLine("    x-axis [" + string.Join(", ", xLabels) + "]");
             // Axis bounds and points are printed with the invariant culture so the decimal
-            // separator is always '.', which Mermaid needs. N2 also adds thousands separators
-            // (1,234.56), which may not parse in Mermaid.
-            sb.AppendLine("    y-axis \"" + yAxisLabel + "\" " + (lo - pad).ToString("N2", _ci) + " --> " + (hi + pad).ToString("N2", _ci));
+            // separator is always '.', which Mermaid needs, and in fixed-point: thousands
+            // separators would split a number in Mermaid's comma-separated list.
+            sb.AppendLine("    y-axis \"" + yAxisLabel + "\" " + (lo - pad).ToString("F2", _ci) + " --> " + (hi + pad).ToString("F2", _ci));
             foreach (var (name, values) in series)
-                sb.AppendLine("    line \"" + name + "\" [" + string.Join(", ", values.Select(v => v.ToString("N2", _ci))) + "]");
+                sb.AppendLine("    line \"" + name + "\" [" + string.Join(", ", values.Select(v => v.ToString("F2", _ci))) + "]");
             sb.AppendLine("```");
             sb.AppendLine();
             return sb.ToString();
@@ -529,7 +529,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             string sep = "│";
             string s0 = "Area: " + F(ahx.Area, su.area)
                      + "  " + sep + "  U: " + F(ahx.OverallCoefficientCalc, su.heat_transf_coeff)
-                     + "  " + sep + "  Duty: " + F(ahx.Q, su.heatflow)
+                     + "  " + sep + "  Duty: " + F(ahx.Q / 1000.0, su.heatflow)
                      + "  " + sep + "  LMTD: " + F(ahx.LMTD, su.deltaT);
             s.AppendLine($"  <text x=\"420\" y=\"{tableY}\" text-anchor=\"middle\" fill=\"#333\" font-size=\"11\">{s0}</text>");
 
@@ -646,7 +646,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             sb.AppendLine();
             sb.AppendLine("| Result | Value |");
             sb.AppendLine("|--------|-------|");
-            sb.AppendLine(Row("Duty (Q)",                    F(ahx.Q, su.heatflow)));
+            sb.AppendLine(Row("Duty (Q)",                    F(ahx.Q / 1000.0, su.heatflow)));
             sb.AppendLine(Row("LMTD",                        F(ahx.LMTD, su.deltaT)));
             sb.AppendLine(Row("LMTD Correction Factor (F)",  N(ahx.LMTD_F)));
             sb.AppendLine(Row("Heat Transfer Area",          F(ahx.Area, su.area)));
@@ -789,7 +789,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                     sb.AppendLine(Row("Specified Outlet T",  F(fh.SpecifiedOutletTemperature, su.temperature)));
                     break;
                 case FurnaceSpecMode.Duty:
-                    sb.AppendLine(Row("Specified Duty",      F(fh.SpecifiedDuty, su.heatflow)));
+                    sb.AppendLine(Row("Specified Duty",      F(fh.SpecifiedDuty / 1000.0, su.heatflow)));
                     break;
             }
             sb.AppendLine(Row("Internal HTC",          F(fh.InternalHeatTransferCoefficient, su.heat_transf_coeff)));
@@ -837,7 +837,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             sb.AppendLine(Row("Longitudinal Pitch",      string.Format("{0:N1} mm", cs.LongitudinalPitch * 1000.0)));
             sb.AppendLine(Row("Tube Arrangement",        cs.Arrangement.ToString()));
             sb.AppendLine(Row("Fin Type",                cs.FinType.ToString()));
-            if (cs.FinType != FinType.None)
+            if (cs.FinType != FinType.Bare)
             {
                 sb.AppendLine(Row("Fin Height",          string.Format("{0:N1} mm", cs.FinHeight * 1000.0)));
                 sb.AppendLine(Row("Fin Thickness",       string.Format("{0:N2} mm", cs.FinThickness * 1000.0)));
@@ -891,8 +891,8 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             sb.AppendLine();
             sb.AppendLine("| Result | Value |");
             sb.AppendLine("|--------|-------|");
-            sb.AppendLine(Row("Total Duty Absorbed",           F(r.TotalDutyAbsorbed, su.heatflow)));
-            sb.AppendLine(Row("Total Heat Released",           F(r.TotalHeatReleased, su.heatflow)));
+            sb.AppendLine(Row("Total Duty Absorbed",           F(r.TotalDutyAbsorbed / 1000.0, su.heatflow)));
+            sb.AppendLine(Row("Total Heat Released",           F(r.TotalHeatReleased / 1000.0, su.heatflow)));
             sb.AppendLine(Row("Thermal Efficiency",            P(r.ThermalEfficiency)));
             sb.AppendLine(Row("Fuel Consumption",              F(r.FuelConsumption, su.massflow)));
             sb.AppendLine(Row("Process Outlet Temperature",    F(r.ProcessOutletTemperature, su.temperature)));
@@ -913,7 +913,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 sb.AppendLine(Row("Fuel LHV (mass)",              string.Format("{0:N3} MJ/kg",  comb.LHVMass / 1e6)));
                 sb.AppendLine(Row("Stoichiometric Air Flow",      string.Format("{0:N4} mol/s",  comb.StoichiometricAirMolarFlow)));
                 sb.AppendLine(Row("Actual Air Flow",              F(comb.ActualAirMassFlow, su.massflow)));
-                sb.AppendLine(Row("Heat Released (LHV basis)",    F(comb.HeatReleased, su.heatflow)));
+                sb.AppendLine(Row("Heat Released (LHV basis)",    F(comb.HeatReleased / 1000.0, su.heatflow)));
                 sb.AppendLine(Row("Adiabatic Flame Temperature",  F(comb.AdiabaticFlameTemperature, su.temperature)));
                 sb.AppendLine(Row("Flue Gas Total Flow",          F(comb.FlueGasTotalMassFlow, su.massflow)));
                 sb.AppendLine(Row("Flue Gas — CO₂",              string.Format("{0:N2} mol%", xCO2 * 100.0)));
@@ -933,7 +933,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 sb.AppendLine();
                 sb.AppendLine("| Property | Value |");
                 sb.AppendLine("|----------|-------|");
-                sb.AppendLine(Row("Duty Absorbed",               F(rsr.DutyAbsorbed, su.heatflow)));
+                sb.AppendLine(Row("Duty Absorbed",               F(rsr.DutyAbsorbed / 1000.0, su.heatflow)));
                 sb.AppendLine(Row("Fraction of Total Duty",      P(rsr.FractionOfTotalDuty)));
                 sb.AppendLine(Row("Bridgewall Temperature",      F(rsr.BridgewallTemperature, su.temperature)));
                 sb.AppendLine(Row("Average Heat Flux",           string.Format("{0:N2} kW/m²", rsr.AverageHeatFlux / 1000.0)));
@@ -954,7 +954,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 sb.AppendLine();
                 sb.AppendLine("| Property | Value |");
                 sb.AppendLine("|----------|-------|");
-                sb.AppendLine(Row("Duty Absorbed",            F(ssr.DutyAbsorbed, su.heatflow)));
+                sb.AppendLine(Row("Duty Absorbed",            F(ssr.DutyAbsorbed / 1000.0, su.heatflow)));
                 sb.AppendLine(Row("Gas Outlet Temperature",   F(ssr.GasOutletTemperature, su.temperature)));
                 sb.AppendLine();
             }
@@ -967,7 +967,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 sb.AppendLine();
                 sb.AppendLine("| Property | Value |");
                 sb.AppendLine("|----------|-------|");
-                sb.AppendLine(Row("Duty Absorbed",               F(csr.DutyAbsorbed, su.heatflow)));
+                sb.AppendLine(Row("Duty Absorbed",               F(csr.DutyAbsorbed / 1000.0, su.heatflow)));
                 sb.AppendLine(Row("Flue Gas Outlet Temperature", F(csr.FlueGasOutletTemperature, su.temperature)));
                 sb.AppendLine(Row("Process Fluid Outlet Temperature", F(csr.ProcessFluidOutletTemperature, su.temperature)));
                 sb.AppendLine(Row("Overall U",                   F(csr.OverallHeatTransferCoefficient, su.heat_transf_coeff)));
