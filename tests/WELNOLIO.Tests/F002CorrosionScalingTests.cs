@@ -1,0 +1,68 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using WELNOLIO.CorrosionScaling;
+using WELNOLIO.Host;
+using WELNOLIO.UnitOperations.AdvancedHeatExchanger;
+using Xunit;
+
+namespace WELNOLIO.Tests
+{
+    public class F002CorrosionScalingTests
+    {
+        /// <summary>Runs examples/NNN-….xml on the Host with each plug-in taken, by file name, from the test's own folder.</summary>
+        internal static HostRun Example(string file, StringWriter output = null)
+        {
+            var bin = AppDomain.CurrentDomain.BaseDirectory;
+            var dir = bin;
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            var xml = Regex.Replace(File.ReadAllText(Path.Combine(dir, "examples", file)), "<Plugin>[^<]*?([^/<]+)</Plugin>",
+                m => "<Plugin>" + Path.Combine(bin, m.Groups[1].Value) + "</Plugin>");
+            return Program.Run(xml, Path.Combine(dir, "examples"), output ?? new StringWriter());
+        }
+
+        [Fact]
+        public void SelfTestProgramPasses()
+        {
+            var console = Console.Out;
+            var output = new StringWriter();
+            Console.SetOut(output);
+            try { CorrosionScalingTests.RunAll(); }
+            finally { Console.SetOut(console); }
+            Assert.Contains("All tests passed.", output.ToString());
+        }
+
+        [Fact]
+        public void ExtensionRefusesAndThePipeAndExchangerAnalysesRunBehindIt()
+        {
+            var output = new StringWriter();
+            var r = Example("002-corrosion-scaling.xml", output);
+            Assert.Equal(1, r.Errors);
+            Assert.Contains("ERROR in <Extension>: Exception: You need a higher level WELNOLIO Patreon subscription", output.ToString());
+
+            // Pipe: two sections of the 0.1 m bore; hard water (alkalinity = carbonate, 4 mmol/kg) speciates near pH 8.
+            var pipe = F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects["PIPE-1"]);
+            Assert.Equal(2, Convert.ToInt32(pipe["CSA_SectionCount"]));
+            Assert.Equal(100.0, (double)pipe["CSA_Sec0_DI_mm"], 6);
+            Assert.InRange((double)pipe["CSA_Sec0_pH_worst"], 7.8, 8.3);
+            Assert.InRange((double)pipe["CSA_MaxLSI"], 1.0, 2.0);
+            Assert.Contains("## Section-by-Section Summary", (string)pipe["CSA_MarkdownReport"]);
+
+            // Host exchanger: the cooling water (more ions, less water) is analysed; calcite's solubility
+            // falls as it heats, so the worst LSI sits at its 45 °C outlet.
+            var hx = F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects["HX-1"]);
+            Assert.Equal("Cold", hx["CSA_ProcessSide"]);
+            Assert.Equal(45.0, (double)hx["CSA_WorstLSI_T_C"], 1);
+            Assert.Equal(836.0, (double)hx["CSA_HeatDuty_kW"], 6);
+            Assert.Equal(11500.0, (double)hx["CSA_UA_WperK"], 6);
+
+            // Advanced exchanger (022 calculated it): its duty in kW and its design data.
+            var ahx = (AdvancedHeatExchanger)r.Flowsheet.SimulationObjects["AHX-1"];
+            var a = F004LifeCycleAssessmentTests.Extra(ahx);
+            Assert.Equal(ahx.Q / 1000, (double)a["CSA_HeatDuty_kW"], 6);
+            Assert.Equal("AEL", a["CSA_TEMA_Type"]);
+            Assert.Contains("## 5. Advanced HX Design Data", (string)a["CSA_MarkdownReport"]);
+        }
+    }
+}
