@@ -6,3 +6,5 @@ namespace WELNOLIO.SharedClasses.Extras { internal static class NamespaceMarker 
 namespace WELNOLIO.SharedClasses.Extensions { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.Methods { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.Streams { internal static class NamespaceMarker { } }
+namespace WELNOLIO.SharedClasses.ExtensionMethods { internal static class NamespaceMarker { } }
+namespace WELNOLIO.SharedClasses.Flowsheet { internal static class NamespaceMarker { } }
