@@ -30,6 +30,8 @@ namespace WELNOLIO.Interfaces.Enums
     }
 
     public enum PhaseName { Liquid, Vapor, Mixture, Solid }
+    /// <summary>What a flowsheet snapshot holds.</summary>
+    public enum SnapshotType { ThermodynamicProperties }
 }
 
 namespace WELNOLIO.Interfaces.Enums.GraphicObjects
