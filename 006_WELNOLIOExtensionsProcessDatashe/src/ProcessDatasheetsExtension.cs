@@ -1078,7 +1078,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             sb.AppendLine(Row("Desorption Temperature",           F(cfg.DesorptionTemperature, su.temperature)));
             sb.AppendLine();
 
-            if (cfg.OperationMode == OperationMode.PSA)
+            if (cfg.OperationMode == OperationMode.PSACycle)
             {
                 sb.AppendLine("## PSA Cycle Parameters");
                 sb.AppendLine();
@@ -1121,7 +1121,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 // heading, with no table.
                 switch (cfg.IsothermModel)
                 {
-                    case IsothermModel.Langmuir1:
+                    case IsothermModel.Langmuir:
                         // ΔH is stored in J/mol and shown in kJ/mol.
                         sb.AppendLine("| Component | qSat₁ [mol/kg] | b₀₁ [Pa⁻¹] | ΔH₁ [kJ/mol] |");
                         sb.AppendLine("|-----------|--------------|------------|--------------|");
@@ -1129,7 +1129,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                             sb.AppendLine(string.Format("| {0} | {1:N4} | {2:E2} | {3:N2} |",
                                 cd.ComponentName, cd.qSat1, cd.b0_1, cd.dH1 / 1000.0));
                         break;
-                    case IsothermModel.Langmuir2:
+                    case IsothermModel.DualSiteLangmuir:
                         sb.AppendLine("| Component | qSat₁ | b₀₁ | ΔH₁ | qSat₂ | b₀₂ | ΔH₂ |");
                         sb.AppendLine("|-----------|-------|-----|-----|-------|-----|-----|");
                         foreach (var cd in cfg.ComponentData)
@@ -1200,7 +1200,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             sb.AppendLine(Row("Key Component Recovery",      P(r.KeyComponentRecovery)));
             sb.AppendLine(Row("Desorbate Purity (key comp.)",P(r.KeyComponentPurityDesorbate)));
             sb.AppendLine(Row("Raffinate Purity (key comp.)",P(r.KeyComponentPurityRaffinate)));
-            sb.AppendLine(Row("Heat of Adsorption",          F(r.HeatOfAdsorption, su.heatflow)));
+            sb.AppendLine(Row("Heat of Adsorption",          F(r.HeatOfAdsorption / 1000.0, su.heatflow)));
             if (r.PressureDrop > 0)
                 sb.AppendLine(Row("Bed Pressure Drop (Ergun)", F(r.PressureDrop, su.deltaP)));
             sb.AppendLine();

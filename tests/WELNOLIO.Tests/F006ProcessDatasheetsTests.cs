@@ -1,0 +1,48 @@
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using WELNOLIO.UnitOperations.AdvancedHeatExchanger;
+using WELNOLIO.UnitOperations.FiredHeater.Models;
+using WELNOLIO.UnitOperations.ZeoliteAdsorber;
+using Xunit;
+
+namespace WELNOLIO.Tests
+{
+    public class F006ProcessDatasheetsTests
+    {
+        [Fact]
+        public void ExtensionRefusesAndTheDatasheetsAreBuiltBehindIt()
+        {
+            var output = new StringWriter();
+            var r = F002CorrosionScalingTests.Example("006-process-datasheets.xml", output);
+            var text = output.ToString();
+            Assert.Equal(1, r.Errors);
+            Assert.Contains("ERROR in <Extension>: Exception: Unable to retrieve a valid/active Premium Supporter subscription", text);
+
+            // Before the calculation: heater, adsorber and bed stop after their configuration.
+            Assert.Equal(new[] { "FiredHeaterReport", "ZeoliteAdsorberReport", "CopperBedReport", "AdvancedHeatExchangerReport",
+                                 "FiredHeaterReport", "ZeoliteAdsorberReport", "CopperBedReport" },
+                Regex.Matches(text, "^(\\w+) -> # Process Datasheet", RegexOptions.Multiline).Cast<Match>().Select(m => m.Groups[1].Value));
+            Assert.Equal(3, Regex.Matches(text, "has not been calculated yet").Count);
+            Assert.Equal(1, Regex.Matches(text, "<svg ").Count);
+
+            // Heat flows are kept in W by the unit operations and shown in kW.
+            string Kw(double watts) => (watts / 1000).ToString("N4", CultureInfo.InvariantCulture) + " kW |";
+            var ahx = (AdvancedHeatExchanger)r.Flowsheet.SimulationObjects["AHX-1"];
+            var fh = (FiredHeaterUnitOperation)r.Flowsheet.SimulationObjects["FHT-1"];
+            var za = (ZeoliteAdsorberUnitOperation)r.Flowsheet.SimulationObjects["ZA-1"];
+            Assert.Contains("| Duty (Q) | " + Kw(ahx.Q), text);
+            Assert.Contains("| Total Duty Absorbed | " + Kw(fh.Results.TotalDutyAbsorbed), text);
+            Assert.Contains("| Heat of Adsorption | " + Kw(za.Results.HeatOfAdsorption), text);
+            Assert.Contains("## PSA Cycle Steps", text);
+            Assert.Contains("## Wheeler-Jonas Breakthrough Analysis", text);
+            Assert.Contains("| Fin Efficiency |", text);
+
+            // Mermaid data: numbers separated by ", " and nothing else.
+            foreach (Match m in Regex.Matches(text, "    line \"[^\"]*\" \\[([^\\]]*)\\]"))
+                foreach (var v in m.Groups[1].Value.Split(new[] { ", " }, System.StringSplitOptions.None))
+                    Assert.Matches("^-?[0-9]+\\.[0-9]{2}$", v);
+        }
+    }
+}
