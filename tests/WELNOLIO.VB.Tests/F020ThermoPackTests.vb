@@ -4,6 +4,7 @@ Imports WELNOLIO.Extensions.PropertyPackages.ThermoPack
 ''' <summary>
 ''' 020: the ThermoPack packages on the Host (through the thermopack stand-in module, stubs/thermopack).
 ''' </summary>
+<Collection("Windows Forms")>
 Public Class F020ThermoPackTests
 
     ' Python started as the host starts it, before the flowsheets (in the test runner it fails when first

@@ -125,6 +125,8 @@ namespace WELNOLIO.XMLSerializer
                 foreach (var item in seq) { var x = new XElement("Item"); WriteValue(x, item, it); el.Add(x); }
                 return;
             }
+            // A value held under an interface or abstract type (a phase's ICompound) names its class.
+            if (t != declared && (declared.IsInterface || declared.IsAbstract)) el.SetAttributeValue("Type", t.AssemblyQualifiedName);
             el.Add(Serialize(value));
         }
 
@@ -174,7 +176,7 @@ namespace WELNOLIO.XMLSerializer
                 foreach (var x in items) l.Add(x);
                 return l;
             }
-            var obj = existing ?? Activator.CreateInstance(u);
+            var obj = existing ?? Activator.CreateInstance((string)el.Attribute("Type") != null ? Type.GetType((string)el.Attribute("Type"), true) : u);
             Deserialize(obj, el.Elements().ToList());
             return obj;
         }
