@@ -34,6 +34,17 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ProfileSegmentsAtTheInletTemperatureKeepTheInletSpeciation()
+        {
+            // Test 7's water: 3 mmol/kg of carbonate and no alkalinity, so nearly all of it is dissolved CO2.
+            var inlet = WELNOLIO.CorrosionScaling.Models.ElectrolyteSpeciation.Compute(303.15, 500000, 0.003, 0, 0.002, 0.004, 0.002, 0, 0, 0.08, 0.002, 0.09, 0, 0);
+            var a = HeatExchangerAnalysis.Analyze(inlet, 303.15, 303.15, 313.15, 313.15, 500000, 0.5, 0, 0,
+                new WELNOLIO.CorrosionScaling.Models.EquipmentParameters { InnerDiameter_m = 0.02, FluidVelocity_ms = 1.5 }, 5);
+            Assert.InRange(inlet.pH, 4.2, 4.7);
+            Assert.All(a.Segments, s => Assert.Equal(inlet.pH, s.Corrosion.pH, 6));
+        }
+
+        [Fact]
         public void ExtensionRefusesAndThePipeAndExchangerAnalysesRunBehindIt()
         {
             var output = new StringWriter();

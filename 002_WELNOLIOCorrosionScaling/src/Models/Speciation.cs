@@ -292,6 +292,8 @@ namespace WELNOLIO.CorrosionScaling.Models
                 ["CO32-"] = C_CO3f,
                 ["HS-"]   = C_HSf,
                 ["S2-"]   = C_S2f,
+                // The neutral rest of the carbonate (dissolved CO2), so its total can be rebuilt.
+                ["CO2aq"] = totalCarbonate_molal - C_HCO3f - C_CO3f,
             };
 
             // 4. Activity coefficients via extended Debye-Huckel
