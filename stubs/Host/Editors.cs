@@ -69,15 +69,23 @@ namespace WELNOLIO.Host
         /// controls, the value column of the row named `row` for grids; `png` takes a screenshot.
         /// Tool strip items: a combo box takes the item's text, a button is clicked (a dialog it opens is
         /// answered, Dialogs.Answer). Tree views: the node whose text holds the value is selected (and
-        /// checked or unchecked by `check`).</summary>
+        /// checked or unchecked by `check`). A control without a Name is found as in dialogs (its text,
+        /// its label, its type): a button is clicked (its dialogs answered), a tab page selected. What the
+        /// input changed on screen is printed.</summary>
         public static void Input(HostRun run, XElement el)
         {
             string name = (string)el.Attribute("control"), value = (string)el.Attribute("value");
-            var item = open.Where(f => !f.IsDisposed).SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
-            var c = item?.Owner ?? open.Where(f => !f.IsDisposed).SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault();
+            var forms = open.Where(f => !f.IsDisposed).Reverse().ToList();
+            var item = forms.SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Cast<ToolStripItem>())
+                .FirstOrDefault(x => x.Name == name || x.Text == name);
+            var c = item?.Owner ?? forms.SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
+                ?? forms.Select(f => Dialogs.Find(f, name)).FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
+            var shown = Dialogs.Shown(c.FindForm());
             if (item is ToolStripComboBox tcb) tcb.SelectedItem = tcb.Items.Cast<object>().First(x => x.ToString() == value);
             else if (item != null) Dialogs.Answer(run, el, item.PerformClick);
+            else if (c is Button btn) Dialogs.Answer(run, el, btn.PerformClick);
+            else if (c is TabPage page) ((TabControl)page.Parent).SelectedTab = page;
             else if (c is TreeView tree)
             {
                 tree.SelectedNode = Nodes(tree.Nodes).First(n => n.Text.Contains(value));
@@ -92,6 +100,7 @@ namespace WELNOLIO.Host
             else c.Text = value;
             Pump();
             run.Out.WriteLine("Editor input: " + name + " " + (string)el.Attribute("row") + " = " + value);
+            Dialogs.Changes(run, c.FindForm(), shown);
             var png = (string)el.Attribute("png");
             if (png != null)
             {
@@ -127,12 +136,12 @@ namespace WELNOLIO.Host
             for (int i = 0; i < 10; i++) { Application.DoEvents(); Thread.Sleep(20); }
         }
 
-        /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out).</summary>
+        /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out), within the screen.</summary>
         internal static Bitmap Screenshot(Form f)
         {
             f.Activate();
             Pump();
-            var r = f.RectangleToScreen(f.ClientRectangle);
+            var r = Rectangle.Intersect(f.RectangleToScreen(f.ClientRectangle), Screen.PrimaryScreen.Bounds);
             var bmp = new Bitmap(r.Width, r.Height);
             using (var g = Graphics.FromImage(bmp)) g.CopyFromScreen(r.Location, Point.Empty, r.Size);
             return bmp;

@@ -24,6 +24,8 @@ namespace WELNOLIO.Host
     {
         public Flowsheet Flowsheet { get; } = new Flowsheet();
         public List<Assembly> Plugins { get; } = new List<Assembly>();
+        /// <summary>The extender menu items run, for Release.</summary>
+        public List<object> Extenders { get; } = new List<object>();
         public int Errors { get; set; }
         public TextWriter Out { get; set; }
         public string BaseDir { get; set; }
@@ -185,6 +187,14 @@ namespace WELNOLIO.Host
                     break;
                 case "CloseEditors":
                     Editors.CloseAll(run);
+                    break;
+                case "Release":
+                    // As the host does when the flowsheet closes: the extender items run release their resources.
+                    foreach (var ext in run.Extenders) ext.GetType().GetMethod("ReleaseResources", Type.EmptyTypes)?.Invoke(ext, null);
+                    Application.DoEvents();
+                    var left = Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => "\"" + f.Text + "\"").ToList();
+                    run.Out.WriteLine("Released " + run.Extenders.Count + " extender item(s); windows open: " + (left.Count == 0 ? "none" : string.Join(", ", left)));
+                    run.Extenders.Clear();
                     break;
                 case "Draw":
                     Draw(run, el);
@@ -376,6 +386,7 @@ namespace WELNOLIO.Host
                 ext = ((System.Collections.IEnumerable)coll.GetValue(ext)).Cast<object>().First(x =>
                     new[] { "ID", "DisplayText" }.Any(p => x.GetType().GetProperty(p)?.GetValue(x) as string == A(el, "item")));
             ext.GetType().GetMethod("SetFlowsheet")?.Invoke(ext, new object[] { run.Flowsheet });
+            run.Extenders.Add(ext);
             var before = Application.OpenForms.Cast<Form>().ToList();
             // A modal dialog the item opens is answered as the element says (Dialogs.Answer).
             Dialogs.Answer(run, el, () => ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null));

@@ -38,7 +38,7 @@ namespace WELNOLIO.Extensions.EquipmentDB
             pump.Eficiencia = data.EfficiencyDesign * 100.0;
 
             // Pump type from category
-            if (data.Category == IndustrialPumpCategory.Centrifugal)
+            if (data.Category == PumpCategory.Centrifugal)
                 pump.PumpType = "Centrifugal";
 
             // Apply curves if available
@@ -194,12 +194,14 @@ namespace WELNOLIO.Extensions.EquipmentDB
                     effCurve.yunit = "%";
                     effCurve.Enabled = true;
 
+                    // Map points are dimensionless, phi = Q/(n·d³) and psi = h/(n²·d²) with n in rev/s
+                    // (as CompressorCatalogService reads them), taken at this line's speed.
+                    double n = sl.SpeedFraction * data.DesignSpeedRpm / 60.0;
+                    double d = frame.ImpellerDiameterMm / 1000.0;
                     foreach (MapPoint pt in sl.Points)
                     {
-                        // Map points are dimensionless; flow and head are scaled by the frame
-                        // maxima, e.g. Phi 0.5 with 20000 m³/h max gives 10000 m³/h.
-                        double flowM3h = pt.Phi * frame.InletFlowMaxAm3h;
-                        double head = pt.Psi * frame.MaxPolytropicHeadKJkg;
+                        double flowM3h = pt.Phi * n * d * d * d * 3600.0;
+                        double head = pt.Psi * n * n * d * d / 1000.0;
 
                         headCurve.X.Add(flowM3h);
                         headCurve.Y.Add(head);

@@ -300,7 +300,7 @@ namespace WELNOLIO.UnitOperations.Pumps
 
         /// <summary>
         /// Result is set before the centrifugal fields are filled. For reciprocating or rotary
-        /// frames, only the identity, frame, material and seal are populated. Numeric fields stay
+        /// frames, only the identity, rated speed, frame, material and seal are populated. Numeric fields stay
         /// 0, and the coefficient arrays stay null.
         /// </summary>
         private void OnOk(object sender, EventArgs e)
@@ -313,6 +313,7 @@ namespace WELNOLIO.UnitOperations.Pumps
                 Description = _pump.Description,
                 Category = _pump.Category,
                 Api610Type = _pump.Api610Type?.ToString(),
+                SpeedRpm = _pump.SpeedRpm,
                 Frame = _cmbFrame.SelectedItem?.ToString() ?? "",
                 MaterialGroup = _cmbMaterial.SelectedItem?.ToString() ?? "",
                 SealArrangement = _cmbSeal.SelectedItem?.ToString() ?? ""

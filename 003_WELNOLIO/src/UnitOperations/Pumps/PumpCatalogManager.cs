@@ -85,7 +85,7 @@ namespace WELNOLIO.UnitOperations.Pumps
             _statusStrip.Items.Add(_statusLabel);
 
             // --- Main Split Container (Left: Tree | Right: Content) ---
-            _mainSplit = new SplitContainer { Dock = DockStyle.Fill, FixedPanel = FixedPanel.Panel1, Panel1MinSize = 300, SplitterDistance = 300 };
+            _mainSplit = new SplitContainer { Dock = DockStyle.Fill, Size = this.Size, FixedPanel = FixedPanel.Panel1, Panel1MinSize = 300, SplitterDistance = 300 };
 
             // Left Panel: Search + Tree
             var leftPanel = new Panel { Dock = DockStyle.Fill };
@@ -98,7 +98,7 @@ namespace WELNOLIO.UnitOperations.Pumps
             _mainSplit.Panel1.Controls.Add(leftPanel);
 
             // Right Panel: Master Grid (Top) | Detail Tabs (Bottom)
-            _rightSplit = new SplitContainer { Dock = DockStyle.Fill, Orientation = Orientation.Horizontal, SplitterDistance = 250 };
+            _rightSplit = new SplitContainer { Dock = DockStyle.Fill, Size = this.Size, Orientation = Orientation.Horizontal, SplitterDistance = 250 };
 
             _lblMasterTitle = new Label
             {
