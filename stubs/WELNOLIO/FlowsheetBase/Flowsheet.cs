@@ -15,12 +15,12 @@ namespace WELNOLIO.FlowsheetBase
 {
     public class FlowsheetOptions : IFlowsheetOptions
     {
-        public IUnitsOfMeasure SelectedUnitSystem { get; set; } = new SI();
+        public Units SelectedUnitSystem { get; set; } = new SI();
         public string NumberFormat { get; set; } = "N4";
         public string FractionNumberFormat { get; set; } = "N4";
     }
 
-    public class Flowsheet : IFlowsheet
+    public class Flowsheet : IFlowsheet, IFlowsheetGUI
     {
         public Dictionary<string, ISimulationObject> SimulationObjects { get; } = new Dictionary<string, ISimulationObject>();
         public Dictionary<string, IGraphicObject> GraphicObjects { get; } = new Dictionary<string, IGraphicObject>();
@@ -28,6 +28,8 @@ namespace WELNOLIO.FlowsheetBase
         public Dictionary<string, ICompoundConstantProperties> SelectedCompounds { get; } = new Dictionary<string, ICompoundConstantProperties>();
         public IFlowsheetOptions FlowsheetOptions { get; } = new FlowsheetOptions();
         public dynamic ExtraProperties { get; set; } = new System.Dynamic.ExpandoObject();
+
+        public ISimulationObject GetFlowsheetSimulationObject(string tag) => SimulationObjects.Values.FirstOrDefault(o => o.GraphicObject?.Tag == tag);
 
         /// <summary>Messages shown, in order, with their type.</summary>
         public List<Tuple<IFlowsheet.MessageType, string>> Messages { get; } = new List<Tuple<IFlowsheet.MessageType, string>>();

@@ -11,6 +11,8 @@ namespace WELNOLIO.Interfaces
         double Critical_Pressure { get; set; }
         double Acentric_Factor { get; set; }
         double Normal_Boiling_Point { get; set; }
+        /// <summary>1 for a pseudocomponent (petroleum fraction), else 0.</summary>
+        int IsPF { get; set; }
         int Charge { get; set; }
         bool IsHydratedSalt { get; set; }
         double TemperatureOfFusion { get; set; }
