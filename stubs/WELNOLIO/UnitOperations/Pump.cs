@@ -1,8 +1,10 @@
 // Stand-in for the host simulator: the pump. Raises its liquid inlet to OutletPressure (Pa) at an
 // efficiency (%); DeltaQ is the power (kW) = mass flow x pressure rise / density / efficiency.
 // Results: Pout (Pa), OutletTemperature (K), DeltaT (K), DeltaP (Pa); NPSH (m) is what the host sets.
+// Also holds its type, calculation mode and performance curves (not used by this calculation).
 using System;
 using WELNOLIO.Interfaces.Enums.GraphicObjects;
+using WELNOLIO.UnitOperations.UnitOperations.Auxiliary.PumpOps;
 
 namespace WELNOLIO.UnitOperations.UnitOperations
 {
@@ -13,8 +15,13 @@ namespace WELNOLIO.UnitOperations.UnitOperations
 
         public double OutletPressure { get; set; } = 101325;
         public double Efficiency { get; set; } = 75;
+        /// <summary>The efficiency (%) under its other name.</summary>
+        public double Eficiencia { get => Efficiency; set => Efficiency = value; }
+        public enum CalculationMode { OutletPressure, Curves }
+        public CalculationMode CalcMode { get; set; }
+        public string PumpType { get; set; } = "";
+        public CurveSet PumpCurveSet { get; set; } = new CurveSet();
         public double? DeltaQ { get; set; }
-        public string CalcMode { get; set; } = "OutletPressure";
         public double Pout { get; set; }
         public double OutletTemperature { get; set; }
         public double DeltaT { get; set; }

@@ -1,6 +1,6 @@
 // Stand-in for the host simulator: what the compressor and the expander share, as plug-ins read it after
 // the host calculated them: power (kW), efficiencies (%), outlet temperature (K) and pressure (Pa),
-// changes (K, Pa), pressure ratio, heads (m) and coefficients.
+// changes (K, Pa), pressure ratio, heads (m) and coefficients; calculation mode and process path.
 using System;
 
 namespace WELNOLIO.UnitOperations.UnitOperations
@@ -8,11 +8,14 @@ namespace WELNOLIO.UnitOperations.UnitOperations
     [Serializable]
     public abstract class RotatingMachine : HostUnitOperation
     {
+        public enum ProcessPathType { Adiabatic, Polytropic }
+        public enum CalculationMode { OutletPressure, Curves }
+
         public double DeltaQ { get; set; }
-        public string CalcMode { get; set; } = "OutletPressure";
-        public string ProcessPath { get; set; } = "Adiabatic";
+        public CalculationMode CalcMode { get; set; }
+        public ProcessPathType ProcessPath { get; set; }
         public double AdiabaticEfficiency { get; set; } = 75;
-        public double PolytropicEfficiency { get; set; }
+        public double PolytropicEfficiency { get; set; } = 75;
         public double POut { get; set; }
         public double OutletTemperature { get; set; }
         public double DeltaT { get; set; }
