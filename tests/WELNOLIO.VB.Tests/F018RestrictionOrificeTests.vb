@@ -39,7 +39,7 @@ Public Class F018RestrictionOrificeTests
     <Fact>
     Public Sub SizingGivesTheDiameterAndFlowModeTheFlowWithBothOutlets()
         Dim r = Run("<Property name='Mass Flow Rate' value='0.4'/>")
-        Assert.Equal(0, r.Errors)
+        Assert.True(r.Errors = 0, r.Out.ToString())
         Dim o = Ro(r)
         Dim rho = S(r, "Feed").Phases(2).Properties.density.Value
         Assert.Equal(o.OrificeDiameter / 0.0525, o.Beta, 0.000001)
@@ -59,7 +59,7 @@ Public Class F018RestrictionOrificeTests
         ' (not of the first guess, half the feed).
         Dim d = o.OrificeDiameter
         r = Run("<Set path='SizingMode' value='False'/><Property name='Orifice Diameter' value='" & d.ToString("R", CultureInfo.InvariantCulture) & "'/>")
-        Assert.Equal(0, r.Errors)
+        Assert.True(r.Errors = 0, r.Out.ToString())
         Assert.Equal(0.4, Ro(r).MassFlowRate, 0.00001)
         Assert.Equal(1.0, Reynolds(r, Ro(r).MassFlowRate, d) / Ro(r).Reynolds, 0.00001)
         Assert.Equal(Ro(r).MassFlowRate, S(r, "Out1").GetMassFlow(), 12)
@@ -69,7 +69,7 @@ Public Class F018RestrictionOrificeTests
     <Fact>
     Public Sub LiquidFeedAndFlowAboveTheFeedGiveTheCodesErrors()
         Dim r = Run("<Property name='Mass Flow Rate' value='0.4'/>", feed:="Methane:0, Ethane:0, Water:1")
-        Assert.Equal(1, r.Errors)
+        Assert.True(r.Errors = 1, r.Out.ToString())
         Assert.Equal("Inlet stream must be 100% gas", Ro(r).ErrorMessage)
         Assert.False(S(r, "Out1").Calculated)
         r = Run("<Property name='Mass Flow Rate' value='2'/>")
@@ -82,7 +82,7 @@ Public Class F018RestrictionOrificeTests
         Dim r = Run("<Property name='Mass Flow Rate' value='0.4'/>",
                     "<Calculate/><Editor object='RO' png='" & png & "' keepOpen='true'/>" &
                     "<EditorInput control='gridInput' row='Mass Flow Rate' value='0.2'/><CloseEditors/>")
-        Assert.Equal(0, r.Errors)
+        Assert.True(r.Errors = 0, r.Out.ToString())
         Assert.True(New FileInfo(png).Length > 1000)
         Assert.Equal(0.2, Ro(r).MassFlowRate)
         Assert.Equal(0.2, S(r, "Out1").GetMassFlow(), 9)
@@ -94,7 +94,7 @@ Public Class F018RestrictionOrificeTests
         Dim file = Path.Combine(Path.GetTempPath(), "f018-ro.xml")
         Dim r = Run("<Property name='Mass Flow Rate' value='0.4'/>",
                     "<Calculate/><Save object='RO' file='" & file & "'/><UnitOperation name='RO2' type='RestrictionOrifice'/><Load object='RO2' file='" & file & "'/>")
-        Assert.Equal(0, r.Errors)
+        Assert.True(r.Errors = 0, r.Out.ToString())
         Assert.Equal(Ro(r).OrificeDiameter, Ro(r, "RO2").OrificeDiameter)
         Assert.Equal(0.0525, Ro(r, "RO2").PipeInternalDiameter)
         Assert.Equal(Ro(r).C, CType(Ro(r).CloneXML(), RestrictionOrifice).C)

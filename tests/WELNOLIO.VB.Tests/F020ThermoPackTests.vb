@@ -3,7 +3,9 @@ Imports WELNOLIO.Extensions.PropertyPackages.ThermoPack
 
 ''' <summary>
 ''' 020: the ThermoPack packages on the Host (through the thermopack stand-in module, stubs/thermopack).
+''' The example opens the package's editor: with the other editor tests, one at a time (F018).
 ''' </summary>
+<Collection("Windows Forms")>
 Public Class F020ThermoPackTests
 
     ' Python started as the host starts it, before the flowsheets (in the test runner it fails when first
@@ -33,7 +35,7 @@ Public Class F020ThermoPackTests
         Assert.Contains("K (y/x): Methane 2.568", text)
         Assert.Contains("Editor opened: ""ThermoPack Property Package"" (Editor", text)
         Assert.Contains("ERROR in <Save>: Exception: Thermopack Property Package: Unable to retrieve a valid/active Premium Supporter subscription", text)
-        Assert.Equal(1, run.Errors)
+        Assert.True(run.Errors = 1, run.Out.ToString())
     End Sub
 
     ' A compound with no ThermoPack identifier is not supported and its stream does not calculate; SRK gives
@@ -47,11 +49,11 @@ Public Class F020ThermoPackTests
             Examples(), output)
         Assert.False(DirectCast(run.Flowsheet.PropertyPackages("SRK"), ThermoPackSRKPropertyPackage).SupportsComponent(Nothing))
         Assert.Contains("no ThermoPack identifier", output.ToString())
-        Assert.Equal(1, run.Errors)
+        Assert.True(run.Errors = 1, run.Out.ToString())
         run = Program.Run(head & "Methane, Ethane, Propane, N-butane</Compounds><PropertyPackage name='SRK' type='ThermoPackSRKPropertyPackage' />" &
             "<MaterialStream name='Dew' P='3000000' VF='1' spec='PVF' molarflow='1' composition='Methane:0.8, Ethane:0.1, Propane:0.06, N-butane:0.04' />" &
             "<Calculate object='Dew' /></Host>", Examples(), New StringWriter())
-        Assert.Equal(0, run.Errors)
+        Assert.True(run.Errors = 0, run.Out.ToString())
         Dim dew = DirectCast(run.Flowsheet.SimulationObjects("Dew"), WELNOLIO.Thermodynamics.Streams.MaterialStream).GetTemperature()
         Assert.InRange(dew, 265, 285)
         Assert.NotInRange(dew, 275.4, 275.7)

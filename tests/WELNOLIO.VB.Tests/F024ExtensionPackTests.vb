@@ -82,7 +82,7 @@ Public Class F024ExtensionPackTests
         Assert.Equal(0.0, tpv.GetPropertyValue("Wilson-1: Water / Ethanol: A12"))
         Assert.Equal(-0.0778, tpv.GetPropertyValue("PR-1: Water / Methanol: kij"))
 
-        Assert.Equal(1, r.Errors)
+        Assert.True(r.Errors = 1, r.Out.ToString())
         Assert.Equal("Unable to retrieve a valid/active Premium Supporter subscription. Please check your credentials and try again.", tpv.ErrorMessage)
         Dim target As MaterialStream = Obj(r, "Target")
         Assert.False(target.Calculated)
@@ -96,7 +96,7 @@ Public Class F024ExtensionPackTests
     <Fact>
     Public Sub MapperCopiesTheStreamAndAppliesTheOverridesAndMappings()
         Dim r = Mapper()
-        Assert.Equal(0, r.Errors)
+        Assert.True(r.Errors = 0, r.Out.ToString())
         Dim src As MaterialStream = Obj(r, "Liquid"), outlet As MaterialStream = Obj(r, "Mapped")
         Assert.Equal(323.15, outlet.GetTemperature(), 9)
         Assert.Equal(200000, outlet.GetPressure(), 9)
@@ -137,7 +137,7 @@ Public Class F024ExtensionPackTests
         Dim png = Path.Combine(Path.GetTempPath(), "f024-")
         Dim r = Switch(150, "HF &gt; 100", "<Calculate/><Editor object='ESW' png='" & png & "esw.png' keepOpen='true'/>" &
                        "<EditorInput control='gridInput' row='Expression' value='HF &lt; 100'/><CloseEditors/>")
-        Assert.Equal(0, r.Errors)
+        Assert.True(r.Errors = 0, r.Out.ToString())
         Assert.Equal({0, 150}, Flows(r))
 
         r = Editor("<Editor object='TPV' png='" & png & "tpv.png' keepOpen='true'/>" &
@@ -149,7 +149,7 @@ Public Class F024ExtensionPackTests
                    "<EditorInput control='gridInput' row='Methanol: Override' value='Mass Flow'/>" &
                    "<EditorInput control='gridInput' row='Methanol: Value' value='360'/><EditorInput control='gridInput' row='Methanol: Units' value='kg/h'/>" &
                    "<EditorInput control='gridInput' row='Ethanol: Map To' value='(none)'/><CloseEditors/>")
-        Assert.Equal(0, r.Errors)
+        Assert.True(r.Errors = 0, r.Out.ToString())
         Dim outlet As MaterialStream = Obj(r, "Mapped")
         Assert.Equal(300.0, outlet.GetTemperature(), 9)
         Assert.Equal(0.1, outlet.GetCompoundMassFlow("Methanol"), 9)
@@ -162,7 +162,7 @@ Public Class F024ExtensionPackTests
     <Fact>
     Public Sub SavingAsksForASubscriptionSerializedDataLoadsAndIconsDraw()
         Dim r = Switch(150, "HF &gt; 100", "<Calculate/><Save object='ESW'/>")
-        Assert.Equal(1, r.Errors)
+        Assert.True(r.Errors = 1, r.Out.ToString())
         Dim esw As EnergyStreamSwitch = Obj(r, "ESW")
         Dim ex = Assert.Throws(Of Exception)(Function() esw.CloneXML())
         Assert.Contains("higher level WELNOLIO Patreon subscription", ex.Message)
@@ -171,7 +171,7 @@ Public Class F024ExtensionPackTests
         Assert.Equal("HF > 100", copy.Expression)
 
         r = Mapper("", "<Save object='MSMAP'/>")
-        Assert.Equal(1, r.Errors)
+        Assert.True(r.Errors = 1, r.Out.ToString())
         Dim m As MaterialStreamMapper = Obj(r, "MSMAP")
         Assert.Throws(Of Exception)(Function() m.SaveData())
 
