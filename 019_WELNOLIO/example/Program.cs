@@ -94,13 +94,6 @@ namespace ConvergenceAssistantExample
                     foreach (var g in Manager.Database.GroupBy(d => d.Request.RequestType + " / " + d.Request.ModelName))
                         o.WriteLine("  " + g.Key + ": " + g.Count());
                     break;
-                case "TrustCertificate":
-                    // The online stand-in's self-signed certificate: trusted for this run, that certificate only.
-                    var trusted = new System.Security.Cryptography.X509Certificates.X509Certificate2(A(el, "file"));
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = (s, cert, chain, errs) =>
-                        errs == System.Net.Security.SslPolicyErrors.None || cert.GetCertHashString() == trusted.GetCertHashString();
-                    o.WriteLine("Trusting " + trusted.Subject + " " + trusted.Thumbprint);
-                    break;
                 case "Train":
                     var finished = new ManualResetEventSlim();
                     ModelUpdater.StatusUpdate = s => o.WriteLine("  " + s);

@@ -1,6 +1,7 @@
-// 019: the convergence assistant's solution providers (NeqSim, ThermoPack, the learned models) behind the main
+// 019: the convergence assistant's solution providers (NeqSim, ThermoPack, the learned models, online) behind the main
 // provider's subscription check, and the data generation and training the learned models rest on.
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -127,6 +128,55 @@ namespace WELNOLIO.Tests
             var pv = (ConvergenceHelperResponse)ai.GetSolutionEstimate(new ConvergenceHelperRequest { RequestType = ConvergenceHelperRequestType.PVFlash,
                 ModelName = "Raoult's Law", CompoundNames = Gas, MixtureMolarFlows = new[] { 0.2, 0.3, 0.3, 0.2 }, Pressure = 1.6e6, VaporMolarFraction = 0 });
             Assert.Equal(1, pv.KValuesVL1.Select((k, i) => k * new[] { 0.2, 0.3, 0.3, 0.2 }[i]).Sum(), 1);
+        }
+
+        // The online provider, run by the example program, sends its request to the estimate server stand-in, which
+        // decodes it. The stand-in's self-signed certificate is trusted as an operator trusts one (cert-sync --user),
+        // in a trust store of that run's own (XDG_CONFIG_HOME in a folder deleted after).
+        [Fact]
+        public void OnlineProviderRequestReachesTheServerDecoded()
+        {
+            string repo = Path.GetDirectoryName(Examples()), dir = Path.Combine(Path.GetTempPath(), "f019-online-" + Guid.NewGuid().ToString("N"));
+            string crt = Path.Combine(dir, "server.crt"), input = Path.Combine(dir, "online.xml");
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(input, "<Assistant><Estimate provider='OnlineServerSolutionProvider' type='TPFlash' model='Peng-Robinson (PR)' " +
+                "compounds='Methane, Ethane, Propane, N-butane' z='0.8,0.1,0.06,0.04' T='220' P='3000000'/></Assistant>");
+            Process server = null;
+            try
+            {
+                // The code's port (7182) is fixed: another test run's server may hold it for a moment.
+                for (int i = 0; i < 60 && server == null; i++)
+                {
+                    server = Start("python3", Path.Combine(repo, "stubs", "EstimateServer", "estimate_server.py") + " --certout " + crt, dir);
+                    if (server.StandardOutput.ReadLine()?.StartsWith("listening") != true) { server = null; Thread.Sleep(1000); }
+                }
+                Assert.NotNull(server);
+                Assert.Contains("1 new root certificates were added", Output(Start("cert-sync", "--user " + crt, dir), out _));
+                string output = Output(Start("mono", typeof(ConvergenceAssistantExample.Program).Assembly.Location + " " + input, dir), out int exit);
+                Assert.True(exit == 0 && output.Contains("ConvergenceHelperResponse:"), output);
+            }
+            finally
+            {
+                server?.Kill();
+                Directory.Delete(dir, true);
+            }
+            Assert.Contains("request (key=YOUR-API-KEY): {\"RequestType\": 0, \"ModelName\": \"Peng-Robinson (PR)\", \"CompoundNames\": [\"Methane\", \"Ethane\", " +
+                "\"Propane\", \"N-butane\"], \"MixtureMolarFlows\": [0.8, 0.1, 0.06, 0.04], \"Temperature\": 220.0, \"Pressure\": 3000000.0", server.StandardOutput.ReadToEnd());
+        }
+
+        static Process Start(string file, string args, string configHome)
+        {
+            var psi = new ProcessStartInfo(file, args) { UseShellExecute = false, RedirectStandardOutput = true };
+            psi.EnvironmentVariables["XDG_CONFIG_HOME"] = configHome;
+            return Process.Start(psi);
+        }
+
+        static string Output(Process p, out int exit)
+        {
+            string text = p.StandardOutput.ReadToEnd();
+            p.WaitForExit();
+            exit = p.ExitCode;
+            return text;
         }
     }
 }
