@@ -70,10 +70,13 @@ namespace WELNOLIO.Tests
             Assert.Equal(dewT, ((ConvergenceHelperResponse)neqsim.GetSolutionEstimate(Request(ConvergenceHelperRequestType.PVFlash, null, 3e6, 1))).Temperature, 0);
             Assert.InRange(bubbleT, 180, 190);
             Assert.InRange(dewT, 270, 280);
-            // A compound ThermoPack has no identifier for gives the empty answer.
+            // A compound ThermoPack has no identifier for gives the empty answer, wherever it stands in the list.
             var unknown = Request(ConvergenceHelperRequestType.TwoPhaseTPVFEstimate, 220, 3e6);
-            unknown.CompoundNames = new[] { "Methane", "Sodium ion", "Propane", "N-butane" };
-            Assert.Null(((ConvergenceHelperResponse)tp.GetSolutionEstimate(unknown)).KValuesVL1);
+            foreach (int at in new[] { 0, 1, 3 })
+            {
+                unknown.CompoundNames = Gas.Select((c, i) => i == at ? "Sodium ion" : c).ToArray();
+                Assert.Null(((ConvergenceHelperResponse)tp.GetSolutionEstimate(unknown)).KValuesVL1);
+            }
         }
 
         [Fact]

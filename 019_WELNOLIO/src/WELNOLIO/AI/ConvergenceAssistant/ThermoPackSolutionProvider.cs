@@ -55,11 +55,12 @@ namespace WELNOLIO.AI.ConvergenceAssistant
             }
 
             // Builds ThermoPack's comma-separated component list, e.g. "C1,C2,C3". A name with no
-            // entry becomes an empty item, so it appears as ",," between its neighbours.
+            // entry becomes an empty item, so it appears as ",," between its neighbours; at either end the
+            // trim drops it, leaving fewer items than compounds.
             var compounds = request.CompoundNames.Select(c => FluidIdentifiers.ContainsKey(c.ToLower()) ? FluidIdentifiers[c.ToLower()].FluidIdentifier : "").ToArray().ToArrayString().Trim('{', '}', ' ', ',').Replace(" ", string.Empty);
             // An unmapped compound gives back the empty response rather than null, so callers can
             // tell "no identifier" apart from "solver failed".
-            if (compounds.Contains(",,"))
+            if (compounds.Contains(",,") || compounds.Split(',').Length != request.CompoundNames.Count())
             {
                 return response;
             }
@@ -188,7 +189,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
             var response = new Classes.ConvergenceHelperResponse();
 
             var compounds = request.CompoundNames.Select(c => FluidIdentifiers.ContainsKey(c.ToLower()) ? FluidIdentifiers[c.ToLower()].FluidIdentifier : "").ToArray().ToArrayString().Trim('{', '}', ' ', ',').Replace(" ", string.Empty);
-            if (compounds.Contains(",,")) {
+            if (compounds.Contains(",,") || compounds.Split(',').Length != request.CompoundNames.Length) {
                 return response;
             }
 
