@@ -74,6 +74,7 @@ Public Class ThermoPackFunctions
     ''' </summary>
     Public Function CalcProp(ByVal prop As String, ByVal Vx As Array, ByVal T As Double, ByVal P As Double, ByVal phase As String) As Double
 
+        RequireModel()
         Using Py.GIL()
             Dim args = Arguments(Vx, T, P, phase)
             Dim kw As New PyDict()
@@ -99,6 +100,7 @@ Public Class ThermoPackFunctions
     ''' </summary>
     Public Function CalcFugacity(ByVal Vx As Array, ByVal T As Double, ByVal P As Double, ByVal phase As String) As Double()
 
+        RequireModel()
         Using Py.GIL()
             Dim lnphi = eos.InvokeMethod("thermo", Arguments(Vx, T, P, phase)).GetItem(0)
             Return Enumerable.Range(0, Vx.Length).Select(Function(i) Math.Exp(lnphi.GetItem(i).As(Of Double)())).ToArray()
@@ -106,8 +108,14 @@ Public Class ThermoPackFunctions
 
     End Function
 
-    Private Function Arguments(ByVal Vx As Array, ByVal T As Double, ByVal P As Double, ByVal phase As String) As PyObject()
+    ''' <summary>
+    ''' No model (a compound without an identifier): thrown before Python is touched, which may not be started yet.
+    ''' </summary>
+    Private Sub RequireModel()
         If eos Is Nothing Then Throw New InvalidOperationException("ThermoPack: a compound of the stream has no ThermoPack identifier.")
+    End Sub
+
+    Private Function Arguments(ByVal Vx As Array, ByVal T As Double, ByVal P As Double, ByVal phase As String) As PyObject()
         Dim x As New PyList(Vx.Cast(Of Double)().Select(Function(v) CType(New PyFloat(v), PyObject)).ToArray())
         Return {New PyFloat(T), New PyFloat(P), x, eos.GetAttr(If(phase = "L", "LIQPH", "VAPPH"))}
     End Function

@@ -8,12 +8,6 @@ Imports WELNOLIO.Extensions.PropertyPackages.ThermoPack
 <Collection("Windows Forms")>
 Public Class F020ThermoPackTests
 
-    ' Python started as the host starts it, before the flowsheets (in the test runner it fails when first
-    ' started from inside a Host run).
-    Shared Sub New()
-        WELNOLIO.GlobalSettings.Settings.InitializePythonEnvironment("")
-    End Sub
-
     Private Shared Function Examples() As String
         Dim dir = AppDomain.CurrentDomain.BaseDirectory
         While Not Directory.Exists(Path.Combine(dir, "examples"))
@@ -38,8 +32,8 @@ Public Class F020ThermoPackTests
         Assert.True(run.Errors = 1, run.Out.ToString())
     End Sub
 
-    ' A compound with no ThermoPack identifier is not supported and its stream does not calculate; SRK gives
-    ' another dew point than PR78 (275.54 K).
+    ' A compound with no ThermoPack identifier is not supported and its stream does not calculate (before
+    ' Python is started: the next package still starts it); SRK gives another dew point than PR78 (275.54 K).
     <Fact>
     Public Sub UnmappedCompoundIsNotSupportedAndSrkDiffers()
         Dim head = "<Host><Plugin>" & GetType(ThermoPackSRKPropertyPackage).Assembly.Location & "</Plugin><Compounds>"
