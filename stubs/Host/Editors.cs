@@ -65,26 +65,37 @@ namespace WELNOLIO.Host
             }
         }
 
-        /// <summary>Types a value into a control (by Name, the form's field of that name, else as a dialog
-        /// finds it: text, label) of the editors kept open: text for text boxes, the item's text for combo
-        /// boxes, true/false for check boxes, the page's text for tab controls, the value column (or
-        /// `column`) of the row named `row` for grids; `png` takes a screenshot. Tool strip items: a combo
-        /// box takes the item's text, a button is clicked (a dialog it opens is answered, Dialogs.Answer).
-        /// Tree views: the node whose text holds the value is selected (and checked or unchecked by
-        /// `check`). Buttons are clicked (a dialog answered); a value other than "click" is the item to
-        /// pick in the menu the button shows; while the button stays disabled (a background run) the Host
-        /// waits.</summary>
+        /// <summary>Types a value into a control (by Name, or the form's field of that name) of the editors kept open: text for text boxes,
+        /// the item's text for combo boxes, true/false for check boxes, the page's text for tab
+        /// controls, the value column (or `column`) of the row named `row` for grids; `png` takes a screenshot.
+        /// Tool strip items: a combo box takes the item's text, a button is clicked (a dialog it opens is
+        /// answered, Dialogs.Answer). Tree views: the node whose text holds the value is selected (and
+        /// checked or unchecked by `check`). A control without a Name is found as in dialogs (its text,
+        /// its label, its type): a button is clicked (its dialogs answered; a value other than "click" is
+        /// the item to pick in the menu it shows; while it stays disabled, a background run, the Host
+        /// waits), a tab page selected. `file=` gives a path as in dialogs. What the input changed on
+        /// screen is printed.</summary>
         public static void Input(HostRun run, XElement el)
         {
             string name = (string)el.Attribute("control"), value = Dialogs.Value(run, el);
-            var forms = open.Where(f => !f.IsDisposed && f.Visible).ToList();
-            var item = forms.SelectMany(f => All(f).OfType<ToolStrip>()).SelectMany(t => t.Items.Find(name, true)).FirstOrDefault();
+            var forms = open.Where(f => !f.IsDisposed && f.Visible).Reverse().ToList();
+            var strips = forms.SelectMany(f => All(f).OfType<ToolStrip>()).ToList();
+            var item = strips.SelectMany(t => t.Items.Find(name, true)).FirstOrDefault()
+                ?? strips.SelectMany(t => t.Items.Cast<ToolStripItem>()).FirstOrDefault(x => x.Text == name);
             var c = item?.Owner ?? forms.SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
                 ?? forms.Select(f => f.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as Control).FirstOrDefault(x => x != null)
                 ?? forms.Select(f => Dialogs.Find(f, name)).FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
+            var shown = Dialogs.Shown(c.FindForm());
             if (item is ToolStripComboBox tcb) tcb.SelectedItem = tcb.Items.Cast<object>().First(x => x.ToString() == value);
             else if (item != null) Dialogs.Answer(run, el, item.PerformClick);
+            else if (c is Button btn)
+            {
+                Dialogs.Answer(run, el, btn.PerformClick);
+                if (value != "click") Dialogs.Answer(run, el, MenuItems().First(x => x.Text == value).PerformClick);
+                for (var t0 = DateTime.Now; !btn.Enabled && !btn.IsDisposed && DateTime.Now - t0 < TimeSpan.FromMinutes(10);) Pump();
+            }
+            else if (c is TabPage page) ((TabControl)page.Parent).SelectedTab = page;
             else if (c is TreeView tree)
             {
                 tree.SelectedNode = Nodes(tree.Nodes).First(n => n.Text.Contains(value));
@@ -94,15 +105,10 @@ namespace WELNOLIO.Host
                 grid.Rows.Cast<DataGridViewRow>().First(r => r.Cells[0].Value?.ToString() == (string)el.Attribute("row")).Cells[(int?)el.Attribute("column") ?? 1].Value = value;
             else if (c is TabControl tabs)
                 tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().First(t => t.Text == value);
-            else if (c is Button b)
-            {
-                Dialogs.Answer(run, el, b.PerformClick);
-                if (value != "click") Dialogs.Answer(run, el, MenuItems().First(x => x.Text == value).PerformClick);
-                for (var t0 = DateTime.Now; !b.Enabled && !b.IsDisposed && DateTime.Now - t0 < TimeSpan.FromMinutes(10);) Pump();
-            }
             else Dialogs.Set(c, value);
             Pump();
             run.Out.WriteLine("Editor input: " + name + " " + (string)el.Attribute("row") + " = " + value);
+            Dialogs.Changes(run, c.FindForm(), shown);
             var png = (string)el.Attribute("png");
             if (png != null)
             {
@@ -143,14 +149,14 @@ namespace WELNOLIO.Host
             for (int i = 0; i < 10; i++) { Application.DoEvents(); Thread.Sleep(20); }
         }
 
-        /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out).</summary>
+        /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out), within the screen.</summary>
         internal static Bitmap Screenshot(Form f)
         {
             // A window placed partly off the screen (cascaded after others) is moved into view first.
             if (!Screen.PrimaryScreen.Bounds.Contains(f.Bounds)) f.Location = Point.Empty;
             f.Activate();
             Pump();
-            var r = f.RectangleToScreen(f.ClientRectangle);
+            var r = Rectangle.Intersect(f.RectangleToScreen(f.ClientRectangle), Screen.PrimaryScreen.Bounds);
             var bmp = new Bitmap(r.Width, r.Height);
             using (var g = Graphics.FromImage(bmp)) g.CopyFromScreen(r.Location, Point.Empty, r.Size);
             return bmp;

@@ -230,7 +230,7 @@ namespace WELNOLIO.CorrosionScaling.Models
 
                 // Newton step for pH
                 double dCharge_dpH =
-                    2.303*H*((C_HCO3) + 4*C_CO3 + C_HS + 4*C_S2 + H + OH) ;
+                    -2.303*((C_HCO3) + 4*C_CO3 + C_HS + 4*C_S2 + H + OH) ;
                 // The Newton step divides by the slope of net charge with respect to pH, so
                 // positive net charge raises pH.
                 double delta = -netCharge / dCharge_dpH;
@@ -292,6 +292,8 @@ namespace WELNOLIO.CorrosionScaling.Models
                 ["CO32-"] = C_CO3f,
                 ["HS-"]   = C_HSf,
                 ["S2-"]   = C_S2f,
+                // The neutral rest of the carbonate (dissolved CO2), so its total can be rebuilt.
+                ["CO2aq"] = totalCarbonate_molal - C_HCO3f - C_CO3f,
             };
 
             // 4. Activity coefficients via extended Debye-Huckel
@@ -317,15 +319,15 @@ namespace WELNOLIO.CorrosionScaling.Models
         public static double Ka1_Carbonic(double T_K)
         {
             // Linear temperature form
-            double logKa1 = -14.84 + 0.033 * (T_K - 298.15) / 10.0;
+            double logKa1 = -6.35 + 0.033 * (T_K - 298.15) / 10.0;
             // Linear in temperature, rising 0.0033 log units per kelvin.
             return Math.Pow(10.0, logKa1);
         }
 
         public static double Ka2_Carbonic(double T_K)
         {
-            // Harned form: log Ka2 = -10.329 at 25°C
-            double logKa2 = -10.33 - 0.014 * (T_K - 298.15);
+            // Harned form: log Ka2 = -10.329 at 25°C, rising to -10.12 at 80°C
+            double logKa2 = -10.33 + 0.004 * (T_K - 298.15);
             return Math.Pow(10.0, logKa2);
         }
 

@@ -10,5 +10,8 @@ namespace WELNOLIO.Interfaces
         Dictionary<int, Phase> Phases { get; set; }
 
         bool AtEquilibrium { get; set; }
+
+        /// <summary>mol/s</summary>
+        double GetMolarFlow();
     }
 }
