@@ -3,10 +3,8 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using WELNOLIO.Interfaces.Enums;
-using WELNOLIO.SharedClasses.SystemsOfUnits;
 using WELNOLIO.UnitOperations.FiredHeater.Enums;
 using WELNOLIO.UnitOperations.FiredHeater.Models;
-using WeifenLuo.WinFormsUI.Docking;
 
 namespace WELNOLIO.UnitOperations.FiredHeater.Editors
 {
@@ -15,17 +13,8 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Editors
     /// (GetProperties), grouped by section, read with GetPropertyValue and written back with
     /// SetPropertyValue in the flowsheet's unit system. The Report tab shows the results report.
     /// </summary>
-    public class FormEditorFiredHeater : DockContent
+    public class FormEditorFiredHeater : UnitOpEditorForm<FiredHeaterUnitOperation>
     {
-        /// <summary>
-        /// This must be set before the form loads, because Form_Load reads from it.
-        /// </summary>
-        public FiredHeaterUnitOperation SimObject;
-        public bool Loaded = false;
-
-        private Units units = null;
-        private string nf = null;
-
         /// <summary>
         /// The properties edited through a list; the texts are the ones SetPropertyValue accepts.
         /// </summary>
@@ -44,48 +33,29 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Editors
         /// </summary>
         static readonly string[] _sections = { "Radiant", "Shield", "Convection", "Stack" };
 
-        public FormEditorFiredHeater()
+        private readonly TextBox txtReport;
+
+        public FormEditorFiredHeater() : base(_choices)
         {
-            InitializeComponent();
-            ShowHint = (DockState)GlobalSettings.Settings.DefaultEditFormLocation;
+            txtReport = new TextBox { Name = "txtReport", Multiline = true, ReadOnly = true, ScrollBars = ScrollBars.Both, WordWrap = false, Dock = DockStyle.Fill };
+            txtReport.Font = new System.Drawing.Font(System.Drawing.FontFamily.GenericMonospace, 8f);
+            var tabPageReport = new TabPage("Report");
+            tabPageReport.Controls.Add(txtReport);
+            tabControl1.TabPages.Insert(2, tabPageReport);
+            ClientSize = new System.Drawing.Size(540, 670);
+            Text = "Fired Heater";
         }
 
-        private void Form_Load(object sender, EventArgs e) => UpdateInfo();
-
-        /// <summary>
-        /// This rebuilds the whole editor from the unit operation.
-        /// </summary>
-        public void UpdateInfo()
+        protected override void FillRows()
         {
-            units = (Units)SimObject.FlowSheet.FlowsheetOptions.SelectedUnitSystem;
-            nf = SimObject.FlowSheet.FlowsheetOptions.NumberFormat;
-            Loaded = false;
-
-            Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
-            lblTag.Text = SimObject.GraphicObject.Tag;
-            if (SimObject.Calculated)
-            { lblStatus.Text = "Calculated (" + SimObject.LastUpdated + ")"; lblStatus.ForeColor = System.Drawing.Color.Blue; }
-            else if (SimObject.ErrorMessage?.Length > 0)
-            { lblStatus.Text = "Error (" + SimObject.ErrorMessage + ")"; lblStatus.ForeColor = System.Drawing.Color.Red; }
-            else { lblStatus.Text = "Not calculated"; lblStatus.ForeColor = System.Drawing.Color.Black; }
-
-            gridConnections.Rows.Clear();
-            foreach (var cp in SimObject.GraphicObject.InputConnectors)
-                gridConnections.Rows.Add(cp.ConnectorName, cp.IsAttached ? cp.AttachedConnector.AttachedFrom.Tag : "");
-            foreach (var cp in SimObject.GraphicObject.OutputConnectors)
-                gridConnections.Rows.Add(cp.ConnectorName, cp.IsAttached ? cp.AttachedConnector.AttachedTo.Tag : "");
-
             FillGrid(gridInput, PropertyType.WR);
             FillGrid(gridOutput, PropertyType.RO);
             // The report reads every section's results, which a failed calculation may leave unset.
             txtReport.Text = SimObject.Calculated && SimObject.Results != null ? SimObject.Results.GenerateReport() : "Not calculated.";
-
-            Loaded = true;
         }
 
         private void FillGrid(DataGridView grid, PropertyType type)
         {
-            grid.Rows.Clear();
             grid.AddSectionHeader("General");
             string section = null;
             foreach (var p in SimObject.GetProperties(type))
@@ -98,108 +68,5 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Editors
                 else grid.AddTextRow(p, val, unit, p);
             }
         }
-
-        private string Format(object v) => v is double d ? d.ToString(nf) : v?.ToString() ?? "";
-
-        private void gridInput_CellValueChanged(object sender, DataGridViewCellEventArgs e)
-        {
-            if (!Loaded || e.ColumnIndex != 1 || e.RowIndex < 0) return;
-            var row = gridInput.Rows[e.RowIndex];
-            var prop = row.Tag as string;
-            if (prop == null) return;
-            string val = row.Cells[1].Value?.ToString() ?? "";
-            // Numbers are typed in the current culture; SetPropertyValue reads the invariant one.
-            double d;
-            if (!_choices.ContainsKey(prop) && double.TryParse(val, out d))
-                val = d.ToString(System.Globalization.CultureInfo.InvariantCulture);
-            SimObject.SetPropertyValue(prop, val, units);
-            // The solver runs after this event has finished, since it refreshes this grid.
-            if (GlobalSettings.Settings.CallSolverOnEditorPropertyChanged)
-                BeginInvoke(new Action(() => SimObject.FlowSheet.RequestCalculation(null, false)));
-        }
-
-        private void gridInput_CurrentCellDirtyStateChanged(object sender, EventArgs e)
-        {
-            if (gridInput.IsCurrentCellDirty && gridInput.CurrentCell is DataGridViewComboBoxCell) gridInput.CommitEdit(DataGridViewDataErrorContexts.Commit);
-        }
-
-        private void gridInput_DataError(object sender, DataGridViewDataErrorEventArgs e) => e.Cancel = true;
-
-        #region Designer-generated code (IComponent / UI)
-
-        private GroupBox GroupBox5;
-        private Label lblTag;
-        private Label lblStatus;
-        private Label Label11;
-        private Label Label12;
-        private TabControl tabControl1;
-        private TabPage tabPageConnections;
-        private TabPage tabPageParams;
-        private TabPage tabPageResults;
-        private TabPage tabPageReport;
-        private DataGridView gridConnections;
-        private DataGridView gridInput;
-        private DataGridView gridOutput;
-        private TextBox txtReport;
-
-        private void InitializeComponent()
-        {
-            GroupBox5 = new GroupBox { Text = "General Info", Location = new System.Drawing.Point(10, 6), Size = new System.Drawing.Size(520, 72) };
-            GroupBox5.Anchor = AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right;
-            lblTag = new Label { AutoSize = true, Location = new System.Drawing.Point(133, 22) };
-            lblStatus = new Label { AutoSize = true, Location = new System.Drawing.Point(133, 47) };
-            Label11 = new Label { AutoSize = true, Location = new System.Drawing.Point(9, 22), Text = "Object" };
-            Label12 = new Label { AutoSize = true, Location = new System.Drawing.Point(9, 47), Text = "Status" };
-            GroupBox5.Controls.AddRange(new Control[] { lblTag, lblStatus, Label12, Label11 });
-
-            tabControl1 = new TabControl { Name = "tabControl1", Location = new System.Drawing.Point(10, 84), Size = new System.Drawing.Size(520, 576) };
-            tabControl1.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
-            gridInput = NewGrid("gridInput", "Parameter");
-            gridInput.CellValueChanged += gridInput_CellValueChanged;
-            gridInput.CurrentCellDirtyStateChanged += gridInput_CurrentCellDirtyStateChanged;
-            gridInput.DataError += gridInput_DataError;
-            gridOutput = NewGrid("gridOutput", "Property");
-            gridOutput.ReadOnly = true;
-            gridConnections = NewGrid("gridConnections", "Port");
-            gridConnections.Columns.RemoveAt(2);
-            gridConnections.Columns[1].HeaderText = "Connected Object";
-            gridConnections.ReadOnly = true;
-            txtReport = new TextBox { Name = "txtReport", Multiline = true, ReadOnly = true, ScrollBars = ScrollBars.Both, WordWrap = false, Dock = DockStyle.Fill };
-            txtReport.Font = new System.Drawing.Font(System.Drawing.FontFamily.GenericMonospace, 8f);
-            tabPageParams = new TabPage("Parameters");
-            tabPageParams.Controls.Add(gridInput);
-            tabPageResults = new TabPage("Results");
-            tabPageResults.Controls.Add(gridOutput);
-            tabPageReport = new TabPage("Report");
-            tabPageReport.Controls.Add(txtReport);
-            tabPageConnections = new TabPage("Connections");
-            tabPageConnections.Controls.Add(gridConnections);
-            tabControl1.Controls.AddRange(new Control[] { tabPageParams, tabPageResults, tabPageReport, tabPageConnections });
-
-            ClientSize = new System.Drawing.Size(540, 670);
-            Controls.Add(tabControl1);
-            Controls.Add(GroupBox5);
-            DockAreas = DockAreas.Float | DockAreas.DockLeft | DockAreas.DockRight;
-            Text = "Fired Heater";
-            Load += Form_Load;
-        }
-
-        private static DataGridView NewGrid(string name, string firstHeader)
-        {
-            var g = new DataGridView { Name = name, Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false, AllowUserToResizeRows = false };
-            g.RowHeadersVisible = false;
-            g.SelectionMode = DataGridViewSelectionMode.CellSelect;
-            g.BackgroundColor = System.Drawing.SystemColors.Window;
-            g.BorderStyle = BorderStyle.None;
-            g.RowTemplate.Height = 22;
-            g.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill;
-            g.Columns.Add("colName", firstHeader);
-            g.Columns.Add("colValue", "Value");
-            g.Columns.Add("colUnit", "Unit");
-            g.Columns[0].FillWeight = 55f; g.Columns[1].FillWeight = 25f; g.Columns[2].FillWeight = 20f;
-            return g;
-        }
-
-        #endregion
     }
 }
