@@ -6,7 +6,7 @@ using System.Linq;
 using System.Windows.Forms;
 using WELNOLIO.Extensions.LifeCycleAssessment.Models;
 using WELNOLIO.Interfaces;
-using WELNOLIO.Interfaces.Enums.GraphicObjects;
+using static WELNOLIO.Extensions.AnalysisFormParts;
 
 namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
 {
@@ -49,25 +49,12 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
             split.Controls.Add(_gvContributions, 0, 0);
             split.Controls.Add(_chart, 0, 1);
             tabs.TabPages.Add(Page("Contribution Analysis", split));
-            _report = new TextBox
-            {
-                Name = "txtReport",
-                Dock = DockStyle.Fill, Multiline = true, ReadOnly = true, WordWrap = false,
-                ScrollBars = ScrollBars.Both, Font = new Font(FontFamily.GenericMonospace, 9)
-            };
+            _report = ReportBox();
             tabs.TabPages.Add(Page("Report", _report));
 
-            _lblSummary = new Label { Name = "lblSummary", Dock = DockStyle.Bottom, Height = 26, Padding = new Padding(6, 4, 6, 4), Text = "Ready." };
+            _lblSummary = SummaryLabel();
             Controls.Add(tabs);
             Controls.Add(_lblSummary);
-        }
-
-        private static TabPage Page(string text, Control content)
-        {
-            var page = new TabPage(text);
-            content.Dock = DockStyle.Fill;
-            page.Controls.Add(content);
-            return page;
         }
 
         private static DataGridView Grid(string name, params string[] headers)
@@ -84,21 +71,10 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
 
         private Control BuildSettingsTab()
         {
-            var layout = new TableLayoutPanel { ColumnCount = 2, AutoScroll = true, Padding = new Padding(10) };
-            layout.ColumnStyles.Add(new ColumnStyle(SizeType.Absolute, 260));
-            layout.ColumnStyles.Add(new ColumnStyle(SizeType.Absolute, 300));
+            var layout = SettingsTable();
             layout.Controls.Add(new Label { Text = "LCA Scope", AutoSize = true, Font = new Font(Font, FontStyle.Bold) }, 0, 0);
 
-            // Product-stream candidates: all material streams in the flowsheet.
-            var streams = new List<string>();
-            try
-            {
-                streams = _flowsheet.SimulationObjects.Values
-                    .Where(o => o.GraphicObject.ObjectType == ObjectType.MaterialStream)
-                    .Select(o => o.GraphicObject.Tag).OrderBy(t => t).ToList();
-            }
-            catch { }
-            if (streams.Count == 0) streams.Add("");
+            var streams = MaterialStreams(_flowsheet);
             AddCombo(layout, "Product Stream", streams, Math.Max(0, streams.IndexOf(_settings.ProductStreamName ?? "")),
                 cb => _settings.ProductStreamName = cb.SelectedItem?.ToString() ?? "");
             AddNumber(layout, "Functional Unit (kg)", _settings.FunctionalUnitKg, 0.001, 1000000, 3, v => _settings.FunctionalUnitKg = v);
@@ -120,18 +96,8 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
             AddCheck(layout, "Include direct process emissions", _settings.IncludeDirectEmissions, v => _settings.IncludeDirectEmissions = v);
             AddCheck(layout, "Include utility emissions", _settings.IncludeUtilityEmissions, v => _settings.IncludeUtilityEmissions = v);
 
-            var run = new Button { Name = "btnRun", Text = "Run Analysis", AutoSize = true };
-            run.Click += (s, e) => RunAnalysis();
-            layout.Controls.Add(run, 1, ++layout.RowCount);
+            AddButton(layout, "btnRun", "Run Analysis", RunAnalysis);
             return layout;
-        }
-
-        private static void AddRow(TableLayoutPanel t, string label, Control c)
-        {
-            int row = ++t.RowCount;
-            t.Controls.Add(new Label { Text = label, AutoSize = true, Anchor = AnchorStyles.Left }, 0, row);
-            c.Width = 280;
-            t.Controls.Add(c, 1, row);
         }
 
         private static void AddCombo(TableLayoutPanel t, string label, List<string> items, int selected, Action<ComboBox> changed)
@@ -143,14 +109,6 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
             AddRow(t, label, cb);
         }
 
-        private static void AddNumber(TableLayoutPanel t, string label, double value, double min, double max, int decimals, Action<double> changed)
-        {
-            var nud = new NumericUpDown { Minimum = (decimal)min, Maximum = (decimal)max, DecimalPlaces = decimals };
-            nud.Value = Math.Max(nud.Minimum, Math.Min(nud.Maximum, (decimal)value));
-            nud.ValueChanged += (s, e) => changed((double)nud.Value);
-            AddRow(t, label, nud);
-        }
-
         private static void AddCheck(TableLayoutPanel t, string label, bool value, Action<bool> changed)
         {
             var chk = new CheckBox { Text = label, Checked = value, AutoSize = true };
@@ -158,32 +116,8 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
             t.Controls.Add(chk, 1, ++t.RowCount);
         }
 
-        private void RunAnalysis()
-        {
-            if (_flowsheet == null)
-            {
-                MessageBox.Show(this, "No active flowsheet.", "LCA", MessageBoxButtons.OK, MessageBoxIcon.Warning);
-                return;
-            }
-            _lblSummary.Text = "Running analysis...";
-            // The analysis runs off the UI thread; results are applied back on it.
-            System.Threading.Tasks.Task.Run(() =>
-            {
-                LCAApiResult result = null;
-                string error = null;
-                try { result = LCAApi.Analyze(_flowsheet, _settings); }
-                catch (Exception ex) { error = ex.Message; }
-                try
-                {
-                    BeginInvoke((Action)(() =>
-                    {
-                        if (error != null) _lblSummary.Text = "Error: " + error;
-                        else PopulateResults(result);
-                    }));
-                }
-                catch { }
-            });
-        }
+        private void RunAnalysis() =>
+            RunInBackground(this, _flowsheet, "LCA", _lblSummary, () => LCAApi.Analyze(_flowsheet, _settings), PopulateResults);
 
         private static string Fmt(double v, string f = "G4") => v.ToString(f, CultureInfo.InvariantCulture);
 

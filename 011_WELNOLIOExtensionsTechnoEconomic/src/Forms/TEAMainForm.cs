@@ -10,7 +10,7 @@ using WELNOLIO.Extensions.TechnoEconomicAnalysis.CostEstimation;
 using WELNOLIO.Extensions.TechnoEconomicAnalysis.FormsEto;
 using WELNOLIO.Extensions.TechnoEconomicAnalysis.Models;
 using WELNOLIO.Interfaces;
-using WELNOLIO.Interfaces.Enums.GraphicObjects;
+using static WELNOLIO.Extensions.AnalysisFormParts;
 
 namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
 {
@@ -66,25 +66,12 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
             _gvCashFlow = Grid("gvCashFlow", Col("Year", ""), Col("Revenue ($)", ""), Col("OPEX ($)", ""), Col("Depreciation ($)", ""),
                 Col("Tax ($)", ""), Col("Net CF ($)", ""), Col("Discounted CF ($)", ""), Col("Cumulative CF ($)", ""));
             tabs.TabPages.Add(Page("Cash Flow", _gvCashFlow));
-            _report = new TextBox
-            {
-                Name = "txtReport",
-                Multiline = true, ReadOnly = true, WordWrap = false, ScrollBars = ScrollBars.Both,
-                Font = new Font(FontFamily.GenericMonospace, 9)
-            };
+            _report = ReportBox();
             tabs.TabPages.Add(Page("Report", _report));
 
-            _lblSummary = new Label { Name = "lblSummary", Dock = DockStyle.Bottom, Height = 26, Padding = new Padding(6, 4, 6, 4), Text = "Ready." };
+            _lblSummary = SummaryLabel();
             Controls.Add(tabs);
             Controls.Add(_lblSummary);
-        }
-
-        private static TabPage Page(string text, Control content)
-        {
-            var page = new TabPage(text);
-            content.Dock = DockStyle.Fill;
-            page.Controls.Add(content);
-            return page;
         }
 
         private static DataGridViewColumn Col(string header, string prop, bool editable = false) =>
@@ -118,19 +105,9 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
 
         private Control BuildSettingsTab()
         {
-            var layout = new TableLayoutPanel { ColumnCount = 2, AutoScroll = true, Padding = new Padding(10) };
-            layout.ColumnStyles.Add(new ColumnStyle(SizeType.Absolute, 260));
-            layout.ColumnStyles.Add(new ColumnStyle(SizeType.Absolute, 300));
+            var layout = SettingsTable();
 
-            var streams = new List<string>();
-            try
-            {
-                streams = _flowsheet.SimulationObjects.Values
-                    .Where(o => o.GraphicObject.ObjectType == ObjectType.MaterialStream)
-                    .Select(o => o.GraphicObject.Tag).OrderBy(t => t).ToList();
-            }
-            catch { }
-            if (streams.Count == 0) streams.Add("");
+            var streams = MaterialStreams(_flowsheet);
             var cb = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
             cb.Items.AddRange(streams.Cast<object>().ToArray());
             cb.SelectedIndex = Math.Max(0, streams.IndexOf(_settings.ProductStreamName ?? ""));
@@ -151,30 +128,10 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
             AddNumber(layout, "Annual Production (kg/yr)", _settings.AnnualProductionKgPerYear, 0, 1e12, 0, v => _settings.AnnualProductionKgPerYear = v);
             AddNumber(layout, "Carbon Tax ($/tonne CO2)", _settings.CarbonTaxPerTonneCO2, 0, 10000, 2, v => _settings.CarbonTaxPerTonneCO2 = v);
 
-            var run = new Button { Name = "btnRun", Text = "Run Analysis", AutoSize = true };
-            run.Click += (s, e) => RunAnalysis();
-            layout.Controls.Add(run, 1, ++layout.RowCount);
+            AddButton(layout, "btnRun", "Run Analysis", RunAnalysis);
             // Maps the flowsheet into the grids without computing cash flow, NPV or the report.
-            var populate = new Button { Name = "btnPopulate", Text = "Populate Grids from Flowsheet (no analysis)", AutoSize = true };
-            populate.Click += (s, e) => PrePopulate();
-            layout.Controls.Add(populate, 1, ++layout.RowCount);
+            AddButton(layout, "btnPopulate", "Populate Grids from Flowsheet (no analysis)", PrePopulate);
             return layout;
-        }
-
-        private static void AddRow(TableLayoutPanel t, string label, Control c)
-        {
-            int row = ++t.RowCount;
-            t.Controls.Add(new Label { Text = label, AutoSize = true, Anchor = AnchorStyles.Left }, 0, row);
-            c.Width = 280;
-            t.Controls.Add(c, 1, row);
-        }
-
-        private static void AddNumber(TableLayoutPanel t, string label, double value, double min, double max, int decimals, Action<double> changed)
-        {
-            var nud = new NumericUpDown { Minimum = (decimal)min, Maximum = (decimal)max, DecimalPlaces = decimals };
-            nud.Value = Math.Max(nud.Minimum, Math.Min(nud.Maximum, (decimal)value));
-            nud.ValueChanged += (s, e) => changed((double)nud.Value);
-            AddRow(t, label, nud);
         }
 
         private void PrePopulate()
@@ -194,38 +151,17 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
             }
         }
 
-        private void RunAnalysis()
-        {
-            if (_flowsheet == null)
+        private void RunAnalysis() =>
+            RunInBackground(this, _flowsheet, "TEA", _lblSummary, () => _tea.RunFullAnalysis(_flowsheet, _ccase, _settings), result =>
             {
-                MessageBox.Show(this, "No active flowsheet.", "TEA", MessageBoxButtons.OK, MessageBoxIcon.Warning);
-                return;
-            }
-            _lblSummary.Text = "Running analysis...";
-            // The analysis runs off the UI thread; results are applied back on it.
-            System.Threading.Tasks.Task.Run(() =>
-            {
-                TEAResult result = null;
-                string error = null;
-                try { result = _tea.RunFullAnalysis(_flowsheet, _ccase, _settings); }
-                catch (Exception ex) { error = ex.Message; }
-                try
-                {
-                    BeginInvoke((Action)(() =>
-                    {
-                        if (error != null) { _lblSummary.Text = "Error: " + error; return; }
-                        RefreshGridsFromCcase();
-                        PopulateCashFlow(result);
-                        PopulateReport(result);
-                        _lblSummary.Text = string.Format(CultureInfo.InvariantCulture,
-                            "NPV: ${0:N0}    IRR: {1:P2}    Payback: {2:N2} yr    TCI: ${3:N0}    OPEX: ${4:N0}/yr",
-                            result.NPVUSD, result.IRR, result.PaybackPeriodYears,
-                            result.TotalCapitalInvestmentUSD, result.AnnualOperatingCostsUSD);
-                    }));
-                }
-                catch { }
+                RefreshGridsFromCcase();
+                PopulateCashFlow(result);
+                PopulateReport(result);
+                _lblSummary.Text = string.Format(CultureInfo.InvariantCulture,
+                    "NPV: ${0:N0}    IRR: {1:P2}    Payback: {2:N2} yr    TCI: ${3:N0}    OPEX: ${4:N0}/yr",
+                    result.NPVUSD, result.IRR, result.PaybackPeriodYears,
+                    result.TotalCapitalInvestmentUSD, result.AnnualOperatingCostsUSD);
             });
-        }
 
         private void RefreshGridsFromCcase()
         {
