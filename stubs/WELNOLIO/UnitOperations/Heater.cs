@@ -15,6 +15,9 @@ namespace WELNOLIO.UnitOperations.UnitOperations
         public double? DeltaQ { get; set; }
         public double? DeltaT { get; set; }
 
+        /// <summary>1 here; -1 in the cooler, whose DeltaQ and DeltaT count the heat removed and the drop.</summary>
+        protected virtual double Sign => 1;
+
         public override void Calculate(object args = null)
         {
             var inlet = GetInletMaterialStream(0);
@@ -24,8 +27,8 @@ namespace WELNOLIO.UnitOperations.UnitOperations
             outlet.SetPressure(inlet.GetPressure() - DeltaP);
             outlet.SetFlashSpec("PT");
             outlet.Calculate();
-            DeltaT = OutletTemperature - inlet.GetTemperature();
-            DeltaQ = inlet.GetMassFlow() * (outlet.GetMassEnthalpy() - inlet.GetMassEnthalpy());
+            DeltaT = Sign * (OutletTemperature - inlet.GetTemperature());
+            DeltaQ = Sign * inlet.GetMassFlow() * (outlet.GetMassEnthalpy() - inlet.GetMassEnthalpy());
             SetEnergyStream(DeltaQ.Value);
         }
     }
