@@ -130,8 +130,10 @@ namespace WELNOLIO.Host
         }
 
         /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out).</summary>
-        internal static Bitmap Screenshot(Form f)
+        public static Bitmap Screenshot(Form f)
         {
+            // New windows open further down the screen each time; one past its edge cannot be read back.
+            f.Location = Point.Empty;
             f.Activate();
             Pump();
             var r = f.RectangleToScreen(f.ClientRectangle);

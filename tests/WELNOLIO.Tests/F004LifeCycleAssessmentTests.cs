@@ -41,14 +41,8 @@ namespace WELNOLIO.Tests
             foreach (var page in pages)
             {
                 tabs.SelectedIndex = page;
-                form.Activate();
-                for (int i = 0; i < 10; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
-                var rect = form.RectangleToScreen(form.ClientRectangle);
-                using (var bmp = new Bitmap(rect.Width, rect.Height))
-                {
-                    using (var g = Graphics.FromImage(bmp)) g.CopyFromScreen(rect.Location, Point.Empty, rect.Size);
+                using (var bmp = Editors.Screenshot(form))
                     bmp.Save(Path.Combine(Path.GetTempPath(), name + "-" + page + ".png"), ImageFormat.Png);
-                }
             }
         }
 
