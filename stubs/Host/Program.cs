@@ -24,6 +24,8 @@ namespace WELNOLIO.Host
     {
         public Flowsheet Flowsheet { get; } = new Flowsheet();
         public List<Assembly> Plugins { get; } = new List<Assembly>();
+        /// <summary>The extender menu items run, for Release.</summary>
+        public List<object> Extenders { get; } = new List<object>();
         public int Errors { get; set; }
         public TextWriter Out { get; set; }
         public string BaseDir { get; set; }
@@ -140,6 +142,7 @@ namespace WELNOLIO.Host
                         var kv = c.Split(':');
                         rx.Components[kv[0].Trim()] = new WELNOLIO.Thermodynamics.BaseClasses.ReactionStoichBase(kv[0].Trim(), double.Parse(kv[1], ci));
                     }
+                    rx.ID = A(el, "id", rx.ID);
                     rx.A = D(el, "A"); rx.B = A(el, "B") != null ? D(el, "B") : 0; rx.C = A(el, "C") != null ? D(el, "C") : 0; rx.D = A(el, "D") != null ? D(el, "D") : 0;
                     fs.Reactions[rx.ID] = rx;
                     break;
@@ -185,6 +188,14 @@ namespace WELNOLIO.Host
                     break;
                 case "CloseEditors":
                     Editors.CloseAll(run);
+                    break;
+                case "Release":
+                    // As the host does when the flowsheet closes: the extender items run release their resources.
+                    foreach (var ext in run.Extenders) ext.GetType().GetMethod("ReleaseResources", Type.EmptyTypes)?.Invoke(ext, null);
+                    Application.DoEvents();
+                    var left = Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => "\"" + f.Text + "\"").ToList();
+                    run.Out.WriteLine("Released " + run.Extenders.Count + " extender item(s); windows open: " + (left.Count == 0 ? "none" : string.Join(", ", left)));
+                    run.Extenders.Clear();
                     break;
                 case "Draw":
                     Draw(run, el);
@@ -295,7 +306,7 @@ namespace WELNOLIO.Host
 
         // ------------------------------------------------------------------ reflection helpers
 
-        /// <summary>Sets a member path such as "Config.BedLength" on an object to a value given as text.</summary>
+        /// <summary>Sets a member path such as "Config.BedLength" (a number picks a list element) on an object to a value given as text.</summary>
         public static void SetPath(HostRun run, object target, string path, string value)
         {
             var parts = path.Split('.');
@@ -310,6 +321,7 @@ namespace WELNOLIO.Host
 
         public static object GetMember(object target, string name)
         {
+            if (target is System.Collections.IList list && int.TryParse(name, out int index)) return list[index];
             var t = target.GetType();
             var p = t.GetProperty(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
             if (p != null) return p.GetValue(target);
@@ -318,13 +330,17 @@ namespace WELNOLIO.Host
             return f.GetValue(target);
         }
 
-        /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet.</summary>
+        /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet, "@units" its unit
+        /// system, "[..."/"{..." JSON.</summary>
         public static object ConvertText(HostRun run, string s, Type t)
         {
+            if (s == "@units") return run.Flowsheet.FlowsheetOptions.SelectedUnitSystem;
             if (s != null && s.StartsWith("@")) return s == "@flowsheet" ? run.Flowsheet : (object)Obj(run, s.Substring(1));
             var u = Nullable.GetUnderlyingType(t);
             if (u != null) return string.IsNullOrEmpty(s) ? null : ConvertText(run, s, u);
             if (t == typeof(string) || t == typeof(object)) return s;
+            // A list, array, dictionary or class member takes its value as JSON ("[400, 380]", "{\"P\": {...}}").
+            if (s != null && (s.StartsWith("[") || s.StartsWith("{"))) return Newtonsoft.Json.JsonConvert.DeserializeObject(s, t);
             if (t.IsEnum) return Enum.Parse(t, s);
             return Convert.ChangeType(s, t, ci);
         }
@@ -349,7 +365,8 @@ namespace WELNOLIO.Host
                     values = m.GetParameters().Select((p, i) => i < args.Count ? ConvertText(run, args[i], p.ParameterType) : p.DefaultValue).ToArray();
                 }
                 catch (FormatException) { continue; }
-                var result = m.Invoke(target, values);
+                // type= with an instance method: on a new instance of the class (an extension's report builder).
+                var result = m.Invoke(target ?? (m.IsStatic ? null : Activator.CreateInstance(type)), values);
                 if (m.ReturnType != typeof(void)) run.Out.WriteLine(name + " -> " + Printer.Show(result));
                 return;
             }
@@ -376,6 +393,7 @@ namespace WELNOLIO.Host
                 ext = ((System.Collections.IEnumerable)coll.GetValue(ext)).Cast<object>().First(x =>
                     new[] { "ID", "DisplayText" }.Any(p => x.GetType().GetProperty(p)?.GetValue(x) as string == A(el, "item")));
             ext.GetType().GetMethod("SetFlowsheet")?.Invoke(ext, new object[] { run.Flowsheet });
+            run.Extenders.Add(ext);
             var before = Application.OpenForms.Cast<Form>().ToList();
             // A modal dialog the item opens is answered as the element says (Dialogs.Answer).
             Dialogs.Answer(run, el, () => ext.GetType().GetMethod("Run", Type.EmptyTypes).Invoke(ext, null));

@@ -28,6 +28,10 @@ namespace WELNOLIO.Interfaces.Enums
     {
         PressureTemperature, PressureEnthalpy, PressureEntropy, PressureVaporFraction, TemperatureVaporFraction
     }
+
+    public enum PhaseName { Liquid, Vapor, Mixture, Solid }
+    /// <summary>What a flowsheet snapshot holds.</summary>
+    public enum SnapshotType { ThermodynamicProperties }
 }
 
 namespace WELNOLIO.Interfaces.Enums.GraphicObjects
@@ -42,7 +46,7 @@ namespace WELNOLIO.Interfaces.Enums.GraphicObjects
         Pipe, Pump, Compressor, Expander, Valve, OrificePlate, Tank, Vessel, Filter, ComponentSeparator, SolidSeparator,
         ShortcutColumn, DistillationColumn, AbsorptionColumn, ReboiledAbsorber, RefluxedAbsorber,
         RCT_Conversion, RCT_Equilibrium, RCT_Gibbs, RCT_GibbsReaktoro, RCT_CSTR, RCT_PFR,
-        PEMFC_Amphlett, WaterElectrolyzer, SolarPanel, WindTurbine, HydroelectricTurbine
+        PEMFC_Amphlett, WaterElectrolyzer, SolarPanel, WindTurbine, HydroelectricTurbine, Mixer, Splitter
     }
 }
 

@@ -28,6 +28,9 @@ namespace WELNOLIO.Interfaces
         string GetTranslatedString(string text);
         void UpdateInterface();
         void UpdateOpenEditForms();
+        string SaveToXML();
+        Dictionary<string, List<System.Xml.Linq.XElement>> GetSnapshot(Enums.SnapshotType stype);
+        void RunCodeOnUIThread(System.Action act);
     }
 
     /// <summary>The flowsheet's window side; the stand-in's flowsheet is its own.</summary>

@@ -1,13 +1,12 @@
-// Stand-in for the host simulator: the cooler. The heater's work (Heater.cs), cooling its inlet to
-// OutletTemperature (K) with a pressure drop DeltaP (Pa); DeltaQ is the heat removed (kW, positive),
-// DeltaT the temperature drop (K).
+// Stand-in for the host simulator: the cooler. It cools its inlet to OutletTemperature (K); its members and
+// calculation are in HeaterCoolerBase.cs.
 using System;
 using WELNOLIO.Interfaces.Enums.GraphicObjects;
 
 namespace WELNOLIO.UnitOperations.UnitOperations
 {
     [Serializable]
-    public class Cooler : Heater
+    public class Cooler : HeaterCoolerBase
     {
         protected override ObjectType HostObjectType => ObjectType.Cooler;
 

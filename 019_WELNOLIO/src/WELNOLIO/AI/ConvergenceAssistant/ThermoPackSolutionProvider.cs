@@ -55,11 +55,12 @@ namespace WELNOLIO.AI.ConvergenceAssistant
             }
 
             // Builds ThermoPack's comma-separated component list, e.g. "C1,C2,C3". A name with no
-            // entry becomes an empty item, so it appears as ",," between its neighbours.
+            // entry becomes an empty item, so it appears as ",," between its neighbours; at either end the
+            // trim drops it, leaving fewer items than compounds.
             var compounds = request.CompoundNames.Select(c => FluidIdentifiers.ContainsKey(c.ToLower()) ? FluidIdentifiers[c.ToLower()].FluidIdentifier : "").ToArray().ToArrayString().Trim('{', '}', ' ', ',').Replace(" ", string.Empty);
             // An unmapped compound gives back the empty response rather than null, so callers can
             // tell "no identifier" apart from "solver failed".
-            if (compounds.Contains(",,"))
+            if (compounds.Contains(",,") || compounds.Split(',').Length != request.CompoundNames.Count())
             {
                 return response;
             }
@@ -75,10 +76,10 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                     dynamic os = Py.Import("os");
                     // The ThermoPack package and its native library sit beside this assembly.
                     // os.add_dll_directory is needed because Python 3.8+ on Windows no longer
-                    // looks up dependent DLLs through PATH.
+                    // looks up dependent DLLs through PATH; it exists only on Windows.
                     var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                     sys.path.append(path);
-                    os.add_dll_directory(path);
+                    if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                     dynamic model = null;
                     // The "pr" test comes first, so any model name containing "pr" picks
@@ -188,7 +189,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
             var response = new Classes.ConvergenceHelperResponse();
 
             var compounds = request.CompoundNames.Select(c => FluidIdentifiers.ContainsKey(c.ToLower()) ? FluidIdentifiers[c.ToLower()].FluidIdentifier : "").ToArray().ToArrayString().Trim('{', '}', ' ', ',').Replace(" ", string.Empty);
-            if (compounds.Contains(",,")) {
+            if (compounds.Contains(",,") || compounds.Split(',').Length != request.CompoundNames.Length) {
                 return response;
             }
 
@@ -206,7 +207,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                             dynamic os = Py.Import("os");
                             var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                             sys.path.append(path);
-                            os.add_dll_directory(path);
+                            if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                             dynamic model = null;
                             if ((request.ModelName.ToLower().Contains("pr")))
@@ -254,7 +255,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                             dynamic os = Py.Import("os");
                             var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                             sys.path.append(path);
-                            os.add_dll_directory(path);
+                            if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                             dynamic model = null;
                             if ((request.ModelName.ToLower().Contains("pr")))
@@ -315,7 +316,7 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                             dynamic os = Py.Import("os");
                             var path = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ThermoPack");
                             sys.path.append(path);
-                            os.add_dll_directory(path);
+                            if (Environment.OSVersion.Platform == PlatformID.Win32NT) os.add_dll_directory(path);
 
                             dynamic model = null;
                             if ((request.ModelName.ToLower().Contains("pr")))
