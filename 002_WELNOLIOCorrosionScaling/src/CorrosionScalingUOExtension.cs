@@ -132,8 +132,8 @@ namespace WELNOLIO.CorrosionScaling
             var baseIonic     = ExtractIonicComposition(rawStream, cmpds, overall);
 
             // Carbonic / sulfurous partial pressures from inlet (bar)
-            double inletPCO2  = PartialPressure_bar(rawStream, cmpds, overall, streamP, "CO2");
-            double inletPH2S  = PartialPressure_bar(rawStream, cmpds, overall, streamP, "H2S");
+            double inletPCO2  = PartialPressure_bar(rawStream, cmpds, overall, streamP, "CO2", "Carbon dioxide");
+            double inletPH2S  = PartialPressure_bar(rawStream, cmpds, overall, streamP, "H2S", "Hydrogen sulfide");
 
             var pipeSections = pipeuo.Profile?.Sections;
             if (pipeSections == null || pipeSections.Count == 0) return;
@@ -573,12 +573,12 @@ namespace WELNOLIO.CorrosionScaling
             // CO2/H2S partial pressures
             double pCO2 = Override_pCO2_bar > 0
                 ? Override_pCO2_bar
-                : PartialPressure_bar(stream, compounds, comp, P, "CO2");
+                : PartialPressure_bar(stream, compounds, comp, P, "CO2", "Carbon dioxide");
 
             // The override is already in kPa. The computed value is in bar and is scaled ×100.
             double pH2S_kPa = Override_pH2S_kPa > 0
                 ? Override_pH2S_kPa
-                : PartialPressure_bar(stream, compounds, comp, P, "H2S") * 100.0; // bar→kPa
+                : PartialPressure_bar(stream, compounds, comp, P, "H2S", "Hydrogen sulfide") * 100.0; // bar→kPa
 
             // Electrolyte speciation
             SpeciationResult = ElectrolyteSpeciation.Compute(
@@ -669,6 +669,8 @@ namespace WELNOLIO.CorrosionScaling
                 { "Carbonic Acid",    "CO2aq"},
                 { "CO2",              "CO2aq"},
                 { "H2S",              "H2Saq"},
+                { "Carbon dioxide",   "CO2aq"},
+                { "Hydrogen sulfide", "H2Saq"},
                 { "Water",            "__water__" }
             };
 
@@ -745,7 +747,7 @@ namespace WELNOLIO.CorrosionScaling
             {
                 var comp = kv.Value;
                 // Matching is by case-insensitive substring, so every compound whose name contains
-                // "CO2" or "H2S" adds to the sum.
+                // one of the names given ("CO2" or "Carbon dioxide", likewise H2S) adds to the sum.
                 if (names.Any(n =>
                     comp.Name.IndexOf(n, StringComparison.OrdinalIgnoreCase) >= 0))
                 {

@@ -135,9 +135,9 @@ namespace WELNOLIO.CorrosionScaling
             var ionic = HXExtractIonicComposition(analysisStream, anPC, anComp);
 
             // CO₂ and H₂S partial pressures from analysis stream vapour
-            double co2_bar = HXPartialPressure_bar(analysisStream, anPC, anComp, anPa, "CO2");
+            double co2_bar = HXPartialPressure_bar(analysisStream, anPC, anComp, anPa, "CO2", "Carbon dioxide");
             // The helper returns bar; multiplying by 100 gives kPa for H₂S.
-            double h2s_kPa = HXPartialPressure_bar(analysisStream, anPC, anComp, anPa, "H2S") * 100;
+            double h2s_kPa = HXPartialPressure_bar(analysisStream, anPC, anComp, anPa, "H2S", "Hydrogen sulfide") * 100;
 
             var specInlet = ElectrolyteSpeciation.Compute(
                 anTK, anPa,
@@ -334,8 +334,8 @@ namespace WELNOLIO.CorrosionScaling
             var aComp = aStream.GetOverallComposition();
             var aPC   = aStream.Phases[0].Compounds;
             var ionic  = HXExtractIonicComposition(aStream, aPC, aComp);
-            double co2 = HXPartialPressure_bar(aStream, aPC, aComp, aPa, "CO2");
-            double h2s = HXPartialPressure_bar(aStream, aPC, aComp, aPa, "H2S") * 100;
+            double co2 = HXPartialPressure_bar(aStream, aPC, aComp, aPa, "CO2", "Carbon dioxide");
+            double h2s = HXPartialPressure_bar(aStream, aPC, aComp, aPa, "H2S", "Hydrogen sulfide") * 100;
 
             var specInlet = ElectrolyteSpeciation.Compute(
                 aInK, aPa,
@@ -1121,7 +1121,8 @@ namespace WELNOLIO.CorrosionScaling
                 ["Carbonate"]="CO32-", ["Carbonate Ion"]="CO32-",
                 ["Bisulfide"]="HS-", ["Bisulfide Ion"]="HS-",
                 ["Carbonic Acid"]="CO2aq", ["CO2"]="CO2aq",
-                ["H2S"]="H2Saq", ["Water"]="__water__"
+                ["H2S"]="H2Saq", ["Water"]="__water__",
+                ["Carbon dioxide"]="CO2aq", ["Hydrogen sulfide"]="H2Saq"
             };
 
             // The composition array is indexed in the same order as the compound dictionary's

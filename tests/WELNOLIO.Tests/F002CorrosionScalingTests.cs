@@ -52,12 +52,15 @@ namespace WELNOLIO.Tests
             Assert.Equal(1, r.Errors);
             Assert.Contains("ERROR in <Extension>: Exception: You need a higher level WELNOLIO Patreon subscription", output.ToString());
 
-            // Pipe: two sections of the 0.1 m bore; hard water (alkalinity = carbonate, 4 mmol/kg) speciates near pH 8.
+            // Pipe: two sections of the 0.1 m bore; the hard water takes up the sour gas's CO2 (pH below 4,
+            // calcite dissolves), and its "Carbon dioxide" (1.4 bar) and "Hydrogen sulfide" (6 kPa) both corrode.
             var pipe = F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects["PIPE-1"]);
             Assert.Equal(2, Convert.ToInt32(pipe["CSA_SectionCount"]));
             Assert.Equal(100.0, (double)pipe["CSA_Sec0_DI_mm"], 6);
-            Assert.InRange((double)pipe["CSA_Sec0_pH_worst"], 7.8, 8.3);
-            Assert.InRange((double)pipe["CSA_MaxLSI"], 1.0, 2.0);
+            Assert.InRange((double)pipe["CSA_Sec0_pH_worst"], 3.5, 4.0);
+            Assert.InRange((double)pipe["CSA_MaxLSI"], -3.5, -2.0);
+            Assert.InRange((double)pipe["CSA_Sec0_MaxCR_CO2"], 0.1, 5.0);
+            Assert.InRange((double)pipe["CSA_Sec0_MaxCR_H2S"], 0.1, 5.0);
             Assert.Contains("## Section-by-Section Summary", (string)pipe["CSA_MarkdownReport"]);
 
             // Host exchanger: the cooling water (more ions, less water) is analysed; calcite's solubility
