@@ -112,6 +112,24 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ReverseOsmosisPumpingIsCountedAsElectricity()
+        {
+            // 013 keeps the feed pump's power (flow x TMP, W) as Results.EnergyConsumption.
+            var r = Program.Run("<Host><Plugin>" + typeof(WELNOLIO.UnitOperations.ElectrolyteOps.ReverseOsmosisUnitOperation).Assembly.Location + "</Plugin>" +
+                "<Compounds>Water, Sodium ion, Chloride ion</Compounds><PropertyPackage name='Ideal'/>" +
+                "<MaterialStream name='Feed' T='298.15' P='1600000' massflow='1' composition='Water:0.9982, Sodium ion:0.0009, Chloride ion:0.0009'/>" +
+                "<MaterialStream name='Permeate'/><MaterialStream name='Brine'/>" +
+                "<UnitOperation name='RO-1' type='ReverseOsmosisUnitOperation'><Property name='TMP' value='1500000'/></UnitOperation>" +
+                "<Connect from='Feed' to='RO-1'/><Connect from='RO-1' to='Permeate'/><Connect from='RO-1' to='Brine' fromPort='1'/><Calculate/></Host>",
+                Path.GetTempPath(), new StringWriter());
+            LCAApi.Analyze(r.Flowsheet);
+            var ro = (WELNOLIO.UnitOperations.ElectrolyteOps.ReverseOsmosisUnitOperation)r.Flowsheet.SimulationObjects["RO-1"];
+            double kW = ro.Results.EnergyConsumption / 1000.0;
+            Assert.True(kW > 1);
+            Assert.Equal(kW / 3600 * 0.475, (double)Extra(ro)["LCA_RO-1_GWP_kgCO2eq"], 9);
+        }
+
+        [Fact]
         public void WindowRunsTheAnalysisAndShowsTheResults()
         {
             var fs = Plant().Flowsheet;

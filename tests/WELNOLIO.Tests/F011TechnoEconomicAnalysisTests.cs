@@ -66,6 +66,23 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void AdsorberBedsAreSizedByTheirSorbentMass()
+        {
+            // 016 and 012 keep the mass in Config.Bed; the costing fell back to 100 kg.
+            var r = Program.Run("<Host><Plugin>" + typeof(WELNOLIO.UnitOperations.ZeoliteAdsorber.ZeoliteAdsorberUnitOperation).Assembly.Location + "</Plugin>" +
+                "<Plugin>" + typeof(WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.CopperBedMercuryAdsorberUnitOperation).Assembly.Location + "</Plugin>" +
+                "<UnitOperation name='ZA-1' type='ZeoliteAdsorberUnitOperation'><Set path='Config.Bed.AdsorbentMass' value='2500'/></UnitOperation>" +
+                "<UnitOperation name='HGA-1' type='CopperBedMercuryAdsorberUnitOperation'><Set path='Config.Bed.SorbentMass' value='20000'/></UnitOperation></Host>",
+                Path.GetTempPath(), new StringWriter());
+            foreach (var (tag, kg) in new[] { ("ZA-1", 2500.0), ("HGA-1", 20000.0) })
+            {
+                var uo = r.Flowsheet.SimulationObjects[tag];
+                UnitOpCostAnalyzers.Analyze((IUnitOperation)uo, new EquipmentCostEngine(), Cepci);
+                Assert.Equal(kg, (double)F004LifeCycleAssessmentTests.Extra(uo)["TEA_" + tag + "_CapacityParam"]);
+            }
+        }
+
+        [Fact]
         public void WindowKeepsGridEditsRunsTheAnalysisAndShowsTheResults()
         {
             var fs = Plant().Flowsheet;

@@ -451,7 +451,7 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Inventory
                     double pumpKw = 0;
                     // Pump power is in W and is converted to kW. It defaults to zero when the
                     // result is missing.
-                    try { pumpKw = Math.Abs((double)d.Results.PumpPower) / 1000.0; } catch { }
+                    try { pumpKw = Math.Abs((double)d.Results.EnergyConsumption) / 1000.0; } catch { }
                     if (pumpKw > 1e-10)
                     {
                         inventory.Add(new InventoryItem

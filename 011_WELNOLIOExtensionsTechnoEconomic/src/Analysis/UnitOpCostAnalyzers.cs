@@ -713,7 +713,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                         double mass = 0;
                         // A missing or unconvertible mass falls back to a fixed 100 kg rather than
                         // 0, so the unit is still priced.
-                        try { mass = Math.Abs((double)o.Config.AdsorbentMass); } catch { mass = 100; }
+                        try { mass = Math.Abs((double)o.Config.Bed.AdsorbentMass); } catch { mass = 100; }
                         capacityParam = mass;
                         capacityUnit = "kg";
                         comments = $"Adsorbent mass = {mass:N0} kg";
@@ -724,7 +724,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                     case "Copper Bed Hg Adsorber":
                     {
                         double mass = 0;
-                        try { mass = Math.Abs((double)o.Config.SorbentMass); } catch { mass = 100; }
+                        try { mass = Math.Abs((double)o.Config.Bed.SorbentMass); } catch { mass = 100; }
                         capacityParam = mass;
                         capacityUnit = "kg";
                         comments = $"Sorbent mass = {mass:N0} kg";
