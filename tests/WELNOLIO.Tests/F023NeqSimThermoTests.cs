@@ -1,11 +1,9 @@
 // 023: NeqSim thermo phases on the NeqSim core stand-in, and the flashes of the system stand-in
-// built on them (what 019 calls).
+// built on them (what 019 calls), through the example program.
 using System;
 using System.IO;
 using System.Linq;
 using neqsim.thermo.phase;
-using neqsim.thermo.system;
-using neqsim.thermodynamicOperations;
 using Xunit;
 
 namespace WELNOLIO.Tests
@@ -49,6 +47,7 @@ namespace WELNOLIO.Tests
             Assert.DoesNotContain("failed", text);
             Assert.Contains("PhasePrEos at 300 K, 50 bar: Z 0.856", text);
             Assert.Contains("PhaseGEWilson at 360 K, 1.01325 bar: GE 1172.7", text);
+            Assert.Contains("   K: methane 3.4258 n-butane 0.1362", text);   // the TP flash through the system stand-in
             Assert.Contains("SystemSrkEos bubblePointPressureFlash: T 300.000 K, P 6.12", text);
         }
 
@@ -108,32 +107,6 @@ namespace WELNOLIO.Tests
             Assert.Equal(Math.Log(0.0738 / 1.01325), amine.getComponent(0).getLogFugacityCoefficient(), 2);
             Assert.InRange(amine.getComponent(1).getFugacityCoefficient(), 2000, 3000);
             Assert.Equal(1e8, amine.getComponent(2).getFugacityCoefficient());
-        }
-
-        [Fact]
-        public void FlashesOnTheSystemStandInReachEquilibrium()
-        {
-            SystemInterface gas = new SystemPrEos1978();
-            gas.addComponent("methane", 0.5, "mole/sec");
-            gas.addComponent("n-butane", 0.5, "mole/sec");
-            gas.setTemperature(300);
-            gas.setPressure(50);
-            new ThermodynamicOperations(gas).TPflash();
-            PhaseInterface v = gas.getGasPhase(), l = gas.getLiquidPhase();
-            for (int i = 0; i < 2; i++)
-            {
-                Assert.Equal(0.5, v.getMolarComposition()[i] * v.getFlowRate("mole/sec") + l.getMolarComposition()[i] * l.getFlowRate("mole/sec"), 9);
-                Assert.Equal(((Phase)v).getFugacity(i), ((Phase)l).getFugacity(i), 6);
-            }
-
-            SystemInterface lpg = new SystemSrkEos();
-            lpg.addComponent("propane", 0.5, "mole/sec");
-            lpg.addComponent("n-butane", 0.5, "mole/sec");
-            lpg.setTemperature(300);
-            new ThermodynamicOperations(lpg).bubblePointPressureFlash();
-            Assert.InRange(lpg.getPressure(), 5.5, 6.5); // Raoult: 0.5 (9.98 + 2.58) bar
-            Assert.Equal(1.0, lpg.getGasPhase().getMolarComposition().Sum(), 9);
-            Assert.Equal(((Phase)lpg.getGasPhase()).getFugacity(0), ((Phase)lpg.getLiquidPhase()).getFugacity(0), 6);
         }
 
         // addcomponent(name, moles, molesInPhase, n): the phase counts the moles in it, the

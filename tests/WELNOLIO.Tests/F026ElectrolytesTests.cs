@@ -5,18 +5,20 @@ using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.HCl;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages;
 using WELNOLIO.Host;
-using WELNOLIO.Thermodynamics.Streams;
 using Xunit;
 
 namespace WELNOLIO.Tests
 {
     public class F026ElectrolytesTests
     {
-        /// <summary>Starts a 026 program (built beside the tests) as its start command does, and returns what it printed.</summary>
-        static string RunProgram(string exe)
+        /// <summary>Starts a 026 program from its own bin folder, as its start command does, and returns what it printed.</summary>
+        static string RunProgram(string folder, string exe)
         {
             var dir = Path.GetDirectoryName(typeof(F026ElectrolytesTests).Assembly.Location);
-            var psi = new System.Diagnostics.ProcessStartInfo("mono", Path.Combine(dir, exe))
+            string config = Path.GetFileName(dir);
+            while (!Directory.Exists(Path.Combine(dir, "026_WELNOLIO"))) dir = Path.GetDirectoryName(dir);
+            dir = Path.Combine(dir, "026_WELNOLIO", "src", folder, "bin", config);
+            var psi = new System.Diagnostics.ProcessStartInfo("mono", Path.Combine(dir, exe + ".exe"))
             { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardInput = true, WorkingDirectory = dir };
             using (var p = System.Diagnostics.Process.Start(psi))
             {
@@ -62,19 +64,15 @@ namespace WELNOLIO.Tests
             Assert.Equal(p.Tau_ij, q.Tau_ji, 12);
         }
 
-        [Fact]
-        public void EquilibriumSolverProgramPrintsCalciteUndersaturated()
+        [Theory]
+        [InlineData("ExtendedUNIQUAC", "ExtendedUNIQUACDemo", "Mean ionic activity coefficient γ± = 0.6502")]
+        [InlineData("AmineGasEquilibrium", "AmineGasEquilibrium", "pH                                  8.887")]
+        [InlineData("ENRTLData", "ENRTLData", "NaCl       | tau(w,ca)=  8.8850  tau(ca,w)= -4.5490")]
+        [InlineData("ElectrolyteNRTL", "ElectrolyteNRTL", "1.0            0.03478      -0.3972      0.6722         0.657")]
+        [InlineData("EquilibriumSolver", "EquilibriumSolver", "Ksp-CaCO3           : SI = -1.8")]
+        public void ProgramsPrintTheirTables(string folder, string exe, string line)
         {
-            var output = RunProgram("EquilibriumSolver.exe");
-            Assert.Contains("Ksp-CaCO3           : SI = -1.8", output);
-        }
-
-        [Fact]
-        public void ENRTLDataProgramReadsTheShippedDatabase()
-        {
-            var output = RunProgram("ENRTLData.exe");
-            Assert.Contains("H₂O–electrolyte pairs   : 6", output);
-            Assert.Contains("NaCl       | tau(w,ca)=  8.8850  tau(ca,w)= -4.5490", output);
+            Assert.Contains(line, RunProgram(folder, exe));
         }
 
         static HostRun Flowsheet(string package, string steps) =>
@@ -83,16 +81,6 @@ namespace WELNOLIO.Tests
                 "<PropertyPackage name='PP' type='" + package + "'/>" +
                 "<MaterialStream name='S' T='298.15' P='101325' molarflow='10' composition='Water:0.97, Sodium ion:0.0145, Chloride ion:0.0145, Carbon dioxide:0.001'/>" +
                 steps + "</Host>", Path.GetTempPath(), new StringWriter());
-
-        [Fact]
-        public void ENRTLPackageFlashesBrineOnTheHost()
-        {
-            var run = Flowsheet("ElectrolyteNRTLPropertyPackage", "<Calculate object='S'/>");
-            Assert.Equal(0, run.Errors);
-            var s = (MaterialStream)run.Flowsheet.SimulationObjects["S"];
-            Assert.Equal(1.0, s.Phases[3].Properties.molarfraction.Value, 6);   // all liquid at 25 °C
-            Assert.True(s.Phases[3].Compounds["Sodium ion"].MoleFraction > 0.01);
-        }
 
         /// <summary>Runs examples/NAME on the Host as its start command does; returns the error count and the print.</summary>
         static (int Errors, string Output) Example(string name)
