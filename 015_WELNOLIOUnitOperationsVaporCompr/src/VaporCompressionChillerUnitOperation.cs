@@ -572,7 +572,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
 
             // PROCESS side: the process stream we chill must lose heat equal to evaporator duty
             double h_proc_in  = processIn.GetMassEnthalpy();
-            // If the outlet enthalpy cannot be read, the inlet value is returned. The duty is then
+            // If the outlet temperature cannot be read, the inlet value is returned. The duty is then
             // zero and the "not being cooled" check below throws.
             double h_proc_out = CalcProcessOutletEnthalpy(processIn, processOut);
 
