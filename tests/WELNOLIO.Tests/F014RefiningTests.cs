@@ -127,6 +127,21 @@ namespace WELNOLIO.Tests
             Assert.NotEqual(v[0], v[1], 6);
         }
 
+        // 004's life cycle and 011's cost analyses pick each unit by its display name.
+        [Fact]
+        public void LifeCycleAndCostAnalysesFindEachUnit()
+        {
+            var fs = Refinery.Value.Run.Flowsheet;
+            WELNOLIO.Extensions.LifeCycleAssessment.LCAApi.Analyze(fs);
+            WELNOLIO.Extensions.TechnoEconomicAnalysis.TEAApi.Analyze(fs);
+            foreach (var tag in new[] { "ALK-1", "AMT-1", "BLD-1", "SRU-1", "COK-1", "FCC-1", "HCR-1", "HDS-1", "ISO-1", "REF-1", "CDU-1" })
+            {
+                var ep = ((BaseClass)Obj(tag)).ExtraProperties;
+                Assert.True((double)ep["TEA_" + tag + "_Price_USD"] > 0, tag);
+                if (tag != "BLD-1") Assert.True((int)ep["LCA_" + tag + "_InventoryItemCount"] > 0, tag);   // 004 books nothing for a blender
+            }
+        }
+
         public static IEnumerable<object[]> Units() => Plugin.GetTypes()
             .Where(t => typeof(IExternalUnitOperation).IsAssignableFrom(t) && !t.IsAbstract).OrderBy(t => t.Name).Select(t => new object[] { t.Name });
 

@@ -47,7 +47,7 @@ namespace WELNOLIO.UnitOperations.Refining.Alkylation
         public string Prefix => "ALK-";
         public override bool MobileCompatible => false;
 
-        public override string GetDisplayName() { return "Shortcut Alkylation"; }
+        public override string GetDisplayName() { return "Alkylation (Shortcut)"; }
         public override string GetDisplayDescription() { return "Shortcut Alkylation Unit"; }
         public override string ComponentDescription { get => GetDisplayDescription(); set { } }
         public override double GetPreferredGraphicObjectWidth() => 80.0;

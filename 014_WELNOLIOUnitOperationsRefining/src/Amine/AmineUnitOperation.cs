@@ -38,7 +38,7 @@ namespace WELNOLIO.UnitOperations.Refining.Amine
         public string Prefix { get { return "AMT-"; } }
         public override bool MobileCompatible { get { return false; } }
 
-        public override string GetDisplayName() { return "Shortcut Amine Treater"; }
+        public override string GetDisplayName() { return "Amine Treater (Shortcut)"; }
         public override string GetDisplayDescription() { return "Shortcut Amine Treater"; }
         public override string ComponentDescription { get { return GetDisplayDescription(); } set { } }
 

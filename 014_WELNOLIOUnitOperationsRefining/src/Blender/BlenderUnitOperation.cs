@@ -49,7 +49,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
 
         public override bool MobileCompatible => false;
 
-        public override string GetDisplayName() { return "Shortcut Blender"; }
+        public override string GetDisplayName() { return "Product Blender (Shortcut)"; }
         public override string GetDisplayDescription() { return "Shortcut Product Blender"; }
 
         public override string ComponentDescription { get { return GetDisplayDescription(); } set { } }

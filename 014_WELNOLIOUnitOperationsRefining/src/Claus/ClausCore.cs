@@ -64,7 +64,7 @@ namespace WELNOLIO.UnitOperations.Refining.Claus
         public bool IsRefining { get; } = true;
         public override bool MobileCompatible => false;
 
-        public override string GetDisplayName() => "Shortcut Claus SRU";
+        public override string GetDisplayName() => "Claus SRU (Shortcut)";
         public override string GetDisplayDescription() => "Shortcut Claus Sulfur Recovery Unit";
 
         /// <summary>

@@ -74,7 +74,7 @@ namespace WELNOLIO.UnitOperations.Refining.Coker
 
         public override string GetDisplayName()
         {
-            return "Shortcut Coker";
+            return "Delayed Coker (Shortcut)";
         }
 
         public override string GetDisplayDescription()

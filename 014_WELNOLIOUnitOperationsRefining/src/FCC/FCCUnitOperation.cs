@@ -52,7 +52,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
 
         public override bool MobileCompatible => false;
 
-        public override string GetDisplayName() => "Shortcut FCC";
+        public override string GetDisplayName() => "Fluid Catalytic Cracker (Shortcut)";
 
         public override string GetDisplayDescription() => "Shortcut Fluid Catalytic Cracker";
 

@@ -82,7 +82,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR
             "Feed xP", "Feed xN", "Feed xA"
         };
 
-        public override string GetDisplayName() { return "Shortcut Hydrocracker"; }
+        public override string GetDisplayName() { return "Hydrocracker (Shortcut)"; }
         public override string GetDisplayDescription() { return "Shortcut Hydrocracker"; }
         public override string ComponentDescription { get { return GetDisplayDescription(); } set { } }
 

@@ -96,7 +96,7 @@ namespace WELNOLIO.UnitOperations.Refining.HDS
 
         public override string GetDisplayName()
         {
-            return "Shortcut HDS";
+            return "Hydrodesulfurizer (Shortcut)";
         }
 
         public override string GetDisplayDescription()

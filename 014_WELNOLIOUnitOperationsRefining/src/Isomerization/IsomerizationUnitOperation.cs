@@ -38,7 +38,7 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization
 
         public override bool MobileCompatible => false;
 
-        public override string GetDisplayName() => "Shortcut Isomerization";
+        public override string GetDisplayName() => "Isomerization (Shortcut)";
 
         public override string GetDisplayDescription() => "Shortcut C5/C6 Isomerization Unit";
 

@@ -56,7 +56,7 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer
 
         public override string GetDisplayName()
         {
-            return "Shortcut Reformer";
+            return "Catalytic Reformer (Shortcut)";
         }
 
         public override string GetDisplayDescription()
