@@ -659,18 +659,18 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             sb.AppendLine("| Property | Value |");
             sb.AppendLine("|----------|-------|");
             sb.AppendLine(Row("Outlet Temperature",    F(ahx.HotSideOutletTemperature,  su.temperature)));
-            // The hot side is reported with shell-side values and the cold side with tube-side
-            // values, whatever the Shell_Fluid and Tube_Fluid settings shown above say.
-            sb.AppendLine(Row("Pressure Drop",         F(ahx.ShellSidePressureDrop,     su.deltaP)));
-            sb.AppendLine(Row("Film Coefficient",      F(ahx.ShellSideCoefficient,      su.heat_transf_coeff)));
+            // Each side takes the values of the side it flows on, as Shell_Fluid says (0: hot on the shell).
+            bool shellHot = geo.Shell_Fluid == 0;
+            sb.AppendLine(Row("Pressure Drop",         F(shellHot ? ahx.ShellSidePressureDrop : ahx.TubeSidePressureDrop, su.deltaP)));
+            sb.AppendLine(Row("Film Coefficient",      F(shellHot ? ahx.ShellSideCoefficient : ahx.TubeSideCoefficient, su.heat_transf_coeff)));
             sb.AppendLine();
             sb.AppendLine("### Cold Side");
             sb.AppendLine();
             sb.AppendLine("| Property | Value |");
             sb.AppendLine("|----------|-------|");
             sb.AppendLine(Row("Outlet Temperature",    F(ahx.ColdSideOutletTemperature, su.temperature)));
-            sb.AppendLine(Row("Pressure Drop",         F(ahx.TubeSidePressureDrop,      su.deltaP)));
-            sb.AppendLine(Row("Film Coefficient",      F(ahx.TubeSideCoefficient,       su.heat_transf_coeff)));
+            sb.AppendLine(Row("Pressure Drop",         F(shellHot ? ahx.TubeSidePressureDrop : ahx.ShellSidePressureDrop, su.deltaP)));
+            sb.AppendLine(Row("Film Coefficient",      F(shellHot ? ahx.TubeSideCoefficient : ahx.ShellSideCoefficient, su.heat_transf_coeff)));
             sb.AppendLine();
 
             // ---- Warnings ----

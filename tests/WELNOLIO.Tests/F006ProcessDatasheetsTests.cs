@@ -2,6 +2,9 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
+using WELNOLIO.Extensions.ProcessDatasheets;
+using WELNOLIO.Host;
+using WELNOLIO.Thermodynamics.Streams;
 using WELNOLIO.UnitOperations.AdvancedHeatExchanger;
 using WELNOLIO.UnitOperations.FiredHeater.Models;
 using WELNOLIO.UnitOperations.ZeoliteAdsorber;
@@ -43,6 +46,26 @@ namespace WELNOLIO.Tests
             foreach (Match m in Regex.Matches(text, "    line \"[^\"]*\" \\[([^\\]]*)\\]"))
                 foreach (var v in m.Groups[1].Value.Split(new[] { ", " }, System.StringSplitOptions.None))
                     Assert.Matches("^-?[0-9]+\\.[0-9]{2}$", v);
+        }
+
+        [Fact]
+        public void ExchangerSidesTakeTheValuesOfTheSideTheyFlowOn()
+        {
+            // Cold water on the shell: the hot stream flows in the tubes and loses the tube-side drop.
+            var output = new StringWriter();
+            var r = Program.Run("<Host><Plugin>" + typeof(ProcessDatasheetsExtension).Assembly.Location + "</Plugin>" +
+                "<Plugin>" + typeof(AdvancedHeatExchanger).Assembly.Location + "</Plugin><Compounds>Water</Compounds><PropertyPackage name='Ideal'/>" +
+                "<MaterialStream name='HotIn' T='363.15' P='400000' massflow='5' composition='Water:1'/>" +
+                "<MaterialStream name='ColdIn' T='293.15' P='300000' massflow='8' composition='Water:1'/><MaterialStream name='HotOut'/><MaterialStream name='ColdOut'/>" +
+                "<UnitOperation name='AHX-1' type='AdvancedHeatExchanger'><Property name='Calculation Mode' value='Rating'/>" +
+                "<Property name='Shell-Side Fluid' value='Cold'/></UnitOperation>" +
+                "<Connect from='HotIn' to='AHX-1' toPort='0'/><Connect from='ColdIn' to='AHX-1' toPort='1'/>" +
+                "<Connect from='AHX-1' to='HotOut' fromPort='0'/><Connect from='AHX-1' to='ColdOut' fromPort='1'/><Calculate/>" +
+                "<Invoke type='ProcessDatasheetsExtension' method='AdvancedHeatExchangerReport'><Arg>@AHX-1</Arg><Arg>@units</Arg></Invoke></Host>",
+                Path.GetTempPath(), output);
+            double lost = 400000 - ((MaterialStream)r.Flowsheet.SimulationObjects["HotOut"]).GetPressure();
+            Assert.True(lost > 0);
+            Assert.Matches("### Hot Side[^#]*\\| Pressure Drop \\| " + Regex.Escape(lost.ToString("N4", CultureInfo.InvariantCulture)) + " Pa", output.ToString());
         }
     }
 }
