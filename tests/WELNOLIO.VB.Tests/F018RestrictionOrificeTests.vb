@@ -6,7 +6,8 @@ Imports WELNOLIO.UnitOperations.RestrictionOrifice
 ''' <summary>
 ''' 018: the Restriction Orifice through the Host on a natural-gas feed (10 bar, 300 K, 1 kg/s) in a 2-inch
 ''' line with a 2 bar permanent drop, as in examples/018-restriction-orifice.xml. The classes whose tests
-''' open editors share one collection: the Host's editors and Windows Forms run one at a time.
+''' open editors share one collection: the Host's editors and Windows Forms run one at a time (two editors
+''' at once also crashed the test host: fontconfig, under Mono's System.Drawing, asserted in FcFontSetMatch).
 ''' </summary>
 <Collection("Windows Forms")>
 Public Class F018RestrictionOrificeTests
