@@ -140,8 +140,11 @@ namespace WELNOLIO.Host
         }
 
         /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out), within the screen.</summary>
-        internal static Bitmap Screenshot(Form f)
+        public static Bitmap Screenshot(Form f)
         {
+            // Mono puts each new window 22 px further right and down (15 steps, then from the top again):
+            // a large one can stick out of the screen, whose outside can't be copied. It is moved onto it.
+            if (!Screen.PrimaryScreen.Bounds.Contains(f.Bounds)) f.Location = Point.Empty;
             f.Activate();
             Pump();
             var r = Rectangle.Intersect(f.RectangleToScreen(f.ClientRectangle), Screen.PrimaryScreen.Bounds);

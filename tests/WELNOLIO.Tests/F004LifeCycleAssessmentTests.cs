@@ -31,6 +31,10 @@ namespace WELNOLIO.Tests
             return Program.Run(xml, Path.Combine(dir, "examples"), output ?? new StringWriter());
         }
 
+        /// <summary>Asserts a Host run's error count; a wrong count fails with the run's output.</summary>
+        internal static void Errors(int expected, HostRun r) =>
+            Assert.True(r.Errors == expected, "Host errors: " + r.Errors + ", expected " + expected + ". Output:\n" + r.Out);
+
         internal static IDictionary<string, object> Extra(object o) =>
             (IDictionary<string, object>)(o is IFlowsheet fs ? fs.ExtraProperties : ((ISimulationObject)o).ExtraProperties);
 
@@ -41,14 +45,8 @@ namespace WELNOLIO.Tests
             foreach (var page in pages)
             {
                 tabs.SelectedIndex = page;
-                form.Activate();
-                for (int i = 0; i < 10; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
-                var rect = form.RectangleToScreen(form.ClientRectangle);
-                using (var bmp = new Bitmap(rect.Width, rect.Height))
-                {
-                    using (var g = Graphics.FromImage(bmp)) g.CopyFromScreen(rect.Location, Point.Empty, rect.Size);
+                using (var bmp = Editors.Screenshot(form))
                     bmp.Save(Path.Combine(Path.GetTempPath(), name + "-" + page + ".png"), ImageFormat.Png);
-                }
             }
         }
 
@@ -61,7 +59,7 @@ namespace WELNOLIO.Tests
             var output = new StringWriter();
             var r = Plant(output);
             // The menu item and the per-unit hook refuse; everything else ran.
-            Assert.Equal(2, r.Errors);
+            Errors(2, r);
             Assert.Equal(2, Regex.Matches(output.ToString(), "ERROR in <Exten\\w+>: Exception: Unable to retrieve").Count);
 
             var ep = Extra(r.Flowsheet);
