@@ -21,7 +21,7 @@ namespace WELNOLIO.Tests
         {
             var w = new StringWriter();
             var r = F004LifeCycleAssessmentTests.Example("003-equipment-catalogs.xml", typeof(PumpCatalogExtender).Assembly, w);
-            Assert.True(r.Errors == 0, w.ToString());
+            F004LifeCycleAssessmentTests.Errors(0, r);
             return (r, w.ToString());
         });
 
@@ -56,7 +56,7 @@ namespace WELNOLIO.Tests
                 "<EditorInput control='TreeView' value='Frame 80-50-200' png='" + png + "'/></Host>", Path.GetTempPath(), new StringWriter());
             try
             {
-                Assert.Equal(0, r.Errors);
+                F004LifeCycleAssessmentTests.Errors(0, r);
                 var form = Application.OpenForms.OfType<PumpCatalogManager>().Single();
                 var all = new List<Control>();
                 void Walk(Control c) { foreach (Control x in c.Controls) { all.Add(x); Walk(x); } }

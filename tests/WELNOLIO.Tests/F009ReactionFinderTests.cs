@@ -24,7 +24,7 @@ namespace WELNOLIO.Tests
         {
             var output = new StringWriter();
             var r = F004LifeCycleAssessmentTests.Example("009-reaction-finder.xml", typeof(ReactionFinderExtender).Assembly, output);
-            Assert.True(r.Errors == 0, output.ToString());
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var fs = r.Flowsheet;
             var set = fs.ReactionSets.Values.Single();
             Assert.Equal("Auto-Suggested", set.Name);

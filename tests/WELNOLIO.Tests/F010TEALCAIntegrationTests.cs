@@ -14,7 +14,7 @@ namespace WELNOLIO.Tests
         {
             var output = new StringWriter();
             var r = F004LifeCycleAssessmentTests.Example("010-tea-lca-integration.xml", typeof(TEALCAIntegrationExtender).Assembly, output);
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var ep = F004LifeCycleAssessmentTests.Extra(r.Flowsheet);
 
             // The dialog's edits are saved as JSON in the flowsheet.

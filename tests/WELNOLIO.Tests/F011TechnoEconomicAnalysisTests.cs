@@ -27,7 +27,7 @@ namespace WELNOLIO.Tests
         {
             var output = new StringWriter();
             var r = Plant(output);
-            Assert.Equal(2, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(2, r);
             Assert.Equal(2, Regex.Matches(output.ToString(), "ERROR in <Exten\\w+>: Exception: Unable to retrieve").Count);
 
             // Per-unit costing: the pump at its feed's flow in L/s, A + B S^N (2010) corrected by CEPCI.

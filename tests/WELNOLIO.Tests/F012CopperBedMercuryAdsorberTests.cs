@@ -35,7 +35,7 @@ namespace WELNOLIO.Tests
         public void CalculatesRemovalLifetimeAndOutletInEachMode()
         {
             var r = Run("<Property object='HGA' name='Max Hg Capacity' value='50'/><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var res = Bed(r).Results;
             // 5e-9 mol/mol at 44.615 mol/Nm3 and 200.59 g/mol.
             Assert.Equal(44.75, res.InletHgConcentrationNm3, 2);
@@ -98,7 +98,7 @@ namespace WELNOLIO.Tests
             var file = Path.Combine(Path.GetTempPath(), "f012-config.xml");
             new XElement("Data", WELNOLIO.XMLSerializer.XMLSerializer.Serialize(bed)).Save(file);
             var r = Run("<Load object='HGA' file='" + file + "'/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var copy = Bed(r).Config;
             Assert.Equal(CopperBedOperationMode.WheelerJonas, copy.OperationMode);
             Assert.Equal(HgIsothermModel.Freundlich, copy.IsothermModel);
@@ -139,7 +139,7 @@ namespace WELNOLIO.Tests
             var r = Run("<Calculate/><Editor object='HGA' png='" + png + "' keepOpen='true'/><EditorInput control='tabControl1' value='Parameters'/>" +
                         "<EditorInput control='gridInput' row='Sorbent Mass' value='10000'/><EditorInput control='gridInput' row='Operation Mode' value='WheelerJonas'/>" +
                         "<Calculate/><CloseEditors/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.True(new FileInfo(png).Length > 1000);
             Assert.Equal(10000, Bed(r).Config.Bed.SorbentMass);
             Assert.Equal(CopperBedOperationMode.WheelerJonas, Bed(r).Config.OperationMode);

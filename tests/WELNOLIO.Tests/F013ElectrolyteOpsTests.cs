@@ -53,7 +53,7 @@ namespace WELNOLIO.Tests
         public void IonExchangeTreatsTheFeedAndSendsWhatItTakesToTheSpentRegenerant()
         {
             var r = Run();
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var ix = U<IonExchangeUnitOperation>(r, "IX");
             var res = ix.Results;
             // Hardness as CaCO3 from the feed's calcium per litre; the fresh bed softens it completely.
@@ -71,7 +71,7 @@ namespace WELNOLIO.Tests
             // A small bed in counter-current stages takes part of the ions; without a regenerant inlet the
             // spent stream is 10 % of the feed plus what was taken.
             r = Run("<Property object='IX' name='Operation Mode' value='1'/><Property object='IX' name='Bed Volume' value='0.004'/><Calculate/>", false);
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             res = U<IonExchangeUnitOperation>(r, "IX").Results;
             Assert.InRange(res.EffluentTotalHardness, 1, res.FeedTotalHardness - 1);
             double caFeed = N(r, "Hard", "Calcium ion"), caSoft = N(r, "Soft", "Calcium ion");
@@ -83,7 +83,7 @@ namespace WELNOLIO.Tests
         public void NeutralizationGivesPHReagentDemandAndTheMixedOutlet()
         {
             var r = Run();
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var res = U<NeutralizationReactorUnitOperation>(r, "NR").Results;
             var o = S(r, "Neutral");
             Balance(r, new[] { "Acid", "Base" }, new[] { "Neutral" });
@@ -111,7 +111,7 @@ namespace WELNOLIO.Tests
         public void PrecipitationSettlesGypsumAndClarifiesTheLiquidToKsp()
         {
             var r = Run("<Property object='PR' name='Activity Coefficient Model' value='0'/><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var res = U<PrecipitationReactorUnitOperation>(r, "PR").Results;
             var gypsum = res.PrecipitateResults.Single();
             Assert.Equal("CaSO4", gypsum.Formula);
@@ -134,7 +134,7 @@ namespace WELNOLIO.Tests
             {
                 var r = Run("<Set object='RO' path='Config.PressureSpec' value='" + spec + "'/><Set object='RO' path='Config.FeedPressure' value='2000000'/>" +
                             "<Invoke object='RO' path='Config.SpecificRejections' method='Add'><Arg>Sodium ion</Arg><Arg>0.9</Arg></Invoke><Calculate/>");
-                Assert.Equal(0, r.Errors);
+                F004LifeCycleAssessmentTests.Errors(0, r);
                 var res = U<ReverseOsmosisUnitOperation>(r, "RO").Results;
                 Balance(r, new[] { "Feed" }, new[] { "Perm", "Conc" });
                 double tmp = spec == "FixedFeedPressure" ? 2000000 - 101325 : 1.5e6;
@@ -165,7 +165,7 @@ namespace WELNOLIO.Tests
             var r = Run("<Calculate/><Editor object='IX' keepOpen='true'/><EditorInput control='gridFeeds' row='1' column='2' value='Brine'/><CloseEditors/>" +
                         Edit("IX", "Bed Volume", "0.00001") + Edit("NR", "Outlet Temperature", "310") +
                         Edit("PR", "Activity Coefficient Model", "Ideal") + Edit("RO", "Membrane Area", "50") + "<Calculate/>", false);
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             foreach (var u in new[] { "IX", "NR", "PR", "RO" }) Assert.True(new FileInfo(png + u + ".png").Length > 1000);
             Assert.Equal(N(r, "Brine", "Sodium ion"), N(r, "Spent", "Sodium ion") - (N(r, "Hard", "Sodium ion") - N(r, "Soft", "Sodium ion")), 12);
             Assert.True(U<IonExchangeUnitOperation>(r, "IX").Results.EffluentTotalHardness > 100);
@@ -213,7 +213,7 @@ namespace WELNOLIO.Tests
                         "<Invoke object='PR' path='Config.SolidCompoundNames' method='Add'><Arg>Gypsum</Arg></Invoke>" +
                         "<Set object='RO' path='Config.PressureSpec' value='FixedFeedPressure'/>" +
                         "<Invoke object='RO' path='Config.SpecificRejections' method='Add'><Arg>Sodium ion</Arg><Arg>0.9</Arg></Invoke><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var units = new[] { "IX", "NR", "PR", "RO" };
             var load = "";
             foreach (var u in units)
@@ -226,7 +226,7 @@ namespace WELNOLIO.Tests
                 load += "<Load object='" + u + "' file='" + file + "'/>";
             }
             var l = Run(load + "<Calculate/>");
-            Assert.Equal(0, l.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, l);
             Assert.Equal(IXOperationMode.StagedCountercurrent, U<IonExchangeUnitOperation>(l, "IX").Config.OperationMode);
             Assert.Equal(14, U<IonExchangeUnitOperation>(l, "IX").Config.SelectivityCoefficients.Count);
             Assert.Equal(NeutralizationThermalMode.Adiabatic, U<NeutralizationReactorUnitOperation>(l, "NR").Config.ThermalMode);

@@ -52,7 +52,7 @@ namespace WELNOLIO.Tests
         [InlineData("HCR-1")] [InlineData("HDS-1")] [InlineData("ISO-1")] [InlineData("REF-1")] [InlineData("CDU-1")]
         public void EachUnitCalculatesProductsDutyAndResultsFromItsFeed(string unit)
         {
-            Assert.Equal(0, Refinery.Value.Run.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, Refinery.Value.Run);
             Assert.True(Obj(unit).Calculated);
             double h2sIn = 10 * 0.05 * 34.082 / (0.85 * 16.043 + 0.05 * 34.082 + 0.04 * 44.01 + 0.06 * 44.097);   // kg/s in the sour gas
             switch (unit)
@@ -212,12 +212,12 @@ namespace WELNOLIO.Tests
                 "<Calculate/></Host>";
             // No aromatics (below the 2 % reference): the isomerate share would pass 1 and the light ends go negative.
             var r = Program.Run(Unit("IsomerizationUnitOperation", 2, ""), Path.GetTempPath(), new StringWriter());
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.Equal(20, ((MaterialStream)r.Flowsheet.SimulationObjects["P0"]).GetMassFlow(), 6);
             Assert.Equal(0, ((MaterialStream)r.Flowsheet.SimulationObjects["P1"]).GetMassFlow(), 6);
             // A slate without LCO and slurry: all products finite, the converted ones take the feed.
             r = Program.Run(Unit("FCCUnitOperation", 5, "<Set path='Config.BaseLCO' value='0'/><Set path='Config.BaseSlurry' value='0'/>"), Path.GetTempPath(), new StringWriter());
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var masses = Enumerable.Range(0, 5).Select(i => ((MaterialStream)r.Flowsheet.SimulationObjects["P" + i]).GetMassFlow()).ToArray();
             Assert.All(masses, m => Assert.False(double.IsNaN(m)));
             Assert.Equal(0, masses[3] + masses[4]);

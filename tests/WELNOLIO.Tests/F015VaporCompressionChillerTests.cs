@@ -45,7 +45,7 @@ namespace WELNOLIO.Tests
             foreach (var (n, econ) in new[] { (1, 0), (2, 1), (3, 3) })
             {
                 var r = Run(Stages(n, econ));
-                Assert.Equal(0, r.Errors);
+                F004LifeCycleAssessmentTests.Errors(0, r);
                 var v = Vcc(r);
                 // The process leaves at its outlet's temperature; the duty is its mass flow times its enthalpy drop.
                 Assert.Equal(253.15, S(r, "Out").GetTemperature(), 3);
@@ -81,7 +81,7 @@ namespace WELNOLIO.Tests
         {
             // Recalculated after DeCalculate cleared the outlets: the same duty.
             var r = Run("", "<Calculate/><Invoke object='VCC' method='DeCalculate'/><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.Equal(10 * 1000 * (S(r, "In").GetMassEnthalpy() - S(r, "Out").GetMassEnthalpy()), Vcc(r).EvaporatorDuty, 0);
             Assert.Equal(253.15, S(r, "Out").GetTemperature(), 3);
             // An outlet without a temperature gives the code's own message; so does an outlet warmer than the inlet.
@@ -119,7 +119,7 @@ namespace WELNOLIO.Tests
             var file = Path.Combine(Path.GetTempPath(), "f015-config.xml");
             new XElement("Data", WELNOLIO.XMLSerializer.XMLSerializer.Serialize(v)).Save(file);
             var r = Run("", "<Load object='VCC' file='" + file + "'/><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.Equal(2, Vcc(r).NumberOfStages);
             Assert.Equal(HeatExchangerType.AirCooled, Vcc(r).EvaporatorSizing.Type);
             Assert.Equal(CondenserSpec.ApproachDeltaT, Vcc(r).CondenserSpecification);
@@ -136,7 +136,7 @@ namespace WELNOLIO.Tests
             // Through the Host's Draw step: the bitmap (a blank placeholder), the silhouette and the vector icon.
             var pngs = new[] { 2, 1, 0 }.Select(m => Path.Combine(Path.GetTempPath(), "f015-icon-" + m + ".png")).ToArray();
             var r = Run("", string.Concat(pngs.Select((p, i) => "<Draw object='VCC' png='" + p + "' mode='" + (2 - i) + "'/>")));
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             foreach (var p in pngs.Skip(1))
                 using (var bmp = SKBitmap.Decode(p))
                     Assert.Contains(bmp.Pixels, px => px.Red < 128);
@@ -152,7 +152,7 @@ namespace WELNOLIO.Tests
             var r = Run(Stages(3, 3), "<Calculate/><Editor object='VCC' png='" + png + "' keepOpen='true'/>" +
                         "<EditorInput control='gridInput' row='Number of Stages' value='1'/><Calculate/>" +
                         "<EditorInput control='gridInput' row='HX Type' value='AirCooled'/><CloseEditors/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.True(new FileInfo(png).Length > 1000);
             Assert.Equal(1, Vcc(r).NumberOfStages);
             Assert.Single(Vcc(r).StageResults);

@@ -40,7 +40,7 @@ namespace WELNOLIO.Tests
                 {
                     var r = Run("<Property object='ZA' name='Operation Mode' value='" + mode + "'/><Property object='ZA' name='Isotherm Model' value='" + model +
                                 "'/><Property object='ZA' name='Desorption Temperature' value='298.15'/><Calculate/>");
-                    Assert.Equal(0, r.Errors);
+                    F004LifeCycleAssessmentTests.Errors(0, r);
                     var res = Za(r).Results;
                     var n2 = res.ComponentResults[0];
                     Assert.True(n2.LoadingAdsorption > n2.LoadingDesorption && n2.LoadingDesorption > 0, mode + " " + model);
@@ -66,7 +66,7 @@ namespace WELNOLIO.Tests
             var r = Run("<Property object='ZA' name='Desorption Pressure' value='400000'/><Calculate/>");
             Assert.StartsWith("Desorption pressure (400000 Pa) must be lower", Za(r).ErrorMessage);
             r = Run("<Property object='ZA' name='Desorption Pressure' value='400000'/><Property object='ZA' name='Regeneration Mode' value='TemperatureSwing'/><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.Equal(423.15, S(r, "Waste").GetTemperature(), 6);
         }
 
@@ -98,7 +98,7 @@ namespace WELNOLIO.Tests
             var fresh = Program.Run("<Host><Plugin>" + typeof(ZeoliteAdsorberUnitOperation).Assembly.Location + "</Plugin>" +
                                     "<UnitOperation name='ZA' type='ZeoliteAdsorberUnitOperation'/><Load object='ZA' file='" + file + "'/></Host>",
                                     Path.GetTempPath(), new StringWriter());
-            Assert.Equal(0, fresh.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, fresh);
             var cfg = Za(fresh).Config;
             Assert.Equal(OperationMode.PSACycle, cfg.OperationMode);
             Assert.Equal(RegenerationMode.Combined, cfg.RegenerationMode);
@@ -121,7 +121,7 @@ namespace WELNOLIO.Tests
             var r = Run("<Editor object='ZA' png='" + png + "' keepOpen='true'/><EditorInput control='tabControl1' value='Parameters'/>" +
                         "<EditorInput control='gridInput' row='Isotherm Model' value='DualSiteLangmuir'/><EditorInput control='gridInput' row='Zeolite Preset' value='Zeolite5A'/>" +
                         "<Calculate/><CloseEditors/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.True(new FileInfo(png).Length > 1000);
             var za = Za(r);
             Assert.Equal(ZeolitePreset.Zeolite5A, za.Config.Preset);

@@ -42,7 +42,7 @@ namespace WELNOLIO.Tests
         public void CalculatesEachSpecModeFromTheFeedsAndGeometry()
         {
             var r = Run(Mode("OutletTemperature") + "<Property name='Specified Outlet Temperature' value='573.15'/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var res = Fh(r).Results;
             // The sections absorb about the duty the outlet spec asks for; the outlet stream carries the inlet's flow and water.
             Assert.InRange(S(r, "Out").GetTemperature(), 571, 575);
@@ -65,7 +65,7 @@ namespace WELNOLIO.Tests
             Assert.True(res.DraftAndEmissions.NetDraft > 0 && res.DraftAndEmissions.NOxMassFlow > 0 && res.ThermalEfficiency > 0.7);
 
             r = Run(Mode("Duty") + "<Property name='Specified Duty' value='6000'/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             res = Fh(r).Results;
             // T_out from h_in + Q/m; the fuel is sized for the spec with the estimated efficiency.
             double hOut = S(r, "In").GetMassEnthalpyAt(res.ProcessOutletTemperature, true);
@@ -73,7 +73,7 @@ namespace WELNOLIO.Tests
             Assert.InRange(res.TotalDutyAbsorbed, 5.7e6, 6.3e6);
 
             r = Run(Mode("FuelFlowRate"));
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             res = Fh(r).Results;
             // The fuel stream's own flow burns: 15 mol/s of it.
             Assert.Equal(S(r, "Fuel").GetMassFlow(), res.FuelConsumption, 9);
@@ -86,7 +86,7 @@ namespace WELNOLIO.Tests
         {
             // The default convection tubes (10 m) do not fit the default 3 m x 1.5 m duct.
             var r = Run("");
-            Assert.Equal(1, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(1, r);
             Assert.Equal("Convection section tube effective length (10.00 m) exceeds the duct dimensions (W=3.00 m, H=1.50 m).", Fh(r).ErrorMessage);
             Assert.False(S(r, "Out").Calculated);
         }
@@ -121,7 +121,7 @@ namespace WELNOLIO.Tests
             var file = Path.Combine(Path.GetTempPath(), "f021-config.xml");
             new XElement("Data", WELNOLIO.XMLSerializer.XMLSerializer.Serialize(fh)).Save(file);
             var r = Run("", "<Load object='FHT' file='" + file + "'/><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.Equal(FurnaceSpecMode.FuelFlowRate, Fh(r).Config.SpecMode);
             Assert.Equal(FinType.SolidFin, Fh(r).Config.ConvectionSection.FinType);
             Assert.Equal(0.25, Fh(r).Config.ExcessAir);
@@ -154,7 +154,7 @@ namespace WELNOLIO.Tests
             var png = Path.Combine(Path.GetTempPath(), "f021-editor.png");
             var r = Run(Mode("OutletTemperature"), "<Calculate/><Editor object='FHT' png='" + png + "' keepOpen='true'/>" +
                         "<EditorInput control='gridInput' row='Specified Outlet Temperature' value='590'/><CloseEditors/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.True(new FileInfo(png).Length > 1000);
             Assert.Equal(590, Fh(r).SpecifiedOutletTemperature);
             Assert.Equal(590, Fh(r).Results.ProcessOutletTemperature);

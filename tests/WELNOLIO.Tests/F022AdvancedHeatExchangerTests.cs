@@ -46,7 +46,7 @@ namespace WELNOLIO.Tests
         public void CalculatesEachModeFromTheInletsAndGeometry()
         {
             var r = Run("<Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             var hx = Hx(r);
             // Both outlets carry the duty; hot and cold enthalpy changes match it.
             Assert.Equal(hx.Q / 1000, 5 * (S(r, "HotIn").GetMassEnthalpy() - S(r, "HotOut").GetMassEnthalpy()), 1);
@@ -57,20 +57,20 @@ namespace WELNOLIO.Tests
             Assert.Equal(21, hx.TemperatureProfileHot.Length);
 
             r = Run("<Property object='AHX' name='Calculation Mode' value='Design'/><Property object='AHX' name='Hot Side Outlet Temperature Spec' value='320'/><Calculate/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.Equal(320, Hx(r).HotSideOutletTemperature, 0);
             Assert.NotEqual(120, Hx(r).STProperties.Tube_NumberPerShell);
 
             r = Run("<Property object='AHX' name='Calculation Mode' value='Simulation'/><Property object='AHX' name='Overall Coefficient' value='400'/><Calculate/>");
             hx = Hx(r);
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.Equal(400 * hx.Area * hx.LMTD * hx.LMTD_F, hx.Q, 3);
             Assert.Equal(hx.HotSideOutletTemperature, S(r, "HotOut").GetTemperature(), 1);
 
             r = Run("<Property object='AHX' name='Calculation Mode' value='FoulingFactor'/><Property object='AHX' name='Hot Side Outlet Temperature Spec' value='330'/>" +
                     "<Property object='AHX' name='Cold Side Outlet Temperature Spec' value='312'/><Calculate/>");
             hx = Hx(r);
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.True(hx.OverallFoulingFactor > 0);
             Assert.Equal(0.0002, hx.STProperties.Shell_Fouling);
             Assert.Equal(hx.Q / 1000, 5 * (S(r, "HotIn").GetMassEnthalpy() - S(r, "HotOut").GetMassEnthalpy()), 1);
@@ -80,7 +80,7 @@ namespace WELNOLIO.Tests
         public void MissingInletGivesTheCodesOwnError()
         {
             var r = Run("<Calculate/>", connect: "");
-            Assert.Equal(1, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(1, r);
             Assert.Equal("Hot-side inlet stream not connected.", Hx(r).ErrorMessage);
             Assert.False(S(r, "HotOut").Calculated);
         }
@@ -182,7 +182,7 @@ namespace WELNOLIO.Tests
             var png = Path.Combine(Path.GetTempPath(), "f022-editor.png");
             var r = Run("<Calculate/><Editor object='AHX' png='" + png + "' keepOpen='true'/>" +
                         "<EditorInput control='gridInput' row='Tube Length' value='6'/><CloseEditors/><Editor package='Ideal'/>");
-            Assert.Equal(0, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, r);
             Assert.True(new FileInfo(png).Length > 1000);
             Assert.Equal(6, Hx(r).STProperties.Tube_Length);
             Assert.Equal(6 * Math.PI * 0.0254 * 120, Hx(r).Area, 6);

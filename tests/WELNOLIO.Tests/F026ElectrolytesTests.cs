@@ -88,7 +88,7 @@ namespace WELNOLIO.Tests
         public void ENRTLPackageFlashesBrineOnTheHost()
         {
             var run = Flowsheet("ElectrolyteNRTLPropertyPackage", "<Calculate object='S'/>");
-            Assert.Equal(0, run.Errors);
+            F004LifeCycleAssessmentTests.Errors(0, run);
             var s = (MaterialStream)run.Flowsheet.SimulationObjects["S"];
             Assert.Equal(1.0, s.Phases[3].Properties.molarfraction.Value, 6);   // all liquid at 25 °C
             Assert.True(s.Phases[3].Compounds["Sodium ion"].MoleFraction > 0.01);
@@ -115,7 +115,7 @@ namespace WELNOLIO.Tests
         public void ENRTLExampleRunsEveryFlashSpec()
         {
             var (errors, output) = Example("026-electrolyte-nrtl.xml");
-            Assert.Equal(0, errors);
+            Assert.True(errors == 0, output);
             Assert.InRange(After(output, "PH", "Temperature ="), 298.0, 298.3);   // the PT flash's enthalpy gives its T back
             Assert.InRange(After(output, "PS", "Temperature ="), 298.0, 298.3);
             Assert.InRange(After(output, "TVF", "Pressure ="), 5e3, 5e4);     // bubble point of the brine with its CO2
@@ -130,7 +130,7 @@ namespace WELNOLIO.Tests
         public void PackageExamplesFlashOnTheHost(string example, string spec, string pattern, double lo, double hi)
         {
             var (errors, output) = Example(example);
-            Assert.Equal(0, errors);
+            Assert.True(errors == 0, output);
             Assert.InRange(After(output, spec, pattern), lo, hi);
         }
 
