@@ -22,7 +22,7 @@ namespace WELNOLIO.Tests
         {
             var output = new StringWriter();
             var r = Units(output);
-            Assert.Equal(1, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(1, r);
             Assert.Contains("ERROR in <Extension>: Exception: Unable to retrieve a valid/active Premium Supporter subscription", output.ToString());
 
             // Hydro: the flow from the inlet's 1000 kg/s of water, the ideal power rho g Q h.

@@ -49,7 +49,7 @@ namespace WELNOLIO.Tests
         {
             var output = new StringWriter();
             var r = Example("002-corrosion-scaling.xml", output);
-            Assert.Equal(1, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(1, r);
             Assert.Contains("ERROR in <Extension>: Exception: You need a higher level WELNOLIO Patreon subscription", output.ToString());
 
             // Pipe: two sections of the 0.1 m bore; the hard water takes up the sour gas's CO2 (pH below 4,

@@ -14,7 +14,7 @@ namespace WELNOLIO.Tests
             var output = new StringWriter();
             var r = F004LifeCycleAssessmentTests.Example("005-markdown-reports.xml", typeof(MarkdownReportsExtension).Assembly, output);
             var text = output.ToString();
-            Assert.Equal(1, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(1, r);
             Assert.Contains("ERROR in <Extension>: Exception: Unable to retrieve a valid/active Premium Supporter subscription", text);
 
             var headings = Regex.Matches(text, "GenerateReport -> # ([^\n]*)").Cast<Match>().Select(m => m.Groups[1].Value).ToList();

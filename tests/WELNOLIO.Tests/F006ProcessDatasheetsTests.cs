@@ -17,7 +17,7 @@ namespace WELNOLIO.Tests
             var output = new StringWriter();
             var r = F002CorrosionScalingTests.Example("006-process-datasheets.xml", output);
             var text = output.ToString();
-            Assert.Equal(1, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(1, r);
             Assert.Contains("ERROR in <Extension>: Exception: Unable to retrieve a valid/active Premium Supporter subscription", text);
 
             // Before the calculation: heater, adsorber and bed stop after their configuration.
