@@ -31,6 +31,10 @@ namespace WELNOLIO.Tests
             return Program.Run(xml, Path.Combine(dir, "examples"), output ?? new StringWriter());
         }
 
+        /// <summary>Asserts a Host run's error count; a wrong count fails with the run's output.</summary>
+        internal static void Errors(int expected, HostRun r) =>
+            Assert.True(r.Errors == expected, "Host errors: " + r.Errors + ", expected " + expected + ". Output:\n" + r.Out);
+
         internal static IDictionary<string, object> Extra(object o) =>
             (IDictionary<string, object>)(o is IFlowsheet fs ? fs.ExtraProperties : ((ISimulationObject)o).ExtraProperties);
 
@@ -55,7 +59,7 @@ namespace WELNOLIO.Tests
             var output = new StringWriter();
             var r = Plant(output);
             // The menu item and the per-unit hook refuse; everything else ran.
-            Assert.Equal(2, r.Errors);
+            Errors(2, r);
             Assert.Equal(2, Regex.Matches(output.ToString(), "ERROR in <Exten\\w+>: Exception: Unable to retrieve").Count);
 
             var ep = Extra(r.Flowsheet);

@@ -103,7 +103,7 @@ namespace WELNOLIO.Tests
         public void ENRTLExampleRunsEveryFlashSpec()
         {
             var (errors, output) = Example("026-electrolyte-nrtl.xml");
-            Assert.Equal(0, errors);
+            Assert.True(errors == 0, output);
             Assert.InRange(After(output, "PH", "Temperature ="), 298.0, 298.3);   // the PT flash's enthalpy gives its T back
             Assert.InRange(After(output, "PS", "Temperature ="), 298.0, 298.3);
             Assert.InRange(After(output, "TVF", "Pressure ="), 5e3, 5e4);     // bubble point of the brine with its CO2
@@ -118,7 +118,7 @@ namespace WELNOLIO.Tests
         public void PackageExamplesFlashOnTheHost(string example, string spec, string pattern, double lo, double hi)
         {
             var (errors, output) = Example(example);
-            Assert.Equal(0, errors);
+            Assert.True(errors == 0, output);
             Assert.InRange(After(output, spec, pattern), lo, hi);
         }
 
