@@ -23,11 +23,6 @@ namespace SkiaSharp.Views.Desktop
             using (var image = SKImage.FromBitmap(bitmap)) return image.ToBitmap();
         }
 
-        public static Bitmap ToBitmap(this SKPixmap pixmap)
-        {
-            using (var image = SKImage.FromPixels(pixmap)) return image.ToBitmap();
-        }
-
         public static SKBitmap ToSKBitmap(this Bitmap bitmap)
         {
             var info = new SKImageInfo(bitmap.Width, bitmap.Height, SKColorType.Bgra8888, SKAlphaType.Premul);
@@ -50,9 +45,5 @@ namespace SkiaSharp.Views.Desktop
         {
             using (var sk = bitmap.ToSKBitmap()) return SKImage.FromBitmap(sk);
         }
-
-        public static SKColor ToSKColor(this Color color) => new SKColor(color.R, color.G, color.B, color.A);
-
-        public static Color ToDrawingColor(this SKColor color) => Color.FromArgb(color.Alpha, color.Red, color.Green, color.Blue);
     }
 }

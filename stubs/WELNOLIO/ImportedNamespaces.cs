@@ -8,3 +8,5 @@ namespace WELNOLIO.SharedClasses.Methods { internal static class NamespaceMarker
 namespace WELNOLIO.SharedClasses.Streams { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.ExtensionMethods { internal static class NamespaceMarker { } }
 namespace WELNOLIO.SharedClasses.Flowsheet { internal static class NamespaceMarker { } }
+// Some files import the global namespace XMLSerializer; inside WELNOLIO.* their XMLSerializer.XMLSerializer is WELNOLIO's.
+namespace XMLSerializer { internal static class NamespaceMarker { } }

@@ -17,7 +17,6 @@ namespace WELNOLIO.FlowsheetBase
     {
         public Units SelectedUnitSystem { get; set; } = new SI();
         public string NumberFormat { get; set; } = "N4";
-        public string FractionNumberFormat { get; set; } = "N4";
     }
 
     public partial class Flowsheet : IFlowsheet, IFlowsheetGUI
@@ -130,7 +129,6 @@ namespace WELNOLIO.FlowsheetBase
         /// objects downstream of it stay uncalculated. Raises FlowsheetCalculationFinished.</summary>
         public void RequestCalculation(ISimulationObject sender = null, bool ChangeCalcOrder = false)
         {
-            FlowsheetSolver.FlowsheetSolver.RaiseStarted(this);
             var errors = new List<Exception>();
             var done = new HashSet<string>();
             var pending = SimulationObjects.Values.ToList();

@@ -6,10 +6,8 @@ namespace WELNOLIO.FlowsheetSolver
 {
     public static class FlowsheetSolver
     {
-        public static event CustomEvent FlowsheetCalculationStarted;
         public static event CustomEvent FlowsheetCalculationFinished;
 
-        internal static void RaiseStarted(object sender) => FlowsheetCalculationStarted?.Invoke(sender, EventArgs.Empty, null);
         internal static void RaiseFinished(object sender, object extrainfo) => FlowsheetCalculationFinished?.Invoke(sender, EventArgs.Empty, extrainfo);
     }
 }

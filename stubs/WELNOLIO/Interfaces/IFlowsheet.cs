@@ -43,6 +43,5 @@ namespace WELNOLIO.Interfaces
     {
         SharedClasses.SystemsOfUnits.Units SelectedUnitSystem { get; set; }
         string NumberFormat { get; set; }
-        string FractionNumberFormat { get; set; }
     }
 }

@@ -23,6 +23,5 @@ namespace WELNOLIO.Interfaces
         double? CalculatedEnthalpy { get; set; }
         double? CalculatedEntropy { get; set; }
         double GetVaporPhaseMoleFraction();
-        double GetLiquidPhase1MoleFraction();
     }
 }

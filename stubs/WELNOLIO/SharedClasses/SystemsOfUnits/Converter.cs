@@ -71,10 +71,5 @@ namespace WELNOLIO.SharedClasses.SystemsOfUnits
             var f = Lookup(unit);
             return (value - f[1]) / f[0];
         }
-
-        public static double Convert(string fromUnit, string toUnit, double value)
-        {
-            return ConvertFromSI(toUnit, ConvertToSI(fromUnit, value));
-        }
     }
 }

@@ -41,7 +41,5 @@ namespace WELNOLIO.Thermodynamics.BaseClasses
         public bool IsSalt { get; set; }
         /// <summary>Element symbol → atoms per molecule (a Dictionary&lt;string, int&gt;).</summary>
         public System.Collections.IDictionary Elements { get; set; } = new Dictionary<string, int>();
-
-        public ConstantProperties Clone() => (ConstantProperties)MemberwiseClone();
     }
 }

@@ -15,6 +15,5 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         public double[] Kvalues { get; set; }
 
         public double GetVaporPhaseMoleFraction() => VaporPhaseMoleFraction;
-        public double GetLiquidPhase1MoleFraction() => 1.0 - VaporPhaseMoleFraction;
     }
 }
