@@ -150,10 +150,10 @@ namespace WELNOLIO.Host
         }
 
         /// <summary>What the display shows of the form (Mono's DrawToBitmap leaves child controls out), within the screen.</summary>
-        internal static Bitmap Screenshot(Form f)
+        public static Bitmap Screenshot(Form f)
         {
-            // A window placed partly off the screen (cascaded after others) is moved into view first.
-            if (!Screen.PrimaryScreen.Bounds.Contains(f.Bounds)) f.Location = Point.Empty;
+            // New windows open further down the screen each time; one past its edge cannot be read back.
+            f.Location = Point.Empty;
             f.Activate();
             Pump();
             var r = Rectangle.Intersect(f.RectangleToScreen(f.ClientRectangle), Screen.PrimaryScreen.Bounds);

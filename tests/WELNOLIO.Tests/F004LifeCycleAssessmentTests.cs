@@ -31,6 +31,10 @@ namespace WELNOLIO.Tests
             return Program.Run(xml, Path.Combine(dir, "examples"), output ?? new StringWriter());
         }
 
+        /// <summary>Asserts a Host run's error count; a wrong count fails with the run's output.</summary>
+        internal static void Errors(int expected, HostRun r) =>
+            Assert.True(r.Errors == expected, "Host errors: " + r.Errors + ", expected " + expected + ". Output:\n" + r.Out);
+
         internal static IDictionary<string, object> Extra(object o) =>
             (IDictionary<string, object>)(o is IFlowsheet fs ? fs.ExtraProperties : ((ISimulationObject)o).ExtraProperties);
 
@@ -41,14 +45,8 @@ namespace WELNOLIO.Tests
             foreach (var page in pages)
             {
                 tabs.SelectedIndex = page;
-                form.Activate();
-                for (int i = 0; i < 10; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
-                var rect = form.RectangleToScreen(form.ClientRectangle);
-                using (var bmp = new Bitmap(rect.Width, rect.Height))
-                {
-                    using (var g = Graphics.FromImage(bmp)) g.CopyFromScreen(rect.Location, Point.Empty, rect.Size);
+                using (var bmp = Editors.Screenshot(form))
                     bmp.Save(Path.Combine(Path.GetTempPath(), name + "-" + page + ".png"), ImageFormat.Png);
-                }
             }
         }
 
@@ -61,7 +59,7 @@ namespace WELNOLIO.Tests
             var output = new StringWriter();
             var r = Plant(output);
             // The menu item and the per-unit hook refuse; everything else ran.
-            Assert.Equal(2, r.Errors);
+            Errors(2, r);
             Assert.Equal(2, Regex.Matches(output.ToString(), "ERROR in <Exten\\w+>: Exception: Unable to retrieve").Count);
 
             var ep = Extra(r.Flowsheet);
@@ -115,6 +113,24 @@ namespace WELNOLIO.Tests
             var ng = LCAApi.Analyze(fs, new LCASettings { ProductStreamName = "NG-Product" });
             Assert.Equal(1 * 3600 * 8000.0, ng.AnnualProductionFU, 3);
             Assert.Equal(cradle.GWP * 2, ng.GWP, 9);
+        }
+
+        [Fact]
+        public void ReverseOsmosisPumpingIsCountedAsElectricity()
+        {
+            // 013 keeps the feed pump's power (flow x TMP, W) as Results.EnergyConsumption.
+            var r = Program.Run("<Host><Plugin>" + typeof(WELNOLIO.UnitOperations.ElectrolyteOps.ReverseOsmosisUnitOperation).Assembly.Location + "</Plugin>" +
+                "<Compounds>Water, Sodium ion, Chloride ion</Compounds><PropertyPackage name='Ideal'/>" +
+                "<MaterialStream name='Feed' T='298.15' P='1600000' massflow='1' composition='Water:0.9982, Sodium ion:0.0009, Chloride ion:0.0009'/>" +
+                "<MaterialStream name='Permeate'/><MaterialStream name='Brine'/>" +
+                "<UnitOperation name='RO-1' type='ReverseOsmosisUnitOperation'><Property name='TMP' value='1500000'/></UnitOperation>" +
+                "<Connect from='Feed' to='RO-1'/><Connect from='RO-1' to='Permeate'/><Connect from='RO-1' to='Brine' fromPort='1'/><Calculate/></Host>",
+                Path.GetTempPath(), new StringWriter());
+            LCAApi.Analyze(r.Flowsheet);
+            var ro = (WELNOLIO.UnitOperations.ElectrolyteOps.ReverseOsmosisUnitOperation)r.Flowsheet.SimulationObjects["RO-1"];
+            double kW = ro.Results.EnergyConsumption / 1000.0;
+            Assert.True(kW > 1);
+            Assert.Equal(kW / 3600 * 0.475, (double)Extra(ro)["LCA_RO-1_GWP_kgCO2eq"], 9);
         }
 
         [Fact]

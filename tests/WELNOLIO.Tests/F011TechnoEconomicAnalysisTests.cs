@@ -27,7 +27,7 @@ namespace WELNOLIO.Tests
         {
             var output = new StringWriter();
             var r = Plant(output);
-            Assert.Equal(2, r.Errors);
+            F004LifeCycleAssessmentTests.Errors(2, r);
             Assert.Equal(2, Regex.Matches(output.ToString(), "ERROR in <Exten\\w+>: Exception: Unable to retrieve").Count);
 
             // Per-unit costing: the pump at its feed's flow in L/s, A + B S^N (2010) corrected by CEPCI.
@@ -63,6 +63,23 @@ namespace WELNOLIO.Tests
             // The carbon cost reads each unit's LCA GWP in kg CO2-eq per second.
             F004LifeCycleAssessmentTests.Extra(fs.SimulationObjects["C1"])["LCA_C1_GWP_kgCO2eq"] = 0.01;
             Assert.Equal(before + 0.01 * 8000 * 3600 / 1000 * 50, TEAApi.Analyze(fs, s).AnnualOperatingCostsUSD, 3);
+        }
+
+        [Fact]
+        public void AdsorberBedsAreSizedByTheirSorbentMass()
+        {
+            // 016 and 012 keep the mass in Config.Bed; the costing fell back to 100 kg.
+            var r = Program.Run("<Host><Plugin>" + typeof(WELNOLIO.UnitOperations.ZeoliteAdsorber.ZeoliteAdsorberUnitOperation).Assembly.Location + "</Plugin>" +
+                "<Plugin>" + typeof(WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.CopperBedMercuryAdsorberUnitOperation).Assembly.Location + "</Plugin>" +
+                "<UnitOperation name='ZA-1' type='ZeoliteAdsorberUnitOperation'><Set path='Config.Bed.AdsorbentMass' value='2500'/></UnitOperation>" +
+                "<UnitOperation name='HGA-1' type='CopperBedMercuryAdsorberUnitOperation'><Set path='Config.Bed.SorbentMass' value='20000'/></UnitOperation></Host>",
+                Path.GetTempPath(), new StringWriter());
+            foreach (var (tag, kg) in new[] { ("ZA-1", 2500.0), ("HGA-1", 20000.0) })
+            {
+                var uo = r.Flowsheet.SimulationObjects[tag];
+                UnitOpCostAnalyzers.Analyze((IUnitOperation)uo, new EquipmentCostEngine(), Cepci);
+                Assert.Equal(kg, (double)F004LifeCycleAssessmentTests.Extra(uo)["TEA_" + tag + "_CapacityParam"]);
+            }
         }
 
         [Fact]
