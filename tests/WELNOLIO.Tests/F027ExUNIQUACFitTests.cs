@@ -23,9 +23,9 @@ namespace WELNOLIO.Tests
             var pairs = (JObject)json["interaction_parameters"];
             Assert.Equal(new[] { "H2O|Na+", "H2O|Cl-", "Na+|Cl-" }, pairs.Properties().Select(p => p.Name));
             Assert.All(pairs.Properties(), p => Assert.NotNull(p.Value["u0"]));
-            // From 4.2 (the database's pairs) to 0.048 with the database's r, q of Na+ and Cl- (picked
-            // from its ions); with the ion lists left empty they stay 1 and the fit ends at 0.074.
-            Assert.InRange((double)json["_metadata"]["chi2"], 0, 0.06);
+            // From 0.0096 (the database's Thomsen pairs) to 0.0080 with the database's r, q of Na+ and Cl-
+            // (picked from its ions); with the ion lists left empty they stay 1 and the fit ends at 0.068.
+            Assert.InRange((double)json["_metadata"]["chi2"], 0, 0.009);
         }
     }
 }
