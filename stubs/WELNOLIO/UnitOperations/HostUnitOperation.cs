@@ -45,10 +45,8 @@ namespace WELNOLIO.UnitOperations.UnitOperations
         /// <summary>The energy stream on the energy connector, if any, takes the duty (kW).</summary>
         protected void SetEnergyStream(double kW)
         {
-            var ec = GraphicObject.EnergyConnector;
-            if (!ec.IsAttached) return;
-            var other = ec.AttachedConnector.AttachedFrom == GraphicObject ? ec.AttachedConnector.AttachedTo : ec.AttachedConnector.AttachedFrom;
-            ((EnergyStream)FlowSheet.SimulationObjects[other.Name]).EnergyFlow = kW;
+            var es = GetEnergyStream();
+            if (es != null) es.EnergyFlow = kW;
         }
     }
 }
