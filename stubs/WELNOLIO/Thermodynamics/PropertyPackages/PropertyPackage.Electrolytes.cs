@@ -66,29 +66,21 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         /// the flash spec names (T/P, P/H, P/S, P/VAP, T/VAP).</summary>
         public virtual void DW_CalcEquilibrium(FlashSpec spec1, FlashSpec spec2)
         {
-            var s = new HashSet<FlashSpec> { spec1, spec2 };
-            string spec = s.SetEquals(new[] { FlashSpec.T, FlashSpec.P }) ? "PT"
-                : s.SetEquals(new[] { FlashSpec.P, FlashSpec.H }) ? "PH"
-                : s.SetEquals(new[] { FlashSpec.P, FlashSpec.S }) ? "PS"
-                : s.SetEquals(new[] { FlashSpec.P, FlashSpec.VAP }) ? "PVF"
-                : s.SetEquals(new[] { FlashSpec.T, FlashSpec.VAP }) ? "TVF"
-                : throw new NotSupportedException(spec1 + "/" + spec2);
+            string spec = flashSpecs.FirstOrDefault(kv => spec1 != spec2 && kv.Value.Contains(spec1) && kv.Value.Contains(spec2)).Key
+                ?? throw new NotSupportedException(spec1 + "/" + spec2);
             DW_CalcEquilibrium(spec);
         }
 
-        /// <summary>The flash spec name as the pair the packages take.</summary>
-        public static FlashSpec[] FlashSpecPair(string spec)
+        private static readonly Dictionary<string, FlashSpec[]> flashSpecs = new Dictionary<string, FlashSpec[]>
         {
-            switch (spec)
-            {
-                case "PT": return new[] { FlashSpec.T, FlashSpec.P };
-                case "PH": return new[] { FlashSpec.P, FlashSpec.H };
-                case "PS": return new[] { FlashSpec.P, FlashSpec.S };
-                case "PVF": return new[] { FlashSpec.P, FlashSpec.VAP };
-                case "TVF": return new[] { FlashSpec.T, FlashSpec.VAP };
-                default: throw new ArgumentException("Unknown flash spec: " + spec);
-            }
-        }
+            { "PT", new[] { FlashSpec.T, FlashSpec.P } }, { "PH", new[] { FlashSpec.P, FlashSpec.H } },
+            { "PS", new[] { FlashSpec.P, FlashSpec.S } }, { "PVF", new[] { FlashSpec.P, FlashSpec.VAP } },
+            { "TVF", new[] { FlashSpec.T, FlashSpec.VAP } },
+        };
+
+        /// <summary>The flash spec name as the pair the packages take.</summary>
+        public static FlashSpec[] FlashSpecPair(string spec) =>
+            flashSpecs.TryGetValue(spec, out var pair) ? pair : throw new ArgumentException("Unknown flash spec: " + spec);
 
         /// <summary>K-values in the form the flashes call; the base is DW_CalcKvalue(Array, Array, T, P).</summary>
         public virtual double[] DW_CalcKvalue(double[] Vx, double[] Vy, double T, double P, string type = "LV") =>
@@ -116,8 +108,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
         {
             var ph = CurrentMaterialStream.Phases[(int)phase];
             var x = RET_VMOL(phase);
-            var phi = DW_CalcFugCoeff(x, ph.Properties.temperature.GetValueOrDefault(), ph.Properties.pressure.GetValueOrDefault(),
-                phase == Phase.Vapor ? State.Vapor : phase == Phase.Solid ? State.Solid : State.Liquid);
+            var phi = DW_CalcFugCoeff(x, ph.Properties.temperature.GetValueOrDefault(), ph.Properties.pressure.GetValueOrDefault(), StateOf(phase));
             int i = 0;
             foreach (var c in ph.Compounds.Values) c.FugacityCoeff = phi[i++];
         }

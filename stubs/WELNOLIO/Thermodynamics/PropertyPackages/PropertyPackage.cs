@@ -108,9 +108,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             // Above Tc the Tr^6 terms overflow (hydrogen at room temperature): ln P goes on along its
             // slope at Tc, the Clausius-Clapeyron line that AUX_HVAPi's value at Tc gives.
             if (Tr > 1) return c.Critical_Pressure * Math.Exp((5.82394 + w * 4.83002) * (1 - 1 / Tr));
-            double f0 = 5.92714 - 6.09648 / Tr - 1.28862 * Math.Log(Tr) + 0.169347 * Math.Pow(Tr, 6);
-            double f1 = 15.2518 - 15.6875 / Tr - 13.4721 * Math.Log(Tr) + 0.43577 * Math.Pow(Tr, 6);
-            return c.Critical_Pressure * Math.Exp(f0 + w * f1);
+            return Auxiliary.PROPS.Pvp_leekesler(T, c.Critical_Temperature, c.Critical_Pressure, w);
         }
 
         /// <summary>Heat of vaporisation from the Lee-Kesler slope (Clausius-Clapeyron), J/mol.</summary>
@@ -394,13 +392,11 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
             pr.entropy = DW_CalcEntropy(x, T, P, st);
             pr.molar_enthalpy = pr.enthalpy * mw;
             pr.molar_entropy = pr.entropy * mw;
-            double hf = 0;
-            var cs = Compounds();
-            for (int i = 0; i < cs.Count; i++) hf += x[i] * cs[i].IG_Enthalpy_of_Formation_25C * 1000;
-            pr.enthalpyF = pr.enthalpy + hf / mw;
+            pr.enthalpyF = pr.enthalpy + AUX_HFm25(phase);
             pr.entropyF = pr.entropy;
             pr.heatCapacityCp = DW_CalcCp(x, T, P, st);
             pr.heatCapacityCv = st == State.Vapor ? pr.heatCapacityCp - R / mw : pr.heatCapacityCp;
+            var cs = Compounds();
             double cpig = 0;
             for (int i = 0; i < cs.Count; i++) cpig += x[i] * AUX_CPi(i, T);
             pr.idealGasHeatCapacityRatio = cpig / (cpig - R);
