@@ -18,7 +18,7 @@ namespace WELNOLIO.Thermodynamics.Streams
     [Serializable]
     public class MaterialStream : BaseClass, IMaterialStream
     {
-        public static readonly string[] PhaseNames = { "Mixture", "OverallLiquid", "Vapor", "Liquid1", "Liquid2", "Liquid3", "Aqueous", "Solid" };
+        public static readonly string[] PhaseNames = Enum.GetNames(typeof(PhaseLabel));
 
         public Dictionary<int, BaseClasses.Phase> Phases { get; set; } = new Dictionary<int, BaseClasses.Phase>();
 
@@ -95,7 +95,7 @@ namespace WELNOLIO.Thermodynamics.Streams
             copy.Calculate();
             return copy.GetMassEnthalpy();
         }
-        public double[] GetOverallComposition() => Phases[0].Compounds.Values.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray();
+        public double[] GetOverallComposition() => GetPhaseComposition(0);
 
         /// <summary>Mole fractions of a phase (index as in Phases) in compound order.</summary>
         public double[] GetPhaseComposition(int phaseIndex) => Phases[phaseIndex].Compounds.Values.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray();
