@@ -27,7 +27,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages.Auxiliary
             return xw > 0 ? s / (xw * 0.018015) : 0;
         }
 
-        /// <summary>Liquid Cp: water's 4.18 kJ/(kg K) for the water mass, solutes at their ideal-gas Cp.</summary>
+        /// <summary>Liquid Cp: water's 4.18 kJ/(kg K) for the water mass, 2.0 kJ/(kg K) for the solutes' mass.</summary>
         public double HeatCapacityCp(double T, Array Vx, List<ICompoundConstantProperties> cprops)
         {
             double mw = MolarMass(Vx, cprops), cp = 0;
