@@ -9,7 +9,6 @@
 // (Changes).
 using System;
 using System.Collections.Generic;
-using System.Drawing.Imaging;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Linq;
@@ -56,12 +55,7 @@ namespace WELNOLIO.Host
                     var steps = spec.Elements().Where(x => x.Name != "DialogInput" && x.Name != "Dialog").ToList();
                     if (steps.Count > 0) Editors.Keep(run, new List<Form> { d });
                     foreach (var step in steps) Program.RunStep(run, step);
-                    var png = (string)spec.Attribute("png");
-                    if (png != null)
-                    {
-                        Editors.Screenshot(d).Save(Program.FindPath(run, png, false), ImageFormat.Png);
-                        run.Out.WriteLine("Screenshot: " + png);
-                    }
+                    if (spec.Attribute("png") != null) Editors.Shoot(run, d, (string)spec.Attribute("png"));
                     var button = (string)spec.Attribute("button") ?? "OK";
                     run.Out.WriteLine("Dialog button: " + button);
                     busy = false;   // a message box the button raises is answered too
@@ -144,7 +138,7 @@ namespace WELNOLIO.Host
             }
         }
 
-        private static System.Collections.Generic.IEnumerable<Control> All(Control root) =>
+        internal static IEnumerable<Control> All(Control root) =>
             root.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
     }
 }

@@ -56,13 +56,16 @@ namespace WELNOLIO.Host
         {
             run.Out.WriteLine("Editor opened: \"" + f.Text + "\" (" + f.GetType().Name + ", " + f.Width + "x" + f.Height + ")");
             var png = (string)el.Attribute("png");
-            if (png != null)
-            {
-                if (i > 0) png = System.IO.Path.ChangeExtension(png, null) + "-" + i + ".png";
-                png = Program.FindPath(run, png, false);
-                Screenshot(f).Save(png, ImageFormat.Png);
-                run.Out.WriteLine("Screenshot: " + png);
-            }
+            if (png == null) return;
+            if (i > 0) png = System.IO.Path.ChangeExtension(png, null) + "-" + i + ".png";
+            Shoot(run, f, Program.FindPath(run, png, false));
+        }
+
+        /// <summary>Writes the form's screenshot to png (a path from the input's folder).</summary>
+        internal static void Shoot(HostRun run, Form f, string png)
+        {
+            Screenshot(f).Save(Program.FindPath(run, png, false), ImageFormat.Png);
+            run.Out.WriteLine("Screenshot: " + png);
         }
 
         /// <summary>Types a value into a control (by Name, or the form's field of that name) of the editors kept open: text for text boxes,
@@ -79,10 +82,10 @@ namespace WELNOLIO.Host
         {
             string name = (string)el.Attribute("control"), value = Dialogs.Value(run, el);
             var forms = open.Where(f => !f.IsDisposed && f.Visible).Reverse().ToList();
-            var strips = forms.SelectMany(f => All(f).OfType<ToolStrip>()).ToList();
+            var strips = forms.SelectMany(f => Dialogs.All(f).OfType<ToolStrip>()).ToList();
             var item = strips.SelectMany(t => t.Items.Find(name, true)).FirstOrDefault()
                 ?? strips.SelectMany(t => t.Items.Cast<ToolStripItem>()).FirstOrDefault(x => x.Text == name);
-            var c = item?.Owner ?? forms.SelectMany(f => f.Controls.Find(name, true)).FirstOrDefault()
+            var c = item?.Owner
                 ?? forms.Select(f => f.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as Control).FirstOrDefault(x => x != null)
                 ?? forms.Select(f => Dialogs.Find(f, name)).FirstOrDefault(x => x != null);
             if (c == null) throw new ArgumentException("No control named " + name + " in the open editors.");
@@ -95,7 +98,6 @@ namespace WELNOLIO.Host
                 if (value != "click") Dialogs.Answer(run, el, MenuItems().First(x => x.Text == value).PerformClick);
                 for (var t0 = DateTime.Now; !btn.Enabled && !btn.IsDisposed && DateTime.Now - t0 < TimeSpan.FromMinutes(10);) Pump();
             }
-            else if (c is TabPage page) ((TabControl)page.Parent).SelectedTab = page;
             else if (c is TreeView tree)
             {
                 tree.SelectedNode = Nodes(tree.Nodes).First(n => n.Text.Contains(value));
@@ -109,12 +111,7 @@ namespace WELNOLIO.Host
             Pump();
             run.Out.WriteLine("Editor input: " + name + " " + (string)el.Attribute("row") + " = " + value);
             Dialogs.Changes(run, c.FindForm(), shown);
-            var png = (string)el.Attribute("png");
-            if (png != null)
-            {
-                Screenshot(c.FindForm()).Save(Program.FindPath(run, png, false), ImageFormat.Png);
-                run.Out.WriteLine("Screenshot: " + png);
-            }
+            if (el.Attribute("png") != null) Shoot(run, c.FindForm(), (string)el.Attribute("png"));
         }
 
         /// <summary>Windows an extender menu item left open: reported and kept for EditorInput and CloseEditors.</summary>
@@ -132,8 +129,6 @@ namespace WELNOLIO.Host
         private static IEnumerable<ToolStripItem> MenuItems() =>
             ((List<WeakReference>)typeof(ToolStripManager).GetField("toolstrips", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null))
             .Select(w => w.Target).OfType<ToolStripDropDown>().Where(t => t.Visible).SelectMany(t => t.Items.Cast<ToolStripItem>());
-
-        private static IEnumerable<Control> All(Control root) => root.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 
         private static IEnumerable<TreeNode> Nodes(TreeNodeCollection nodes) => nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(Nodes(n.Nodes)));
 

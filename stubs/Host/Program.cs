@@ -316,29 +316,29 @@ namespace WELNOLIO.Host
 
         // ------------------------------------------------------------------ reflection helpers
 
+        private const BindingFlags AnyMember = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
+
         /// <summary>Sets a member path such as "Config.BedLength" (a number picks a list element) on an object to a value given as text.</summary>
         public static void SetPath(HostRun run, object target, string path, string value)
         {
             var parts = path.Split('.');
             for (int i = 0; i < parts.Length - 1; i++) target = GetMember(target, parts[i]);
-            var t = target.GetType();
-            var p = t.GetProperty(parts.Last(), BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
-            if (p != null) { p.SetValue(target, ConvertText(run, value, p.PropertyType)); return; }
-            var f = t.GetField(parts.Last(), BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
-            if (f == null) throw new MissingMemberException(t.Name, parts.Last());
-            f.SetValue(target, ConvertText(run, value, f.FieldType));
+            var m = Member(target, parts.Last());
+            if (m is PropertyInfo p) p.SetValue(target, ConvertText(run, value, p.PropertyType));
+            else ((FieldInfo)m).SetValue(target, ConvertText(run, value, ((FieldInfo)m).FieldType));
         }
 
         public static object GetMember(object target, string name)
         {
             if (target is System.Collections.IList list && int.TryParse(name, out int index)) return list[index];
-            var t = target.GetType();
-            var p = t.GetProperty(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
-            if (p != null) return p.GetValue(target);
-            var f = t.GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static);
-            if (f == null) throw new MissingMemberException(t.Name, name);
-            return f.GetValue(target);
+            var m = Member(target, name);
+            return m is PropertyInfo p ? p.GetValue(target) : ((FieldInfo)m).GetValue(target);
         }
+
+        /// <summary>The property, else the field, of that name (public or not).</summary>
+        private static MemberInfo Member(object target, string name) =>
+            (MemberInfo)target.GetType().GetProperty(name, AnyMember) ?? target.GetType().GetField(name, AnyMember)
+            ?? throw new MissingMemberException(target.GetType().Name, name);
 
         /// <summary>Text to a value of type t; "@name" is a flowsheet object, "@flowsheet" the flowsheet, "@units" its unit
         /// system, "[..."/"{..." JSON.</summary>
@@ -365,7 +365,7 @@ namespace WELNOLIO.Host
             var type = target?.GetType() ?? FindType(run, A(el, "type"));
             var args = el.Elements("Arg").Select(a => a.Value).ToList();
             var name = A(el, "method");
-            foreach (var m in type.GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static)
+            foreach (var m in type.GetMethods(AnyMember)
                 .Where(m => m.Name == name && m.GetParameters().Length >= args.Count &&
                             m.GetParameters().Skip(args.Count).All(p => p.IsOptional)))
             {
