@@ -2,7 +2,6 @@
 // copying the pixels (32-bit BGRA, premultiplied on the Skia side).
 using System.Drawing;
 using System.Drawing.Imaging;
-using System.Runtime.InteropServices;
 
 namespace SkiaSharp.Views.Desktop
 {
@@ -23,27 +22,15 @@ namespace SkiaSharp.Views.Desktop
             using (var image = SKImage.FromBitmap(bitmap)) return image.ToBitmap();
         }
 
-        public static SKBitmap ToSKBitmap(this Bitmap bitmap)
+        public static SKImage ToSKImage(this Bitmap bitmap)
         {
-            var info = new SKImageInfo(bitmap.Width, bitmap.Height, SKColorType.Bgra8888, SKAlphaType.Premul);
-            var sk = new SKBitmap(info);
             using (var src = new Bitmap(bitmap.Width, bitmap.Height, PixelFormat.Format32bppPArgb))
             {
                 using (var g = Graphics.FromImage(src)) g.DrawImage(bitmap, new Rectangle(0, 0, bitmap.Width, bitmap.Height));
                 var data = src.LockBits(new Rectangle(0, 0, src.Width, src.Height), ImageLockMode.ReadOnly, src.PixelFormat);
-                var buf = new byte[data.Stride * data.Height];
-                Marshal.Copy(data.Scan0, buf, 0, buf.Length);
-                src.UnlockBits(data);
-                var dst = sk.GetPixels();
-                for (int y = 0; y < info.Height; y++)
-                    Marshal.Copy(buf, y * data.Stride, dst + y * sk.RowBytes, info.Width * 4);
+                try { return SKImage.FromPixelCopy(new SKImageInfo(src.Width, src.Height, SKColorType.Bgra8888, SKAlphaType.Premul), data.Scan0, data.Stride); }
+                finally { src.UnlockBits(data); }
             }
-            return sk;
-        }
-
-        public static SKImage ToSKImage(this Bitmap bitmap)
-        {
-            using (var sk = bitmap.ToSKBitmap()) return SKImage.FromBitmap(sk);
         }
     }
 }
