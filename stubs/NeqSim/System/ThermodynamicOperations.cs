@@ -4,6 +4,7 @@
 // system's phases (023's classes).
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using neqsim.thermo.system;
 
 namespace neqsim.thermodynamicOperations
@@ -156,17 +157,8 @@ namespace neqsim.thermodynamicOperations
 
         private static double[] normalize(double[] v)
         {
-            double s = 0.0;
-            foreach (double e in v)
-            {
-                s += e;
-            }
-            double[] r = new double[v.Length];
-            for (int i = 0; i < v.Length; i++)
-            {
-                r[i] = v[i] / s;
-            }
-            return r;
+            double s = v.Sum();
+            return v.Select(e => e / s).ToArray();
         }
 
         /// <summary>
@@ -181,12 +173,7 @@ namespace neqsim.thermodynamicOperations
             if (inPressure)
             {
                 // Start from Wilson's saturation pressure.
-                double[] K1 = wilsonK(system.getTemperature(), 1.0);
-                double s = 0.0;
-                for (int i = 0; i < z.Length; i++)
-                {
-                    s += bubble ? z[i] * K1[i] : z[i] / K1[i];
-                }
+                double s = weights(bubble, z, wilsonK(system.getTemperature(), 1.0)).Sum();
                 variable = Math.Log(bubble ? s : 1.0 / s);
             }
             else
@@ -197,13 +184,7 @@ namespace neqsim.thermodynamicOperations
                 for (int i = 0; i < 100; i++)
                 {
                     double t = 0.5 * (low + high);
-                    double[] Kt = wilsonK(t, system.getPressure());
-                    double s = 0.0;
-                    for (int j = 0; j < z.Length; j++)
-                    {
-                        s += bubble ? z[j] * Kt[j] : z[j] / Kt[j];
-                    }
-                    if (bubble == s > 1.0)
+                    if (bubble == weights(bubble, z, wilsonK(t, system.getPressure())).Sum() > 1.0)
                     {
                         high = t;
                     }
@@ -215,8 +196,7 @@ namespace neqsim.thermodynamicOperations
                 variable = 2.0 / (low + high);
             }
             set(inPressure, variable);
-            double[] K = wilsonK(system.getTemperature(), system.getPressure());
-            double[] incipient = normalize(bubble ? multiply(z, K, 1) : multiply(z, K, -1));
+            double[] incipient = normalize(weights(bubble, z, wilsonK(system.getTemperature(), system.getPressure())));
             for (int iteration = 0; iteration < MaxIterations; iteration++)
             {
                 double[] trial = (double[])incipient.Clone();
@@ -246,14 +226,9 @@ namespace neqsim.thermodynamicOperations
             {
                 K[i] = kValue(i);
             }
-            double[] w = bubble ? multiply(z, K, 1) : multiply(z, K, -1);
-            double s = 0.0;
-            foreach (double e in w)
-            {
-                s += e;
-            }
+            double[] w = weights(bubble, z, K);
             incipient = normalize(w);
-            return Math.Log(s);
+            return Math.Log(w.Sum());
         }
 
         private void set(bool inPressure, double variable)
@@ -268,15 +243,8 @@ namespace neqsim.thermodynamicOperations
             }
         }
 
-        private static double[] multiply(double[] z, double[] K, int power)
-        {
-            double[] r = new double[z.Length];
-            for (int i = 0; i < z.Length; i++)
-            {
-                r[i] = power > 0 ? z[i] * K[i] : z[i] / K[i];
-            }
-            return r;
-        }
+        /// <summary>The incipient phase's amounts: z K for a bubble point, z/K for a dew point.</summary>
+        private static double[] weights(bool bubble, double[] z, double[] K) => z.Select((zi, i) => bubble ? zi * K[i] : zi / K[i]).ToArray();
 
         /// <summary>Both phases the same (all K = 1) is no saturation point.</summary>
         private void trivialCheck(int n)
