@@ -64,6 +64,27 @@ namespace neqsim.thermo.component
             ComponentInterface water = phase.getComponent("water");
             return phase.getComponent(i).getNumberOfMolesInPhase() / (water.getNumberOfMolesInPhase() * water.getMolarMass());
         }
+
+        /// <summary>
+        /// 1 - ln sum_j w_j L(i, j) - sum_j w_j L(j, i) / sum_m w_m L(j, m): Wilson's ln gamma_i, and the
+        /// bracket of UNIQUAC's and UNIFAC's residual part with L(a, b) = tau(b, a).
+        /// </summary>
+        protected static double wilsonTerm(double[] w, Func<int, int, double> L, int i)
+        {
+            double s1 = 0.0;
+            double s2 = 0.0;
+            for (int j = 0; j < w.Length; j++)
+            {
+                s1 += w[j] * L(i, j);
+                double s3 = 0.0;
+                for (int m = 0; m < w.Length; m++)
+                {
+                    s3 += w[m] * L(j, m);
+                }
+                s2 += w[j] * L(j, i) / s3;
+            }
+            return 1.0 - Math.Log(s1) - s2;
+        }
     }
 
     /// <summary>NRTL (Renon, Prausnitz 1968): tau_ij = Dij[i][j]/T, G_ij = exp(-alpha_ij tau_ij); missing matrices count as zero.</summary>
@@ -169,20 +190,7 @@ namespace neqsim.thermo.component
                 theta[j] = c[j].getx() * c[j].q / sumQ;
             }
             Func<int, int, double> tau = (j, k) => Math.Exp(-(HVgij == null ? 0.0 : HVgij[j][k]) / temperature);
-            int i = componentNumber;
-            double s1 = 0.0;
-            double s2 = 0.0;
-            for (int j = 0; j < numberOfComponents; j++)
-            {
-                s1 += theta[j] * tau(j, i);
-                double s3 = 0.0;
-                for (int k = 0; k < numberOfComponents; k++)
-                {
-                    s3 += theta[k] * tau(k, j);
-                }
-                s2 += theta[j] * tau(i, j) / s3;
-            }
-            return setGamma(combinatorial(c) + q * (1.0 - Math.Log(s1) - s2));
+            return setGamma(combinatorial(c) + q * wilsonTerm(theta, (a, b) => tau(b, a), componentNumber));
         }
 
         /// <summary>ln gamma_C = ln(Phi/x) + z/2 q ln(theta/Phi) + l - Phi/x sum x_j l_j, written without dividing by x.</summary>
@@ -287,19 +295,7 @@ namespace neqsim.thermo.component
             }
             for (int k = 0; k < groups; k++)
             {
-                double s1 = 0.0;
-                double s2 = 0.0;
-                for (int m = 0; m < groups; m++)
-                {
-                    s1 += theta[m] * psi[m, k];
-                    double s3 = 0.0;
-                    for (int n = 0; n < groups; n++)
-                    {
-                        s3 += theta[n] * psi[n, m];
-                    }
-                    s2 += theta[m] * psi[k, m] / s3;
-                }
-                lnGamma[k] = unifacGroups[k].getQ() * (1.0 - Math.Log(s1) - s2);
+                lnGamma[k] = unifacGroups[k].getQ() * wilsonTerm(theta, (a, b) => psi[b, a], k);
             }
             return lnGamma;
         }
@@ -341,20 +337,12 @@ namespace neqsim.thermo.component
                 double vj = c[j].getMolarMass() / ((Component)c[j]).getNormalLiquidDensity();
                 return vj / vi * Math.Exp(-NeqSimDataBase.binary(c[i].getName(), c[j].getName(), "wilson") / phase.getTemperature());
             };
-            int k = componentNumber;
-            double s1 = 0.0;
-            double s2 = 0.0;
+            double[] x = new double[n];
             for (int j = 0; j < n; j++)
             {
-                s1 += c[j].getx() * lambda(k, j);
-                double s3 = 0.0;
-                for (int m = 0; m < n; m++)
-                {
-                    s3 += c[m].getx() * lambda(j, m);
-                }
-                s2 += c[j].getx() * lambda(j, k) / s3;
+                x[j] = c[j].getx();
             }
-            return setGamma(1.0 - Math.Log(s1) - s2);
+            return setGamma(wilsonTerm(x, lambda, componentNumber));
         }
     }
 
