@@ -33,16 +33,15 @@ COMPS = {
 
 
 class FlashResult:
-    """Result of two_phase_tpflash: T, p, z, x, y, betaV, betaL and phase (a phase flag)."""
+    """Result of two_phase_tpflash: x, y, betaV and betaL."""
 
-    def __init__(self, T, p, z, x, y, betaV, phase):
-        self.T, self.p, self.z, self.x, self.y = T, p, z, x, y
-        self.betaV, self.betaL, self.phase = betaV, 1.0 - betaV, phase
+    def __init__(self, x, y, betaV):
+        self.x, self.y, self.betaV, self.betaL = x, y, betaV, 1.0 - betaV
 
 
 class cubic:
     """A cubic equation of state for the comma-separated compound ids given."""
-    TWOPH, LIQPH, VAPPH, MINGIBBSPH, SINGLEPH = 0, 1, 2, 3, 4
+    LIQPH, VAPPH, MINGIBBSPH = 1, 2, 3
 
     def __init__(self, comps, d1, d2, omega_a, omega_b, mfun):
         self.comps = [c.strip() for c in comps.split(",")]
@@ -183,7 +182,6 @@ class cubic:
         n = sum(z)
         z = [zi / n for zi in z]
         K = self._wilson(temp, press)
-        beta = 0.5
         for _ in range(500):
             beta = self._rr(z, K)
             x = [zi / (1 + beta * (k - 1)) for zi, k in zip(z, K)]
@@ -198,10 +196,10 @@ class cubic:
         beta = self._rr(z, K)
         if beta <= 0 or beta >= 1 or max(abs(math.log(k)) for k in K) < 1e-6:
             beta = 1.0 if beta >= 1 else 0.0 if beta <= 0 else (1.0 if self._state(temp, press, z, self.MINGIBBSPH)[0] > 0.5 else 0.0)
-            return FlashResult(temp, press, z, list(z), list(z), beta, self.VAPPH if beta == 1 else self.LIQPH)
+            return FlashResult(list(z), list(z), beta)
         x = [zi / (1 + beta * (k - 1)) for zi, k in zip(z, K)]
         y = [k * xi for k, xi in zip(K, x)]
-        return FlashResult(temp, press, z, x, y, beta, self.TWOPH)
+        return FlashResult(x, y, beta)
 
     def _residuals(self, X, z, beta):
         """Saturation equations in X = (ln K..., ln T, ln P): ln K + ln phi(incipient or feed) ... and sum(y - x) = 0."""
@@ -220,7 +218,6 @@ class cubic:
         """Solves the saturation equations with X[s] = S; returns (X, iterations) or None."""
         X = list(X)
         X[s] = S
-        m = len(X)
         for it in range(1, 40):
             F = self._residuals(X, z, beta) + [X[s] - S]
             if max(abs(f) for f in F) < 1e-9:
@@ -240,7 +237,7 @@ class cubic:
             Xp = list(X)
             h = 1e-7 * max(1.0, abs(X[j]))
             Xp[j] += h
-            Fp = self._residuals(Xp, z, beta) + [Xp[s] - X[s] - F[-1] + F[-1]]
+            Fp = self._residuals(Xp, z, beta)
             for i in range(m - 1):
                 J[i][j] = (Fp[i] - F[i]) / h
         J[m - 1][s] = 1.0
@@ -304,7 +301,7 @@ class cubic:
         Ts, Ps, crit, tangent, h = [T], [p0], None, None, 0.05
         s = nc + 1
         for _ in range(2000):
-            F = self._residuals(X, z, 1) + [0.0]
+            F = self._residuals(X, z, 1)
             J = self._jacobian(X, z, 1, s, F)
             e = [0.0] * (nc + 1) + [1.0]
             t = _solve(J, e)
