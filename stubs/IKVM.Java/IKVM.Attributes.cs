@@ -15,7 +15,6 @@ namespace IKVM.Attributes
     [Flags]
     public enum HideFromJavaFlags
     {
-        All = 0,
         Reflection = 1,
         StackWalk = 2,
         StackTrace = 4
@@ -31,8 +30,7 @@ namespace IKVM.Attributes
     [AttributeUsage(AttributeTargets.All)]
     public sealed class ModifiersAttribute : Attribute
     {
-        public ModifiersAttribute(Modifiers modifiers) { Modifiers = modifiers; }
-        public Modifiers Modifiers { get; }
+        public ModifiersAttribute(Modifiers modifiers) { }
     }
 
     [AttributeUsage(AttributeTargets.All)]
