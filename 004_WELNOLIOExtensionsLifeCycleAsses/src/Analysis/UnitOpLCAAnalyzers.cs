@@ -28,27 +28,18 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Analysis
                 .Where(i => i.SourceUnitOp == tag && i.FlowType != InventoryFlowType.Product)
                 .ToList();
 
-            var rates = ImpactCategoryCalculator.CreateEmptyImpacts();
-            var annual = ImpactCategoryCalculator.CreateEmptyImpacts();
-            foreach (var item in items)
+            // FlowRate is kg/s for materials and kW for utilities, whose factors are per kWh.
+            var perSecond = items.Select(item => new InventoryItem
             {
-                // FlowRate is kg/s for materials and kW for utilities, whose factors are per kWh.
-                bool utility = item.FlowType == InventoryFlowType.Electricity ||
-                               item.FlowType == InventoryFlowType.Heating ||
-                               item.FlowType == InventoryFlowType.Cooling;
-                var perSecond = new InventoryItem
-                {
-                    Name = item.Name,
-                    CAS = item.CAS,
-                    FlowType = item.FlowType,
-                    AnnualAmount = utility ? item.FlowRate / 3600.0 : item.FlowRate,
-                    MatchedFactor = item.MatchedFactor
-                };
-                foreach (var kvp in ImpactCategoryCalculator.CalculateItemImpact(perSecond, charFactors))
-                    rates[kvp.Key] += kvp.Value;
-                foreach (var kvp in ImpactCategoryCalculator.CalculateItemImpact(item, charFactors))
-                    annual[kvp.Key] += kvp.Value;
-            }
+                Name = item.Name,
+                CAS = item.CAS,
+                FlowType = item.FlowType,
+                AnnualAmount = item.FlowType == InventoryFlowType.Electricity || item.FlowType == InventoryFlowType.Heating ||
+                               item.FlowType == InventoryFlowType.Cooling ? item.FlowRate / 3600.0 : item.FlowRate,
+                MatchedFactor = item.MatchedFactor
+            }).ToList();
+            var rates = ImpactCategoryCalculator.Calculate(perSecond, charFactors);
+            var annual = ImpactCategoryCalculator.Calculate(items, charFactors);
 
             IDictionary<string, object> props = ((BaseClass)uo).ExtraProperties;
             var sb = new StringBuilder();
