@@ -46,6 +46,15 @@ namespace WELNOLIO.Extensions
             AddRow(t, label, nud);
         }
 
+        internal static void AddCombo(TableLayoutPanel t, string label, List<string> items, int selected, Action<ComboBox> changed)
+        {
+            var cb = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
+            cb.Items.AddRange(items.Cast<object>().ToArray());
+            cb.SelectedIndex = Math.Min(selected, items.Count - 1);
+            cb.SelectedIndexChanged += (s, e) => changed(cb);
+            AddRow(t, label, cb);
+        }
+
         internal static void AddButton(TableLayoutPanel t, string name, string text, Action click)
         {
             var button = new Button { Name = name, Text = text, AutoSize = true };

@@ -100,15 +100,6 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Forms
             return layout;
         }
 
-        private static void AddCombo(TableLayoutPanel t, string label, List<string> items, int selected, Action<ComboBox> changed)
-        {
-            var cb = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
-            cb.Items.AddRange(items.Cast<object>().ToArray());
-            cb.SelectedIndex = Math.Min(selected, items.Count - 1);
-            cb.SelectedIndexChanged += (s, e) => changed(cb);
-            AddRow(t, label, cb);
-        }
-
         private static void AddCheck(TableLayoutPanel t, string label, bool value, Action<bool> changed)
         {
             var chk = new CheckBox { Text = label, Checked = value, AutoSize = true };

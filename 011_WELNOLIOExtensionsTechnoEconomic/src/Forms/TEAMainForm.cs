@@ -108,11 +108,8 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Forms
             var layout = SettingsTable();
 
             var streams = MaterialStreams(_flowsheet);
-            var cb = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
-            cb.Items.AddRange(streams.Cast<object>().ToArray());
-            cb.SelectedIndex = Math.Max(0, streams.IndexOf(_settings.ProductStreamName ?? ""));
-            cb.SelectedIndexChanged += (s, e) => _settings.ProductStreamName = cb.SelectedItem?.ToString() ?? "";
-            AddRow(layout, "Product Stream", cb);
+            AddCombo(layout, "Product Stream", streams, Math.Max(0, streams.IndexOf(_settings.ProductStreamName ?? "")),
+                cb => _settings.ProductStreamName = cb.SelectedItem?.ToString() ?? "");
 
             layout.Controls.Add(new Label { Text = "Economic Parameters", AutoSize = true, Font = new Font(Font, FontStyle.Bold) }, 0, ++layout.RowCount);
             // Percentages are shown as 0–100 and stored as fractions.
