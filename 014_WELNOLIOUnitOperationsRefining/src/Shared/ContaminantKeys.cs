@@ -3,7 +3,6 @@ namespace WELNOLIO.UnitOperations.Refining.Shared
     using System.Collections.Generic;
     using System.Linq;
     using System.Runtime.CompilerServices;
-    using System.Text.RegularExpressions;
     using WELNOLIO.Interfaces;
 
     /// <summary>
@@ -53,9 +52,8 @@ namespace WELNOLIO.UnitOperations.Refining.Shared
         // A hydrocarbon CnHm is a paraffin for m = 2n+2, an aromatic for m <= 2n-6, else a naphthene.
         static double FromFormula(ICompoundConstantProperties cp, string key)
         {
-            if (cp == null || cp.IsPF == 1 || string.IsNullOrEmpty(cp.Formula) || cp.Molar_Weight <= 0) return 0.0;
-            var atoms = Regex.Matches(cp.Formula, @"([A-Z][a-z]?)(\d*)").Cast<Match>().GroupBy(m => m.Groups[1].Value)
-                .ToDictionary(g => g.Key, g => g.Sum(m => m.Groups[2].Value == "" ? 1 : int.Parse(m.Groups[2].Value)));
+            if (cp == null || cp.IsPF == 1 || cp.Elements == null || cp.Molar_Weight <= 0) return 0.0;
+            var atoms = cp.Elements.Keys.Cast<string>().ToDictionary(k => k, k => System.Convert.ToInt32(cp.Elements[k]));
             atoms.TryGetValue("C", out int nC);
             atoms.TryGetValue("H", out int nH);
             bool hydrocarbon = nC > 0 && nH > 0 && atoms.Count == 2;
