@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using WELNOLIO.AI.ConvergenceAssistant.Classes;
@@ -16,8 +15,6 @@ namespace WELNOLIO.AI.ConvergenceAssistant
     /// </summary>
     public class AISolutionProvider : IAIAssistedSolutionProvider
     {
-        private static readonly Dictionary<string, Tuple<DateTime, FlashModel>> Models = new Dictionary<string, Tuple<DateTime, FlashModel>>();
-
         public IPhaseEnvelopeResult GetPhaseEnvelope(IPhaseEnvelopeRequest request)
         {
             return null;
@@ -26,7 +23,8 @@ namespace WELNOLIO.AI.ConvergenceAssistant
         public IConvergenceHelperResponse GetSolutionEstimate(IConvergenceHelperRequest request)
         {
             if (!FlashModel.Types.Contains(request.RequestType)) return null;
-            var model = GetModel(FlashModel.FileName(Manager.Settings.HomeDirectory, request.RequestType, request.ModelName, request.CompoundNames));
+            var file = FlashModel.FileName(Manager.Settings.HomeDirectory, request.RequestType, request.ModelName, request.CompoundNames);
+            var model = File.Exists(file) ? FlashModel.Load(file) : null;
             if (model == null || !model.Compounds.OrderBy(c => c).SequenceEqual(request.CompoundNames.OrderBy(c => c))) return null;
 
             var prediction = model.Predict(model.Inputs(request));
@@ -51,19 +49,6 @@ namespace WELNOLIO.AI.ConvergenceAssistant
             if (request.RequestType == ConvergenceHelperRequestType.TVFlash) response.Pressure = prediction.Item1;
             else if (request.RequestType != ConvergenceHelperRequestType.TPFlash) response.Temperature = prediction.Item1;
             return response;
-        }
-
-        /// <summary>The model in the file, read again when the file changes; null when there is none.</summary>
-        private static FlashModel GetModel(string file)
-        {
-            if (!File.Exists(file)) return null;
-            var time = File.GetLastWriteTimeUtc(file);
-            lock (Models)
-            {
-                Tuple<DateTime, FlashModel> m;
-                if (!Models.TryGetValue(file, out m) || m.Item1 != time) Models[file] = m = Tuple.Create(time, FlashModel.Load(file));
-                return m.Item2;
-            }
         }
     }
 }
