@@ -1,4 +1,4 @@
-// EditorGridHelpers: the Parameter/Value/Units grid rows of the unit-operation editors (012-016).
+// EditorGridHelpers: the Parameter/Value/Units grid rows of the unit-operation editors (012-016, 021, 022).
 // One definition, compiled into each of those projects (linked source). It sits in the namespace
 // that encloses every plug-in's editor, so the editors reach it without a using, both as
 // EditorGridHelpers.AddTextRow(grid, …) and as grid.AddTextRow(…).

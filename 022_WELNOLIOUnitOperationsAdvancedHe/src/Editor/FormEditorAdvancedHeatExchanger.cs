@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Linq;
 using System.Windows.Forms;
 using WELNOLIO.Interfaces.Enums;
 
@@ -38,25 +37,15 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger.Editor
         {
             foreach (var p in HeatExchanger.GetProperties(PropertyType.RW))
             {
-                var row = new DataGridViewRow { Tag = p };
-                row.Cells.Add(new DataGridViewTextBoxCell { Value = p });
-                string val = Format(HeatExchanger.GetPropertyValue(p, units));
-                if (_choices.ContainsKey(p))
-                {
-                    var cb = new DataGridViewComboBoxCell();
-                    cb.Items.AddRange(_choices[p]);
-                    cb.Value = _choices[p].FirstOrDefault(x => x.Equals(val, StringComparison.OrdinalIgnoreCase)) ?? val;
-                    row.Cells.Add(cb);
-                }
-                else row.Cells.Add(new DataGridViewTextBoxCell { Value = val });
-                row.Cells.Add(new DataGridViewTextBoxCell { Value = HeatExchanger.GetPropertyUnit(p, units) });
-                gridInput.Rows.Add(row);
+                string val = Format(HeatExchanger.GetPropertyValue(p, units)), unit = HeatExchanger.GetPropertyUnit(p, units);
+                if (_choices.ContainsKey(p)) gridInput.AddComboRow(p, _choices[p], val, unit, p);
+                else gridInput.AddTextRow(p, val, unit, p);
             }
 
             foreach (var p in HeatExchanger.GetProperties(PropertyType.RO))
-                gridOutput.Rows.Add(p, Format(HeatExchanger.GetPropertyValue(p, units)), HeatExchanger.GetPropertyUnit(p, units));
+                gridOutput.AddResultRow(p, Format(HeatExchanger.GetPropertyValue(p, units)), HeatExchanger.GetPropertyUnit(p, units));
             foreach (var w in HeatExchanger.VibrationWarnings ?? new List<string>())
-                gridOutput.Rows.Add("Vibration Warning", w, "");
+                gridOutput.AddResultRow("Vibration Warning", w, "");
         }
 
         /// <summary>
