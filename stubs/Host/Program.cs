@@ -63,9 +63,8 @@ namespace WELNOLIO.Host
             // Mono's file dialogs open in the folder they showed last; where that folder is gone they refuse
             // every name typed (the fallback, ~/Desktop, may not exist): a gone folder is forgotten.
             var config = typeof(Form).Assembly.GetType("System.Windows.Forms.MWFConfig");
-            const BindingFlags any = BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic;
-            if (config?.GetMethod("GetValue", any).Invoke(null, new object[] { "FileDialog", "LastFolder" }) is string last && !Directory.Exists(last))
-                config.GetMethod("RemoveClassValue", any).Invoke(null, new object[] { "FileDialog", "LastFolder" });
+            if (config?.GetMethod("GetValue", AnyMember).Invoke(null, new object[] { "FileDialog", "LastFolder" }) is string last && !Directory.Exists(last))
+                config.GetMethod("RemoveClassValue", AnyMember).Invoke(null, new object[] { "FileDialog", "LastFolder" });
             foreach (var el in XDocument.Parse(xml).Root.Elements()) RunStep(run, el);
             output.Flush();
             return run;
