@@ -61,8 +61,9 @@ namespace WELNOLIO.Host
             AppDomain.CurrentDomain.AssemblyResolve -= Resolve;
             AppDomain.CurrentDomain.AssemblyResolve += Resolve;
             // Mono's file dialogs open in the folder they showed last; where that folder is gone they refuse
-            // every name typed (the fallback, ~/Desktop, may not exist): a gone folder is forgotten.
-            var config = typeof(Form).Assembly.GetType("System.Windows.Forms.MWFConfig");
+            // every name typed (the fallback, ~/Desktop, may not exist): a gone folder is forgotten. Reading the
+            // setting opens the display, so a run without one (no dialog can show) leaves it be.
+            var config = Environment.GetEnvironmentVariable("DISPLAY") == null ? null : typeof(Form).Assembly.GetType("System.Windows.Forms.MWFConfig");
             if (config?.GetMethod("GetValue", AnyMember).Invoke(null, new object[] { "FileDialog", "LastFolder" }) is string last && !Directory.Exists(last))
                 config.GetMethod("RemoveClassValue", AnyMember).Invoke(null, new object[] { "FileDialog", "LastFolder" });
             foreach (var el in XDocument.Parse(xml).Root.Elements()) RunStep(run, el);
