@@ -351,10 +351,10 @@ Public Class RestrictionOrifice
     Private Image As SKImage
 
     ''' <summary>
-    ''' This field is excluded from XML serialization, so saving or CloneXML never writes the
-    ''' open window.
+    ''' This field is excluded from XML and JSON serialization, so saving, CloneXML or CloneJSON
+    ''' never writes the open window.
     ''' </summary>
-    <System.Xml.Serialization.XmlIgnore> Public editwindow As Editor
+    <Newtonsoft.Json.JsonIgnore> <System.Xml.Serialization.XmlIgnore> Public editwindow As Editor
 
     ReadOnly Property Name As String Implements IExternalUnitOperation.Name
         Get
@@ -586,7 +586,7 @@ Public Class RestrictionOrifice
 
     Public Overrides Sub UpdateEditForm()
 
-        If editwindow IsNot Nothing Then
+        If editwindow IsNot Nothing AndAlso Not editwindow.IsDisposed Then
             ' Calls from another thread are marshalled onto the window's UI thread.
             If editwindow.InvokeRequired Then
                 editwindow.Invoke(Sub()

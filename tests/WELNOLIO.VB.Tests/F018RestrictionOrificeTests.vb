@@ -91,6 +91,14 @@ Public Class F018RestrictionOrificeTests
     End Sub
 
     <Fact>
+    Public Sub AfterTheEditorClosedTheFlowsheetSolvesAndCloneJSONWorks()
+        Dim r = Run("<Property name='Mass Flow Rate' value='0.4'/>",
+                    "<Calculate/><Editor object='RO'/><Property object='RO' name='Permanent Pressure Drop' value='250000'/><Calculate/>")
+        Assert.True(r.Errors = 0, r.Out.ToString())
+        Assert.Equal(Ro(r).OrificeDiameter, CType(Ro(r).CloneJSON(), RestrictionOrifice).OrificeDiameter)
+    End Sub
+
+    <Fact>
     Public Sub SavedDataLoadsIntoAnotherOrificeAndTheIconDraws()
         Dim file = Path.Combine(Path.GetTempPath(), "f018-ro.xml")
         Dim r = Run("<Property name='Mass Flow Rate' value='0.4'/>",
