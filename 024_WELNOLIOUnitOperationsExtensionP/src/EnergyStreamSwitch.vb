@@ -322,9 +322,8 @@ Public Class EnergyStreamSwitch
 
         For Each conpout As Interfaces.IConnectionPoint In GraphicObject.OutputConnectors
             If conpout.IsAttached = True Then
-                Dim mstr As Thermodynamics.Streams.MaterialStream = FlowSheet.SimulationObjects(conpout.AttachedConnector.AttachedTo.Name)
-                mstr.Clear()
-                mstr.ClearAllProps()
+                Dim estr As Thermodynamics.Streams.EnergyStream = FlowSheet.SimulationObjects(conpout.AttachedConnector.AttachedTo.Name)
+                estr.EnergyFlow = Nothing
             End If
         Next
 

@@ -44,9 +44,9 @@ Public Class ThermoPropertyEditor
     End Sub
 
     ''' <summary>
-    ''' The editor form is excluded from XML saving, so clones and saved files never carry it.
+    ''' The editor form is excluded from XML saving and from JSON, so clones and saved files never carry it.
     ''' </summary>
-    <Xml.Serialization.XmlIgnore>
+    <Newtonsoft.Json.JsonIgnore> <Xml.Serialization.XmlIgnore>
     Public EditForm As EditingForm_ThermoPropertyEditor
 
     Public Overrides Sub DisplayEditForm()

@@ -65,6 +65,19 @@ Public Class F024ExtensionPackTests
     End Sub
 
     <Fact>
+    Public Sub SwitchDeCalculateClearsBothOutlets()
+        Dim r = Switch(150, "HF &gt; 100", "<Calculate/><Invoke object='ESW' method='DeCalculate'/>")
+        Assert.True(r.Errors = 0, r.Out.ToString())
+        Assert.Equal({Nothing, Nothing}, Flows(r))
+    End Sub
+
+    <Fact>
+    Public Sub ThermoPropertyEditorClonesByJSONAfterItsEditorWasShown()
+        Dim tpv As ThermoPropertyEditor = Obj(Editor("<Editor object='TPV'/>"), "TPV")
+        Assert.IsType(Of ThermoPropertyEditor)(tpv.CloneJSON())
+    End Sub
+
+    <Fact>
     Public Sub ThermoPropertyEditorListsWritesAndReadsTheBinaryParametersAndCalculateAsksForASubscription()
         Dim r = Editor("<Calculate/>")
         Dim tpv As ThermoPropertyEditor = Obj(r, "TPV")
