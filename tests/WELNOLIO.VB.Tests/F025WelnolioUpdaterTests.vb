@@ -95,6 +95,13 @@ Public Class F025WelnolioUpdaterTests
     End Sub
 
     <Fact>
+    Public Sub ThreePartInstalledVersionIsNotOlderThanTheSamePackage()
+        ' A product version "9.1.3" (or "9.1.3+sha") reads as 9.1.3; WELNOLIO.9.1.3.7z gives 9.1.3.0.
+        Dim package = WelnolioUpdater.Services.VersionHelper.ParseVersionFromFileName("WELNOLIO.9.1.3.7z")
+        Assert.False(WelnolioUpdater.Services.VersionHelper.IsNewer(package, New Version(9, 1, 3)))
+    End Sub
+
+    <Fact>
     Public Sub ServerErrorsGiveErrorAndNonZeroExit()
         Dim badStatus = Run(_url, "no-such-bucket")
         Assert.Equal(1, badStatus.Code)

@@ -109,7 +109,9 @@ Namespace Services
         ''' </summary>
         Public Function IsNewer(candidate As Version, current As Version) As Boolean
             If current Is Nothing Then Return True
-            Return candidate.CompareTo(current) > 0
+            ' Parts missing from a parsed version (-1) count as 0, so 9.1.3 equals 9.1.3.0.
+            Dim full = Function(v As Version) New Version(v.Major, v.Minor, Math.Max(0, v.Build), Math.Max(0, v.Revision))
+            Return full(candidate).CompareTo(full(current)) > 0
         End Function
 
         ''' <summary>
