@@ -14,10 +14,7 @@ namespace WELNOLIO.Tests
         /// <summary>Starts a 026 program from its own bin folder, as its start command does, and returns what it printed.</summary>
         static string RunProgram(string folder, string exe)
         {
-            var dir = Path.GetDirectoryName(typeof(F026ElectrolytesTests).Assembly.Location);
-            string config = Path.GetFileName(dir);
-            while (!Directory.Exists(Path.Combine(dir, "026_WELNOLIO"))) dir = Path.GetDirectoryName(dir);
-            dir = Path.Combine(dir, "026_WELNOLIO", "src", folder, "bin", config);
+            var dir = ProgramDir(folder);
             var psi = new System.Diagnostics.ProcessStartInfo("mono", Path.Combine(dir, exe + ".exe"))
             { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardInput = true, WorkingDirectory = dir };
             using (var p = System.Diagnostics.Process.Start(psi))
@@ -27,6 +24,14 @@ namespace WELNOLIO.Tests
                 p.WaitForExit();
                 return output;
             }
+        }
+
+        static string ProgramDir(string folder)
+        {
+            var dir = Path.GetDirectoryName(typeof(F026ElectrolytesTests).Assembly.Location);
+            string config = Path.GetFileName(dir);
+            while (!Directory.Exists(Path.Combine(dir, "026_WELNOLIO"))) dir = Path.GetDirectoryName(dir);
+            return Path.Combine(dir, "026_WELNOLIO", "src", folder, "bin", config);
         }
 
         [Fact]
@@ -73,6 +78,14 @@ namespace WELNOLIO.Tests
         public void ProgramsPrintTheirTables(string folder, string exe, string line)
         {
             Assert.Contains(line, RunProgram(folder, exe));
+        }
+
+        [Fact]
+        public void ENRTLDataProgramTakesTheLibrarysClasses()
+        {
+            var exe = System.Reflection.Assembly.LoadFile(Path.Combine(ProgramDir("ENRTLData"), "ENRTLData.exe"));
+            Assert.Null(exe.GetType("ENRTLData.ENRTLDatabase"));
+            Assert.Contains(exe.GetReferencedAssemblies(), a => a.Name == typeof(ElectrolyteNRTLPropertyPackage).Assembly.GetName().Name);
         }
 
         static HostRun Flowsheet(string package, string steps) =>
