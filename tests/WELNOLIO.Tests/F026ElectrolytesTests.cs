@@ -88,12 +88,25 @@ namespace WELNOLIO.Tests
             Assert.Contains(exe.GetReferencedAssemblies(), a => a.Name == typeof(ElectrolyteNRTLPropertyPackage).Assembly.GetName().Name);
         }
 
-        static HostRun Flowsheet(string package, string steps) =>
+        static HostRun Flowsheet(string package, string steps, string compounds = "Water, Sodium ion, Chloride ion, Carbon dioxide",
+            string composition = "Water:0.97, Sodium ion:0.0145, Chloride ion:0.0145, Carbon dioxide:0.001", string tp = "T='298.15' P='101325'") =>
             Program.Run("<Host><Plugin>" + typeof(ElectrolyteNRTLPropertyPackage).Assembly.Location + "</Plugin>" +
-                "<Compounds>Water, Sodium ion, Chloride ion, Carbon dioxide</Compounds>" +
+                "<Compounds>" + compounds + "</Compounds>" +
                 "<PropertyPackage name='PP' type='" + package + "'/>" +
-                "<MaterialStream name='S' T='298.15' P='101325' molarflow='10' composition='Water:0.97, Sodium ion:0.0145, Chloride ion:0.0145, Carbon dioxide:0.001'/>" +
+                "<MaterialStream name='S' " + tp + " molarflow='10' composition='" + composition + "'/>" +
                 steps + "</Host>", Path.GetTempPath(), new StringWriter());
+
+        [Fact]
+        public void ENRTLFugacityTakesOnlyTheSaltsPresent()
+        {
+            // NaCl 4 mol/kg with K+ listed but not in the stream: the liquid fugacity gives the flash's water gamma.
+            var run = Flowsheet("ElectrolyteNRTLPropertyPackage", "<Calculate object='S'/>", "Water, Sodium ion, Potassium ion, Chloride ion",
+                "Water:0.87403419, Sodium ion:0.0629829, Chloride ion:0.0629829");
+            var pp = (ElectrolyteNRTLPropertyPackage)run.Flowsheet.PropertyPackages["PP"];
+            var liq = ((WELNOLIO.Thermodynamics.Streams.MaterialStream)run.Flowsheet.SimulationObjects["S"]).Phases[3].Compounds.Values.ToList();
+            var phi = pp.DW_CalcFugCoeff(liq.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray(), 298.15, 101325, WELNOLIO.Thermodynamics.PropertyPackages.State.Liquid);
+            Assert.Equal(liq[0].ActivityCoeff.Value, phi[0] * 101325 / pp.AUX_PVAPi(0, 298.15), 3);
+        }
 
         /// <summary>Runs examples/NAME on the Host as its start command does; returns the error count and the print.</summary>
         static (int Errors, string Output) Example(string name)

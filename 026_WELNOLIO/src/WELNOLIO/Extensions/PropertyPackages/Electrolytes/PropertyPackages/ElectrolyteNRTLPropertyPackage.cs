@@ -215,16 +215,19 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
                     x[k] = sol_mass > 0.0 ? (double)Vx.GetValue(k) / sol_mass : 0.0;
 
                 // The model takes this call's composition (Vx) and the package's parameters: α, ε,
-                // density and the salts' taus at T. Coefficients come back as ln(gamma) keyed by
-                // species name.
+                // density and, as the flash, the taus at T of the salts whose two ions are present,
+                // set afresh on each call. Coefficients come back as ln(gamma) keyed by species name.
                 var cnames = ConstProps.Select(s => s.Name).ToList();
+                Model = new ElectrolyteNRTL.ENRTLModel { Species = Model.Species };
                 foreach (var sp in Model.Species)
                     sp.MoleFraction = (double)Vx.GetValue(cnames.IndexOf(sp.Name));
+                var present = new HashSet<string>(Model.Species.Where(s => s.MoleFraction > 1e-10 || s.IsSolvent).Select(s => s.Name), StringComparer.OrdinalIgnoreCase);
                 Model.Alpha = ModelAlpha;
                 Model.DielectricConstant = ModelDielectricConstant;
                 Model.SolventDensity = ModelSolventDensity;
                 foreach (var pair in _equilDb != null ? _equilTauPairs : new List<ResolvedTauPair>())
                 {
+                    if (!present.Contains(pair.CationName) || !present.Contains(pair.AnionName)) continue;
                     var tr = _equilDb.GetTauAtT(pair.Salt, T);
                     foreach (var ion in new[] { pair.CationName, pair.AnionName })
                     {
