@@ -108,6 +108,15 @@ namespace WELNOLIO.Tests
             Assert.Equal(liq[0].ActivityCoeff.Value, phi[0] * 101325 / pp.AUX_PVAPi(0, 298.15), 3);
         }
 
+        [Theory]
+        [InlineData("Ammonia", "Water:0.99820174, Ammonia:0.00179826", 9.65)]                              // 0.1 mol/kg, Kb by +3.6 kJ/mol
+        [InlineData("Hydrogen sulfide", "Water:0.99910006, Hydrogen sulfide:0.00089994", 3.85)]            // 0.05 mol/kg, Ka1 by +22.1 kJ/mol
+        public void SourWaterPhAt80C(string solute, string composition, double pH)
+        {
+            var run = Flowsheet("SourWaterPropertyPackage", "<Calculate object='S'/><Print object='S'/>", "Water, " + solute, composition, "T='353.15' P='500000'");
+            Assert.InRange(After(run.Out.ToString(), "PT", "pH"), pH - 0.05, pH + 0.05);
+        }
+
         /// <summary>Runs examples/NAME on the Host as its start command does; returns the error count and the print.</summary>
         static (int Errors, string Output) Example(string name)
         {
@@ -139,7 +148,7 @@ namespace WELNOLIO.Tests
         [Theory]
         [InlineData("026-extended-uniquac.xml", "PT", "pH", 9.3, 9.9)]                     // carbonate/bicarbonate 1:1 at I = 1
         [InlineData("026-hcl.xml", "PVF", "Temperature =", 374.0, 380.0)]                 // 10 wt% HCl boils near 104 C
-        [InlineData("026-sour-water.xml", "PT", "pH", 8.5, 9.2)]                          // NH3-rich sour water
+        [InlineData("026-sour-water.xml", "PT", "pH", 7.2, 8.0)]                          // NH3-rich sour water at 100 C (pKa NH4+ 7.4)
         [InlineData("026-glycol.xml", "PT", @"Vapor: [^\n]*\n    x: Water", 1e-5, 2e-4)] // water left in the gas
         public void PackageExamplesFlashOnTheHost(string example, string spec, string pattern, double lo, double hi)
         {

@@ -24,9 +24,9 @@ namespace SourWater.Thermodynamics
         /// <summary>
         /// Enthalpies in J/mol for shifting each constant away from T_REF.
         /// </summary>
-        public const double dH_Ka1_H2S = -22000.0;
+        public const double dH_Ka1_H2S = 22100.0;   // NBS tables (Wagman et al. 1982)
         public const double dH_Ka2_H2S = -16000.0;
-        public const double dH_Kb_NH3 = 35000.0;
+        public const double dH_Kb_NH3 = 3600.0;     // NBS tables (Wagman et al. 1982)
         public const double dH_Ka1_CO2 = 4100.0;
         public const double dH_Ka2_CO2 = 14900.0;
         public const double dH_Ka_HCN = 12100.0;
