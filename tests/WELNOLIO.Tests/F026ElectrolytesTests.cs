@@ -70,10 +70,10 @@ namespace WELNOLIO.Tests
         }
 
         [Theory]
-        [InlineData("ExtendedUNIQUAC", "ExtendedUNIQUACDemo", "Mean ionic activity coefficient γ± = 0.6502")]
+        [InlineData("ExtendedUNIQUAC", "ExtendedUNIQUACDemo", "Mean ionic activity coefficient γ± = 0.6572")]
         [InlineData("AmineGasEquilibrium", "AmineGasEquilibrium", "pH                                  8.887")]
         [InlineData("ENRTLData", "ENRTLData", "NaCl       | tau(w,ca)=  8.8850  tau(ca,w)= -4.5490")]
-        [InlineData("ElectrolyteNRTL", "ElectrolyteNRTL", "1.0            0.03478      -0.3972      0.6722         0.657")]
+        [InlineData("ElectrolyteNRTL", "ElectrolyteNRTL", "1.0            0.03478      -0.4326      0.6488         0.657")]
         [InlineData("EquilibriumSolver", "EquilibriumSolver", "Ksp-CaCO3           : SI = -1.8")]
         public void ProgramsPrintTheirTables(string folder, string exe, string line)
         {

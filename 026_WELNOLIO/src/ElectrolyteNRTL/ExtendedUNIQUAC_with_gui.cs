@@ -427,11 +427,12 @@ namespace ElectrolyteNRTL
                 model.Species = csp;
                 var lnG   = model.CalculateActivityCoefficients(T);
                 // With ν+ = ν− = 1 this is exp of the plain mean, so it equals exp(lnGA) shown
-                // beside it.
-                double gMaxAct = model.MeanIonicActivityCoefficient(lnG, csp[1], 1.0, csp[2], 1.0);
+                // beside it; both on the molality scale of the literature column (the rational γ±
+                // times the water mole fraction).
+                double gMaxAct = model.MeanIonicActivityCoefficient(lnG, csp[1], 1.0, csp[2], 1.0) * xH2O;
 
                 // Mean arithmetic of the two ion activity coefficients for display
-                double lnGA = 0.5 * (lnG["Na+"] + lnG["Cl-"]);
+                double lnGA = 0.5 * (lnG["Na+"] + lnG["Cl-"]) + Math.Log(xH2O);
 
                 // Looked up by exact double key, which works because the dictionary keys and this
                 // array share the same literals.

@@ -57,21 +57,22 @@ public static class Demo
 
     private static void RunNaClExample(ExtendedUNIQUACModel model, double T, double molality = 0.5)
     {
-        var (x, _, iNa, iCl) = NaClMolefractions(model, molality);
+        var (x, iW, iNa, iCl) = NaClMolefractions(model, molality);
 
         ActivityCoefficients acts = model.Calculate(x, T);
 
         Console.WriteLine(acts);
 
-        // Mean ionic activity coefficient: γ± = √(γ+ · γ−) for 1:1 electrolyte
-        double gammaPM = Math.Sqrt(acts.Gamma(iNa) * acts.Gamma(iCl));
+        // Mean ionic activity coefficient: γ± = √(γ+ · γ−) for 1:1 electrolyte, on the molality
+        // scale (the rational γ± times the water mole fraction)
+        double gammaPM = Math.Sqrt(acts.Gamma(iNa) * acts.Gamma(iCl)) * x[iW];
         Console.WriteLine($"  Mean ionic activity coefficient γ± = {gammaPM:F4}");
     }
 
     private static void TemperatureSweep(ExtendedUNIQUACModel model)
     {
         const double m = 1.0;
-        var (x, _, iNa, iCl) = NaClMolefractions(model, m);
+        var (x, iW, iNa, iCl) = NaClMolefractions(model, m);
 
         Console.WriteLine($"  {"T (K)",8} {"T (°C)",8} {"γ±",10}");
         Console.WriteLine("  " + new string('-', 30));
@@ -80,7 +81,7 @@ public static class Demo
         for (double T = 273.15; T <= 373.15; T += 10.0)
         {
             var acts   = model.Calculate(x, T);
-            double gamma = Math.Sqrt(acts.Gamma(iNa) * acts.Gamma(iCl));
+            double gamma = Math.Sqrt(acts.Gamma(iNa) * acts.Gamma(iCl)) * x[iW];
             Console.WriteLine($"  {T,8:F2} {T - 273.15,8:F1} {gamma,10:F4}");
         }
     }

@@ -579,7 +579,7 @@ namespace ExtendedUNIQUAC
             model.AddSpecies("Na+",     SpeciesType.Cation,     +1,  1.4034, 1.199);
             model.AddSpecies("K+",      SpeciesType.Cation,     +1,  2.1226, 1.896);
             model.AddSpecies("NH4+",    SpeciesType.Cation,     +1,  4.8153, 4.600);
-            model.AddSpecies("Cl-",     SpeciesType.Anion,      -1,  4.6801, 4.3680);
+            model.AddSpecies("Cl-",     SpeciesType.Anion,      -1,  10.386, 10.197);
             model.AddSpecies("SO4(2-)", SpeciesType.Anion,      -2,  5.1672, 5.534);
             model.AddSpecies("HSO4-",   SpeciesType.Anion,      -1,  5.3448, 4.972);
             model.AddSpecies("NO3-",    SpeciesType.Anion,      -1,  5.4648, 4.9760);
@@ -602,8 +602,8 @@ namespace ExtendedUNIQUAC
             ip.Set(H, SO4, 426.8, -0.4318);
             ip.Set(H, NO3, -63.4,  0.0);
             ip.Set(H, OH, -1024.5, 0.5012);
-            ip.Set(0, Na, 179.0,  -0.6062);
-            ip.Set(Na, Cl, 71.4,  -0.1118);
+            ip.Set(0, Na, 733.286, 0.4872);
+            ip.Set(Na, Cl, 1443.23, 15.635);
             ip.Set(Na, SO4, 371,  -0.7299);
             ip.Set(Na, NO3, 47.1,  -0.04);
             ip.Set(Na, OH, 353.5, -0.493);
@@ -618,7 +618,8 @@ namespace ExtendedUNIQUAC
             ip.Set(NH4, Cl,  75.7, -0.21);
             ip.Set(NH4, SO4, 458.0, -0.81);
             ip.Set(NH4, NO3,  18.2, -0.08);
-            ip.Set(0, Cl,  -111.2,  0.27);
+            ip.Set(0, Cl,  1523.39, 14.631);
+            ip.Set(Cl, Cl, 2214.81, 14.436);
             ip.Set(0, SO4,  285.0, -0.512);
             ip.Set(0, HSO4, 219.0, -0.37);
             ip.Set(0, NO3,  -18.0,  0.025);
