@@ -14,10 +14,7 @@ namespace WELNOLIO.Tests
         /// <summary>Starts a 026 program from its own bin folder, as its start command does, and returns what it printed.</summary>
         static string RunProgram(string folder, string exe)
         {
-            var dir = Path.GetDirectoryName(typeof(F026ElectrolytesTests).Assembly.Location);
-            string config = Path.GetFileName(dir);
-            while (!Directory.Exists(Path.Combine(dir, "026_WELNOLIO"))) dir = Path.GetDirectoryName(dir);
-            dir = Path.Combine(dir, "026_WELNOLIO", "src", folder, "bin", config);
+            var dir = ProgramDir(folder);
             var psi = new System.Diagnostics.ProcessStartInfo("mono", Path.Combine(dir, exe + ".exe"))
             { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardInput = true, WorkingDirectory = dir };
             using (var p = System.Diagnostics.Process.Start(psi))
@@ -27,6 +24,14 @@ namespace WELNOLIO.Tests
                 p.WaitForExit();
                 return output;
             }
+        }
+
+        static string ProgramDir(string folder)
+        {
+            var dir = Path.GetDirectoryName(typeof(F026ElectrolytesTests).Assembly.Location);
+            string config = Path.GetFileName(dir);
+            while (!Directory.Exists(Path.Combine(dir, "026_WELNOLIO"))) dir = Path.GetDirectoryName(dir);
+            return Path.Combine(dir, "026_WELNOLIO", "src", folder, "bin", config);
         }
 
         [Fact]
@@ -65,22 +70,52 @@ namespace WELNOLIO.Tests
         }
 
         [Theory]
-        [InlineData("ExtendedUNIQUAC", "ExtendedUNIQUACDemo", "Mean ionic activity coefficient γ± = 0.6502")]
+        [InlineData("ExtendedUNIQUAC", "ExtendedUNIQUACDemo", "Mean ionic activity coefficient γ± = 0.6572")]
         [InlineData("AmineGasEquilibrium", "AmineGasEquilibrium", "pH                                  8.887")]
         [InlineData("ENRTLData", "ENRTLData", "NaCl       | tau(w,ca)=  8.8850  tau(ca,w)= -4.5490")]
-        [InlineData("ElectrolyteNRTL", "ElectrolyteNRTL", "1.0            0.03478      -0.3972      0.6722         0.657")]
+        [InlineData("ElectrolyteNRTL", "ElectrolyteNRTL", "1.0            0.03478      -0.4326      0.6488         0.657")]
         [InlineData("EquilibriumSolver", "EquilibriumSolver", "Ksp-CaCO3           : SI = -1.8")]
         public void ProgramsPrintTheirTables(string folder, string exe, string line)
         {
             Assert.Contains(line, RunProgram(folder, exe));
         }
 
-        static HostRun Flowsheet(string package, string steps) =>
+        [Fact]
+        public void ENRTLDataProgramTakesTheLibrarysClasses()
+        {
+            var exe = System.Reflection.Assembly.LoadFile(Path.Combine(ProgramDir("ENRTLData"), "ENRTLData.exe"));
+            Assert.Null(exe.GetType("ENRTLData.ENRTLDatabase"));
+            Assert.Contains(exe.GetReferencedAssemblies(), a => a.Name == typeof(ElectrolyteNRTLPropertyPackage).Assembly.GetName().Name);
+        }
+
+        static HostRun Flowsheet(string package, string steps, string compounds = "Water, Sodium ion, Chloride ion, Carbon dioxide",
+            string composition = "Water:0.97, Sodium ion:0.0145, Chloride ion:0.0145, Carbon dioxide:0.001", string tp = "T='298.15' P='101325'") =>
             Program.Run("<Host><Plugin>" + typeof(ElectrolyteNRTLPropertyPackage).Assembly.Location + "</Plugin>" +
-                "<Compounds>Water, Sodium ion, Chloride ion, Carbon dioxide</Compounds>" +
+                "<Compounds>" + compounds + "</Compounds>" +
                 "<PropertyPackage name='PP' type='" + package + "'/>" +
-                "<MaterialStream name='S' T='298.15' P='101325' molarflow='10' composition='Water:0.97, Sodium ion:0.0145, Chloride ion:0.0145, Carbon dioxide:0.001'/>" +
+                "<MaterialStream name='S' " + tp + " molarflow='10' composition='" + composition + "'/>" +
                 steps + "</Host>", Path.GetTempPath(), new StringWriter());
+
+        [Fact]
+        public void ENRTLFugacityTakesOnlyTheSaltsPresent()
+        {
+            // NaCl 4 mol/kg with K+ listed but not in the stream: the liquid fugacity gives the flash's water gamma.
+            var run = Flowsheet("ElectrolyteNRTLPropertyPackage", "<Calculate object='S'/>", "Water, Sodium ion, Potassium ion, Chloride ion",
+                "Water:0.87403419, Sodium ion:0.0629829, Chloride ion:0.0629829");
+            var pp = (ElectrolyteNRTLPropertyPackage)run.Flowsheet.PropertyPackages["PP"];
+            var liq = ((WELNOLIO.Thermodynamics.Streams.MaterialStream)run.Flowsheet.SimulationObjects["S"]).Phases[3].Compounds.Values.ToList();
+            var phi = pp.DW_CalcFugCoeff(liq.Select(c => c.MoleFraction.GetValueOrDefault()).ToArray(), 298.15, 101325, WELNOLIO.Thermodynamics.PropertyPackages.State.Liquid);
+            Assert.Equal(liq[0].ActivityCoeff.Value, phi[0] * 101325 / pp.AUX_PVAPi(0, 298.15), 3);
+        }
+
+        [Theory]
+        [InlineData("Ammonia", "Water:0.99820174, Ammonia:0.00179826", 9.65)]                              // 0.1 mol/kg, Kb by +3.6 kJ/mol
+        [InlineData("Hydrogen sulfide", "Water:0.99910006, Hydrogen sulfide:0.00089994", 3.85)]            // 0.05 mol/kg, Ka1 by +22.1 kJ/mol
+        public void SourWaterPhAt80C(string solute, string composition, double pH)
+        {
+            var run = Flowsheet("SourWaterPropertyPackage", "<Calculate object='S'/><Print object='S'/>", "Water, " + solute, composition, "T='353.15' P='500000'");
+            Assert.InRange(After(run.Out.ToString(), "PT", "pH"), pH - 0.05, pH + 0.05);
+        }
 
         /// <summary>Runs examples/NAME on the Host as its start command does; returns the error count and the print.</summary>
         static (int Errors, string Output) Example(string name)
@@ -113,7 +148,7 @@ namespace WELNOLIO.Tests
         [Theory]
         [InlineData("026-extended-uniquac.xml", "PT", "pH", 9.3, 9.9)]                     // carbonate/bicarbonate 1:1 at I = 1
         [InlineData("026-hcl.xml", "PVF", "Temperature =", 374.0, 380.0)]                 // 10 wt% HCl boils near 104 C
-        [InlineData("026-sour-water.xml", "PT", "pH", 8.5, 9.2)]                          // NH3-rich sour water
+        [InlineData("026-sour-water.xml", "PT", "pH", 7.2, 8.0)]                          // NH3-rich sour water at 100 C (pKa NH4+ 7.4)
         [InlineData("026-glycol.xml", "PT", @"Vapor: [^\n]*\n    x: Water", 1e-5, 2e-4)] // water left in the gas
         public void PackageExamplesFlashOnTheHost(string example, string spec, string pattern, double lo, double hi)
         {
