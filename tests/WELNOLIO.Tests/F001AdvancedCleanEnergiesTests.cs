@@ -69,5 +69,17 @@ namespace WELNOLIO.Tests
             Assert.StartsWith("FAIL — check: CO", (string)fc["ACE_FC_ISO14687_Compliance"]);
             Assert.Contains(r.Flowsheet.Messages, m => m.Item2.Contains("CO contamination"));
         }
+
+        [Fact]
+        public void WindSpecificPowerIsPerRotorAndCpAboveBetzIsFlagged()
+        {
+            var r = Units();
+            var wt = (WindTurbine)r.Flowsheet.SimulationObjects["WT-1"];
+            // Three 6361.7 m2 rotors at 8 m/s carry 5985 kW of wind: 4500 kW is Cp 0.75, above 16/27.
+            wt.GeneratedPower = 4500;
+            WindTurbineAnalysis.Analyze(wt);
+            Assert.Equal(4500e3 / (3 * 6361.7), (double)Extra(r, "WT-1")["ACE_Wind_SpecificPower_Wm2"], 1);
+            Assert.Contains(r.Flowsheet.Messages, m => m.Item2.Contains("exceeds Betz limit"));
+        }
     }
 }

@@ -67,15 +67,16 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
 
                 // Cp = P_generated / P_available
                 double Cp = (P_kinetic_kW > 0) ? P_kW / P_kinetic_kW : eta / 100.0;
-                // The result is clamped to 16/27, so every later use sees Cp no higher than the
-                // Betz limit. For example, rho 1.225, A 5027 m², v 10 m/s and N 1 give about 3079
+                // The figures use Cp clamped to 16/27; the Betz check below tests the unclamped
+                // value. For example, rho 1.225, A 5027 m², v 10 m/s and N 1 give about 3079
                 // kW available. With 1500 kW generated, Cp is about 0.487, which is 82% of Betz.
+                double CpUncapped = Cp;
                 Cp = Math.Min(Cp, CP_BETZ); // cap at Betz
 
                 double CpBetzPct = (Cp / CP_BETZ) * 100.0;
 
-                // Specific power: generated power per unit swept area (W/m²)
-                double specPower = (A > 0) ? (P_kW * 1000.0) / A : 0.0;
+                // Specific power: generated power per unit swept area of all rotors (W/m²)
+                double specPower = (A * N > 0) ? (P_kW * 1000.0) / (A * N) : 0.0;
 
                 // Per-turbine generated power
                 double Ptk_single = (N > 0) ? P_kW / N : P_kW;
@@ -182,8 +183,8 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
 
                 // ── Validation warnings ─────────────────────────────────────────
                 var fs = uo.GetFlowsheet();
-                if (Cp > CP_BETZ && fs != null)
-                    fs.ShowMessage($"[ACE Wind] Cp = {Cp:F4} exceeds Betz limit — check turbine parameters.", IFlowsheet.MessageType.Warning, "");
+                if (CpUncapped > CP_BETZ && fs != null)
+                    fs.ShowMessage($"[ACE Wind] Cp = {CpUncapped:F4} exceeds Betz limit — check turbine parameters.", IFlowsheet.MessageType.Warning, "");
                 if (CpBetzPct < OPEX_OFFSHORE_USD_kW_yr && fs != null) // reuse 60 as a rough threshold
                     fs.ShowMessage($"[ACE Wind] Cp is only {CpBetzPct:F0}% of Betz limit. Consider turbine upgrade.", IFlowsheet.MessageType.Warning, "");
                 if (specPower > 400 && fs != null)
