@@ -66,7 +66,7 @@ namespace WELNOLIO.CorrosionScaling
         // -------------------------------------------------------------------
         // Test 2: CO2 Corrosion Rate — Baseline Condition
         // Reference: de Waard & Milliams (1975)
-        // Condition: T=60°C, pCO2=1 bar, pH=4.0, stagnant (v=0), D=4"
+        // Condition: T=60°C, pCO2=1 bar, pH=4.0, v=1 m/s, D=4"
         // Expected: CR ≈ 3–8 mm/yr (literature range for stagnant-to-moderate)
         // -------------------------------------------------------------------
         private static void Test_CO2Corrosion_Baseline()
@@ -77,7 +77,7 @@ namespace WELNOLIO.CorrosionScaling
             // default.
             double cr = CorrosionModels.CO2CorrosionRate(
                 T_C: 60.0, pCO2_bar: 1.0, pH: 4.0,
-                velocity_ms: 0.0, diameter_m: 0.1016,
+                velocity_ms: 1.0, diameter_m: 0.1016,
                 material: SteelGrade.CarbonSteel);
 
             // The band is wide because the result multiplies empirical temperature, pH,

@@ -129,7 +129,8 @@ namespace WELNOLIO.CorrosionScaling
             if (streamP <= 0) streamP = 101325;
             double[] overall  = rawStream.GetOverallComposition();
             var cmpds         = rawStream.Phases[0].Compounds;
-            var baseIonic     = ExtractIonicComposition(rawStream, cmpds, overall);
+            // Dissolved species from the liquid (phase 1): the gas's CO2 is not dissolved.
+            var baseIonic     = ExtractIonicComposition(rawStream, cmpds, rawStream.GetPhaseComposition(1));
 
             // Carbonic / sulfurous partial pressures from inlet (bar)
             double inletPCO2  = PartialPressure_bar(rawStream, cmpds, overall, streamP, "CO2", "Carbon dioxide");

@@ -132,7 +132,7 @@ namespace WELNOLIO.CorrosionScaling
             // Extract ionic from analysis stream
             var anPC = analysisStream.Phases[0].Compounds;
             var anComp = analysisStream.GetOverallComposition();
-            var ionic = HXExtractIonicComposition(analysisStream, anPC, anComp);
+            var ionic = HXExtractIonicComposition(analysisStream, anPC, analysisStream.GetPhaseComposition(1)); // dissolved: liquid only
 
             // CO₂ and H₂S partial pressures from analysis stream vapour
             double co2_bar = HXPartialPressure_bar(analysisStream, anPC, anComp, anPa, "CO2", "Carbon dioxide");
@@ -333,7 +333,7 @@ namespace WELNOLIO.CorrosionScaling
 
             var aComp = aStream.GetOverallComposition();
             var aPC   = aStream.Phases[0].Compounds;
-            var ionic  = HXExtractIonicComposition(aStream, aPC, aComp);
+            var ionic  = HXExtractIonicComposition(aStream, aPC, aStream.GetPhaseComposition(1)); // dissolved: liquid only
             double co2 = HXPartialPressure_bar(aStream, aPC, aComp, aPa, "CO2", "Carbon dioxide");
             double h2s = HXPartialPressure_bar(aStream, aPC, aComp, aPa, "H2S", "Hydrogen sulfide") * 100;
 
@@ -1092,7 +1092,7 @@ namespace WELNOLIO.CorrosionScaling
         }
 
         /// <summary>
-        /// Converts the stream's overall composition into molalities (mol per kg water), keyed by
+        /// Converts the stream's liquid composition into molalities (mol per kg water), keyed by
         /// the ion names the speciation uses. Compounds are matched by exact name through the map
         /// below; unmapped compounds are ignored. The dictionary is case-insensitive, so "co2" and
         /// "CO2" map alike.

@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using WELNOLIO.CorrosionScaling;
+using WELNOLIO.CorrosionScaling.Models;
 using WELNOLIO.Host;
 using WELNOLIO.UnitOperations.AdvancedHeatExchanger;
 using Xunit;
@@ -52,12 +53,12 @@ namespace WELNOLIO.Tests
             F004LifeCycleAssessmentTests.Errors(1, r);
             Assert.Contains("ERROR in <Extension>: Exception: You need a higher level WELNOLIO Patreon subscription", output.ToString());
 
-            // Pipe: two sections of the 0.1 m bore; the hard water takes up the sour gas's CO2 (pH below 4,
+            // Pipe: two sections of the 0.1 m bore; the hard water takes up the sour gas's CO2 (pH about 4,
             // calcite dissolves), and its "Carbon dioxide" (1.4 bar) and "Hydrogen sulfide" (6 kPa) both corrode.
             var pipe = F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects["PIPE-1"]);
             Assert.Equal(2, Convert.ToInt32(pipe["CSA_SectionCount"]));
             Assert.Equal(100.0, (double)pipe["CSA_Sec0_DI_mm"], 6);
-            Assert.InRange((double)pipe["CSA_Sec0_pH_worst"], 3.5, 4.0);
+            Assert.InRange((double)pipe["CSA_Sec0_pH_worst"], 3.8, 4.3);
             Assert.InRange((double)pipe["CSA_MaxLSI"], -3.5, -2.0);
             Assert.InRange((double)pipe["CSA_Sec0_MaxCR_CO2"], 0.1, 5.0);
             Assert.InRange((double)pipe["CSA_Sec0_MaxCR_H2S"], 0.1, 5.0);
@@ -77,6 +78,41 @@ namespace WELNOLIO.Tests
             Assert.Equal(ahx.Q / 1000, (double)a["CSA_HeatDuty_kW"], 6);
             Assert.Equal("AEL", a["CSA_TEMA_Type"]);
             Assert.Contains("## 5. Advanced HX Design Data", (string)a["CSA_MarkdownReport"]);
+        }
+
+        [Fact]
+        public void NeutralBrineIsNeutral()
+        {
+            // NaCl water without CO2: pH = pKw/2, 7.00 at 25 °C and 6.51 at 60 °C.
+            double PH(double T) => ElectrolyteSpeciation.Compute(T, 101325, 0, 0, 0, 0, 0, 0, 0, 0.03, 0, 0.03, 0).pH;
+            Assert.InRange(PH(298.15), 6.95, 7.05);
+            Assert.InRange(PH(333.15), 6.46, 6.56);
+        }
+
+        [Fact]
+        public void FlowingLineCorrodesAtTheDeWaardRate()
+        {
+            // 60 °C, 1 bar CO2, pH 4, 4" bore: de Waard-Milliams about 4.6 mm/yr; flow only adds a mass-transfer limit.
+            double Rate(double v) => CorrosionModels.CO2CorrosionRate(60, 1, 4, v, 0.1016);
+            Assert.InRange(Rate(1), 3.0, 8.0);
+            Assert.True(Rate(0.001) > 0.5 * Rate(0));
+        }
+
+        [Fact]
+        public void GasCO2IsNotCountedAsDissolved()
+        {
+            // The same liquid under the same gas, at 2 % and at 50 % vapour: the same water chemistry.
+            string Pipe(string n, string z) => $"<MaterialStream name='W{n}' T='325' P='800000' massflow='20' composition='{z}'/>" +
+                $"<UnitOperation name='P{n}' type='Pipe'><Set path='Profile.Sections' value='{{\"0\": {{\"Comprimento\": 100, \"DI\": 0.15}}}}'/></UnitOperation>" +
+                $"<Connect from='W{n}' to='P{n}'/>";
+            var r = Program.Run("<Host><Plugin>" + typeof(CorrosionScalingTests).Assembly.Location + "</Plugin>" +
+                "<Compounds>Water, Methane, Carbon dioxide, Calcium ion, Bicarbonate ion, Sodium ion, Chloride ion</Compounds><PropertyPackage name='Ideal'/>" +
+                Pipe("A", "Water:0.9549, Methane:0.03, Carbon dioxide:0.012, Calcium ion:0.0005, Bicarbonate ion:0.0008, Sodium ion:0.0008, Chloride ion:0.0010") +
+                Pipe("B", "Water:0.493697, Methane:0.432155, Carbon dioxide:0.0725665, Calcium ion:0.000255168, Bicarbonate ion:0.000408269, Sodium ion:0.000408269, Chloride ion:0.000510335") +
+                "<Calculate/><Invoke type='CorrosionScalingUOExtension' method='AnalyzePipeSegmentUO'><Arg>@PA</Arg></Invoke>" +
+                "<Invoke type='CorrosionScalingUOExtension' method='AnalyzePipeSegmentUO'><Arg>@PB</Arg></Invoke></Host>", Path.GetTempPath(), new StringWriter());
+            double PH(string n) => (double)F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects[n])["CSA_Sec0_pH_worst"];
+            Assert.Equal(PH("PA"), PH("PB"), 2);
         }
     }
 }

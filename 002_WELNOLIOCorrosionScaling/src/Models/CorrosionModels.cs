@@ -122,7 +122,7 @@ namespace WELNOLIO.CorrosionScaling.Models
             f_pH = Math.Min(f_pH, 10.0); // Cap at physically reasonable limit
 
             // Mass transfer / velocity factor
-            double f_v = MassTransferFactor(T_C, velocity_ms, diameter_m, pCO2_bar);
+            double f_v = MassTransferFactor(T_C, velocity_ms, diameter_m, pCO2_bar, CR_base * f_T * f_pH);
 
             // Material condition factor (protective film)
             double f_mat = MaterialFactor(material);
@@ -162,10 +162,9 @@ namespace WELNOLIO.CorrosionScaling.Models
 
         // Mass transfer / velocity correction (simplified)
         private static double MassTransferFactor(double T_C, double velocity_ms,
-                                                   double diameter_m, double pCO2_bar)
+                                                   double diameter_m, double pCO2_bar, double Vr_mmyr)
         {
-            // Zero or negative velocity returns 1.0. Any flowing case returns less than 1 (see the
-            // factor below).
+            // Zero or negative velocity returns 1.0 (no mass-transfer limit).
             if (velocity_ms <= 0) return 1.0;
 
             double T_K = T_C + 273.15;
@@ -200,14 +199,13 @@ namespace WELNOLIO.CorrosionScaling.Models
             // Mass transfer coefficient (m/s)
             double k_D = Sh * D_H / diameter_m;
 
-            // Reference mass transfer coefficient
-            double k_D_ref = 0.001 * Math.Exp(-4000.0 * (1.0 / T_K - 1.0 / 333.15));
+            // Mass-transfer limit Vm (mm/yr): dissolved CO2 (Henry's law as in ReferencepH_CO2, mol/m³)
+            // carried to the wall at k_D, one Fe per CO2 (55.845 g/mol, 7870 kg/m³).
+            double C_CO2 = 34.0 * Math.Exp(2400.0 * (1.0 / T_K - 1.0 / 298.15)) * pCO2_bar;
+            double Vm = k_D * C_CO2 * 0.055845 / 7870.0 * 3.1536e10;
 
-            // Factor normalized to reference
-            double factor = (k_D * k_D_ref / (k_D + k_D_ref)) / k_D_ref;
-            // This equals k_D/(k_D + k_D_ref), two resistances in series. It always lies between 0
-            // and 1 and approaches 1 as k_D grows.
-            return factor;
+            // de Waard-Lotz: 1/V = 1/Vr + 1/Vm, so V = Vr · Vm/(Vr + Vm).
+            return Vm / (Vr_mmyr + Vm);
         }
 
         // Material correction factor for CO₂

@@ -151,9 +151,9 @@ namespace WELNOLIO.CorrosionScaling.Models
         public static double WaterKw(double T_K)
         {
             double T = T_K;
-            double logKw = -4808.1 / T - 7.077 * Math.Log(T) + 26.88;
-            // Math.Exp uses base e, so logKw here is a natural log.
-            return Math.Exp(logKw);
+            // log10 Kw = -4470.99/T + 6.0875 - 0.01706 T (Harned & Owen): pKw 14.00 at 25°C, 13.02 at 60°C.
+            double logKw = -4470.99 / T + 6.0875 - 0.01706 * T;
+            return Math.Pow(10.0, logKw);
         }
 
         // -----------------------------------------------------------------
