@@ -359,7 +359,8 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             // Number of baffles from tube length and central spacing (default 5)
             int baffleCount = 5;
             if (geo.Shell_BaffleSpacing > 0.0 && geo.Tube_Length > 0.0)
-                baffleCount = Math.Max(1, Math.Min(12, (int)Math.Round(geo.Tube_Length / geo.Shell_BaffleSpacing) - 1));
+                baffleCount = Math.Max(1, (int)Math.Round(geo.Tube_Length / geo.Shell_BaffleSpacing) - 1);
+            int drawnBaffles = Math.Min(12, baffleCount); // the drawing shows at most 12
 
             // ---- Build SVG string ----
             var s = new System.Text.StringBuilder();
@@ -403,11 +404,11 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             int tightRise = (int)(118.0 * geo.Shell_BaffleCut / 100.0);
             if (tightRise < 1) tightRise = 1;
 
-            for (int i = 0; i < baffleCount; i++)
+            for (int i = 0; i < drawnBaffles; i++)
             {
                 // Baffles are spaced evenly across the 390-pixel shell, between x = 185 and x =
                 // 575. Example: 5 baffles fall at 250, 315, 380, 445 and 510.
-                int bx = 185 + ((i + 1) * 390) / (baffleCount + 1);
+                int bx = 185 + ((i + 1) * 390) / (drawnBaffles + 1);
                 // The window alternates top and bottom, starting at the top, to show the
                 // shell-side zigzag path.
                 if (i % 2 == 0)

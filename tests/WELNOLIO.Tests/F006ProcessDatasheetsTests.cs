@@ -48,24 +48,37 @@ namespace WELNOLIO.Tests
                     Assert.Matches("^-?[0-9]+\\.[0-9]{2}$", v);
         }
 
+        /// <summary>The datasheet of a water-water exchanger calculated in rating mode with the given properties.</summary>
+        static HostRun Ahx(string properties, StringWriter output) =>
+            Program.Run("<Host><Plugin>" + typeof(ProcessDatasheetsExtension).Assembly.Location + "</Plugin>" +
+                "<Plugin>" + typeof(AdvancedHeatExchanger).Assembly.Location + "</Plugin><Compounds>Water</Compounds><PropertyPackage name='Ideal'/>" +
+                "<MaterialStream name='HotIn' T='363.15' P='400000' massflow='5' composition='Water:1'/>" +
+                "<MaterialStream name='ColdIn' T='293.15' P='300000' massflow='8' composition='Water:1'/><MaterialStream name='HotOut'/><MaterialStream name='ColdOut'/>" +
+                "<UnitOperation name='AHX-1' type='AdvancedHeatExchanger'><Property name='Calculation Mode' value='Rating'/>" +
+                properties + "</UnitOperation>" +
+                "<Connect from='HotIn' to='AHX-1' toPort='0'/><Connect from='ColdIn' to='AHX-1' toPort='1'/>" +
+                "<Connect from='AHX-1' to='HotOut' fromPort='0'/><Connect from='AHX-1' to='ColdOut' fromPort='1'/><Calculate/>" +
+                "<Invoke type='ProcessDatasheetsExtension' method='AdvancedHeatExchangerReport'><Arg>@AHX-1</Arg><Arg>@units</Arg></Invoke></Host>",
+                Path.GetTempPath(), output);
+
         [Fact]
         public void ExchangerSidesTakeTheValuesOfTheSideTheyFlowOn()
         {
             // Cold water on the shell: the hot stream flows in the tubes and loses the tube-side drop.
             var output = new StringWriter();
-            var r = Program.Run("<Host><Plugin>" + typeof(ProcessDatasheetsExtension).Assembly.Location + "</Plugin>" +
-                "<Plugin>" + typeof(AdvancedHeatExchanger).Assembly.Location + "</Plugin><Compounds>Water</Compounds><PropertyPackage name='Ideal'/>" +
-                "<MaterialStream name='HotIn' T='363.15' P='400000' massflow='5' composition='Water:1'/>" +
-                "<MaterialStream name='ColdIn' T='293.15' P='300000' massflow='8' composition='Water:1'/><MaterialStream name='HotOut'/><MaterialStream name='ColdOut'/>" +
-                "<UnitOperation name='AHX-1' type='AdvancedHeatExchanger'><Property name='Calculation Mode' value='Rating'/>" +
-                "<Property name='Shell-Side Fluid' value='Cold'/></UnitOperation>" +
-                "<Connect from='HotIn' to='AHX-1' toPort='0'/><Connect from='ColdIn' to='AHX-1' toPort='1'/>" +
-                "<Connect from='AHX-1' to='HotOut' fromPort='0'/><Connect from='AHX-1' to='ColdOut' fromPort='1'/><Calculate/>" +
-                "<Invoke type='ProcessDatasheetsExtension' method='AdvancedHeatExchangerReport'><Arg>@AHX-1</Arg><Arg>@units</Arg></Invoke></Host>",
-                Path.GetTempPath(), output);
+            var r = Ahx("<Property name='Shell-Side Fluid' value='Cold'/>", output);
             double lost = 400000 - ((MaterialStream)r.Flowsheet.SimulationObjects["HotOut"]).GetPressure();
             Assert.True(lost > 0);
             Assert.Matches("### Hot Side[^#]*\\| Pressure Drop \\| " + Regex.Escape(lost.ToString("N4", CultureInfo.InvariantCulture)) + " Pa", output.ToString());
+        }
+
+        [Fact]
+        public void SchematicGivesTheWholeBaffleCount()
+        {
+            // 4.88 m tubes at 0.25 m spacing: round(19.5) - 1 = 19 baffles (12 drawn).
+            var output = new StringWriter();
+            Ahx("<Property name='Tube Length' value='4.88'/><Property name='Central Baffle Spacing' value='0.25'/>", output);
+            Assert.Contains("19\u00A0baffles", output.ToString());
         }
     }
 }
