@@ -230,13 +230,13 @@ Public MustInherit Class ThermoPackPropertyPackageBase
 
                 Dim H1 = DW_CalcEnthalpy(RET_VMOL(Phase1), T, P, State.Liquid)
 
-                val = (DW_CalcEnthalpy(RET_VMOL(Phase1), T + 0.01, P, State.Liquid) - H1) / 0.01 / (8.314 / AUX_MMM(Phase1))
+                val = (DW_CalcEnthalpy(RET_VMOL(Phase1), T + 0.01, P, State.Liquid) - H1) / 0.01 - 8.314 / AUX_MMM(Phase1)
 
             Case Phase.Vapor
 
                 Dim H1 = DW_CalcEnthalpy(RET_VMOL(Phase1), T, P, State.Vapor)
 
-                val = (DW_CalcEnthalpy(RET_VMOL(Phase1), T + 0.01, P, State.Vapor) - H1) / 0.01 / (8.314 / AUX_MMM(Phase1))
+                val = (DW_CalcEnthalpy(RET_VMOL(Phase1), T + 0.01, P, State.Vapor) - H1) / 0.01 - 8.314 / AUX_MMM(Phase1)
 
             Case Else
 

@@ -53,4 +53,16 @@ Public Class F020ThermoPackTests
         Assert.NotInRange(dew, 275.4, 275.7)
     End Sub
 
+    ' Cv of a gas near the ideal state is Cp less R/M (it was dH/dT divided by R/M: 5.16 for a Cp of 1.91).
+    <Fact>
+    Public Sub CvIsCpLessROverM()
+        Dim run = Program.Run("<Host><Plugin>" & GetType(ThermoPackPengRobinsonPropertyPackage).Assembly.Location & "</Plugin><Compounds>Methane, Ethane</Compounds>" &
+            "<PropertyPackage name='PR' type='ThermoPackPengRobinsonPropertyPackage' /><MaterialStream name='G' T='300' P='100000' molarflow='1' composition='Methane:0.9, Ethane:0.1' package='PR' /><Calculate /></Host>",
+            Examples(), New StringWriter())
+        Dim pp = DirectCast(run.Flowsheet.PropertyPackages("PR"), ThermoPackPengRobinsonPropertyPackage)
+        Dim v = WELNOLIO.Thermodynamics.PropertyPackages.Phase.Vapor
+        Dim cpLessR = pp.DW_CalcCp_ISOL(v, 300, 100000) - 8.314 / pp.AUX_MMM(v)
+        Assert.InRange(pp.DW_CalcCv_ISOL(v, 300, 100000), cpLessR - 0.01, cpLessR + 0.01)
+    End Sub
+
 End Class
