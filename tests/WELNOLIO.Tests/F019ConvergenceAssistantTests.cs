@@ -134,10 +134,11 @@ namespace WELNOLIO.Tests
         }
 
         // The online provider, run by the example program, sends its request to the estimate server stand-in, which
-        // decodes it. The stand-in's self-signed certificate is trusted as an operator trusts one (cert-sync --user),
-        // in a trust store of that run's own (XDG_CONFIG_HOME in a folder deleted after).
+        // decodes it and answers; the provider returns that answer. The stand-in's self-signed certificate is trusted
+        // as an operator trusts one (cert-sync --user), in a trust store of that run's own (XDG_CONFIG_HOME in a
+        // folder deleted after).
         [Fact]
-        public void OnlineProviderRequestReachesTheServerDecoded()
+        public void OnlineProviderRequestReachesTheServerDecodedAndItsAnswerComesBack()
         {
             string repo = Path.GetDirectoryName(Examples()), dir = Path.Combine(Path.GetTempPath(), "f019-online-" + Guid.NewGuid().ToString("N"));
             string crt = Path.Combine(dir, "server.crt"), input = Path.Combine(dir, "online.xml");
@@ -157,6 +158,7 @@ namespace WELNOLIO.Tests
                 Assert.Contains("1 new root certificates were added", Output(Start("cert-sync", "--user " + crt, dir), out _));
                 string output = Output(Start("mono", typeof(ConvergenceAssistantExample.Program).Assembly.Location + " " + input, dir), out int exit);
                 Assert.True(exit == 0 && output.Contains("ConvergenceHelperResponse:"), output);
+                Assert.Contains("  KValuesVL1 = [", output); // the server's estimate, handed back
             }
             finally
             {

@@ -52,6 +52,9 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                 var msg = task.GetAwaiter().GetResult();
 
                 var ok = msg.IsSuccessStatusCode;
+
+                // A good answer carries the estimate as JSON (an empty 204 body gives null: the empty response stays).
+                if (ok) result = Newtonsoft.Json.JsonConvert.DeserializeObject<ConvergenceHelperResponse>(msg.Content.ReadAsStringAsync().GetAwaiter().GetResult()) ?? result;
             }
 
             return result;
