@@ -66,6 +66,21 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ARunAgainPricesTheKeptMapsAtTheNewHoursWithTheirEdits()
+        {
+            var fs = Plant().Flowsheet;
+            var tea = new PlantWideTEA(new EquipmentCostEngine());
+            var ccase = new CapitalCostCase();
+            tea.RunFullAnalysis(fs, ccase, new TEASettings());
+            double raw = ccase.VariableCosts["RawMaterials"].CalculatedValue;
+            ccase.Materials["N2-Product"].UnitPricePerKg = 0.15; // a grid edit
+            var res = tea.RunFullAnalysis(fs, ccase, new TEASettings { OperatingHoursPerYear = 5000 });
+            // The second run kept the first one's prices at 8000 h.
+            Assert.Equal((3 * 0.37 + 1 * 0.15) * 5000 * 3600, res.AnnualRevenueUSD, 3);
+            Assert.Equal(raw * 5000 / 8000, ccase.VariableCosts["RawMaterials"].CalculatedValue, 3);
+        }
+
+        [Fact]
         public void AdsorberBedsAreSizedByTheirSorbentMass()
         {
             // 016 and 012 keep the mass in Config.Bed; the costing fell back to 100 kg.

@@ -288,9 +288,23 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
             // 1. Update cost correction factors
             UpdateFactors(ccase);
 
-            // 2. Map equipments and streams, unless already mapped (edits made in the grids stay)
+            // 2. Map equipments and streams, unless already mapped (edits made in the grids stay); a
+            // map already made is priced again from the current flows and operating hours
             if (ccase.Equipments.Count == 0) MapEquipments(flowsheet, ccase, ccase.CompositeCorrectionEquipment);
             if (ccase.Materials.Count == 0 && ccase.Utilities.Count == 0) MapStreams(flowsheet, ccase, settings);
+            else
+            {
+                foreach (var m in ccase.Materials.Values)
+                {
+                    try { m.BaseAmount = ((IMaterialStream)flowsheet.SimulationObjects[m.AssociatedFlowsheetObject]).Phases[0].Properties.massflow.GetValueOrDefault(); } catch { }
+                    m.PriceUSD = m.BaseAmount * m.UnitPricePerKg * settings.OperatingHoursPerYear * 3600;
+                }
+                foreach (var u in ccase.Utilities.Values)
+                {
+                    try { u.BaseAmount = Convert.ToDouble(flowsheet.SimulationObjects[u.AssociatedFlowsheetObject].GetPropertyValue("PROP_ES_0", null)); } catch { }
+                    u.PriceUSD = Math.Abs(u.BaseAmount) * u.UnitPrice * settings.OperatingHoursPerYear * 3600;
+                }
+            }
 
             // 3. CAPEX
             ProductionCostCalculator.CalculateCAPEX(ccase, ccase.CompositeCorrectionEquipment);
