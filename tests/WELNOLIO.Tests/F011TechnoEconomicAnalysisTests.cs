@@ -98,6 +98,29 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void PlugInUnitsFindTheirRowsAndArePriced()
+        {
+            // No row of equipment_data_2010.txt matched their names: priced $0, type "Unknown".
+            var dir = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            string P(Type t) => "<Plugin>" + t.Assembly.Location + "</Plugin>";
+            string U(string n, string t) => "<UnitOperation name='" + n + "' type='" + t + "'/>";
+            var r = Program.Run("<Host>" + P(typeof(WELNOLIO.UnitOperations.ZeoliteAdsorber.ZeoliteAdsorberUnitOperation)) +
+                P(typeof(WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.CopperBedMercuryAdsorberUnitOperation)) +
+                P(typeof(WELNOLIO.UnitOperations.ElectrolyteOps.ReverseOsmosisUnitOperation)) + P(typeof(WELNOLIO.UnitOperations.VaporCompressionChiller.VaporCompressionChillerUnitOperation)) +
+                "<Plugin>018_WELNOLIOUnitOperationsRestrictio/src/bin/Debug/WELNOLIO.UnitOperations.RestrictionOrifice.dll</Plugin>" +
+                U("ZA-1", "ZeoliteAdsorberUnitOperation") + U("HG-1", "CopperBedMercuryAdsorberUnitOperation") + U("RO-1", "ReverseOsmosisUnitOperation") +
+                U("IX-1", "IonExchangeUnitOperation") + U("CH-1", "VaporCompressionChillerUnitOperation") + U("OR-1", "RestrictionOrifice") + "</Host>", dir, new StringWriter());
+            r.Flowsheet.SimulationObjects["CH-1"].GetType().GetProperty("TotalShaftPower").SetValue(r.Flowsheet.SimulationObjects["CH-1"], 86000.0);
+            foreach (var tag in new[] { "ZA-1", "HG-1", "RO-1", "IX-1", "CH-1", "OR-1" })
+            {
+                var uo = r.Flowsheet.SimulationObjects[tag];
+                UnitOpCostAnalyzers.Analyze((IUnitOperation)uo, new EquipmentCostEngine(), Cepci);
+                Assert.True((double)F004LifeCycleAssessmentTests.Extra(uo)["TEA_" + tag + "_Price_USD"] > 0, tag);
+            }
+        }
+
+        [Fact]
         public void WindowKeepsGridEditsRunsTheAnalysisAndShowsTheResults()
         {
             var fs = Plant().Flowsheet;
