@@ -66,6 +66,21 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ARunAgainPricesTheKeptMapsAtTheNewHoursWithTheirEdits()
+        {
+            var fs = Plant().Flowsheet;
+            var tea = new PlantWideTEA(new EquipmentCostEngine());
+            var ccase = new CapitalCostCase();
+            tea.RunFullAnalysis(fs, ccase, new TEASettings());
+            double raw = ccase.VariableCosts["RawMaterials"].CalculatedValue;
+            ccase.Materials["N2-Product"].UnitPricePerKg = 0.15; // a grid edit
+            var res = tea.RunFullAnalysis(fs, ccase, new TEASettings { OperatingHoursPerYear = 5000 });
+            // The second run kept the first one's prices at 8000 h.
+            Assert.Equal((3 * 0.37 + 1 * 0.15) * 5000 * 3600, res.AnnualRevenueUSD, 3);
+            Assert.Equal(raw * 5000 / 8000, ccase.VariableCosts["RawMaterials"].CalculatedValue, 3);
+        }
+
+        [Fact]
         public void AdsorberBedsAreSizedByTheirSorbentMass()
         {
             // 016 and 012 keep the mass in Config.Bed; the costing fell back to 100 kg.
@@ -79,6 +94,29 @@ namespace WELNOLIO.Tests
                 var uo = r.Flowsheet.SimulationObjects[tag];
                 UnitOpCostAnalyzers.Analyze((IUnitOperation)uo, new EquipmentCostEngine(), Cepci);
                 Assert.Equal(kg, (double)F004LifeCycleAssessmentTests.Extra(uo)["TEA_" + tag + "_CapacityParam"]);
+            }
+        }
+
+        [Fact]
+        public void PlugInUnitsFindTheirRowsAndArePriced()
+        {
+            // No row of equipment_data_2010.txt matched their names: priced $0, type "Unknown".
+            var dir = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            string P(Type t) => "<Plugin>" + t.Assembly.Location + "</Plugin>";
+            string U(string n, string t) => "<UnitOperation name='" + n + "' type='" + t + "'/>";
+            var r = Program.Run("<Host>" + P(typeof(WELNOLIO.UnitOperations.ZeoliteAdsorber.ZeoliteAdsorberUnitOperation)) +
+                P(typeof(WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.CopperBedMercuryAdsorberUnitOperation)) +
+                P(typeof(WELNOLIO.UnitOperations.ElectrolyteOps.ReverseOsmosisUnitOperation)) + P(typeof(WELNOLIO.UnitOperations.VaporCompressionChiller.VaporCompressionChillerUnitOperation)) +
+                "<Plugin>018_WELNOLIOUnitOperationsRestrictio/src/bin/Debug/WELNOLIO.UnitOperations.RestrictionOrifice.dll</Plugin>" +
+                U("ZA-1", "ZeoliteAdsorberUnitOperation") + U("HG-1", "CopperBedMercuryAdsorberUnitOperation") + U("RO-1", "ReverseOsmosisUnitOperation") +
+                U("IX-1", "IonExchangeUnitOperation") + U("CH-1", "VaporCompressionChillerUnitOperation") + U("OR-1", "RestrictionOrifice") + "</Host>", dir, new StringWriter());
+            r.Flowsheet.SimulationObjects["CH-1"].GetType().GetProperty("TotalShaftPower").SetValue(r.Flowsheet.SimulationObjects["CH-1"], 86000.0);
+            foreach (var tag in new[] { "ZA-1", "HG-1", "RO-1", "IX-1", "CH-1", "OR-1" })
+            {
+                var uo = r.Flowsheet.SimulationObjects[tag];
+                UnitOpCostAnalyzers.Analyze((IUnitOperation)uo, new EquipmentCostEngine(), Cepci);
+                Assert.True((double)F004LifeCycleAssessmentTests.Extra(uo)["TEA_" + tag + "_Price_USD"] > 0, tag);
             }
         }
 
