@@ -24,7 +24,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
         public IonExchangeConfig()
         {
-            // Keys are lowercase because GetSelectivity lowercases the name before looking it up.
+            // Keys are lowercase because GetSelectivity lowercases the ion's formula, without its
+            // charge, before looking it up.
             SelectivityCoefficients = new Dictionary<string, double>
             {
                 {"ca", 1.9},
@@ -49,16 +50,10 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         {
             // A null or blank name gets the neutral value 1.0, the same as unknown ions.
             if (string.IsNullOrWhiteSpace(ionName)) return 1.0;
-            string key = ionName.ToLowerInvariant();
+            // The formula names the ion alone: "Cl-" is "cl", "Fe+3" is "fe", "SO4-2" is "so4".
+            string key = ionName.Split('+', '-')[0].ToLowerInvariant();
             if (SelectivityCoefficients.TryGetValue(key, out double val))
                 return val;
-            foreach (var kvp in SelectivityCoefficients)
-            {
-                // Substring fallback: "fe3+" contains "fe". The first match in enumeration order
-                // wins, so short keys such as "f" can claim longer names.
-                if (key.Contains(kvp.Key) || kvp.Key.Contains(key))
-                    return kvp.Value;
-            }
             return 1.0;
         }
 

@@ -161,19 +161,18 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 // of a divalent ion gives 4 meq/L.
                 feedConcMeqL[k] = molPerL * z * 1000.0;                            // meq / effective-L
                 ionNames[k] = compounds[i];
-                selectivity[k] = Config.GetSelectivity(compounds[i]);
+                selectivity[k] = Config.GetSelectivity(feedStr.Phases[0].Compounds[compounds[i]].ConstantProperties.Formula);
             }
 
             // Hardness-related ions: Ca and Mg.
             double feedCaMeq = 0.0, feedMgMeq = 0.0;
             for (int k = 0; k < nIons; k++)
             {
-                var name = ionNames[k].ToLowerInvariant();
-                // Matching is a lowercase substring test on the compound name, so any ion
-                // containing "ca" or "mg" counts, and if several match, the last one in compound
-                // order is kept.
-                if (name.Contains("ca")) feedCaMeq = feedConcMeqL[k];
-                if (name.Contains("mg")) feedMgMeq = feedConcMeqL[k];
+                // Calcium and magnesium are known by their formulas with charge, which name each
+                // alone; if several match, the last one in compound order is kept.
+                var name = feedStr.Phases[0].Compounds[ionNames[k]].ConstantProperties.Formula;
+                if (name == "Ca+2") feedCaMeq = feedConcMeqL[k];
+                if (name == "Mg+2") feedMgMeq = feedConcMeqL[k];
             }
             // Hardness as CaCO3 uses 50 mg per meq; for example 2 meq/L calcium plus 1 meq/L
             // magnesium gives 150 mg/L.
@@ -279,14 +278,14 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                                                                        totalFeedMeq, selectivity,
                                                                        solFractions);
 
-            // Uses the same substring matching as the feed hardness, so effluent and feed hardness
+            // Uses the same formula matching as the feed hardness, so effluent and feed hardness
             // pick the same ions.
             double effCaMg = 0.0, effMg = 0.0;
             for (int k = 0; k < nIons; k++)
             {
-                var name = ionNames[k].ToLowerInvariant();
-                if (name.Contains("ca")) effCaMg = Ce[k];
-                if (name.Contains("mg")) effMg = Ce[k];
+                var name = feedStr.Phases[0].Compounds[ionNames[k]].ConstantProperties.Formula;
+                if (name == "Ca+2") effCaMg = Ce[k];
+                if (name == "Mg+2") effMg = Ce[k];
             }
             double effHardness = 50.0 * (effCaMg + effMg);
 

@@ -437,6 +437,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                     // The expression is truncated to an int and then clamped to 2–6. For example,
                     // 3.9 gives 3 and 9 gives 6.
                     cfg.NumberOfInlets = Math.Max(2, Math.Min(6, (int)tb.Text.ParseExpressionToDouble()));
+                    CreateConnectors();
                     CallSolverIfNeededNR();
                 }
             });
@@ -572,10 +573,14 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             switch (prop)
             {
                 case "Thermal Mode": return (int)Config.ThermalMode;
-                case "Outlet Temperature": return Converter.ConvertFromSI(u.temperature, Config.OutletTemperature);
+                // Outside isothermal mode the outlet is not at the set value: the calculated one is read.
+                case "Outlet Temperature": return Converter.ConvertFromSI(u.temperature, Config.ThermalMode != NeutralizationThermalMode.Isothermal && Results != null ? Results.OutletTemperature : Config.OutletTemperature);
                 case "Use Inlet Pressure": return Config.UseInletPressure;
                 case "Fixed Pressure": return Converter.ConvertFromSI(u.pressure, Config.FixedPressure);
                 case "Number of Inlets": return Config.NumberOfInlets;
+                case "Outlet Pressure": return Converter.ConvertFromSI(u.pressure, Results?.OutletPressure ?? double.NaN);
+                case "Outlet Molar Flow": return Converter.ConvertFromSI(u.molarflow, Results?.OutletMolarFlow ?? double.NaN);
+                case "Outlet Mass Flow": return Converter.ConvertFromSI(u.massflow, Results?.OutletMassFlow ?? double.NaN);
                 case "Estimated pH": return Results?.EstimatedPH ?? double.NaN;
                 case "Heat Duty": return Converter.ConvertFromSI(u.heatflow, (Results?.HeatDuty ?? double.NaN) / 1000.0);
                 default: return base.GetPropertyValue(prop, su);
@@ -585,14 +590,15 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         public override bool SetPropertyValue(string prop, object propval, IUnitsOfMeasure su)
         {
             var u = (SharedClasses.SystemsOfUnits.Units)su;
-            double val = propval is double d ? d : Convert.ToDouble(propval);
+            // Only the numeric properties convert propval, so "Use Inlet Pressure" takes "false" as text.
+            double val() => propval is double d ? d : Convert.ToDouble(propval);
             switch (prop)
             {
-                case "Thermal Mode": Config.ThermalMode = (NeutralizationThermalMode)(int)val; return true;
-                case "Outlet Temperature": Config.OutletTemperature = Converter.ConvertToSI(u.temperature, val); return true;
+                case "Thermal Mode": Config.ThermalMode = (NeutralizationThermalMode)(int)val(); return true;
+                case "Outlet Temperature": Config.OutletTemperature = Converter.ConvertToSI(u.temperature, val()); return true;
                 case "Use Inlet Pressure": Config.UseInletPressure = Convert.ToBoolean(propval); return true;
-                case "Fixed Pressure": Config.FixedPressure = Converter.ConvertToSI(u.pressure, val); return true;
-                case "Number of Inlets": Config.NumberOfInlets = (int)val; return true;
+                case "Fixed Pressure": Config.FixedPressure = Converter.ConvertToSI(u.pressure, val()); return true;
+                case "Number of Inlets": Config.NumberOfInlets = (int)val(); CreateConnectors(); return true;
                 default: return base.SetPropertyValue(prop, propval, su);
             }
         }
@@ -603,7 +609,10 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             switch (prop)
             {
                 case "Outlet Temperature": return u.temperature;
-                case "Fixed Pressure": return u.pressure;
+                case "Fixed Pressure":
+                case "Outlet Pressure": return u.pressure;
+                case "Outlet Molar Flow": return u.molarflow;
+                case "Outlet Mass Flow": return u.massflow;
                 case "Heat Duty": return u.heatflow;
                 default: return base.GetPropertyUnit(prop, su);
             }

@@ -25,8 +25,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         public double DeltaH_diss { get; set; }  // Enthalpy of dissolution, J/mol
 
         /// <summary>
-        /// Ionic composition pattern: ion name(s) and stoichiometric coefficient(s)
-        /// Example: CaCO3 -> { "Ca":1, "CO3":1 }
+        /// Ionic composition pattern: ion formula(s) with charge, as the compound table writes them, and
+        /// stoichiometric coefficient(s). Example: CaCO3 -> { "Ca+2":1, "CO3-2":1 }
         /// </summary>
         public Dictionary<string, int> IonPatterns { get; set; }
 
@@ -70,7 +70,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "CaCO3",
                 Ksp25 = 3.36e-9,
                 DeltaH_diss = 12500,  // J/mol
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "ca", 1 }, { "co3", 1 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Ca+2", 1 }, { "CO3-2", 1 } }
             },
             new PrecipitateDefinition
             {
@@ -78,7 +78,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "CaSO4",
                 Ksp25 = 4.93e-5,
                 DeltaH_diss = 26300,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "ca", 1 }, { "so4", 1 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Ca+2", 1 }, { "SO4-2", 1 } }
             },
             new PrecipitateDefinition
             {
@@ -86,7 +86,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "Ca(OH)2",
                 Ksp25 = 4.68e-6,
                 DeltaH_diss = -16700,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "ca", 1 }, { "oh", 2 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Ca+2", 1 }, { "OH-", 2 } }
             },
             new PrecipitateDefinition
             {
@@ -94,7 +94,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "Mg(OH)2",
                 Ksp25 = 5.61e-12,
                 DeltaH_diss = -2700,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "mg", 1 }, { "oh", 2 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Mg+2", 1 }, { "OH-", 2 } }
             },
             new PrecipitateDefinition
             {
@@ -102,7 +102,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "MgCO3",
                 Ksp25 = 6.82e-6,
                 DeltaH_diss = 14200,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "mg", 1 }, { "co3", 1 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Mg+2", 1 }, { "CO3-2", 1 } }
             },
             new PrecipitateDefinition
             {
@@ -110,7 +110,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "BaSO4",
                 Ksp25 = 1.08e-10,
                 DeltaH_diss = 26000,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "ba", 1 }, { "so4", 1 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Ba+2", 1 }, { "SO4-2", 1 } }
             },
             new PrecipitateDefinition
             {
@@ -118,7 +118,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "Fe(OH)2",
                 Ksp25 = 4.87e-17,
                 DeltaH_diss = -8000,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "fe2", 1 }, { "oh", 2 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Fe+2", 1 }, { "OH-", 2 } }
             },
             new PrecipitateDefinition
             {
@@ -126,7 +126,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "Fe(OH)3",
                 Ksp25 = 2.79e-39,
                 DeltaH_diss = -9200,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "fe3", 1 }, { "oh", 3 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Fe+3", 1 }, { "OH-", 3 } }
             },
             new PrecipitateDefinition
             {
@@ -134,7 +134,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "Al(OH)3",
                 Ksp25 = 1.9e-33,
                 DeltaH_diss = -10500,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "al3", 1 }, { "oh", 3 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Al+3", 1 }, { "OH-", 3 } }
             },
             new PrecipitateDefinition
             {
@@ -142,7 +142,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "PbSO4",
                 Ksp25 = 2.53e-8,
                 DeltaH_diss = 19000,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "pb", 1 }, { "so4", 1 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Pb+2", 1 }, { "SO4-2", 1 } }
             },
             new PrecipitateDefinition
             {
@@ -150,12 +150,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 Formula = "Ca5(PO4)3(OH)",
                 Ksp25 = 2.35e-59,
                 DeltaH_diss = 5000,
-                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "ca", 5 }, { "po4", 3 }, { "oh", 1 } }
+                IonPatterns = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase) { { "Ca+2", 5 }, { "PO4-3", 3 }, { "OH-", 1 } }
             },
         };
 
         /// <summary>
-        /// Filter built-in database to compounds present in the flowsheet.
+        /// Filter built-in database to compounds present in the flowsheet (by their formulas).
         /// </summary>
         public static List<PrecipitateDefinition> FilterByCompounds(IList<string> compoundNames)
         {
@@ -164,16 +164,15 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             foreach (var def in BuiltIn)
             {
                 bool allIonsPresent = true;
-                // A definition is kept only if every ion key is found in at least one compound
-                // name. An empty compoundNames list therefore yields an empty result.
+                // A definition is kept only if every ion key is the formula of a compound. An empty
+                // compoundNames list therefore yields an empty result.
                 foreach (var ionOrCompound in def.IonPatterns)
                 {
                     bool found = false;
                     foreach (var cname in compoundNames)
                     {
-                        // Matching is a case-insensitive substring test on the compound name, not
-                        // an exact match. One name can satisfy several ion keys.
-                        if (cname.IndexOf(ionOrCompound.Key, StringComparison.OrdinalIgnoreCase) >= 0)
+                        // The formula with its charge names the ion alone ("Ca+2", not "CO3-2").
+                        if (cname == ionOrCompound.Key)
                         {
                             found = true;
                             break;
@@ -189,18 +188,16 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         }
 
         /// <summary>
-        /// Find the index of a compound in the flowsheet compound list by name pattern.
+        /// Find the index of a compound in the flowsheet compound list by its formula.
         /// </summary>
         public static int FindCompoundIndex(string ionPattern, IList<string> compoundNames)
         {
             for (int i = 0; i < compoundNames.Count; i++)
             {
-                // The first match in list order wins, so the order of compoundNames decides which
-                // index is returned when several names contain the pattern.
-                if (compoundNames[i].IndexOf(ionPattern, StringComparison.OrdinalIgnoreCase) >= 0)
+                if (compoundNames[i] == ionPattern)
                     return i;
             }
-            // -1 means no compound name contains the pattern, and callers must check for it before
+            // -1 means no compound has that formula, and callers must check for it before
             // indexing.
             return -1;
         }

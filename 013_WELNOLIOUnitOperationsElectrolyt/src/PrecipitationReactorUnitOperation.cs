@@ -92,6 +92,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             var names   = feedStream.Phases[0].Compounds.Keys.ToList();
             // The compound list and order come from the feed's first phase.
             int nc      = names.Count;
+            // Ions are matched on their formulas with charge (e.g. "Ca+2"), which name each alone.
+            var formulas = names.Select(n => feedStream.Phases[0].Compounds[n].ConstantProperties.Formula).ToList();
             var cInlet  = new double[nc];   // accumulated molar flows [mol/s]
 
             double totalMoles = 0, totalMass = 0, sumTF = 0;
@@ -143,7 +145,10 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
             // ── Step 3: Apply Ksp per precipitate ────────────────────────────
 
-            var precipitates = KspDatabase.FilterByCompounds(names);
+            var precipitates = KspDatabase.FilterByCompounds(formulas);
+            // A non-empty Solids list keeps only the salts whose formula is that of a listed compound.
+            if (Config.SolidCompoundNames != null && Config.SolidCompoundNames.Count > 0)
+                precipitates = precipitates.Where(p => Config.SolidCompoundNames.Any(s => names.Contains(s) && formulas[names.IndexOf(s)] == p.Formula)).ToList();
             var results      = new List<PrecipitateResult>();
             var cSolid       = new double[nc];   // precipitated molar flows [mol/s]
             var cPost        = new double[nc];
@@ -170,7 +175,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
                 foreach (var ppt in precipitates)
                 {
-                    ComputeIonProduct(ppt, names, c, gamma, Tmix, out double Q, out double Ksp_T);
+                    ComputeIonProduct(ppt, formulas, c, gamma, Tmix, out double Q, out double Ksp_T);
                     // The 1e-9 relative margin keeps a salt the bisection has just brought to Ksp
                     // from triggering again. The 1e-300 floor avoids dividing by a zero Ksp.
                     if (Q / Math.Max(Ksp_T, 1e-300) <= 1.0 + 1e-9)
@@ -178,7 +183,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
                     changed = true;
                     // deltaConc is in formula units per litre of the salt.
-                    double deltaConc = SolvePrecipitation(ppt, names, c, gamma, Tmix, volumeL, Config);
+                    double deltaConc = SolvePrecipitation(ppt, formulas, c, gamma, Tmix, volumeL, Config);
 
                     // Reduce ion concentrations
                     var cNew = (double[])c.Clone();
@@ -187,7 +192,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                     // cSolid.
                     foreach (var kv in ppt.IonPatterns)
                     {
-                        int i = KspDatabase.FindCompoundIndex(kv.Key, names);
+                        int i = KspDatabase.FindCompoundIndex(kv.Key, formulas);
                         if (i < 0) continue;
                         // Concentrations are clamped at zero so a rounding overshoot cannot turn
                         // negative.
@@ -208,9 +213,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             {
                 // Only Ksp_T is used from this call; the reported ion product is the inlet one
                 // computed below.
-                ComputeIonProduct(ppt, names, c, gamma, Tmix, out double Q, out double Ksp_T);
+                ComputeIonProduct(ppt, formulas, c, gamma, Tmix, out double Q, out double Ksp_T);
                 // Original Q (before precipitation) from inlet concentrations
-                ComputeIonProduct(ppt, names, cLiquid, gamma, Tmix, out double Qinitial, out double _unused);
+                ComputeIonProduct(ppt, formulas, cLiquid, gamma, Tmix, out double Qinitial, out double _unused);
 
                 double precipMoles = 0;
                 // A salt counts as precipitated only if its inlet ion product exceeded Ksp by more
@@ -221,7 +226,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                     // Precipitated moles = initial excess × volume
                     foreach (var kv in ppt.IonPatterns)
                     {
-                        int i = KspDatabase.FindCompoundIndex(kv.Key, names);
+                        int i = KspDatabase.FindCompoundIndex(kv.Key, formulas);
                         if (i >= 0 && cLiquid[i] > 1e-20)
                         {
                             // Each ion's drop is divided by its stoichiometric coefficient to give
@@ -234,7 +239,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                     }
                 }
 
-                double mw_solid = ComputeSolidMW(ppt, names, feedStream);
+                double mw_solid = ComputeSolidMW(ppt, names, formulas, feedStream);
                 // g/mol times mol/s divided by 1000 gives kg/s.
                 double massFlow = precipMoles * mw_solid / 1000.0;  // kg/s
                 precipitateMass += massFlow;
@@ -270,9 +275,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
             // Solid outlet
             double solidMassFlowTotal = precipitateMass; // kg/s
-            // The solid outlet is written only when it is connected and carries more than 1e-30
-            // kg/s; otherwise its previous values are left in place.
-            if (solidOut != null && solidMassFlowTotal > 1e-30)
+            // The solid outlet is written whenever it is connected, with zero flow when nothing
+            // precipitates.
+            if (solidOut != null)
             {
                 solidOut.SetTemperature(Tmix);
                 solidOut.SetPressure(Pmix);
@@ -280,6 +285,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
                 for (int i = 0; i < nc; i++)
                     solidOut.SetOverallCompoundMolarFlow(names[i], cSolid[i]);
+                // Empty, it takes the liquid's composition at zero flow, so its state stays defined.
+                if (solidMassFlowTotal <= 0) solidOut.SetOverallComposition(cPost);
             }
 
             // pH is estimated from the post-precipitation concentrations.
@@ -417,12 +424,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             return (lo + hi) / 2.0;
         }
 
-        private static double ComputeSolidMW(PrecipitateDefinition ppt, List<string> names, MaterialStream refStream)
+        private static double ComputeSolidMW(PrecipitateDefinition ppt, List<string> names, List<string> formulas, MaterialStream refStream)
         {
             double mw = 0;
             foreach (var kv in ppt.IonPatterns)
             {
-                int idx = KspDatabase.FindCompoundIndex(kv.Key, names);
+                int idx = KspDatabase.FindCompoundIndex(kv.Key, formulas);
                 if (idx >= 0)
                 {
                     double ionMW = refStream.Phases[0].Compounds[names[idx]].ConstantProperties.Molar_Weight;
@@ -845,7 +852,11 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 case "Use Inlet Pressure":         return Config.UseInletPressure;
                 case "Fixed Pressure":             return Converter.ConvertFromSI(units.pressure, Config.FixedPressure);
                 case "Activity Coefficient Model": return (int)Config.ActivityModel;
-                // pH and ionic strength read as NaN until a calculation has produced Results.
+                // The outputs read as NaN until a calculation has produced Results.
+                case "Outlet Liquid Temperature":  return Converter.ConvertFromSI(units.temperature, Results?.OutletLiquidTemperature ?? double.NaN);
+                case "Outlet Pressure":            return Converter.ConvertFromSI(units.pressure, Results?.OutletPressure ?? double.NaN);
+                case "Outlet Liquid Molar Flow":   return Converter.ConvertFromSI(units.molarflow, Results?.OutletLiquidMolarFlow ?? double.NaN);
+                case "Solid Mass Flow":            return Converter.ConvertFromSI(units.massflow, Results?.OutletSolidMassFlow ?? double.NaN);
                 case "Estimated pH":               return Results?.EstimatedPH   ?? double.NaN;
                 case "Ionic Strength":             return Results?.IonicStrength ?? double.NaN;
                 default: return base.GetPropertyValue(prop, su);
@@ -855,17 +866,18 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         public override bool SetPropertyValue(string prop, object propval, IUnitsOfMeasure su)
         {
             var units = (Units)su;
-            // propval is converted to a double up front for every property, before the switch.
-            double d  = propval is double dd ? dd : System.Convert.ToDouble(propval);
+            // propval is converted to a double only for the numeric properties, so the yes/no
+            // ones take "false" as text.
+            double d() => propval is double dd ? dd : System.Convert.ToDouble(propval);
             switch (prop)
             {
                 case "Use Inlet Temperature":      Config.UseInletTemperature = System.Convert.ToBoolean(propval); return true;
-                case "Outlet Temperature":         Config.OutletTemperature   = Converter.ConvertToSI(units.temperature, d);   return true;
+                case "Outlet Temperature":         Config.OutletTemperature   = Converter.ConvertToSI(units.temperature, d());   return true;
                 case "Use Inlet Pressure":         Config.UseInletPressure    = System.Convert.ToBoolean(propval); return true;
-                case "Fixed Pressure":             Config.FixedPressure       = Converter.ConvertToSI(units.pressure, d);       return true;
+                case "Fixed Pressure":             Config.FixedPressure       = Converter.ConvertToSI(units.pressure, d());       return true;
                 // The model is stored as its integer index, which matches the drop-down order
                 // Ideal, Debye-Hückel, Davies.
-                case "Activity Coefficient Model": Config.ActivityModel       = (ActivityCoefficientModel)(int)d;               return true;
+                case "Activity Coefficient Model": Config.ActivityModel       = (ActivityCoefficientModel)(int)d();               return true;
                 default: return base.SetPropertyValue(prop, propval, su);
             }
         }
@@ -875,8 +887,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             var units = (Units)su;
             switch (prop)
             {
-                case "Outlet Temperature": return units.temperature;
-                case "Fixed Pressure":     return units.pressure;
+                case "Outlet Temperature":
+                case "Outlet Liquid Temperature": return units.temperature;
+                case "Fixed Pressure":
+                case "Outlet Pressure":    return units.pressure;
+                case "Outlet Liquid Molar Flow": return units.molarflow;
+                case "Solid Mass Flow":    return units.massflow;
                 default: return base.GetPropertyUnit(prop, su);
             }
         }

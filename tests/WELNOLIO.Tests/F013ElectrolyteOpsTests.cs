@@ -64,7 +64,7 @@ namespace WELNOLIO.Tests
             Balance(r, new[] { "Hard", "Brine" }, new[] { "Soft", "Spent" });
             // Breakthrough: capacity (meq/L) over the feed load, times the selectivity-weighted share.
             double load = res.IonResults.Sum(i => i.FeedConcentration);
-            double share = res.IonResults.Sum(i => i.SolutionEquivFraction * ix.Config.GetSelectivity(i.IonName));
+            double share = res.IonResults.Sum(i => i.SolutionEquivFraction * ix.Config.GetSelectivity(S(r, "Hard").Phases[0].Compounds[i.IonName].ConstantProperties.Formula));
             Assert.Equal(2000 / load * share, res.BedVolumesToBreakthrough, 6);
             Assert.InRange(res.ResinSaturationFraction, 0.05, 1);
 
@@ -113,7 +113,7 @@ namespace WELNOLIO.Tests
             var r = Run("<Property object='PR' name='Activity Coefficient Model' value='0'/><Calculate/>");
             F004LifeCycleAssessmentTests.Errors(0, r);
             var res = U<PrecipitationReactorUnitOperation>(r, "PR").Results;
-            var gypsum = res.PrecipitateResults.Single();
+            var gypsum = res.PrecipitateResults.Single(p => p.Precipitates);
             Assert.Equal("CaSO4", gypsum.Formula);
             Assert.True(gypsum.Precipitates && gypsum.SupersaturationRatio > 1);
             // The sludge carries the precipitated calcium and sulfate, one of each per CaSO4.
@@ -125,6 +125,81 @@ namespace WELNOLIO.Tests
             double litres = S(r, "CaBrine").GetMassFlow() + S(r, "Sulfate").GetMassFlow();
             Assert.Equal(4.93e-5, N(r, "Clear", "Calcium ion") / litres * N(r, "Clear", "SO4-2") / litres, 9);
             Assert.Equal(7.0, res.EstimatedPH, 2);
+        }
+
+        /// <summary>Gypsum brines into a precipitation reactor and a carbonate water into an ion exchanger, "Carbonate ion" listed before "Calcium ion".</summary>
+        static HostRun Ions(string steps) => Program.Run("<Host><Plugin>" + typeof(IonExchangeUnitOperation).Assembly.Location + "</Plugin>" +
+            "<Compounds>Water, Carbonate ion, Calcium ion, Chloride ion, Sodium ion, SO4-2, Calcium carbonate</Compounds><PropertyPackage name='Ideal'/>" +
+            "<MaterialStream name='CaB' T='298.15' P='150000' molarflow='12' composition='Water:0.9919, Calcium ion:0.0027, Chloride ion:0.0054'/>" +
+            "<MaterialStream name='SB' T='298.15' P='120000' molarflow='8' composition='Water:0.99325, Sodium ion:0.0045, SO4-2:0.00225'/>" +
+            "<MaterialStream name='C'/><MaterialStream name='Sl'/><UnitOperation name='PR' type='PrecipitationReactorUnitOperation'/>" +
+            "<Connect from='CaB' to='PR'/><Connect from='SB' to='PR' toPort='1'/><Connect from='PR' to='C'/><Connect from='PR' to='Sl' fromPort='1'/>" +
+            "<MaterialStream name='Cw' T='298.15' P='150000' molarflow='10' composition='Water:0.997, Sodium ion:0.002, Chloride ion:0.0005, Carbonate ion:0.00075'/>" +
+            "<MaterialStream name='Sw'/><UnitOperation name='IX' type='IonExchangeUnitOperation'/><Connect from='Cw' to='IX'/><Connect from='IX' to='Sw'/>" +
+            steps + "</Host>", Path.GetTempPath(), new StringWriter());
+
+        [Fact]
+        public void IonsAreMatchedByFormulaNotByNameFragments()
+        {
+            var r = Ions("<Calculate/>");
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            // Gypsum takes calcium (not the carbonate listed first) and sulfate, one of each.
+            var gypsum = U<PrecipitationReactorUnitOperation>(r, "PR").Results.PrecipitateResults.Single(p => p.Precipitates);
+            Assert.Equal("CaSO4", gypsum.Formula);
+            Assert.Equal(gypsum.PrecipitatedMoles, N(r, "Sl", "Calcium ion"), 12);
+            Assert.Equal(gypsum.PrecipitatedMoles, N(r, "Sl", "SO4-2"), 12);
+            Assert.Equal(0, N(r, "Sl", "Carbonate ion"));
+            // Carbonate is no hardness, and Na+, Cl- and CO3-2 each take their own selectivity (1.0), not H+'s or Ca's.
+            var ix = U<IonExchangeUnitOperation>(r, "IX").Results;
+            Assert.Equal(0, ix.FeedTotalHardness);
+            Assert.Equal(1800 / ix.IonResults.Sum(i => i.FeedConcentration), ix.BedVolumesToBreakthrough, 9);
+        }
+
+        [Fact]
+        public void PrecipitationFormsOnlyTheListedSolids()
+        {
+            var r = Ions("<Invoke object='PR' path='Config.SolidCompoundNames' method='Add'><Arg>Calcium carbonate</Arg></Invoke><Calculate/>");
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            Assert.Equal("CaCO3", U<PrecipitationReactorUnitOperation>(r, "PR").Results.PrecipitateResults.Single().Formula);
+            Assert.Equal(0, S(r, "Sl").GetMolarFlow());
+        }
+
+        [Fact]
+        public void PrecipitationWritesAnEmptySolidOutletWhenNothingPrecipitates()
+        {
+            var r = Ions("<Property object='SB' name='Molar Flow' value='0.01'/><Calculate/>");
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            Assert.Equal(0, S(r, "Sl").GetMolarFlow());
+            Assert.Equal(S(r, "C").GetTemperature(), S(r, "Sl").GetTemperature());
+            Assert.Equal(120000, S(r, "Sl").GetPressure());
+        }
+
+        [Fact]
+        public void NeutralizationOffersAsManyFeedPortsAsItsNumberOfInlets()
+        {
+            var r = Run("<UnitOperation name='N4' type='NeutralizationReactorUnitOperation'/><UnitOperation name='N3' type='NeutralizationReactorUnitOperation'>" +
+                        "<Property name='Number of Inlets' value='3'/></UnitOperation><Editor object='N4' keepOpen='true'/><EditorInput control='tabControl1' value='Parameters'/>" +
+                        "<EditorInput control='gridInput' row='Number of Inlets' value='4'/><CloseEditors/><MaterialStream name='W' T='298.15' P='200000' molarflow='1' composition='Water:1'/><Connect from='W' to='N4' toPort='3'/>");
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            Assert.Equal(4, U<NeutralizationReactorUnitOperation>(r, "N4").GraphicObject.InputConnectors.Count);
+            Assert.Equal(3, U<NeutralizationReactorUnitOperation>(r, "N3").GraphicObject.InputConnectors.Count);
+        }
+
+        [Fact]
+        public void ListedOutputsReadTheirValuesAndYesNoInputsTakeText()
+        {
+            var r = Run("<Property object='NR' name='Thermal Mode' value='2'/><Calculate/>");
+            var metric = new Metric();
+            var nr = U<NeutralizationReactorUnitOperation>(r, "NR");
+            var pr = U<PrecipitationReactorUnitOperation>(r, "PR");
+            foreach (var u in new UnitOperations.UnitOperations.UnitOpBaseClass[] { nr, pr })
+                foreach (var p in u.GetProperties(Interfaces.Enums.PropertyType.RO)) Assert.NotNull(u.GetPropertyValue(p, metric));
+            // Adiabatic: the outlet is not at the set 300 K.
+            Assert.Equal(S(r, "Neutral").GetTemperature() - 273.15, (double)nr.GetPropertyValue("Outlet Temperature", metric), 1);
+            Assert.Equal(1.5, (double)nr.GetPropertyValue("Outlet Pressure", metric), 9);
+            Assert.Equal(S(r, "Sludge").GetMassFlow() * 3600, (double)pr.GetPropertyValue("Solid Mass Flow", metric), 9);
+            Assert.True(nr.SetPropertyValue("Use Inlet Pressure", "false", metric) && pr.SetPropertyValue("Use Inlet Temperature", "false", metric));
+            Assert.False(nr.Config.UseInletPressure || pr.Config.UseInletTemperature);
         }
 
         [Fact]

@@ -405,7 +405,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                     // The options are plain digit strings, so parsing them with the current
                     // culture is enough.
                     if (int.TryParse(val, out int n))
+                    {
                         SimObject.Config.NumberOfInlets = n;
+                        // The unit's feed ports follow the new count, and the Connections tab shows them.
+                        SimObject.CreateConnectors();
+                        Loaded = false; PopulateConnections(); Loaded = true;
+                    }
                     break;
             }
         }
