@@ -151,7 +151,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
 
             // Step C: Blowdown – components partially desorb and are recovered as desorbate
             // Removed gas = void gas released from P_ads to P_des + desorbed adsorbate
-            double nVoidBD = V_bed * (P_ads - P_des) / (zRef * R_GAS * T_des);   // gas released from void space
+            double nVoidBD = nVoidPress;   // gas released from void space: what pressurisation brought in
             double[] nDesorbed = new double[n];
             // Half of each working capacity leaves here, and the purge step takes the other half.
             for (int i = 0; i < n; i++)
@@ -160,12 +160,12 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             foreach (var nd in nDesorbed) nDesorbedTotal += nd;
             double nBD = nVoidBD + nDesorbedTotal;
 
-            // Composition of blowdown = mix of void gas (≈ feed) + desorbed components
+            // Composition of blowdown = mix of void gas (the raffinate that repressurised the bed) +
+            // desorbed components
             var yBD = new double[n];
-            // Void gas is treated as feed composition; nBD·yBD[i] recovers nVoidBD·yFeed[i] +
-            // nDesorbed[i] for the balance below.
+            // nBD·yBD[i] recovers nVoidBD·yAdsOut[i] + nDesorbed[i] for the balance below.
             for (int i = 0; i < n; i++)
-                yBD[i] = nBD > 0.0 ? (nVoidBD * yFeed[i] + nDesorbed[i]) / nBD : 0.0;
+                yBD[i] = nBD > 0.0 ? (nVoidBD * yAdsOut[i] + nDesorbed[i]) / nBD : 0.0;
 
             var stepC = new CycleStepResult
             {
@@ -220,19 +220,10 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             for (int i = 0; i < n; i++)
                 raffinateFlows[i] = Math.Max(0.0, nRaff[i] / t_cycle - nDilute[i] / t_cycle);
 
-            // Part of the raffinate is used to repressurise the bed
-            double F_press = nPressStep / t_cycle;
-            double raffinateTotal = 0.0;
-            foreach (var rf in raffinateFlows) raffinateTotal += rf;
-            // Pressurisation flow is removed in proportion, keeping composition: 0.5 mol/s total
-            // with F_press 0.1 gives scale 0.8. When the total is not above F_press, nothing is
-            // removed.
-            if (raffinateTotal > F_press)
-            {
-                double scale = 1.0 - F_press / raffinateTotal;
-                for (int i = 0; i < n; i++)
-                    raffinateFlows[i] *= scale;
-            }
+            // Part of the raffinate is used to repressurise the bed: per compound, the void gas at
+            // the raffinate composition (released again at blowdown) and its pressurisation loading.
+            for (int i = 0; i < n; i++)
+                raffinateFlows[i] = Math.Max(0.0, raffinateFlows[i] - (nVoidPress * yAdsOut[i] + dQ[i] * mAds * tPres) / t_cycle);
 
             // Per-component results at cycle-average conditions
             for (int i = 0; i < n; i++)

@@ -133,6 +133,23 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void EditorAnnotationsTabShowsAndKeepsTheUnitsNote()
+        {
+            var bed = Bed(Run("<Set object='HGA' path='Annotation' value='old note'/><Editor object='HGA' keepOpen='true'/>"));
+            AssertAnnotationsTab(bed, bed._editorForm);
+        }
+
+        /// <summary>The open editor's Annotations box shows the unit's note ("old note"), and a note typed there stays with the unit after it closes; also 016's.</summary>
+        internal static void AssertAnnotationsTab(UnitOpBaseClass unit, System.Windows.Forms.Form editor)
+        {
+            var box = (System.Windows.Forms.Control)editor.GetType().GetField("rtbAnnotations", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(editor);
+            Assert.Equal("old note", box.Text);
+            box.Text = "bed changed";
+            editor.Close();
+            Assert.Equal("bed changed", unit.Annotation);
+        }
+
+        [Fact]
         public void EditorOpensAndAnEditChangesTheNextCalculation()
         {
             var png = Path.Combine(Path.GetTempPath(), "f012-editor.png");

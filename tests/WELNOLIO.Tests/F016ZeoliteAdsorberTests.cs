@@ -61,6 +61,27 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void PressureAndTemperatureSwingCyclesReturnEachCompoundOfTheFeed()
+        {
+            foreach (var regen in new[] { "PressureSwing", "TemperatureSwing" })
+            {
+                var r = Run("<Property object='ZA' name='Operation Mode' value='PSACycle'/><Property object='ZA' name='Regeneration Mode' value='" + regen +
+                            "'/><Property object='ZA' name='Pressurisation Time Fraction' value='0.2'/><Calculate/>");
+                F004LifeCycleAssessmentTests.Errors(0, r);
+                foreach (var c in new[] { "Nitrogen", "Oxygen" })
+                    Assert.Equal(S(r, "Air").Phases[0].Compounds[c].MolarFlow.Value,
+                                 S(r, "Product").Phases[0].Compounds[c].MolarFlow.Value + S(r, "Waste").Phases[0].Compounds[c].MolarFlow.Value, 9);
+            }
+        }
+
+        [Fact]
+        public void EditorAnnotationsTabShowsAndKeepsTheUnitsNote()
+        {
+            var za = Za(Run("<Set object='ZA' path='Annotation' value='old note'/><Editor object='ZA' keepOpen='true'/>"));
+            F012CopperBedMercuryAdsorberTests.AssertAnnotationsTab(za, za._editorForm);
+        }
+
+        [Fact]
         public void PressureSwingNeedsALowerDesorptionPressure()
         {
             var r = Run("<Property object='ZA' name='Desorption Pressure' value='400000'/><Calculate/>");

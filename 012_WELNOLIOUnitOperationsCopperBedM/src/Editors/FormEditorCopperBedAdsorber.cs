@@ -202,6 +202,9 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
             PopulateResults();
             PopulatePropPacks();
 
+            // Annotation
+            rtbAnnotations.Text = SimObject.Annotation;
+
             FormExtensions.ChangeDefaultFont(this);
             Loaded = true;
         }
@@ -547,6 +550,11 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
         /// </summary>
         private void gridAny_DataError(object sender, DataGridViewDataErrorEventArgs e) => e.Cancel = true;
 
+        private void rtbAnnotations_TextChanged(object sender, EventArgs e)
+        {
+            if (Loaded) SimObject.Annotation = rtbAnnotations.Text;
+        }
+
         private void lblTag_TextChanged(object sender, EventArgs e)
         {
             // This hint is shown only for user edits, because UpdateInfo sets the text while
@@ -810,6 +818,7 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
             // Tab 4 – Annotations
             this.tabPage3.Text = "Annotations";
             this.rtbAnnotations.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += new System.EventHandler(this.rtbAnnotations_TextChanged);
             this.tabPage3.Controls.Add(this.rtbAnnotations);
 
             this.AutoScaleDimensions = new System.Drawing.SizeF(96, 96);

@@ -299,6 +299,9 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             PopulateResults();
             PopulatePropPacks();
 
+            // Annotation
+            rtbAnnotations.Text = SimObject.Annotation;
+
             // Set only after every grid and the property-package list are filled. Any handler that
             // fires before this point is ignored.
             Loaded = true;
@@ -787,6 +790,11 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             flowsheet.UpdateInterface();
         }
 
+        private void rtbAnnotations_TextChanged(object sender, EventArgs e)
+        {
+            if (Loaded) SimObject.Annotation = rtbAnnotations.Text;
+        }
+
         private void lblTag_TextChanged(object sender, EventArgs e)
         {
             if (Loaded)
@@ -1069,6 +1077,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             // Annotations
             tabPage3.Text = "Annotations";
             rtbAnnotations.Dock = DockStyle.Fill;
+            rtbAnnotations.TextChanged += rtbAnnotations_TextChanged;
             tabPage3.Controls.Add(rtbAnnotations);
 
             AutoScaleDimensions = new System.Drawing.SizeF(96f, 96f);
