@@ -6,9 +6,12 @@ using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
 using WELNOLIO.Extensions.EquipmentDB;
 using WELNOLIO.Host;
 using WELNOLIO.UnitOperations.Pumps;
+using WELNOLIO.UnitOperations.Valves;
 using WELNOLIO.UnitOperations.UnitOperations;
 using Xunit;
 
@@ -26,6 +29,9 @@ namespace WELNOLIO.Tests
         });
 
         static string Out => example.Value.Out;
+        static string Res(string name) => new StreamReader(typeof(PumpCatalogExtender).Assembly.GetManifestResourceStream("WELNOLIO.Extensions.EquipmentDB." + name)).ReadToEnd();
+        /// <summary>The Host on the given inputs, with the catalogue windows' plug-in loaded.</summary>
+        static HostRun Host(string inputs, string dir) => Program.Run("<Host><Plugin>" + typeof(PumpCatalogExtender).Assembly.Location + "</Plugin>" + inputs + "<Release/></Host>", dir, new StringWriter());
         static T Obj<T>(string name) => (T)example.Value.Run.Flowsheet.SimulationObjects[name];
 
         /// <summary>What the nth input whose line starts with `input` printed (the labels and grids it changed).</summary>
@@ -128,6 +134,26 @@ namespace WELNOLIO.Tests
             Assert.Equal(Pump.CalculationMode.OutletPressure, Obj<Pump>("P-101").CalcMode);
         }
 
+        [Fact]
+        public void PumpWindowSavesTheLoadedCatalogueAndAPdImportKeepsThePumpsEfficiency()
+        {
+            // The catalogue on file in one line: Save writes it back, indented, in the form Open reads.
+            var dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "f003-save")).FullName;
+            var file = Path.Combine(dir, "pumps.json");
+            var catalogue = JObject.Parse(Res("IndustrialPumpCatalog.json"));
+            File.WriteAllText(file, catalogue.ToString(Formatting.None));
+            var r = Host("<UnitOperation name='P-301' type='Pump'/><Extender type='EquipmentCatalogHandler' item='Pump Catalog'/>" +
+                "<EditorInput control='Open Catalog' value='click'><Dialog button='Open'><DialogInput control='File name:' file='pumps.json'/></Dialog></EditorInput>" +
+                "<EditorInput control='Save' value='click'/><EditorInput control='TreeView' value='API674-PLUNGER'/>" +
+                "<EditorInput control='Import to WELNOLIO' value='click'><Dialog button='Import to WELNOLIO'><DialogInput control='Frame:' value='Quintuplex'/></Dialog>" +
+                "<Dialog button='Apply'><DialogInput control='ListBox' value='P-301'/></Dialog><Dialog/></EditorInput>", dir);
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            var text = File.ReadAllText(file);
+            Assert.True(text.Contains("\n") && JToken.DeepEquals(catalogue, JObject.Parse(text)));
+            // The plunger frame carries no design efficiency: the pump keeps its 75 %.
+            Assert.Equal(75, ((Pump)r.Flowsheet.SimulationObjects["P-301"]).Eficiencia);
+        }
+
         // The MB-450 frame (d = 0.45 m) on methane at 8000 Am3/h, 11000 rpm, 10 bara, 303 K: phi = Q/(n d^3) lies
         // between the 100 % line's points 0.12 (psi 30.6, eta 0.80) and 0.14 (29.6, 0.82); h = psi n^2 d^2.
         static readonly double n = 11000 / 60.0, d = 0.45, q = 8000 / 3600.0, phi = q / (n * d * d * d),
@@ -139,7 +165,8 @@ namespace WELNOLIO.Tests
             Assert.Equal(new[] { "CC-MB", "CC-IG" }, Rows(Printed("Editor input: Filter")).Select(x => x[0]));
             var line = Printed("Editor input: Evaluate")[0];
             double R = 8.314 / 16.04, x = 1.31 / 0.31 * eta;
-            double ratio = Math.Exp(head / (0.998 * R * 303 * x / (x - 1)));
+            // Hp = Z R T1 x (PR^(1/x) - 1), x = n/(n-1) = k eta/(k-1), solved for PR.
+            double ratio = Math.Pow(1 + head / (0.998 * R * 303 * x), x);
             double rho = 10e5 * 16.04 / (0.998 * 8314 * 303);
             double surge = 0.100 * n * d * d * d * 3600;
             Shown(head, Num(line, "Hp="), 1);
@@ -182,7 +209,8 @@ namespace WELNOLIO.Tests
             Shown(loss * 100, Num(line, "loss ="), 1);
             Shown(eta * 100, Num(line, "ηs="), 1);
             Shown(3000 / 3600.0 * 1.013e5 * k / (k - 1) * (Math.Pow(pr, (k - 1) / k) - 1) / eta / 1000, Num(line, "P="), 1);
-            Shown(303 * Math.Pow(pr, (k - 1) / (k * eta)), Num(line, "Td="), 0);
+            // Adiabatic with the isentropic efficiency: Td = T1 (1 + (PR^((k-1)/k) - 1) / eta_s).
+            Shown(303 * (1 + (Math.Pow(pr, (k - 1) / k) - 1) / eta), Num(line, "Td="), 0);
         }
 
         [Fact]
@@ -202,6 +230,32 @@ namespace WELNOLIO.Tests
             double t = (8000 - h.X[i - 1]) / (h.X[i] - h.X[i - 1]);
             Assert.Equal(head, h.Y[i - 1] + t * (h.Y[i] - h.Y[i - 1]), 6);
             Assert.Equal("Methane", ((IDictionary<string, object>)k.ExtraProperties)["GasName"]);
+        }
+
+        [Fact]
+        public void CompressorImportWithTheDialogsDefaultsKeepsTheMapAtTheFramesDesignSpeed()
+        {
+            // MB-600 (design 8200 rpm): the speed box starts at the machine's maximum; the lines stay at 0.8-1.05 x 8200 rpm.
+            var r = Host("<UnitOperation name='K-401' type='Compressor'/><Extender type='EquipmentCatalogHandler' item='Compressor Catalog'/>" +
+                "<EditorInput control='Import →' value='click'><Dialog button='Import to Flowsheet'><DialogInput control='Frame:' value='MB-600 (D=600mm, 10500–21000 Am³/h)'/></Dialog>" +
+                "<Dialog button='Apply'/><Dialog/></EditorInput>", Path.GetTempPath());
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            Assert.Equal(new[] { 6560, 7380, 8200, 8610 }, ((Compressor)r.Flowsheet.SimulationObjects["K-401"]).Curves.Keys.OrderBy(x => x));
+        }
+
+        [Fact]
+        public void ReliefValveSizingFollowsApi520ForGasAndLiquid()
+        {
+            var vc = new ValveCatalogService();
+            vc.LoadFromJsonString(Res("IndustrialValveCatalog.json"));
+            // Set 10 barg, 10 % overpressure. Gas, 10 t/h of air at 300 K: A = W sqrt(T Z / M) / (C Kd P1[kPa]), Kd 0.975.
+            double p1 = 11.01325 * 1.1, c = 0.03948 * Math.Sqrt(1.4 * Math.Pow(2 / 2.4, 6));
+            var gas = vc.SizePRVGas(10000, 10, 0, 28.96, 300, 1.0, 1.4);
+            Assert.Equal(10000 * Math.Sqrt(300 / 28.96) / (c * 0.975 * p1 * 100), gas.RequiredAreaMm2, 6);
+            // Liquid, 60 m3/h of water: A = Q sqrt(rho / (2 dP)) / Kd, Kd 0.65, dP to atmosphere.
+            var liquid = vc.SizePRVLiquid(60, 10, 0, 1.0);
+            Assert.Equal(60 / 3600.0 * Math.Sqrt(1000 / (2 * (p1 - 1.01325) * 1e5)) / 0.65 * 1e6, liquid.RequiredAreaMm2, 6);
+            Assert.Equal(new[] { "K", "J" }, new[] { gas.SelectedOrificeLetter, liquid.SelectedOrificeLetter });
         }
 
         [Fact]

@@ -35,7 +35,7 @@ namespace WELNOLIO.Extensions.EquipmentDB
                 "\nMaterial: " + data.MaterialGroup + " | Seal: " + data.SealArrangement;
 
             // Set efficiency
-            pump.Eficiencia = data.EfficiencyDesign * 100.0;
+            if (data.EfficiencyDesign > 0) pump.Eficiencia = data.EfficiencyDesign * 100.0;
 
             // Pump type from category
             if (data.Category == PumpCategory.Centrifugal)
@@ -176,7 +176,7 @@ namespace WELNOLIO.Extensions.EquipmentDB
                 {
                     // Each speed line is keyed by absolute rpm; a 0.9 fraction at 10000 rpm design
                     // gives 9000. Fractions that truncate to the same rpm overwrite each other.
-                    int speedRpm = (int)(sl.SpeedFraction * data.DesignSpeedRpm);
+                    int speedRpm = (int)(sl.SpeedFraction * frame.DesignSpeedRpm);
 
                     var rowData = new System.Collections.Generic.Dictionary<string, Curve>();
 
@@ -196,7 +196,7 @@ namespace WELNOLIO.Extensions.EquipmentDB
 
                     // Map points are dimensionless, phi = Q/(n·d³) and psi = h/(n²·d²) with n in rev/s
                     // (as CompressorCatalogService reads them), taken at this line's speed.
-                    double n = sl.SpeedFraction * data.DesignSpeedRpm / 60.0;
+                    double n = sl.SpeedFraction * frame.DesignSpeedRpm / 60.0;
                     double d = frame.ImpellerDiameterMm / 1000.0;
                     foreach (MapPoint pt in sl.Points)
                     {

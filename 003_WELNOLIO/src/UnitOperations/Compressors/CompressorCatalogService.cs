@@ -385,7 +385,7 @@ public class CompressorCatalogService : ICompressorCatalog
         // Efficiency never drops below 0.3.
         adjustedEta = Max(0.3, adjustedEta);
 
-        double t2 = DischargeTemperature(suctionTemperatureK, actualRatio, k, adjustedEta);
+        double t2 = suctionTemperatureK * (1 + (Pow(actualRatio, (k - 1) / k) - 1) / adjustedEta);
         // Despite the name, this evaluates to shaft power in kW (p·V·adiabatic term / η / 1000),
         // and is stored as ShaftPowerKW.
         double massFlowKgPerS = inletFlowAm3h / 3600.0 * suctionPressureBara * 1e5 *
@@ -424,7 +424,7 @@ public class CompressorCatalogService : ICompressorCatalog
         double x = (k / (k - 1)) * etaP;
         // Inverts the polytropic head relation, with n/(n−1) = k·ηp/(k−1), to get a pressure
         // ratio. The ratio is clamped to 1 so zero or negative head never gives expansion.
-        double ratio = Exp(polyHeadKJkg / ((Z * R_specific * suctionTemperatureK * x) / ((x - 1))));
+        double ratio = Pow(1 + polyHeadKJkg / (Z * R_specific * suctionTemperatureK * x), x);
         ratio = Max(1.0, ratio);
 
         double t_d = DischargeTemperature(suctionTemperatureK, ratio, k, etaP);

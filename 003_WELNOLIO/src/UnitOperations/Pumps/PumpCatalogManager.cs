@@ -475,6 +475,8 @@ namespace WELNOLIO.UnitOperations.Pumps
 
         private void OnSave(object sender, EventArgs e)
         {
+            _catalog.SaveToJson(_currentFilePath);
+            _statusLabel.Text = "Saved: " + Path.GetFileName(_currentFilePath);
         }
 
         private void OnTreeSelect(object sender, TreeViewEventArgs e)

@@ -12,6 +12,7 @@ namespace WELNOLIO.UnitOperations.Pumps
         private Dictionary<string, PumpEntry> _pumpIndex = new Dictionary<string, PumpEntry>();
         private List<PumpMaterialGroup> _materials = new List<PumpMaterialGroup>();
         private List<SealArrangementSpec> _seals = new List<SealArrangementSpec>();
+        private JObject _root;
         private const double G = 9.80665;
 
         public void LoadFromJson(string filePath)
@@ -56,7 +57,10 @@ namespace WELNOLIO.UnitOperations.Pumps
                 // GetPumpById returns the last one.
                 _pumpIndex[pump.Id] = pump;
             }
+            _root = root;
         }
+
+        public void SaveToJson(string filePath) => File.WriteAllText(filePath, _root.ToString());
 
         private PumpEntry ParsePumpEntry(JToken p)
         {

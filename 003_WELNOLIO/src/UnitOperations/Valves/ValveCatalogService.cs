@@ -481,7 +481,7 @@ namespace WELNOLIO.UnitOperations.Valves
             // Bar to kPa, matching the units the area equation expects.
             double pFactor = relievingPressureBarA * 100;
             double areaMm2 = (requiredMassFlowKgPerH * Math.Sqrt(tKelvin * z)) / (cf * Kd * Kb * Kc *
-                       pFactor * Math.Sqrt(molecularWeight) * 1e-3);
+                       pFactor * Math.Sqrt(molecularWeight));
 
             // Relieving pressure is passed on in absolute bar while set pressure stays gauge.
             return MatchPRVOrifice(areaMm2, setPressureBar, relievingPressureBarA,
@@ -503,9 +503,9 @@ namespace WELNOLIO.UnitOperations.Valves
             // absolute. At or below zero the square root below yields NaN or infinity.
             double deltaP = relievingPressureBarA - (backPressureBar + 1.01325);
 
-            // Flow in m3/h is brought to mm3/s (times 1e6, over 3600) and the pressure drop to Pa,
-            // giving the area in mm2.
-            double areaMm2 = (requiredFlowM3PerH * 1e6) * Math.Sqrt(specificGravity) /
+            // A = Q sqrt(rho / 2) / (Kd sqrt(dP)): flow in m3/s (over 3600), rho = 1000 SG, the drop in Pa,
+            // times 1e6 for m2 to mm2.
+            double areaMm2 = (requiredFlowM3PerH * 1e6) * Math.Sqrt(specificGravity * 1000 / 2) /
                              (Kd * Kw * Kv * Kp * Math.Sqrt(deltaP * 1e5) * 3600);
 
             return MatchPRVOrifice(areaMm2, setPressureBar, relievingPressureBarA,
