@@ -179,6 +179,23 @@ namespace WELNOLIO.Tests
             Assert.Equal(data.Select(e => e.ToString()), WELNOLIO.XMLSerializer.XMLSerializer.Serialize(u.CloneJSON()).Select(e => e.ToString()));
         }
 
+        // Each editor's Annotations tab shows the unit's note and keeps what is typed there.
+        [Theory]
+        [MemberData(nameof(Units))]
+        public void EditorKeepsTheAnnotation(string type)
+        {
+            var fs = new Flowsheet { Log = TextWriter.Null };
+            var u = Create(type, fs);
+            u.Annotation = "old";
+            u.DisplayEditForm();
+            var form = fs.Forms.Single();
+            var box = (RichTextBox)form.GetType().GetField("rtbAnnotations").GetValue(form);
+            Assert.Equal("old", box.Text);
+            box.Text = "checked 2024";
+            form.Close();
+            Assert.Equal("checked 2024", u.Annotation);
+        }
+
         [Fact]
         public void PropertiesConvertUnits()
         {
@@ -218,7 +235,7 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
-        public void IsomerateShareAndFCCSlateStayInRange()
+        public void IsomerateShareFCCSlateAndCDUEnergyStayInRange()
         {
             string Unit(string type, int outlets, string set) => "<Host><Plugin>" + Plugin.Location + "</Plugin><Compounds>Propane, Isopentane, N-pentane, Methane, Isooctane, n-Hexadecane</Compounds>" +
                 "<PropertyPackage name='Ideal'/><MaterialStream name='F' T='400' P='300000' massflow='20' composition='N-pentane:0.5, n-Hexadecane:0.5'/>" +
@@ -236,10 +253,30 @@ namespace WELNOLIO.Tests
             var masses = Enumerable.Range(0, 5).Select(i => ((MaterialStream)r.Flowsheet.SimulationObjects["P" + i]).GetMassFlow()).ToArray();
             Assert.All(masses, m => Assert.False(double.IsNaN(m)));
             Assert.Equal(0, masses[3] + masses[4]);
+            // A sharp cut leaves the heavy cuts empty: the CDU's energy figure sums the others.
+            r = Program.Run(Unit("ShortcutCDUUnitOperation", 5, "<Property name='Overlap (K)' value='0'/>"), Path.GetTempPath(), new StringWriter());
+            var ms = Enumerable.Range(0, 5).Select(i => (MaterialStream)r.Flowsheet.SimulationObjects["P" + i]).Append((MaterialStream)r.Flowsheet.SimulationObjects["F"]).ToArray();
+            Assert.Equal(0, ms[4].GetMassFlow());
+            Assert.Equal(ms.Take(5).Where(m => m.GetMassFlow() > 0).Sum(m => m.GetMassFlow() * m.GetMassEnthalpy()) - ms[5].GetMassFlow() * ms[5].GetMassEnthalpy(),
+                Convert.ToDouble(r.Flowsheet.SimulationObjects["U"].GetPropertyValue("Energy Balance Deviation", new SI())), 6);
+        }
+
+        // The blender pools each inlet's own sulfur (the FCC gasoline's is on inlet 3), weighted by its mass flow.
+        [Fact]
+        public void BlenderPoolsEachInletsOwnSulfur()
+        {
+            var inlets = new[] { "Reformate", "Isomerate", "Alkylate", "FccGasoline" };
+            double S(MaterialStream m)
+            {
+                var x = m.GetOverallComposition();
+                return WELNOLIO.UnitOperations.Refining.Shared.ContaminantAggregator.Aggregate(m.Phases[0].Compounds.Keys.Select((k, i) => (k, i)).ToDictionary(t => t.k, t => x[t.i] * m.GetMolarFlow()), m.Phases[0].Compounds).SulfurWtPct;
+            }
+            Assert.True(S((MaterialStream)Obj("FccGasoline")) > 0.01);
+            Assert.Equal(inlets.Sum(s => Mass(s) * S((MaterialStream)Obj(s))) / inlets.Sum(Mass), Value("BLD-1", "Pool Sulfur wt%"), 6);
         }
 
         [Fact]
-        public void CDUEditorTakesOverlapAsWidthAndAppliesADeletedCut()
+        public void CDUEditorTakesOverlapAsWidthKeepsTheCutsOnViewAndAppliesADeletedCut()
         {
             var fs = new Flowsheet { Log = TextWriter.Null };
             fs.FlowsheetOptions.SelectedUnitSystem = new Metric();
@@ -254,6 +291,14 @@ namespace WELNOLIO.Tests
                 Assert.Equal(10, double.Parse((string)row.Cells[1].Value, ci));   // 10 K is 10 °C wide
                 row.Cells[1].Value = "20";
                 Assert.Equal(20, cdu.Config.OverlapK);
+                // Only showing the Cuts page changes nothing.
+                foreach (var (tabs, page) in new[] { ("tabControl1", "Connections"), ("TabControl2", "Cuts") })
+                {
+                    var tc = (TabControl)form.GetType().GetField(tabs, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+                    tc.SelectedTab = tc.TabPages.Cast<TabPage>().First(t => t.Text == page);
+                }
+                Application.DoEvents();
+                Assert.Equal(5, cdu.Config.Cuts.Count);
                 // The user deletes the AGO row: the cut and its outlet go.
                 var cuts = Grid("gridCuts");
                 cuts.CurrentCell = cuts.Rows[3].Cells[0];

@@ -81,6 +81,8 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
             List<string> compoundNames = inlets[0].Phases[0].Compounds.Keys.ToList();
             Dictionary<string, double> compoundMolarFlows = new Dictionary<string, double>();
             Dictionary<string, ICompound> compoundFactories = new Dictionary<string, ICompound>();
+            string[] keys = ContaminantKeys.All.Concat(ContaminantKeys.PNA).ToArray();
+            Dictionary<string, double[]> keyFlows = new Dictionary<string, double[]>();
 
             foreach (string cname in compoundNames)
                 compoundMolarFlows[cname] = 0.0;
@@ -106,9 +108,10 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
                     string cname = inletCompNames[i];
                     if (!compoundMolarFlows.ContainsKey(cname)) compoundMolarFlows[cname] = 0.0;
                     compoundMolarFlows[cname] += inletComp[i] * inletMolarFlow;
-                    // The first inlet that carries a compound supplies the object whose
-                    // contaminant data is propagated and pooled.
-                    if (!compoundFactories.ContainsKey(cname)) compoundFactories[cname] = inlet.Phases[0].Compounds[cname];
+                    // Each inlet's own contaminant values, weighted by its flow of the compound.
+                    if (!keyFlows.ContainsKey(cname)) keyFlows[cname] = new double[keys.Length];
+                    for (int k = 0; k < keys.Length; k++)
+                        keyFlows[cname][k] += inletComp[i] * inletMolarFlow * ContaminantKeys.Get(inlet.Phases[0].Compounds[cname], keys[k]);
                 }
 
                 totalMassFlow += inletMassFlow;
@@ -145,14 +148,17 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
             outlet.SetMolarFlow(totalOutletMoles);
             outlet.SetFlashSpec("PT");
 
-            // Contaminant data is copied onto every phase of the outlet, not just the overall
-            // phase. This runs after the flash spec is set.
+            // Contaminant data (each compound's flow-weighted mean over the inlets) is set on every
+            // phase of the outlet, not just the overall phase, and pooled from the overall phase.
+            // This runs after the flash spec is set.
             for (int p = 0; p < outlet.Phases.Count; p++)
             {
                 foreach (string cname in compoundNames)
                 {
-                    if (outlet.Phases[p].Compounds.ContainsKey(cname) && compoundFactories.TryGetValue(cname, out ICompound factory))
-                        ContaminantKeys.Propagate(factory, outlet.Phases[p].Compounds[cname]);
+                    if (!outlet.Phases[p].Compounds.ContainsKey(cname) || !(compoundMolarFlows[cname] > 0)) continue;
+                    for (int k = 0; k < keys.Length; k++)
+                        ContaminantKeys.Set(outlet.Phases[p].Compounds[cname], keys[k], keyFlows[cname][k] / compoundMolarFlows[cname]);
+                    if (p == 0) compoundFactories[cname] = outlet.Phases[0].Compounds[cname];
                 }
             }
 

@@ -265,9 +265,10 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
                     Contaminants = cutContam
                 });
 
-                // The cut's heat flow (kJ/kg × kg/s = kW) at its outlet state, which the flash gives.
+                // The cut's heat flow (kJ/kg × kg/s = kW) at its outlet state, which the flash gives;
+                // an empty cut (no enthalpy) adds nothing.
                 outStream.Calculate();
-                outHeatTotal += outStream.GetMassEnthalpy() * cutMass;
+                if (cutMass > 0) outHeatTotal += outStream.GetMassEnthalpy() * cutMass;
             }
 
             // The energy audit is informational only.

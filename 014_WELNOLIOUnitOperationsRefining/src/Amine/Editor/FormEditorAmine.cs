@@ -56,6 +56,7 @@ namespace WELNOLIO.UnitOperations.Refining.Amine.Editor
             Loaded = false;
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // The checks run in priority order: calculated, then inactive, then error, then not
             // calculated. An error text longer than 50 characters is cut. A 120-character message
@@ -509,6 +510,7 @@ namespace WELNOLIO.UnitOperations.Refining.Amine.Editor
             // rtbAnnotations
             // 
             this.rtbAnnotations.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             // 
             // ToolTipChangeTag
             // 

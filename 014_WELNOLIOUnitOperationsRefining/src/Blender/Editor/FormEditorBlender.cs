@@ -62,6 +62,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // Status order matters: a calculated object shows as calculated even when it is
             // inactive or has an error message.
@@ -559,6 +560,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
             this.tabPage3.Text = "Annotations";
             this.tabPage3.UseVisualStyleBackColor = true;
             this.rtbAnnotations.Dock = DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
 
             // ToolTipChangeTag
             this.ToolTipChangeTag.ToolTipIcon = System.Windows.Forms.ToolTipIcon.Info;

@@ -237,6 +237,7 @@ namespace WELNOLIO.UnitOperations.Refining.Claus.Editor
             // rtbAnnotations
             //
             this.rtbAnnotations.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             //
             // ToolTipChangeTag
             //

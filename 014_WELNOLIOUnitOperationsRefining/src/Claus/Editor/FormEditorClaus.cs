@@ -60,6 +60,7 @@ namespace WELNOLIO.UnitOperations.Refining.Claus.Editor
             Loaded = false;
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
             if (SimObject.Calculated)
             {
                 lblStatus.Text = SimObject.FlowSheet.GetTranslatedString("Calculado") + " (" + SimObject.LastUpdated + ")";

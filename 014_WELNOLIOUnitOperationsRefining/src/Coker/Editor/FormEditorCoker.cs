@@ -73,6 +73,7 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
 
             this.Text = this.SimObject.GraphicObject.Tag + " (" + this.SimObject.GetDisplayName() + ")";
             lblTag.Text = this.SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = this.SimObject.Annotation;
 
             // Order sets priority: a calculated unit shows as calculated even if it is inactive or
             // has an error message.
@@ -659,6 +660,7 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
             // rtbAnnotations
             // 
             this.rtbAnnotations.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             // 
             // ToolTipChangeTag
             // 

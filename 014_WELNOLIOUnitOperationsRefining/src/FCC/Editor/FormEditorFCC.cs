@@ -103,6 +103,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // Status precedence: calculated, then inactive, then error, then not calculated. An
             // inactive object with a stale error shows as inactive.
@@ -679,6 +680,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
             // rtbAnnotations
             // 
             this.rtbAnnotations.Dock = DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             // 
             // ToolTipChangeTag
             // 

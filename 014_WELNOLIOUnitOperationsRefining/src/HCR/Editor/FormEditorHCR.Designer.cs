@@ -165,6 +165,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
             this.tabPage3.Text = "Annotations";
             this.tabPage3.UseVisualStyleBackColor = true;
             this.rtbAnnotations.Dock = DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             //
             // ToolTipChangeTag
             //

@@ -62,6 +62,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // Calculated takes precedence over Inactive, Inactive over an error message, and the
             // error over Not Calculated.

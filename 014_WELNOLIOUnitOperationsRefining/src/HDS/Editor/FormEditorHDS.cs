@@ -71,6 +71,7 @@ namespace WELNOLIO.UnitOperations.Refining.HDS.Editor
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // Calculated takes precedence over the inactive and error states when choosing the
             // status text.
@@ -598,6 +599,7 @@ namespace WELNOLIO.UnitOperations.Refining.HDS.Editor
             this.tabPage3.Text = "Annotations";
             this.tabPage3.UseVisualStyleBackColor = true;
             this.rtbAnnotations.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             // ToolTipChangeTag
             this.ToolTipChangeTag.ToolTipIcon = System.Windows.Forms.ToolTipIcon.Info;
             this.ToolTipChangeTag.ToolTipTitle = "Info";

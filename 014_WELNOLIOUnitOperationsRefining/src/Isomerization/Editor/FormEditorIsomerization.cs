@@ -69,6 +69,7 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // A calculated result takes precedence over the inactive and error states.
             if (SimObject.Calculated)
@@ -558,6 +559,7 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
             tabPage3.Controls.Add(rtbAnnotations);
             tabPage3.Text = "Annotations"; tabPage3.UseVisualStyleBackColor = true;
             rtbAnnotations.Dock = DockStyle.Fill;
+            rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = rtbAnnotations.Text; };
 
             ToolTipChangeTag.ToolTipIcon = ToolTipIcon.Info;
             ToolTipChangeTag.ToolTipTitle = "Info";

@@ -200,6 +200,7 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
             this.tabPage3.Text = "Annotations";
             this.tabPage3.UseVisualStyleBackColor = true;
             this.rtbAnnotations.Dock = DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             this.ToolTipChangeTag.ToolTipIcon = ToolTipIcon.Info;
             this.ToolTipChangeTag.ToolTipTitle = "Info";
 

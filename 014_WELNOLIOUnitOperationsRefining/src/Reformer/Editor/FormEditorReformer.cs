@@ -56,6 +56,7 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
             // Status order: calculated first, then inactive, then error, otherwise not calculated.
             if (SimObject.Calculated) { lblStatus.Text = SimObject.FlowSheet.GetTranslatedString("Calculado") + " (" + SimObject.LastUpdated + ")"; lblStatus.ForeColor = Color.Blue; }
             else if (!SimObject.GraphicObject.Active) { lblStatus.Text = SimObject.FlowSheet.GetTranslatedString("Inativo"); lblStatus.ForeColor = Color.Gray; }

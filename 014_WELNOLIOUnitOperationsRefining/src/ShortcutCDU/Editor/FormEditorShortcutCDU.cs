@@ -56,6 +56,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // Precedence is calculated, then inactive, then error, then not calculated, so a stale
             // error message is hidden once the object is calculated.
@@ -608,9 +609,10 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             // 
             ConfigureCutsGrid(this.gridCuts, this.colCName, this.colCTBP, this.colCOutP, this.colCOutT);
             this.gridCuts.CellValueChanged += new System.Windows.Forms.DataGridViewCellEventHandler(this.gridCuts_CellValueChanged);
-            // A deleted row changes no cell, so the cut list is rebuilt on the deletion too (not
-            // when the closing form empties the grid).
-            this.gridCuts.RowsRemoved += (s, e) => { if (!this.Disposing) this.gridCuts_CellValueChanged(s, null); };
+            // A deleted row changes no cell, so the cut list is rebuilt on the deletion too: on a
+            // row with rows after it (not when the closing form empties the grid, nor when showing
+            // the page takes out the trailing new row, as Mono's grid does).
+            this.gridCuts.RowsRemoved += (s, e) => { if (!this.Disposing && e.RowIndex < this.gridCuts.Rows.Count) this.gridCuts_CellValueChanged(s, null); };
             this.gridCuts.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.gridAny_DataError);
             // 
             // tabPageParams
@@ -639,6 +641,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             this.tabPage3.Text = "Annotations";
             this.tabPage3.UseVisualStyleBackColor = true;
             this.rtbAnnotations.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             // 
             // ToolTipChangeTag
             // 
