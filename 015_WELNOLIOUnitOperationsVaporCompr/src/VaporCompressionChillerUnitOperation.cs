@@ -32,7 +32,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
     /// Flowsheet connections (in placement order):
     ///   [0] Input  : Process Stream In  (material — process fluid to be cooled)
     ///   [1] Input  : Cooling Fluid In   (material — utility / condenser cooling fluid)
-    ///   [2] Input  : Shaft Power In     (energy   — optional, informational only)
+    ///   [2] Input  : Shaft Power In     (energy   — optional, given the total shaft power)
     ///   [0] Output : Process Stream Out (material — state after cooling)
     ///   [1] Output : Cooling Fluid Out  (material — heated cooling fluid out)
     /// </summary>
@@ -617,6 +617,9 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             SetProcessOutlet(processIn, processOut, h_proc_out);
             // This uses CondenserDuty, so it has to follow the duty assignment above.
             SetCoolingFluidOutlet(coolingIn, coolingOut, CondenserDuty);
+            // An energy stream joined at "Shaft Power In" carries the total shaft power (W to kW).
+            var shaftPowerIn = this.GetInletEnergyStream(2);
+            if (shaftPowerIn != null) shaftPowerIn.EnergyFlow = TotalShaftPower / 1000;
 
             // ─── Size compressors ───
             CompressorSizing = CalcCompressorSizing(refPP, stages);

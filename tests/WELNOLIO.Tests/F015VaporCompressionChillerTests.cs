@@ -158,5 +158,21 @@ namespace WELNOLIO.Tests
             Assert.Single(Vcc(r).StageResults);
             Assert.Equal(HeatExchangerType.AirCooled, Vcc(r).EvaporatorHXType);
         }
+
+        [Fact]
+        public void ShaftPowerGoesToTheEnergyStreamJoinedInTheEditor()
+        {
+            var r = Run("", "<EnergyStream name='W'/><Editor object='VCC' keepOpen='true'/><EditorInput control='gridFeeds' row='2' column='2' value='W'/><CloseEditors/><Calculate/>");
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            Assert.True(Vcc(r).GraphicObject.InputConnectors[2].IsAttached);
+            Assert.Equal(Vcc(r).TotalShaftPower / 1000, ((EnergyStream)r.Flowsheet.SimulationObjects["W"]).EnergyFlow.Value, 9);
+        }
+
+        [Fact]
+        public void EditorKeepsTheAnnotation()
+        {
+            var r = Run("", "<Editor object='VCC' keepOpen='true'/><EditorInput control='rtbAnnotations' value='R717 charge 40 kg'/><CloseEditors/>");
+            Assert.Equal("R717 charge 40 kg", Vcc(r).Annotation);
+        }
     }
 }

@@ -96,6 +96,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
 
             this.Text = SimObject.GraphicObject.Tag + " (" + SimObject.GetDisplayName() + ")";
             lblTag.Text = SimObject.GraphicObject.Tag;
+            rtbAnnotations.Text = SimObject.Annotation;
 
             // Calculated is checked first, so a calculated object shows as calculated even when
             // inactive. An error is shown only for active, uncalculated objects.
@@ -673,31 +674,15 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
                     try { flowsheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO); }
                     catch (Exception ex) { flowsheet.ShowMessage(ex.Message, IFlowsheet.MessageType.GeneralError); }
 
-                // An energy port in the input list is linked from this unit to the energy stream's
-                // inlet. That is why the check is on the target's input 0 rather than its output
-                // 0.
-                if (connector.IsEnergyConnector)
+                // A feed, material or energy (Shaft Power In), is linked from the stream's outlet 0
+                // to this unit's input at the connector's position. The stream's outlet must be free.
+                if (targetGO.OutputConnectors[0].IsAttached)
                 {
-                    if (targetGO.InputConnectors[0].IsAttached)
-                    {
-                        flowsheet.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
-                        return;
-                    }
-                    try { flowsheet.ConnectObjects(myGO, targetGO, 0, 0); }
-                    catch (Exception ex) { flowsheet.ShowMessage(ex.Message, IFlowsheet.MessageType.GeneralError); }
+                    flowsheet.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
+                    return;
                 }
-                else
-                {
-                    // A material feed is linked from the stream's outlet 0 to this unit's input at
-                    // the connector's position. The stream's outlet must be free.
-                    if (targetGO.OutputConnectors[0].IsAttached)
-                    {
-                        flowsheet.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
-                        return;
-                    }
-                    try { flowsheet.ConnectObjects(targetGO, myGO, 0, myGO.InputConnectors.IndexOf(connector)); }
-                    catch (Exception ex) { flowsheet.ShowMessage(ex.Message, IFlowsheet.MessageType.GeneralError); }
-                }
+                try { flowsheet.ConnectObjects(targetGO, myGO, 0, myGO.InputConnectors.IndexOf(connector)); }
+                catch (Exception ex) { flowsheet.ShowMessage(ex.Message, IFlowsheet.MessageType.GeneralError); }
             }
             else
             {
@@ -1057,6 +1042,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             // ── Annotations ──────────────────────────────────────────────
             this.tabPage3.Text = "Annotations";
             this.rtbAnnotations.Dock = DockStyle.Fill;
+            this.rtbAnnotations.TextChanged += (s, e) => { if (Loaded) SimObject.Annotation = this.rtbAnnotations.Text; };
             this.tabPage3.Controls.Add(this.rtbAnnotations);
 
             // ════════════════════════════════════════════════════════════

@@ -145,7 +145,9 @@ namespace WELNOLIO.FlowsheetBase
                     if (feeds.Any(f => !done.Contains(f.Name))) continue;
                     done.Add(o.Name);
                     progress = true;
-                    if (feeds.Any(f => !f.Calculated)) continue;
+                    // An energy stream that nothing feeds and that has no value does not hold up the
+                    // unit it is joined to: that unit sets it (e.g. 015's shaft power).
+                    if (feeds.Any(f => !f.Calculated && !(f is EnergyStream && !f.GraphicObject.InputConnectors.Any(c => c.IsAttached)))) continue;
                     if (o is EnergyStream es && !es.EnergyFlow.HasValue && feeds.Count == 0) continue;
                     try
                     {
