@@ -151,6 +151,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             var feedConcMeqL = new double[nIons];
             var selectivity = new double[nIons];
             var ionNames = new string[nIons];
+            var ionFormulas = new string[nIons];   // formula with charge, e.g. "Ca+2"
             for (int k = 0; k < nIons; k++)
             {
                 int i = chargedIdx[k];
@@ -161,7 +162,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 // of a divalent ion gives 4 meq/L.
                 feedConcMeqL[k] = molPerL * z * 1000.0;                            // meq / effective-L
                 ionNames[k] = compounds[i];
-                selectivity[k] = Config.GetSelectivity(feedStr.Phases[0].Compounds[compounds[i]].ConstantProperties.Formula);
+                ionFormulas[k] = feedStr.Phases[0].Compounds[compounds[i]].ConstantProperties.Formula;
+                selectivity[k] = Config.GetSelectivity(ionFormulas[k]);
             }
 
             // Hardness-related ions: Ca and Mg.
@@ -170,7 +172,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             {
                 // Calcium and magnesium are known by their formulas with charge, which name each
                 // alone; if several match, the last one in compound order is kept.
-                var name = feedStr.Phases[0].Compounds[ionNames[k]].ConstantProperties.Formula;
+                var name = ionFormulas[k];
                 if (name == "Ca+2") feedCaMeq = feedConcMeqL[k];
                 if (name == "Mg+2") feedMgMeq = feedConcMeqL[k];
             }
@@ -283,7 +285,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             double effCaMg = 0.0, effMg = 0.0;
             for (int k = 0; k < nIons; k++)
             {
-                var name = feedStr.Phases[0].Compounds[ionNames[k]].ConstantProperties.Formula;
+                var name = ionFormulas[k];
                 if (name == "Ca+2") effCaMg = Ce[k];
                 if (name == "Mg+2") effMg = Ce[k];
             }

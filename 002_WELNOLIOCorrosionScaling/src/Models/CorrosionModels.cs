@@ -153,12 +153,16 @@ namespace WELNOLIO.CorrosionScaling.Models
         private static double ReferencepH_CO2(double T_C, double pCO2_bar)
         {
             double T_K = T_C + 273.15;
-            double H2CO3 = 0.034 * Math.Exp(2400.0 * (1.0 / T_K - 1.0 / 298.15)) * pCO2_bar;
+            double H2CO3 = DissolvedCO2(T_K, pCO2_bar);
             double Ka1 = ElectrolyteSpeciation.Ka1_Carbonic(T_K);
             // Half the sum of pKa1-type terms: the pH of a CO2-only solution at this pCO2, with
             // H2CO3 from a Henry constant of 0.034 at 25°C.
             return -0.5 * (Math.Log10(Ka1) + Math.Log10(H2CO3));
         }
+
+        // Dissolved CO2 (mol/L): Henry's law with 0.034 mol/(L bar) at 25°C
+        private static double DissolvedCO2(double T_K, double pCO2_bar) =>
+            0.034 * Math.Exp(2400.0 * (1.0 / T_K - 1.0 / 298.15)) * pCO2_bar;
 
         // Mass transfer / velocity correction (simplified)
         private static double MassTransferFactor(double T_C, double velocity_ms,
@@ -199,9 +203,9 @@ namespace WELNOLIO.CorrosionScaling.Models
             // Mass transfer coefficient (m/s)
             double k_D = Sh * D_H / diameter_m;
 
-            // Mass-transfer limit Vm (mm/yr): dissolved CO2 (Henry's law as in ReferencepH_CO2, mol/m³)
-            // carried to the wall at k_D, one Fe per CO2 (55.845 g/mol, 7870 kg/m³).
-            double C_CO2 = 34.0 * Math.Exp(2400.0 * (1.0 / T_K - 1.0 / 298.15)) * pCO2_bar;
+            // Mass-transfer limit Vm (mm/yr): dissolved CO2 (mol/m³) carried to the wall at k_D, one Fe
+            // per CO2 (55.845 g/mol, 7870 kg/m³).
+            double C_CO2 = 1000.0 * DissolvedCO2(T_K, pCO2_bar);
             double Vm = k_D * C_CO2 * 0.055845 / 7870.0 * 3.1536e10;
 
             // de Waard-Lotz: 1/V = 1/Vr + 1/Vm, so V = Vr · Vm/(Vr + Vm).
