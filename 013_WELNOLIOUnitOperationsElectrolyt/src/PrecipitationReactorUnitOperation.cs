@@ -158,6 +158,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
             // Solver iterations (handles compound interaction)
             var c = (double[])cLiquid.Clone();
+            // Formula units of each salt the solver moves to the solid [mol/s].
+            var movedMoles = precipitates.ToDictionary(p => p, p => 0.0);
             bool changed = true;
             int  iter    = 0;
 
@@ -184,6 +186,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                     changed = true;
                     // deltaConc is in formula units per litre of the salt.
                     double deltaConc = SolvePrecipitation(ppt, formulas, c, gamma, Tmix, volumeL, Config);
+                    movedMoles[ppt] += deltaConc * volumeL;
 
                     // Reduce ion concentrations
                     var cNew = (double[])c.Clone();
@@ -217,27 +220,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 // Original Q (before precipitation) from inlet concentrations
                 ComputeIonProduct(ppt, formulas, cLiquid, gamma, Tmix, out double Qinitial, out double _unused);
 
-                double precipMoles = 0;
-                // A salt counts as precipitated only if its inlet ion product exceeded Ksp by more
-                // than a relative 1e-9.
-                bool isss = Qinitial > Ksp_T * (1 + 1e-9);
-                if (isss)
-                {
-                    // Precipitated moles = initial excess × volume
-                    foreach (var kv in ppt.IonPatterns)
-                    {
-                        int i = KspDatabase.FindCompoundIndex(kv.Key, formulas);
-                        if (i >= 0 && cLiquid[i] > 1e-20)
-                        {
-                            // Each ion's drop is divided by its stoichiometric coefficient to give
-                            // formula units, and the largest value over the ions is kept. Example:
-                            // 100 L, Ca 0.010→0.004 mol/L (coefficient 1) gives 0.6; F 0.020→0.008
-                            // mol/L (coefficient 2) also gives 0.6.
-                            double excess = (cLiquid[i] - c[i]) * volumeL / kv.Value;
-                            if (excess > precipMoles) precipMoles = excess;
-                        }
-                    }
-                }
+                // Precipitated moles are the formula units the solver moved for this salt, so an
+                // ion two salts share is counted once, in the salt that took it.
+                double precipMoles = movedMoles[ppt];
 
                 double mw_solid = ComputeSolidMW(ppt, names, formulas, feedStream);
                 // g/mol times mol/s divided by 1000 gives kg/s.

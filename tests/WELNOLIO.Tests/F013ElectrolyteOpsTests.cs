@@ -128,9 +128,9 @@ namespace WELNOLIO.Tests
         }
 
         /// <summary>Gypsum brines into a precipitation reactor and a carbonate water into an ion exchanger, "Carbonate ion" listed before "Calcium ion".</summary>
-        static HostRun Ions(string steps) => Program.Run("<Host><Plugin>" + typeof(IonExchangeUnitOperation).Assembly.Location + "</Plugin>" +
+        static HostRun Ions(string steps, string calciumBrine = "Water:0.9919, Calcium ion:0.0027, Chloride ion:0.0054") => Program.Run("<Host><Plugin>" + typeof(IonExchangeUnitOperation).Assembly.Location + "</Plugin>" +
             "<Compounds>Water, Carbonate ion, Calcium ion, Chloride ion, Sodium ion, SO4-2, Calcium carbonate</Compounds><PropertyPackage name='Ideal'/>" +
-            "<MaterialStream name='CaB' T='298.15' P='150000' molarflow='12' composition='Water:0.9919, Calcium ion:0.0027, Chloride ion:0.0054'/>" +
+            "<MaterialStream name='CaB' T='298.15' P='150000' molarflow='12' composition='" + calciumBrine + "'/>" +
             "<MaterialStream name='SB' T='298.15' P='120000' molarflow='8' composition='Water:0.99325, Sodium ion:0.0045, SO4-2:0.00225'/>" +
             "<MaterialStream name='C'/><MaterialStream name='Sl'/><UnitOperation name='PR' type='PrecipitationReactorUnitOperation'/>" +
             "<Connect from='CaB' to='PR'/><Connect from='SB' to='PR' toPort='1'/><Connect from='PR' to='C'/><Connect from='PR' to='Sl' fromPort='1'/>" +
@@ -153,6 +153,18 @@ namespace WELNOLIO.Tests
             var ix = U<IonExchangeUnitOperation>(r, "IX").Results;
             Assert.Equal(0, ix.FeedTotalHardness);
             Assert.Equal(1800 / ix.IonResults.Sum(i => i.FeedConcentration), ix.BedVolumesToBreakthrough, 9);
+        }
+
+        [Fact]
+        public void SaltsSharingCalciumEachReportTheCalciumTheyTook()
+        {
+            var r = Ions("<Calculate/>", "Water:0.9924, Calcium ion:0.0027, Chloride ion:0.0044, Carbonate ion:0.0005");
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            var res = U<PrecipitationReactorUnitOperation>(r, "PR").Results;
+            // Calcite and gypsum both form: each reports only its own share of the calcium, as the solid holds it.
+            Assert.Equal(N(r, "Sl", "Carbonate ion"), res.PrecipitateResults.Single(p => p.Formula == "CaCO3").PrecipitatedMoles, 12);
+            Assert.Equal(N(r, "Sl", "SO4-2"), res.PrecipitateResults.Single(p => p.Formula == "CaSO4").PrecipitatedMoles, 12);
+            Assert.Equal(S(r, "Sl").GetMassFlow(), res.OutletSolidMassFlow, 9);
         }
 
         [Fact]
