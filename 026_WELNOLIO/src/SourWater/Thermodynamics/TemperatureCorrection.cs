@@ -47,13 +47,13 @@ public static class TemperatureCorrection
     // H2S ⇌ H⁺ + HS⁻       Ka1 = 1.02e-7
     // HS⁻ ⇌ H⁺ + S²⁻      Ka2 = 1.3e-14
     // ΔH_Ka1 = +22100 J/mol (NBS tables, Wagman et al. 1982), ΔH_Ka2 = -16000 J/mol
-    public static double Ka1_H2S(double T_K) => VantHoff(Ka1_H2S_298, 22100, T_K);
+    public static double Ka1_H2S(double T_K) => VantHoff(Ka1_H2S_298, Constants.dH_Ka1_H2S, T_K);
     public static double Ka2_H2S(double T_K) => VantHoff(Ka2_H2S_298, -16000, T_K);
 
     // ─── NH3 + H₂O ⇌ NH4⁺ + OH⁻ ─────────────────────────────────────────
     // Kb = 1.8e-5
     // ΔH = +3600 J/mol (NBS tables, Wagman et al. 1982)
-    public static double Kb_NH3(double T_K) => VantHoff(Kb_NH3_298, 3600, T_K);
+    public static double Kb_NH3(double T_K) => VantHoff(Kb_NH3_298, Constants.dH_Kb_NH3, T_K);
 
     /// <summary>Ka_NH4 = Kw(T) / Kb_NH3(T)</summary>
     public static double Ka_NH4(double T_K) => Kw(T_K) / Kb_NH3(T_K);
