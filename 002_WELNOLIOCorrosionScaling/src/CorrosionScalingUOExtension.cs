@@ -568,8 +568,8 @@ namespace WELNOLIO.CorrosionScaling
             double[] comp = stream.GetOverallComposition();
             var compounds = stream.Phases[0].Compounds;
 
-            // Base ionic profile from stream composition (mol/kg water)
-            var ionic = ExtractIonicComposition(stream, compounds, comp);
+            // Base ionic profile from the liquid (phase 1), mol/kg water: the gas's CO2 is not dissolved
+            var ionic = ExtractIonicComposition(stream, compounds, stream.GetPhaseComposition(1));
 
             // CO2/H2S partial pressures
             double pCO2 = Override_pCO2_bar > 0
