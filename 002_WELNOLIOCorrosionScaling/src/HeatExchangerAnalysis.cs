@@ -1070,7 +1070,7 @@ namespace WELNOLIO.CorrosionScaling
 
         /// <summary>
         /// Rebuilds the ionic input dictionary from a finished speciation so it can be re-speciated
-        /// at each segment temperature. The sulfide total here sums only HS- and S2-.
+        /// at each segment temperature. The sulfide total here sums H2Saq, HS- and S2-.
         /// </summary>
         private static Dictionary<string, double> RebuildIonicFromSpec(SpeciationResult spec)
         {
@@ -1078,7 +1078,7 @@ namespace WELNOLIO.CorrosionScaling
             return new Dictionary<string, double>(StringComparer.OrdinalIgnoreCase)
             {
                 ["CT_carbonate"] = m.GetValueOrDefault("HCO3-", 0.0) + m.GetValueOrDefault("CO32-", 0.0) + m.GetValueOrDefault("CO2aq", 0.0),
-                ["CT_sulfide"]   = m.GetValueOrDefault("HS-", 0.0) + m.GetValueOrDefault("S2-", 0.0),
+                ["CT_sulfide"]   = m.GetValueOrDefault("H2Saq", 0.0) + m.GetValueOrDefault("HS-", 0.0) + m.GetValueOrDefault("S2-", 0.0),
                 ["SO42-"]        = m.GetValueOrDefault("SO42-", 0.0),
                 ["Ca2+"]         = m.GetValueOrDefault("Ca2+", 0.0),
                 ["Mg2+"]         = m.GetValueOrDefault("Mg2+", 0.0),

@@ -294,6 +294,8 @@ namespace WELNOLIO.CorrosionScaling.Models
                 ["S2-"]   = C_S2f,
                 // The neutral rest of the carbonate (dissolved CO2), so its total can be rebuilt.
                 ["CO2aq"] = totalCarbonate_molal - C_HCO3f - C_CO3f,
+                // The neutral rest of the sulfide (dissolved H2S), so its total can be rebuilt.
+                ["H2Saq"] = totalSulfide_molal - C_HSf - C_S2f,
             };
 
             // 4. Activity coefficients via extended Debye-Huckel
