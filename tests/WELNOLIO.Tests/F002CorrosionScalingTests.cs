@@ -114,5 +114,19 @@ namespace WELNOLIO.Tests
             double PH(string n) => (double)F004LifeCycleAssessmentTests.Extra(r.Flowsheet.SimulationObjects[n])["CSA_Sec0_pH_worst"];
             Assert.Equal(PH("PA"), PH("PB"), 2);
         }
+
+        [Fact]
+        public void StrongScalingAtLowTemperatureGetsACO2DoseForItsExcess()
+        {
+            // Hard Ca(HCO3)2 water at 40 °C: pH about 8.2 and LSI about 3.1, so CO2 injection lowers the pH by the excess.
+            var spec = ElectrolyteSpeciation.Compute(313.15, 200000, 0.04, 0, 0, 0.02, 0, 0, 0, 0, 0, 0, 0, 0);
+            var scaling = ScalingModels.Calculate(spec);
+            Assert.True(scaling.LSI > 2.5);
+            double Dose(double targetLSI) => InhibitorDosing.ScaleInhibitors(scaling, spec, 100, targetLSI)
+                .Single(i => i.Type == InhibitorType.pH_Adjustment_CO2).RecommendedDose_ppm;
+            // About 0.7 mol/kg of CO2 to reach pH 5 (a few percent of the water), less for a smaller excess.
+            Assert.InRange(Dose(0), 1e4, 1e5);
+            Assert.True(Dose(1) < Dose(0));
+        }
     }
 }

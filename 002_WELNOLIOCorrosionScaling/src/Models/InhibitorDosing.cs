@@ -237,9 +237,9 @@ namespace WELNOLIO.CorrosionScaling.Models
                 double LSI_after    = delta;
                 // Dose in ppm of CO₂, using 44000 mg/mol and the first carbonic dissociation
                 // constant at the fluid temperature.
-                double CO2_removal  = 44000.0 * Math.Pow(10, LSI_after) *
-                                      ElectrolyteSpeciation.Ka1_Carbonic(T_C + 273.15) /
-                                      Math.Pow(10, -(spec.pH - LSI_after));
+                double CO2_removal  = 44000.0 * (HCO3_mg / 61017.0) *
+                                      (Math.Pow(10, -(spec.pH - LSI_after)) - Math.Pow(10, -spec.pH)) /
+                                      ElectrolyteSpeciation.Ka1_Carbonic(T_C + 273.15);
                 return new InhibitorRecommendation
                 {
                     Type                = InhibitorType.pH_Adjustment_CO2,
