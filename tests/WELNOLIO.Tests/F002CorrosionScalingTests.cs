@@ -128,5 +128,16 @@ namespace WELNOLIO.Tests
             Assert.InRange(Dose(0), 1e4, 1e5);
             Assert.True(Dose(1) < Dose(0));
         }
+
+        [Fact]
+        public void ShortLifeAgainstTheRiskIntervalNeedsAction()
+        {
+            // 2.6 mm/yr for a year of the 9.53 mm wall leaves about 1.5 yr to the 3 mm minimum, under twice High risk's 2 yr interval.
+            var corrosion = new CorrosionResult { CR_CO2_mmyr = 2.6, RiskLevel = CorrosionRisk.High };
+            var today = new DateTime(2025, 1, 1);
+            var r = RemainingLifeAnalysis.Calculate(corrosion, new PipingComponentData { InstallationDate = today.AddYears(-1) }, today);
+            Assert.InRange(r.RemainingLife_yr, 1.4, 1.6);
+            Assert.Equal(IntegrityStatus.ActionRequired, r.Status);
+        }
     }
 }

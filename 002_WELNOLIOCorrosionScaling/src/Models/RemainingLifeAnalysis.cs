@@ -162,7 +162,9 @@ namespace WELNOLIO.CorrosionScaling.Models
             r.NextInspectionDate    = today.AddDays(nextInterval * 365.25);
 
             // ── Status ────────────────────────────────────────────────────
+            r.InspectionInterval_yr = ClassifyInspectionInterval(corrosionResult.RiskLevel);
             r.Status = ClassifyStatus(r, comp);
+            r.InspectionInterval_yr = nextInterval;
 
             // ── Warnings & recommendations ────────────────────────────────
             GenerateRecommendations(r, comp, corrosionResult);
@@ -195,8 +197,8 @@ namespace WELNOLIO.CorrosionScaling.Models
             if (r.RemainingLife_yr < 1.0)
                 return IntegrityStatus.ImmediateAttention;
 
-            // Uses the interval after capping, so the ratio depends on the half-life limit above;
-            // with that cap it trips only when the 0.25 yr floor applies.
+            // Uses the risk-based interval before the half-life cap, so the ratio does not depend
+            // on the half-life limit above.
             if (r.RemainingLife_yr < 2.0 * r.InspectionInterval_yr)
                 return IntegrityStatus.ActionRequired;
 
