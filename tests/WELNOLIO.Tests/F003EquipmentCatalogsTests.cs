@@ -5,6 +5,7 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
+using System.Threading;
 using System.Windows.Forms;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
@@ -197,6 +198,28 @@ namespace WELNOLIO.Tests
             Assert.Contains("2 stages", printed.Last());
             Shown(perK * 611, Num(printed.Last(), "Total power ="), 0);
             Assert.Contains("1 matching frame(s)", printed.Last());
+        }
+
+        [Fact]
+        public void ReciprocatingSizingReadsThePrefilledKAndZAlikeOnACommaLocale()
+        {
+            // 3000 Nm3/h from 2 to 20 bara, MW 17.38, the tab's k 1.3 and Z 1.0: German settings size it alike.
+            string Size(string culture)
+            {
+                var was = Thread.CurrentThread.CurrentCulture;
+                Thread.CurrentThread.CurrentCulture = new CultureInfo(culture);
+                try
+                {
+                    var w = new StringWriter();
+                    F004LifeCycleAssessmentTests.Errors(0, Program.Run("<Host><Plugin>" + typeof(PumpCatalogExtender).Assembly.Location + "</Plugin>" +
+                        "<Extender type='EquipmentCatalogHandler' item='Compressor Catalog'/><EditorInput control='Reciprocating Sizing' value='select'/>" +
+                        "<EditorInput control='Q (Nm³/h):' value='3000'/><EditorInput control='Ps (bara):' value='2'/><EditorInput control='Pd (bara):' value='20'/>" +
+                        "<EditorInput control='MW:' value='17.38'/><EditorInput control='Size Compressor' value='click'/><Release/></Host>", Path.GetTempPath(), w));
+                    return w.ToString().Split('\n').Single(l => l.Contains("Total power ="));
+                }
+                finally { Thread.CurrentThread.CurrentCulture = was; }
+            }
+            Assert.Equal(Size(""), Size("de-DE"));
         }
 
         [Fact]

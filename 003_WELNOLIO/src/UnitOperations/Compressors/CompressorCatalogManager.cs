@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using System.Drawing;
+using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
 namespace WELNOLIO.UnitOperations.Compressors
@@ -478,8 +479,8 @@ namespace WELNOLIO.UnitOperations.Compressors
                 // references, and the message box reports it.
                 var gas = _catalog.GetGasReferences().First(g => g.Name == _cboPGas.SelectedItem.ToString());
                 CentrifugalOperatingPoint op = _catalog.EvaluateCentrifugal(frame,
-                    double.Parse(_txtPQ.Text), double.Parse(_txtPN.Text),
-                    double.Parse(_txtPPs.Text), double.Parse(_txtPTs.Text),
+                    double.Parse(_txtPQ.Text, CultureInfo.InvariantCulture), double.Parse(_txtPN.Text, CultureInfo.InvariantCulture),
+                    double.Parse(_txtPPs.Text, CultureInfo.InvariantCulture), double.Parse(_txtPTs.Text, CultureInfo.InvariantCulture),
                     gas.MW, gas.k, gas.Zref);
                 _lblPerfResult.Text =
                     $"Q={op.InletFlowAm3h:F0} Am³/h  |  Hp={op.PolytropicHeadKJkg:F1} kJ/kg  |  " +
@@ -521,9 +522,9 @@ namespace WELNOLIO.UnitOperations.Compressors
                 // All seven inputs must parse. The flow is in Nm³/h here, not the actual m³/h used
                 // on the other tabs. MW has no default, so it must be entered.
                 RecipSizingResult res = _catalog.SizeReciprocating(
-                    double.Parse(_txtRQ.Text), double.Parse(_txtRPs.Text),
-                    double.Parse(_txtRPd.Text), double.Parse(_txtRTs.Text),
-                    double.Parse(_txtRMW.Text), double.Parse(_txtRk.Text), double.Parse(_txtRZ.Text));
+                    double.Parse(_txtRQ.Text, CultureInfo.InvariantCulture), double.Parse(_txtRPs.Text, CultureInfo.InvariantCulture),
+                    double.Parse(_txtRPd.Text, CultureInfo.InvariantCulture), double.Parse(_txtRTs.Text, CultureInfo.InvariantCulture),
+                    double.Parse(_txtRMW.Text, CultureInfo.InvariantCulture), double.Parse(_txtRk.Text, CultureInfo.InvariantCulture), double.Parse(_txtRZ.Text, CultureInfo.InvariantCulture));
                 _lblRecipResult.Text =
                     $"{res.NumberOfStages} stages  |  Total power = {res.TotalShaftPowerKW:F0} kW  |  " +
                     $"{res.MatchingFrames.Count} matching frame(s)";
