@@ -53,7 +53,7 @@ namespace WELNOLIO.UnitOperations.Pumps
 
             // EfficiencyDesign is a 0–1 fraction, while Eficiencia takes percent, so 0.78 becomes
             // 78.0.
-            pumpUO.Eficiencia = EfficiencyDesign * 100.0;
+            if (EfficiencyDesign > 0) pumpUO.Eficiencia = EfficiencyDesign * 100.0;
 
             // Store EquipmentDB data as extra properties if the pump UO supports it
             try
