@@ -155,6 +155,20 @@ namespace WELNOLIO.Tests
             Assert.Equal(75, ((Pump)r.Flowsheet.SimulationObjects["P-301"]).Eficiencia);
         }
 
+        [Fact]
+        public void PumpWhoseFirstFrameListsNoImpellersIsShown()
+        {
+            // API610-OH2's first frame with an empty impeller list: selecting the pump shows it.
+            var dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "f003-no-impellers")).FullName;
+            var catalogue = JObject.Parse(Res("IndustrialPumpCatalog.json"));
+            catalogue["pumps"][0]["sizes"][0]["impeller_diameters_mm"] = new JArray();
+            File.WriteAllText(Path.Combine(dir, "pumps.json"), catalogue.ToString());
+            var r = Host("<Extender type='EquipmentCatalogHandler' item='Pump Catalog'/>" +
+                "<EditorInput control='Open Catalog' value='click'><Dialog button='Open'><DialogInput control='File name:' file='pumps.json'/></Dialog></EditorInput>" +
+                "<EditorInput control='TreeView' value='API610-OH2'/>", dir);
+            F004LifeCycleAssessmentTests.Errors(0, r);
+        }
+
         // The MB-450 frame (d = 0.45 m) on methane at 8000 Am3/h, 11000 rpm, 10 bara, 303 K: phi = Q/(n d^3) lies
         // between the 100 % line's points 0.12 (psi 30.6, eta 0.80) and 0.14 (29.6, 0.82); h = psi n^2 d^2.
         static readonly double n = 11000 / 60.0, d = 0.45, q = 8000 / 3600.0, phi = q / (n * d * d * d),

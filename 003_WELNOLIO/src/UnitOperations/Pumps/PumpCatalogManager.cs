@@ -352,7 +352,7 @@ namespace WELNOLIO.UnitOperations.Pumps
                 // reassigned. The next two lines then set the size and impeller explicitly.
                 if (cmb.Items.Count > 0) cmb.SelectedIndex = 0;
                 _selectedCurveSize = sz;
-                _selectedImpeller = sz.ImpellerDiameters[0].ToString();
+                _selectedImpeller = sz.ImpellerDiameters.Any() ? sz.ImpellerDiameters[0].ToString() : null;
             }
         }
 
