@@ -306,6 +306,21 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ValveWindowOpensWithTheRatingsOfTheFirstClass()
+        {
+            var r = Program.Run("<Host><Plugin>" + typeof(PumpCatalogExtender).Assembly.Location + "</Plugin>" +
+                "<Extender type='EquipmentCatalogHandler' item='Valve Catalog'/><EditorInput control='P-T Ratings' value='select'/></Host>", Path.GetTempPath(), new StringWriter());
+            try
+            {
+                F004LifeCycleAssessmentTests.Errors(0, r);
+                IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
+                var page = All(Application.OpenForms.OfType<ValveCatalogManager>().Single()).OfType<TabPage>().Single(t => t.Text == "P-T Ratings");
+                Assert.Equal(10, page.Controls.OfType<DataGridView>().Single().Rows.Count);
+            }
+            finally { Program.Run("<Host><CloseEditors/></Host>", Path.GetTempPath(), new StringWriter()); }
+        }
+
+        [Fact]
         public void IsaSizingGivesCvChokedFlowAndMatchesForLiquidGasAndSteam()
         {
             var liquid = Printed("Editor input: Size Valve", 0);

@@ -45,6 +45,7 @@ namespace WELNOLIO.UnitOperations.Valves
             RefreshGrid(_catalog.GetAllValves());
             LoadMaterials();
             LoadTrims();
+            LoadPT();
             // Font adjustment is best-effort; any exception from it is ignored so that the dialog
             // still opens.
             try { WELNOLIO.ExtensionMethods.FormExtensions.ChangeDefaultFont(this); } catch { }
