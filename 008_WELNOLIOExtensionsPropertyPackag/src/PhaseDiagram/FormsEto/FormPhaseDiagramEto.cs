@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using Eto.Drawing;
@@ -456,6 +457,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram.FormsEt
             if (_btnActCalc != null) _btnActCalc.Enabled = !busy;
             if (_btnBinCalc != null) _btnBinCalc.Enabled = !busy;
             if (_btnTernCalc != null) _btnTernCalc.Enabled = !busy;
+            if (_ddPP != null) _ddPP.Enabled = !busy;
+            if (_ddStream != null) _ddStream.Enabled = !busy;
         }
 
         // ==================== Calculations ====================
@@ -536,7 +539,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram.FormsEt
             // Temperatures are exported in °C with two decimals and solubility with four, matching
             // the grid.
             ExportCsv(_lastSolubility?.Points, "T_C,Solubility_mol_kg",
-                      p => string.Format("{0:F2},{1:F4}", p.Temperature - 273.15, p.Concentration));
+                      p => string.Format(CultureInfo.InvariantCulture, "{0:F2},{1:F4}", p.Temperature - 273.15, p.Concentration));
         }
 
         private void RunActivity()
@@ -594,7 +597,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram.FormsEt
         private void ExportActivityCsv()
         {
             ExportCsv(_lastActivity?.Points, "Molality,Gamma,LogGamma,GammaMean,LogGammaMean",
-                      p => string.Format("{0:F4},{1:F6},{2:F6},{3:F6},{4:F6}",
+                      p => string.Format(CultureInfo.InvariantCulture, "{0:F4},{1:F6},{2:F6},{3:F6},{4:F6}",
                           p.Molality, p.Gamma, p.LogGamma,
                           p.MeanIonicGamma, p.LogMeanIonicGamma));
         }
@@ -665,8 +668,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram.FormsEt
                 sw.WriteLine("Reaction,T_C,MassFraction,Molality_mol_per_kg");
                 foreach (var branch in _lastBinary.Branches)
                     foreach (var p in branch.Points)
-                        sw.WriteLine(string.Format("{0},{1:F2},", branch.ReactionName, p.Temperature - 273.15)
-                            + string.Format("{0:F5},{1:F4}", p.MassFraction, p.Molality));
+                        sw.WriteLine(string.Format(CultureInfo.InvariantCulture, "{0},{1:F2},", branch.ReactionName, p.Temperature - 273.15)
+                            + string.Format(CultureInfo.InvariantCulture, "{0:F5},{1:F4}", p.MassFraction, p.Molality));
             }
             _lblStatus.Text = "Exported to " + Path.GetFileName(dlg.FileName);
         }
