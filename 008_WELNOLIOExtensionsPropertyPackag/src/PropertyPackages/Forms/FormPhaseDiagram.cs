@@ -337,6 +337,13 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
 
         private void btnBinCalc_Click(object sender, EventArgs e)
         {
+            if (PropertyPackage?.CurrentMaterialStream == null)
+            {
+                MessageBox.Show("Please select a material stream.", "Phase Diagram",
+                    MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                return;
+            }
+
             double Tmin = (double)nudBinTmin.Value + 273.15;
             double Tmax = (double)nudBinTmax.Value + 273.15;
             int nT = (int)nudBinPoints.Value;
