@@ -218,8 +218,8 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
             double u = rng.NextDouble();
             double mode = (min + max) / 2.0;
             if (u < 0.5)
-                return min + Math.Sqrt(2.0 * u * (mode - min) * (max - min)) / (max - min) * (mode - min);
-            return max - Math.Sqrt(2.0 * (1.0 - u) * (max - mode) * (max - min)) / (max - min) * (max - mode);
+                return min + Math.Sqrt(u * (mode - min) * (max - min));
+            return max - Math.Sqrt((1.0 - u) * (max - mode) * (max - min));
         }
 
         private static double Percentile(List<double> sorted, double pct)
