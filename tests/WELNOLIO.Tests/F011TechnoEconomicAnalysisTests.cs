@@ -66,6 +66,20 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void TheCashFlowChartHasOneValuePerYearUnderADecimalComma()
+        {
+            var fs = Plant().Flowsheet;
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                var report = TEAApi.Analyze(fs).MarkdownReport;
+                Assert.Equal(22, Regex.Match(report, @"line \[(.*)\]").Groups[1].Value.Split(',').Length);
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+        }
+
+        [Fact]
         public void ARunAgainPricesTheKeptMapsAtTheNewHoursWithTheirEdits()
         {
             var fs = Plant().Flowsheet;

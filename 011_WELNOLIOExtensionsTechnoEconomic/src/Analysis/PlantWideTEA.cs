@@ -465,7 +465,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                     cfLabels.Add(string.Format("\"{0}\"", row.Year));
                     // Chart values are in millions of dollars with two decimals. Each year label
                     // is quoted so that the Mermaid x-axis treats it as a category.
-                    cfValues.Add(string.Format("{0:F2}", row.CumulativeCashFlow / 1e6));
+                    cfValues.Add(string.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F2}", row.CumulativeCashFlow / 1e6));
                 }
                 sb.AppendLine("```mermaid");
                 sb.AppendLine("xychart-beta");
