@@ -80,6 +80,16 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void AVesselWeighsItsSteelShell()
+        {
+            var v = new VesselSizer { WL = 20, RhoL = 800, WV = 5, RhoV = 10 };
+            v.CalculateFromProperties();
+            double D = (v.DV + v.DH) / 2, L = (v.AV + v.AH) / 2;
+            // A 2.5 mm steel wall (7890 kg/m3) over the cylinder and two hemispherical heads.
+            Assert.InRange(v.EstimateWeight() / (Math.PI * D * (L + D) * 0.0025 * 7890), 0.99, 1.0);
+        }
+
+        [Fact]
         public void ARunAgainPricesTheKeptMapsAtTheNewHoursWithTheirEdits()
         {
             var fs = Plant().Flowsheet;

@@ -82,7 +82,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.CostEstimation
             double D = (DV + DH) / 2;
             double e = D - 0.005;
             double L = (AH + AV) / 2;
-            double Sc = Math.PI * (D - e) * L / 2;
+            double Sc = Math.PI * (D * D - e * e) * L / 4;
             double Sh = 4.0 / 3.0 * Math.PI * (Math.Pow(D / 2, 3) - Math.Pow(e / 2, 3));
             // The shell volume is multiplied by 7890 to give a weight; NaN from bad sizes is
             // reported as 0.
