@@ -418,6 +418,8 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.FormsEto
                 return;
             }
 
+            if (!_tabs.Enabled) return;
+            _tabs.Enabled = false;
             _lblSummary.Text = "Running analysis...";
             // The analysis runs off the UI thread so the window stays responsive. All control
             // updates are marshalled back through Invoke.
@@ -436,6 +438,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.FormsEto
 
                 Application.Instance.Invoke(() =>
                 {
+                    _tabs.Enabled = true;
                     // On error the previous result and grids are left as they were.
                     if (error != null)
                     {
