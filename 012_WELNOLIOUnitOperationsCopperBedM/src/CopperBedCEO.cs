@@ -15,8 +15,8 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
     {
         /// <summary>
         /// SorbentMass is in kg, as the µg arithmetic in MercuryAdsorptionModel assumes. With these
-        /// defaults BedVolume = 1000 / 700 / (1 - 0.4) = 2.381 m3. VoidFraction must stay below 1
-        /// and BulkDensity above 0, or BedVolume becomes infinite or negative.
+        /// defaults BedVolume = 1000 / 700 = 1.429 m3. BulkDensity must stay above 0, or
+        /// BedVolume becomes infinite or negative.
         /// </summary>
         public double SorbentMass { get; set; } = 1000.0;
         public double BulkDensity { get; set; } = 700.0;
@@ -27,7 +27,7 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
         public double ParticleSphericity { get; set; } = 1.0;
 
         /// <summary>Total vessel bed volume derived from mass and bulk density.</summary>
-        public double BedVolume => SorbentMass / BulkDensity / (1.0 - VoidFraction);
+        public double BedVolume => SorbentMass / BulkDensity;
 
         #region serialization
 
