@@ -150,6 +150,22 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void EditorReadsADecimalCommaAndKeepsTheFeedWhenRefusingAStreamInUse()
+        {
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                var r = Run("<MaterialStream name='Gas2'/><UnitOperation name='HGB' type='CopperBedMercuryAdsorberUnitOperation'/><Connect from='Gas2' to='HGB'/>" +
+                            "<Editor object='HGA' keepOpen='true'/><EditorInput control='gridInput' row='Void Fraction' value='0,45'/>" +
+                            "<EditorInput control='gridFeeds' row='0' column='2' value='Gas2'/><CloseEditors/>");
+                Assert.Equal(0.45, Bed(r).Config.Bed.VoidFraction);
+                Assert.Equal("Feed", Bed(r).GraphicObject.InputConnectors[0].AttachedConnector?.AttachedFrom.Tag);
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+        }
+
+        [Fact]
         public void EditorOpensAndAnEditChangesTheNextCalculation()
         {
             var png = Path.Combine(Path.GetTempPath(), "f012-editor.png");

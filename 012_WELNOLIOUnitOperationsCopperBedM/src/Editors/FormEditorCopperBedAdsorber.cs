@@ -395,10 +395,10 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
             if (string.IsNullOrEmpty(tag)) return;
             var cfg = SimObject.Config;
             // When parsing fails, v stays 0, so any numeric field below takes 0. NumberStyles.Any
-            // with the invariant culture accepts exponent text such as "1.5E-05", which matches
+            // with the current culture accepts exponent text such as "1.5E-05", which matches
             // how b0 and k_v are shown.
             double.TryParse(val, System.Globalization.NumberStyles.Any,
-                System.Globalization.CultureInfo.InvariantCulture, out double v);
+                System.Globalization.CultureInfo.CurrentCulture, out double v);
 
             switch (tag)
             {
@@ -504,12 +504,12 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
                 var target = fs.GetFlowsheetSimulationObject(newVal).GraphicObject;
                 if (direction == "In")
                 {
-                    if (connector.IsAttached)
-                        try { fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO); }
-                        catch (Exception ex) { fs.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError); }
                     // A feed must come from the target's first output connector. If that connector
                     // is already in use, nothing is connected and the message is shown instead.
                     if (target.OutputConnectors[0].IsAttached) { fs.ShowMessage("Selected object already connected.", WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                    if (connector.IsAttached)
+                        try { fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO); }
+                        catch (Exception ex) { fs.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError); }
                     try { fs.ConnectObjects(target, myGO, 0, myGO.InputConnectors.IndexOf(connector)); }
                     catch (Exception ex) { fs.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
