@@ -244,7 +244,8 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
                 results.MassTransferCorrection = delta_t;
 
                 double t_age = cfg.BedAgeHours * 3600.0;
-                C_out = WheelerJonasOutletConcentration(C_in_actual, t_b, cfg.k_v, t_age);
+                C_out = WheelerJonasOutletConcentration(C_in_actual,
+                  double.IsPositiveInfinity(t_b) ? t_b : t_s, cfg.k_v, t_age);
                 // A zero breakthrough time counts as fully saturated, and an infinite t_b gives 0.
                 results.BedSaturationFraction = t_b > 0.0 ? Math.Min(1.0, t_age / t_b) : 1.0;
             }

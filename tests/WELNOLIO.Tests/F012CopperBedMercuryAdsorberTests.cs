@@ -65,6 +65,17 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void AtItsLifetimeTheBedLetsThroughTheBreakthroughSpec()
+        {
+            var cfg = new CopperBedConfiguration { OperationMode = CopperBedOperationMode.WheelerJonas };
+            var res = new CopperBedResults();
+            MercuryAdsorptionModel.Calculate(cfg, 400, 5e6, 303.15, 1984, 0.25, res);
+            cfg.BedAgeHours = res.BedLifetimeSeconds / 3600;
+            MercuryAdsorptionModel.Calculate(cfg, 400, 5e6, 303.15, 1984, 0.25, res);
+            Assert.Equal(cfg.BreakthroughConcentrationNm3, res.OutletHgConcentrationNm3, 6);
+        }
+
+        [Fact]
         public void MissingFeedGivesTheCodesOwnError()
         {
             var r = Program.Run("<Host><Plugin>" + typeof(CopperBedMercuryAdsorberUnitOperation).Assembly.Location + "</Plugin>" +
