@@ -1,6 +1,8 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
 using System.Xml.Linq;
 using SkiaSharp;
 using WELNOLIO.Host;
@@ -261,6 +263,27 @@ namespace WELNOLIO.Tests
             Assert.Equal(ActivityCoefficientModel.Ideal, U<PrecipitationReactorUnitOperation>(r, "PR").Config.ActivityModel);
             Assert.Equal(0.0155, U<PrecipitationReactorUnitOperation>(r, "PR").Results.PrecipitateResults[0].PrecipitatedMoles, 4);
             Assert.Equal(0.215, U<ReverseOsmosisUnitOperation>(r, "RO").Results.Recovery, 3);
+        }
+
+        [Theory]
+        [InlineData("PR", "Use Inlet Temperature", "No")]
+        public void AComboPickedInAnEditorRebuildsItsParameterRows(string unit, string row, string value)
+        {
+            // The user picks the other item, then moves to another row, which commits the pick.
+            Run("<Editor object='" + unit + "' keepOpen='true'/><EditorInput control='tabControl1' value='Parameters'/>");
+            try
+            {
+                var form = Application.OpenForms.Cast<Form>().Last(f => f.GetType().Name.StartsWith("FormEditor"));
+                var grid = (DataGridView)form.GetType().GetField("gridInput", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+                DataGridViewCell Cell() => grid.Rows.Cast<DataGridViewRow>().First(x => (string)x.Cells[0].Value == row).Cells[1];
+                grid.CurrentCell = Cell();
+                grid.BeginEdit(false);
+                ((ComboBox)grid.EditingControl).SelectedItem = value;
+                grid.CurrentCell = grid.Rows[grid.CurrentCell.RowIndex == 0 ? 1 : 0].Cells[1];
+                Application.DoEvents();
+                Assert.Equal(value, Cell().Value);
+            }
+            finally { Program.Run("<Host><CloseEditors/></Host>", Path.GetTempPath(), new StringWriter()); }
         }
 
         [Fact]

@@ -393,9 +393,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                 // PopulateParameters clears and re-adds every row, which raises CellValueChanged
                 // again. Loaded is dropped around the rebuild so those events are ignored. The
                 // rebuild regrays the Outlet Temperature row to match the new flag.
-                Loaded = false;
-                PopulateParameters();
-                Loaded = true;
+                BeginInvoke((Action)(() =>
+                {
+                    Loaded = false;
+                    PopulateParameters();
+                    Loaded = true;
+                }));
                 return;
             }
             if (tag == P_TOUT)
@@ -408,9 +411,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                 SimObject.Config.UseInletPressure = v == "Yes";
                 // This follows the same guarded rebuild as the inlet-temperature toggle, so the
                 // Outlet Pressure row's gray state follows the flag.
-                Loaded = false;
-                PopulateParameters();
-                Loaded = true;
+                BeginInvoke((Action)(() =>
+                {
+                    Loaded = false;
+                    PopulateParameters();
+                    Loaded = true;
+                }));
             }
             else if (tag == P_PFIX)
             {
