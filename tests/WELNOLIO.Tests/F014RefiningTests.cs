@@ -309,5 +309,27 @@ namespace WELNOLIO.Tests
             }
             finally { form.Close(); }
         }
+
+        // Under a comma-decimal culture the editor shows "95,5" for 95.5 and reads it back so.
+        [Theory]
+        [InlineData("AmineUnitOperation", "H2S Removal", "H2SRemovalFraction", 0.955)]
+        public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
+        {
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            var fs = new Flowsheet { Log = TextWriter.Null };
+            var u = Create(type, fs);
+            u.DisplayEditForm();
+            var form = fs.Forms.Single();
+            try
+            {
+                Application.DoEvents();
+                var grid = (DataGridView)form.GetType().GetField("gridInput", BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance).GetValue(form);
+                grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == row).Cells[1].Value = "95,5";
+                var cfg = u.GetType().GetProperty("Config").GetValue(u);
+                Assert.Equal(expected, (double)cfg.GetType().GetProperty(member).GetValue(cfg), 9);
+            }
+            finally { form.Close(); CultureInfo.CurrentCulture = culture; }
+        }
     }
 }

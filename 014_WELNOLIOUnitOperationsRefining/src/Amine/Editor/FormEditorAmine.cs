@@ -166,18 +166,18 @@ namespace WELNOLIO.UnitOperations.Refining.Amine.Editor
             double num;
             switch (tag)
             {
-                // Input is parsed with the invariant culture, so "." is the decimal separator. If
+                // Input is parsed with the current culture, matching how values are displayed. If
                 // parsing fails, num is 0, and 0 is what gets converted and stored.
-                case P_T: double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out num); c.OperatingTemperature = num.ConvertToSI(units.temperature); break;
-                case P_P: double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out num); c.OperatingPressure = num.ConvertToSI(units.pressure); break;
+                case P_T: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.OperatingTemperature = num.ConvertToSI(units.temperature); break;
+                case P_P: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.OperatingPressure = num.ConvertToSI(units.pressure); break;
                 // The grid shows percent and Config stores a fraction: entering 99.5 stores 0.995,
                 // which is shown again as 99.5.
-                case P_H2S_REM: double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out num); c.H2SRemovalFraction = num / 100.0; break;
-                case P_CO2_REM: double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out num); c.CO2RemovalFraction = num / 100.0; break;
-                case P_HC_SLIP: double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out num); c.HydrocarbonSlipFraction = num / 100.0; break;
+                case P_H2S_REM: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.H2SRemovalFraction = num / 100.0; break;
+                case P_CO2_REM: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.CO2RemovalFraction = num / 100.0; break;
+                case P_HC_SLIP: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.HydrocarbonSlipFraction = num / 100.0; break;
                 // The circulation ratio is stored exactly as typed, with no unit conversion. The
                 // row's unit label is fixed text.
-                case P_AMINE: double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out num); c.AmineCirculationLmolPerMolH2S = num; break;
+                case P_AMINE: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.AmineCirculationLmolPerMolH2S = num; break;
                 case P_H2S_CPD: c.H2SCompound = val; break;
                 case P_CO2_CPD: c.CO2Compound = val; break;
             }
