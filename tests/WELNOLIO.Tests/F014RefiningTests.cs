@@ -196,6 +196,30 @@ namespace WELNOLIO.Tests
             Assert.Equal("checked 2024", u.Annotation);
         }
 
+        // Picking, for a fed inlet, a stream that already feeds another unit is refused: the inlet keeps its feed.
+        [Theory]
+        [InlineData("BlenderUnitOperation")]
+        public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
+        {
+            var fs = new Flowsheet { Log = TextWriter.Null };
+            var u = Create(type, fs);
+            fs.AddObject((UnitOpBaseClass)Activator.CreateInstance(u.GetType()), "V");
+            fs.AddObject(new MaterialStream(), "A");
+            fs.AddObject(new MaterialStream(), "B");
+            fs.ConnectObjects(fs.GraphicObjects["A"], u.GraphicObject, 0, 0);
+            fs.ConnectObjects(fs.GraphicObjects["B"], fs.GraphicObjects["V"], 0, 0);
+            u.DisplayEditForm();
+            var form = fs.Forms.Single();
+            try
+            {
+                Application.DoEvents();
+                ((DataGridView)form.GetType().GetField("gridFeeds", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).Rows[0].Cells[2].Value = "B";
+                Assert.Contains(fs.Messages, m => m.Item2 == "Selected object already connected.");
+                Assert.Equal("A", u.GraphicObject.InputConnectors[0].AttachedConnector?.AttachedFrom.Tag);
+            }
+            finally { form.Close(); }
+        }
+
         [Fact]
         public void PropertiesConvertUnits()
         {

@@ -299,17 +299,6 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                 IGraphicObject graphicObject2 = flowsheet.GetFlowsheetSimulationObject(objID).GraphicObject;
                 if (direction == "In")
                 {
-                    if (connector.IsAttached)
-                    {
-                        try
-                        {
-                            flowsheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, graphicObject);
-                        }
-                        catch (Exception ex)
-                        {
-                            flowsheet.ShowMessage(ex.Message, IFlowsheet.MessageType.GeneralError);
-                        }
-                    }
                     // For an energy connector the link runs the other way: this object connects
                     // into input 0 of the selected object.
                     if (connector.IsEnergyConnector)
@@ -321,6 +310,10 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                         }
                         try
                         {
+                            if (connector.IsAttached)
+                            {
+                                flowsheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, graphicObject);
+                            }
                             flowsheet.ConnectObjects(graphicObject, graphicObject2, 0, 0);
                         }
                         catch (Exception ex)
@@ -339,6 +332,10 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                         }
                         try
                         {
+                            if (connector.IsAttached)
+                            {
+                                flowsheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, graphicObject);
+                            }
                             // Stream outlet 0 is wired to the inlet port that matches this row,
                             // found by its position in InputConnectors.
                             flowsheet.ConnectObjects(graphicObject2, graphicObject, 0, graphicObject.InputConnectors.IndexOf(connector));
