@@ -337,6 +337,7 @@ namespace WELNOLIO.Tests
         // Under a comma-decimal culture the editor shows "95,5" for 95.5 and reads it back so.
         [Theory]
         [InlineData("AmineUnitOperation", "H2S Removal", "H2SRemovalFraction", 0.955)]
+        [InlineData("ClausUnitOperation", "Sulfur Recovery", "SulfurRecoveryFraction", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

@@ -194,16 +194,16 @@ namespace WELNOLIO.UnitOperations.Refining.Claus.Editor
             if (string.IsNullOrEmpty(tag)) return;
             var c = SimObject.Config;
             double v;
-            // Parsed with the invariant culture. The compound cases below ignore v and store the
-            // raw text.
-            double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out v);
+            // Parsed with the current culture, matching the displayed format. The compound cases
+            // below ignore v and store the raw text.
+            bool ok = double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.CurrentCulture, out v);
             switch (tag)
             {
-                case P_T: c.OperatingTemperature = v.ConvertToSI(units.temperature); break;
-                case P_P: c.OperatingPressure = v.ConvertToSI(units.pressure); break;
+                case P_T: if (ok) c.OperatingTemperature = v.ConvertToSI(units.temperature); break;
+                case P_P: if (ok) c.OperatingPressure = v.ConvertToSI(units.pressure); break;
                 // Percent back to fraction. An entry of 95 is stored as 0.95.
-                case P_REC: c.SulfurRecoveryFraction = v / 100.0; break;
-                case P_HEAT: c.HeatReleasePerMolH2S = v; break;
+                case P_REC: if (ok) c.SulfurRecoveryFraction = v / 100.0; break;
+                case P_HEAT: if (ok) c.HeatReleasePerMolH2S = v; break;
                 case P_H2S: c.H2SCompound = val; break;
                 case P_SUR: c.SulfurSurrogate = val; break;
                 case P_H2O: c.WaterCompound = val; break;
