@@ -199,6 +199,7 @@ namespace WELNOLIO.Tests
         // Picking, for a fed inlet, a stream that already feeds another unit is refused: the inlet keeps its feed.
         [Theory]
         [InlineData("BlenderUnitOperation")]
+        [InlineData("CokerUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };
@@ -338,6 +339,7 @@ namespace WELNOLIO.Tests
         [Theory]
         [InlineData("AmineUnitOperation", "H2S Removal", "H2SRemovalFraction", 0.955)]
         [InlineData("ClausUnitOperation", "Sulfur Recovery", "SulfurRecoveryFraction", 0.955)]
+        [InlineData("CokerUnitOperation", "Dry Gas of Total Gas", "DryGasOfTotalGas", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

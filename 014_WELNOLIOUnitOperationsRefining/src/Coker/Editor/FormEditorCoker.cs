@@ -246,7 +246,8 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
             // Rows without a tag are not parameters and are ignored.
             if (string.IsNullOrEmpty(tag)) return;
             var cfg = this.SimObject.Config;
-            double.TryParse(val, System.Globalization.NumberStyles.Any, CultureInfo.InvariantCulture, out double dval);
+            bool parsed = double.TryParse(val, System.Globalization.NumberStyles.Any, CultureInfo.CurrentCulture, out double dval);
+            if (!parsed && tag != P_DGSUR && tag != P_LPGSUR && tag != P_NAPSUR && tag != P_LGOSUR) return;
             // Tags are the row tags set in PopulateParameters. A tag that matches no case changes
             // nothing.
             switch (tag)
@@ -356,17 +357,17 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
             var selGO = myFS.GetFlowsheetSimulationObject(oldvalue).GraphicObject;
             if (direction == "In")
             {
-                if (connector.IsAttached)
-                {
-                    try { myFS.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO); }
-                    catch (Exception ex) { myFS.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError, ""); }
-                }
                 if (connector.IsEnergyConnector)
                 {
                     if (selGO.InputConnectors[0].IsAttached)
                     {
                         myFS.ShowMessage("Selected object already connected.", WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError, "");
                         return;
+                    }
+                    if (connector.IsAttached)
+                    {
+                        try { myFS.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO); }
+                        catch (Exception ex) { myFS.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError, ""); }
                     }
                     try { myFS.ConnectObjects(myGO, selGO, 0, 0); }
                     catch (Exception ex) { myFS.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError, ""); }
@@ -379,6 +380,11 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
                     {
                         myFS.ShowMessage("Selected object already connected.", WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError, "");
                         return;
+                    }
+                    if (connector.IsAttached)
+                    {
+                        try { myFS.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO); }
+                        catch (Exception ex) { myFS.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError, ""); }
                     }
                     try { myFS.ConnectObjects(selGO, myGO, 0, myGO.InputConnectors.IndexOf(connector)); }
                     catch (Exception ex) { myFS.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError, ""); }
