@@ -200,6 +200,7 @@ namespace WELNOLIO.Tests
         [Theory]
         [InlineData("BlenderUnitOperation")]
         [InlineData("CokerUnitOperation")]
+        [InlineData("FCCUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };

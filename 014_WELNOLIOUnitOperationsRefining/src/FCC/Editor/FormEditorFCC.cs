@@ -305,7 +305,8 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
             double d;
             // Typed values are read with the invariant culture, so "." is the decimal separator
             // whatever number format is used for display.
-            double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out d);
+            if (!double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out d)
+                && tag != P_YMETHOD && !tag.EndsWith("Surrogate")) return;
             switch (tag)
             {
                 // Only names that parse as FCCYieldMethod are applied, so the combo items "Slate"
@@ -420,17 +421,16 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
 
             if (direction == "In")
             {
-                if (connector.IsAttached)
-                {
-                    try { fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO); }
-                    catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
-                }
                 // For an energy port this unit is the source: it connects from its port 0 to input
                 // 0 of the chosen object, so that input must be free.
                 if (connector.IsEnergyConnector)
                 {
                     if (obj.InputConnectors[0].IsAttached) { fs.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
-                    try { fs.ConnectObjects(myGO, obj, 0, 0); }
+                    try
+                    {
+                        if (connector.IsAttached) fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO);
+                        fs.ConnectObjects(myGO, obj, 0, 0);
+                    }
                     catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
                 else
@@ -438,7 +438,11 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
                     // A material inlet needs output 0 of the chosen stream to be free. It is
                     // connected to the port's own position in InputConnectors.
                     if (obj.OutputConnectors[0].IsAttached) { fs.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
-                    try { fs.ConnectObjects(obj, myGO, 0, myGO.InputConnectors.IndexOf(connector)); }
+                    try
+                    {
+                        if (connector.IsAttached) fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, myGO);
+                        fs.ConnectObjects(obj, myGO, 0, myGO.InputConnectors.IndexOf(connector));
+                    }
                     catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
             }
