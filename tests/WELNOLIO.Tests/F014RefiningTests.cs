@@ -201,6 +201,7 @@ namespace WELNOLIO.Tests
         [InlineData("BlenderUnitOperation")]
         [InlineData("CokerUnitOperation")]
         [InlineData("FCCUnitOperation")]
+        [InlineData("HCRUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };
@@ -341,6 +342,7 @@ namespace WELNOLIO.Tests
         [InlineData("AmineUnitOperation", "H2S Removal", "H2SRemovalFraction", 0.955)]
         [InlineData("ClausUnitOperation", "Sulfur Recovery", "SulfurRecoveryFraction", 0.955)]
         [InlineData("CokerUnitOperation", "Dry Gas of Total Gas", "DryGasOfTotalGas", 0.955)]
+        [InlineData("HCRUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

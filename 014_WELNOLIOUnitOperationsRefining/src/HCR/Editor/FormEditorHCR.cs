@@ -212,8 +212,8 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
             if (string.IsNullOrEmpty(tag)) return;
             var c = SimObject.Config;
             // Text that does not parse leaves d at 0, and that 0 is what gets assigned below.
-            // Parsing uses the invariant culture, so the decimal separator is '.'.
-            double d; double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out d);
+            // Parsing uses the current culture, the same culture the values are shown in.
+            double d; double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out d);
             switch (tag)
             {
                 // Converts from the display unit back to SI, the inverse of PopulateParameters.
@@ -314,6 +314,8 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
                 var gobj = selobj.GraphicObject;
                 if (direction == "In")
                 {
+                    if (connector.IsEnergyConnector ? gobj.InputConnectors[0].IsAttached : gobj.OutputConnectors[0].IsAttached)
+                    { fObj.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError); return; }
                     if (connector.IsAttached)
                     {
                         try { fObj.DisconnectObjects(connector.AttachedConnector.AttachedFrom, graphicobject); }
