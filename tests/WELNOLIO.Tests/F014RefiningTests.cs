@@ -288,6 +288,23 @@ namespace WELNOLIO.Tests
                 Convert.ToDouble(r.Flowsheet.SimulationObjects["U"].GetPropertyValue("Energy Balance Deviation", new SI())), 6);
         }
 
+        // Mercaptan sulfur is part of the total sulfur: the HDS takes out as H2S just the sulfur that leaves the oil.
+        [Fact]
+        public void HDSRemovesTheSulfurThatLeavesTheFeed()
+        {
+            var r = Program.Run("<Host><Plugin>" + Plugin.Location + "</Plugin><Compounds>N-heptane, Thiophene</Compounds><PropertyPackage name='Ideal'/>" +
+                "<MaterialStream name='F' T='600' P='3000000' massflow='10' composition='N-heptane:0.98, Thiophene:0.02'/><UnitOperation name='U' type='HDSUnitOperation'/>" +
+                "<MaterialStream name='P'/><Connect from='F' to='U'/><Connect from='U' to='P'/><Calculate/></Host>", Path.GetTempPath(), new StringWriter());
+            var u = (UnitOpBaseClass)r.Flowsheet.SimulationObjects["U"];
+            // a third of the thiophene's sulfur is assayed as mercaptan sulfur
+            var thiophene = ((MaterialStream)r.Flowsheet.SimulationObjects["F"]).Phases[0].Compounds["Thiophene"];
+            WELNOLIO.UnitOperations.Refining.Shared.ContaminantKeys.Set(thiophene, "MercaptanSulfurWtPct", 12.7);
+            u.Calculate();
+            double V(string p) => Convert.ToDouble(u.GetPropertyValue(p, new SI()));
+            Assert.True(V("Mercaptan Conversion") > 0.5);
+            Assert.Equal(V("Feed Mass Flow") * (V("Inlet Sulfur (wt%)") - V("Outlet Sulfur (wt%)")) / 100, V("Sulfur Removed"), 9);
+        }
+
         // The blender pools each inlet's own sulfur (the FCC gasoline's is on inlet 3), weighted by its mass flow.
         [Fact]
         public void BlenderPoolsEachInletsOwnSulfur()

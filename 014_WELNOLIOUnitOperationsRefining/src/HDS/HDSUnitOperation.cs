@@ -183,12 +183,9 @@ namespace WELNOLIO.UnitOperations.Refining.HDS
             // and not kinetic.
             double mX = Math.Max(0.0, Math.Min(1.0, Config.MercaptanConversion));
 
-            // Sulfur removed is the converted total sulfur plus the converted mercaptan sulfur.
-            // Example: 10 kg/s feed at 1.5 wt% S with sX = 0.6 gives 0.09 kg/s from the first
-            // term.
-            double sAtomPartKgPerS = feedMassFlow * inlet.SulfurWtPct / 100.0 * sX;
-            double mercAtomPartKgPerS = feedMassFlow * inlet.MercaptanSulfurWtPct / 100.0 * mX;
-            double sRemovedKgPerS = sAtomPartKgPerS + mercAtomPartKgPerS;
+            // Sulfur removed is the converted total sulfur; mercaptan sulfur is already part of
+            // the total. Example: 10 kg/s feed at 1.5 wt% S with sX = 0.6 gives 0.09 kg/s.
+            double sRemovedKgPerS = feedMassFlow * inlet.SulfurWtPct / 100.0 * sX;
             double nRemovedKgPerS = feedMassFlow * inlet.NitrogenWtPct / 100.0 * nX;
 
             // kg/s divided by kg/mol gives atom mol/s; 0.09 kg/s S is about 2.807 mol/s. These
