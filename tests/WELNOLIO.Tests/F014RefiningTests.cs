@@ -360,6 +360,7 @@ namespace WELNOLIO.Tests
         [InlineData("ClausUnitOperation", "Sulfur Recovery", "SulfurRecoveryFraction", 0.955)]
         [InlineData("CokerUnitOperation", "Dry Gas of Total Gas", "DryGasOfTotalGas", 0.955)]
         [InlineData("HCRUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
+        [InlineData("IsomerizationUnitOperation", "Base Isomerate", "BaseIsomerate", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

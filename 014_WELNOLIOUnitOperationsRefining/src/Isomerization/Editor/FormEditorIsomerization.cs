@@ -235,9 +235,9 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
             if (string.IsNullOrEmpty(tag)) return;
             var cfg = SimObject.Config;
             // An entry that does not parse leaves d at 0, so a numeric parameter is then set to
-            // zero in display units. Text is read with the invariant culture, so only '.' is
-            // accepted as the decimal separator.
-            double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out double d);
+            // zero in display units. Text is read with the current culture, the same culture the
+            // values are shown in.
+            double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out double d);
             switch (tag)
             {
                 case P_T:     cfg.ReactorTemperature = d.ConvertToSI(units.temperature); break;
