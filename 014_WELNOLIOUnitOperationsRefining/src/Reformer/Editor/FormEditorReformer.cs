@@ -181,7 +181,8 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
             var c = SimObject.Config;
             // Text is read with the invariant culture, so '.' is the decimal separator. Each case
             // below undoes the display scaling in PopulateParameters.
-            double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out double d);
+            bool parsed = double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out double d);
+            if (!parsed && tag != P_H2SUR && tag != P_LESUR && tag != P_REFSUR) return;
             switch (tag)
             {
                 case P_T: c.ReactorTemperature = General.ConvertToSI(d, units.temperature); break;
