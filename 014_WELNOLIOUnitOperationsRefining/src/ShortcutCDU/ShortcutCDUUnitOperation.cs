@@ -607,7 +607,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
                 // 0.375, 0.625 and 0.875 of the height, lightest on top.
                 float y = (i + 0.5f) / nCuts;
                 this.GraphicObject.OutputConnectors[i].Position = new Point(gx + refWidth, gy + y * refHeight);
-                this.GraphicObject.OutputConnectors[i].ConnectorName = Config.Cuts[i].Name;
+                this.GraphicObject.OutputConnectors[i].ConnectorName = Config?.Cuts?[i].Name ?? ("Cut " + (i + 1));
             }
 
             // No energy connector — adiabatic.
