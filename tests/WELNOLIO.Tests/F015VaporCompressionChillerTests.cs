@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
@@ -157,6 +158,20 @@ namespace WELNOLIO.Tests
             Assert.Equal(1, Vcc(r).NumberOfStages);
             Assert.Single(Vcc(r).StageResults);
             Assert.Equal(HeatExchangerType.AirCooled, Vcc(r).EvaporatorHXType);
+        }
+
+        [Fact]
+        public void EditorReadsNumbersInTheCultureItShowsThemIn()
+        {
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                var r = Run("", "<Editor object='VCC' keepOpen='true'/><EditorInput control='gridInput' row='Isentropic Efficiency' value='0,7'/>" +
+                            "<CloseEditors/>");
+                Assert.Equal(0.7, Vcc(r).IsentropicEfficiencies[0], 9);
+            }
+            finally { CultureInfo.CurrentCulture = culture; }
         }
 
         [Fact]

@@ -452,7 +452,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             // U, fouling, h and approach values are stored exactly as typed, in the fixed units
             // shown in their rows.
             double.TryParse(val, System.Globalization.NumberStyles.Any,
-                System.Globalization.CultureInfo.InvariantCulture, out dval);
+                System.Globalization.CultureInfo.CurrentCulture, out dval);
 
             switch (tag)
             {
