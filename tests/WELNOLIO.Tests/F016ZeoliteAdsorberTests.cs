@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
@@ -134,6 +135,19 @@ namespace WELNOLIO.Tests
 
         [Fact]
         public void IconDrawsAndGivesImages() => F012CopperBedMercuryAdsorberTests.AssertIconDraws(Za(Run("")));
+
+        [Fact]
+        public void EditorReadsNumbersInTheCultureItShowsThemIn()
+        {
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                var za = Za(Run("<Editor object='ZA' keepOpen='true'/><EditorInput control='gridInput' row='Void Fraction' value='0,4'/><CloseEditors/>"));
+                Assert.Equal(0.4, za.Config.Bed.VoidFraction, 9);
+            }
+            finally { CultureInfo.CurrentCulture = culture; }
+        }
 
         [Fact]
         public void EditorOpensAndAPresetChangesTheNextCalculation()

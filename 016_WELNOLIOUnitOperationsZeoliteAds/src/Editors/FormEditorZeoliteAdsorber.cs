@@ -527,11 +527,11 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
 
             var cfg = SimObject.Config;
 
-            // Parsed once for every tag with the invariant culture, so a decimal point is expected
-            // rather than a comma. If the text does not parse, d stays 0 and the numeric cases
+            // Parsed once for every tag with the current culture, the same culture the values are
+            // shown in. If the text does not parse, d stays 0 and the numeric cases
             // below store that 0. The enum and choice cases read val instead.
             double.TryParse(val, System.Globalization.NumberStyles.Any,
-                            System.Globalization.CultureInfo.InvariantCulture, out double d);
+                            System.Globalization.CultureInfo.CurrentCulture, out double d);
 
             switch (tag)
             {
