@@ -38,8 +38,13 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
 
             DerivePartialPressuresFromFlows(config, results);
 
-            // Adsorption loadings use the PartialPressure stored on each data entry, not a value
-            // recomputed from feedFlows.
+            double totalFeed = feedFlows.Sum();
+            if (totalFeed > 0.0 && P_ads > 0.0)
+                for (int i = 0; i < n; i++)
+                    dataList[i].PartialPressure = feedFlows[i] / totalFeed * P_ads;
+
+            // Adsorption loadings use the PartialPressure stored on each data entry, set above
+            // from feedFlows and P_ads when both are positive.
             double[] p_ads_arr = dataList.Select(d => d.PartialPressure).ToArray();
             double P_des = config.DesorptionPressure;
             double T_des = config.DesorptionTemperature;
