@@ -21,7 +21,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
 
     /// <summary>
     /// Langmuir isotherm: q = qmax * b*p / (1 + b*p)
-    /// where b = b0 * exp(-dH / (R*T))
+    /// where b = b0 * exp(dH / (R*T)), dH being the (positive) heat of adsorption
     /// </summary>
     public static class LangmuirIsotherm
     {
@@ -34,7 +34,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
         {
             if (pressure <= 0 || temperature <= 0 || b0 <= 0) return 0.0;
             double R = 8.314462618;
-            double b = b0 * Math.Exp(-heatOfAdsorption / (R * temperature));
+            double b = b0 * Math.Exp(heatOfAdsorption / (R * temperature));
             return qMax * b * pressure / (1.0 + b * pressure);
         }
 
