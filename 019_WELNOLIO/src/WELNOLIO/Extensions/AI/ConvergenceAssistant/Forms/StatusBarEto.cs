@@ -56,6 +56,8 @@ namespace WELNOLIO.Extensions.AI.ConvergenceAssistant.Forms
 
         private CancellationTokenSource TokenSource;
 
+        private System.Timers.Timer timer;
+
         /// <summary>
         /// Runs for the panel's whole life and supplies the wall-clock interval that the CPU
         /// percentage is divided by.
@@ -96,10 +98,12 @@ namespace WELNOLIO.Extensions.AI.ConvergenceAssistant.Forms
             Flowsheet = fs;
             Init();
             sw.Start();
-            var timer = new System.Timers.Timer();
+            timer = new System.Timers.Timer();
             timer.Interval = 1000;
             timer.Elapsed += Timer_Elapsed;
             timer.Start();
+            Load += (s, e) => timer.Start();
+            UnLoad += (s, e) => timer.Stop();
         }
 
         /// <summary>
@@ -344,11 +348,18 @@ namespace WELNOLIO.Extensions.AI.ConvergenceAssistant.Forms
 
             btnCancel = new Button() { Text = "Cancel" };
             // This only requests cancellation through the token and hides the activity widgets.
-            // Busy and the clock stay as they are until the running job calls JobFinished.
+            // Busy, the clock and the disabled start buttons stay as they are until the running
+            // job calls JobFinished.
             btnCancel.Click += (s, e) =>
             {
                 TokenSource?.Cancel();
                 ToggleVisibility(false);
+                if (Busy)
+                {
+                    btnSettings.Enabled = false;
+                    btnGenerateData.Enabled = false;
+                    btnTrainModels.Enabled = false;
+                }
             };
 
             trowactivity.Cells.Add(new TableCell(btnCancel));
