@@ -128,8 +128,8 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             double excessO2 = totalO2 * excessAir;
             double airN2 = actualAir * 0.7808;
             double airAr = actualAir * 0.0093;
-            // The remaining 1 % of the air moles is booked as water in the flue gas.
-            double airOther = actualAir * 0.0100;
+            // The air moles left after O2, N2 and Ar are booked as water in the flue gas.
+            double airOther = actualAir * (1.0 - 0.2095 - 0.7808 - 0.0093);
 
             results.FlueGas_CO2 = totalProductsCO2 + totalCO2Fuel;
             results.FlueGas_H2O = totalProductsH2O + totalH2OFuel + airOther;
