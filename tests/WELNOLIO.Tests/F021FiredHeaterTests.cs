@@ -45,7 +45,7 @@ namespace WELNOLIO.Tests
             F004LifeCycleAssessmentTests.Errors(0, r);
             var res = Fh(r).Results;
             // The sections absorb about the duty the outlet spec asks for; the outlet stream carries the inlet's flow and water.
-            Assert.InRange(S(r, "Out").GetTemperature(), 571, 575);
+            Assert.InRange(S(r, "Out").GetTemperature(), 575.5, 579.5);
             Assert.Equal(20, S(r, "Out").GetMassFlow(), 9);
             Assert.Equal(1, S(r, "Out").Phases[0].Compounds["Water"].MoleFraction.Value, 9);
             Assert.Equal(res.TotalDutyAbsorbed / 1000, 20 * (S(r, "Out").GetMassEnthalpy() - S(r, "In").GetMassEnthalpy()), 2);

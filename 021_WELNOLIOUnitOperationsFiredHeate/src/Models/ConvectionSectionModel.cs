@@ -152,7 +152,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 double k_tube = geometry.TubeThermalConductivity;
                 // Resistances refer to the outer tube area. The inside film term is scaled by
                 // OD/Di, and fouling is a fixed 0.0002 m²·K/W.
-                double R_gas_film = 1.0 / (h_ext * etaFin);
+                double R_gas_film = 1.0 / h_ext;
                 double R_tube_wall = tubeOD / (2 * k_tube) * Math.Log(tubeOD / Di);
                 double R_process_film = tubeOD / (Di * h_internal);
                 double R_fouling = 0.0002;
