@@ -48,7 +48,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
 
         /// <summary>
         /// Depends only on D/p and is pinned to 0 and 1 at the ends. The default D/p of 0.5625
-        /// gives about 0.45.
+        /// gives about 0.72.
         /// </summary>
         public double AlphaFactor
         {
@@ -59,7 +59,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 double ratio = D / p;
                 if (ratio <= 0) return 0;
                 if (ratio >= 1) return 1;
-                return 1.0 - (1.0 - ratio) * Math.Sqrt(1.0 - ratio * ratio) - 1.0 / Math.PI * Math.Asin(ratio);
+                return 1.0 - Math.Sqrt(1.0 - ratio * ratio) + ratio * Math.Acos(ratio);
             }
         }
 
