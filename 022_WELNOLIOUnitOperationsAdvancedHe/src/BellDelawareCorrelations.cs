@@ -499,7 +499,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
 
             // Re is not floored in this method, so it must be positive; Re = 0 makes a and e
             // infinite.
-            double epsilon_D = roughness / di;
+            double epsilon_D = roughness / 1000.0 / di;
             // Churchill (1977) explicit approximation
             double a = 7.0 / Re;
             double b = Pow(a, 0.9) + 0.27 * epsilon_D;
