@@ -386,18 +386,18 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
 
             // Two shell pass, 1-2 exchanger formula
             double x = Pow((1.0 - R * P) / (1.0 - P), 1.0 / Nshell);
-            double y = (x - 1.0) / (x - R + 1e-30);
+            double y = Abs(R - 1.0) < 0.001 ? P / (Nshell - (Nshell - 1) * P) : (x - 1.0) / (x - R + 1e-30);
 
             // A per-shell y outside 0 to 1 returns the floor value 0.1.
             if (y <= 0 || y >= 1)
                 return 0.1;
 
             double F;
-            // R near 1 with one shell uses the limiting form, since (R - 1) in the general
+            // R near 1 uses the limiting form on the per-shell value, since (R - 1) in the general
             // denominator goes to zero.
-            if (Abs(R - 1.0) < 0.001 && Nshell == 1)
+            if (Abs(R - 1.0) < 0.001)
             {
-                double u = P;
+                double u = y;
                 if (u >= 1.0) return 0.1;
                 F = Pow(u / (1.0 - u) * Sqrt(2.0) / Log((2.0 - u * (2.0 - Sqrt(2.0))) /
                     (2.0 - u * (2.0 + Sqrt(2.0)))), 1.0);

@@ -77,6 +77,14 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void EqualTemperatureChangesGiveTheLimitingCorrectionFactor()
+        {
+            // Hot 400 -> 360 K, cold 300 -> 340 K: R = 1, P = 0.4; F 0.921 for one shell pass, 0.981 for two.
+            Assert.Equal(0.921, TwoPhaseCorrelations.ComputeFCorrection(400, 360, 300, 340, 1), 3);
+            Assert.Equal(0.981, TwoPhaseCorrelations.ComputeFCorrection(400, 360, 300, 340, 2), 3);
+        }
+
+        [Fact]
         public void MissingInletGivesTheCodesOwnError()
         {
             var r = Run("<Calculate/>", connect: "");
