@@ -118,9 +118,15 @@ namespace phase
 						// The column name is "n" followed by the main group of group j, so a group
 						// j whose main group is 5 reads column n5. Any lookup or parse failure
 						// leaves this entry at 0.0.
-						this.bij[i][j] = java.lang.Double.parseDouble(dataSet.getString(new java.lang.StringBuilder().append("n").append(((ComponentGEUnifac)getComponent(0)).getUnifacGroup(j).getMainGroup()).toString()));
-						dataSet.close();
-						database.getConnection().close();
+						try
+						{
+							this.bij[i][j] = java.lang.Double.parseDouble(dataSet.getString(new java.lang.StringBuilder().append("n").append(((ComponentGEUnifac)getComponent(0)).getUnifacGroup(j).getMainGroup()).toString()));
+						}
+						finally
+						{
+							dataSet.close();
+							database.getConnection().close();
+						}
 					}
 					catch (Exception ex)
 					{
@@ -184,9 +190,15 @@ namespace phase
 							dataSet.next();
 						}
 						// Any failure in the lookup or parse leaves cij[i][j] at its 0.0 default.
-						this.cij[i][j] = java.lang.Double.parseDouble(dataSet.getString(new java.lang.StringBuilder().append("n").append(((ComponentGEUnifac)getComponent(0)).getUnifacGroup(j).getMainGroup()).toString()));
-						dataSet.close();
-						database.getConnection().close();
+						try
+						{
+							this.cij[i][j] = java.lang.Double.parseDouble(dataSet.getString(new java.lang.StringBuilder().append("n").append(((ComponentGEUnifac)getComponent(0)).getUnifacGroup(j).getMainGroup()).toString()));
+						}
+						finally
+						{
+							dataSet.close();
+							database.getConnection().close();
+						}
 					}
 					catch (Exception ex)
 					{
