@@ -109,6 +109,16 @@ namespace WELNOLIO.Tests
             Assert.Equal(1e8, amine.getComponent(2).getFugacityCoefficient());
         }
 
+        // The modified-HV UNIQUAC phase adds its components as UNIQUAC does.
+        [Fact]
+        public void ModifiedHVUniquacPhaseBuildsTheComponentItAdds()
+        {
+            var phase = new PhaseGEUniquacmodifiedHV();
+            phase.addcomponent("water", 1.0, 0.4, 0);
+            Assert.Equal("water", phase.getComponent(0).getName());
+            Assert.Equal(0.4, phase.getNumberOfMolesInPhase());
+        }
+
         // addcomponent(name, moles, molesInPhase, n): the phase counts the moles in it, the
         // component keeps both.
         [Fact]

@@ -3,11 +3,11 @@ using System;
 namespace neqsim.thermo.phase
 {
 	/// <summary>
-	/// Liquid-phase model built on PhaseGEUniquac. Apart from the two-argument-heavy addcomponent
-	/// and getExessGibbsEnergy, every member below only passes its call on to PhaseGEUniquac, so
-	/// this class behaves exactly like its base for all of them. A change in the base class
-	/// therefore changes this class as well. The only field it declares is the serialVersionUID
-	/// constant, so all instance state lives in the base.
+	/// Liquid-phase model built on PhaseGEUniquac. Apart from getExessGibbsEnergy, every member
+	/// below only passes its call on to PhaseGEUniquac, so this class behaves exactly like its
+	/// base for all of them. A change in the base class therefore changes this class as well. The
+	/// only field it declares is the serialVersionUID constant, so all instance state lives in the
+	/// base.
 	/// </summary>
 	[global::System.Serializable]
 	public class PhaseGEUniquacmodifiedHV : PhaseGEUniquac
@@ -46,7 +46,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  addcomponent(System.String componentName, double moles, double molesInPhase, int compNumber)
 		{
-			base.addcomponent((double) molesInPhase);
+			base.addcomponent(componentName, moles, molesInPhase, compNumber);
 		}
 		
 		public override double getExessGibbsEnergy(PhaseInterface phase, int numberOfComponents, double temperature, double pressure, int phasetype)
