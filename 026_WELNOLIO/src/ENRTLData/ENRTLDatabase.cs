@@ -200,9 +200,9 @@ namespace ENRTLData
         {
             // Called first so an unknown salt throws before any fallback is reached.
             var pair = GetPair(salt);
-            // Matched by salt name only; an Id that GetPair accepts skips both correction tables
-            // and falls back to reference values.
-            if (_tempBySalt.TryGetValue(salt, out var tp))
+            // Matched by the resolved pair's salt name, so an Id that GetPair accepts reaches the
+            // same correction tables.
+            if (_tempBySalt.TryGetValue(pair.Salt, out var tp))
             {
                 // The analytic fit takes precedence over the tabulated data when a salt has both.
                 double tWC = tp.TauWaterCaAtT(T);
@@ -220,7 +220,7 @@ namespace ENRTLData
                     Source = string.Join(", ", tp.References)
                 };
             }
-            if (_tabBySalt.TryGetValue(salt, out var tabPair))
+            if (_tabBySalt.TryGetValue(pair.Salt, out var tabPair))
             {
                 // Tabulated values are used only when no analytic fit exists.
                 var (tWC, tCW) = tabPair.InterpolateAt(T);
@@ -392,7 +392,8 @@ namespace ENRTLData
         // ----------------------------------------------------------
 
         public Dictionary<string, TauResult> GetAllTauAtT(double T) =>
-            _root.WaterElectrolytePairs.ToDictionary(p => p.Salt, p => GetTauAtT(p.Salt, T));
+            _root.WaterElectrolytePairs.Select(p => p.Salt).Distinct()
+                 .ToDictionary(s => s, s => GetTauAtT(s, T));
 
         /// <summary>
         /// Builds the tau dictionary for the given salts at temperature T.
