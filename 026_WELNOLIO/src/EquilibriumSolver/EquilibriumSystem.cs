@@ -689,13 +689,13 @@ namespace EquilibriumSolver
                     lnN = freeSpecies.Select(s => Math.Log(Math.Max((double)s.Amount, 1e-20))).ToArray();
                 SolveVLE();
 
-                int prevCount = Solids.Count(s => s.Present);
+                var prevPresent = Solids.Where(s => s.Present).Select(s => s.Name).ToList();
                 if (!SuppressPrecipitation) UpdateSolidAmountsFromBalance();
                 if (!SuppressPrecipitation) CheckPrecipitation();
 
                 // Converged means the set of present solids stopped changing. The residual of the
                 // last inner solve is not checked here.
-                if (Solids.Count(s => s.Present) == prevCount) { converged = true; break; }
+                if (Solids.Where(s => s.Present).Select(s => s.Name).SequenceEqual(prevPresent)) { converged = true; break; }
 
                 // The phase set changed, so the active reactions and unknowns are rebuilt from the
                 // new state.
