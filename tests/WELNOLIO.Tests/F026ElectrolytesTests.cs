@@ -69,6 +69,23 @@ namespace WELNOLIO.Tests
             Assert.Equal(p.Tau_ij, q.Tau_ji, 12);
         }
 
+        [Fact]
+        public void ExUNIQUACAbsentIonHasTheLimitOfATraceOne()
+        {
+            // 0.5 mol/kg NaCl: ln gamma of K+ at x = 0 and at x = 1e-12 agree.
+            var model = ExtendedUNIQUAC.Thomsen1997Parameters.Build();
+            int Index(string name) => model.Species.FindIndex(s => s.Name == name);
+            double LnGammaK(double xK)
+            {
+                var x = new double[model.Species.Count];
+                x[Index("Na+")] = x[Index("Cl-")] = 0.0089;
+                x[Index("K+")] = xK;
+                x[Index("H2O")] = 1 - 0.0178 - xK;
+                return model.Calculate(x, 298.15).LnGamma(Index("K+"));
+            }
+            Assert.Equal(LnGammaK(1e-12), LnGammaK(0), 6);
+        }
+
         [Theory]
         [InlineData("ExtendedUNIQUAC", "ExtendedUNIQUACDemo", "Mean ionic activity coefficient γ± = 0.6572")]
         [InlineData("AmineGasEquilibrium", "AmineGasEquilibrium", "pH                                  8.887")]

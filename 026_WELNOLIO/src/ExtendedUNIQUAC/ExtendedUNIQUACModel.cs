@@ -188,19 +188,27 @@ namespace ExtendedUNIQUAC
                                                double[] theta, int n)
         {
             double[] result = new double[n];
+            double rSum = 0, qSum = 0;
+            for (int j = 0; j < n; j++)
+            {
+                rSum += this.Species[j].R * x[j];
+                qSum += this.Species[j].Q * x[j];
+            }
             for (int i = 0; i < n; i++)
             {
-                // A species with x = 0 would give log(0/0); its combinatorial term is left at 0.
-                if (x[i] < 1e-300) continue;    // ideal dilute – skip
+                // phi/x and phi/theta are formed from r, q and the mixture sums, so a species with
+                // x = 0 gets the finite limit of its combinatorial term.
+                double phiOverX     = this.Species[i].R / rSum;
+                double phiOverTheta = this.Species[i].R * qSum / (this.Species[i].Q * rSum);
 
-                double lnPhiXi   = Math.Log(phi[i] / x[i]);
-                double lnPhiTheta = Math.Log(phi[i] / theta[i]);
+                double lnPhiXi   = Math.Log(phiOverX);
+                double lnPhiTheta = Math.Log(phiOverTheta);
 
                 // The factor 5.0 is Z_COORD / 2 written out, so changing Z_COORD does not change
                 // this term.
                 result[i] = lnPhiXi
-                           + 1.0 - phi[i] / x[i]
-                           - 5.0 * this.Species[i].Q * (lnPhiTheta + 1.0 - phi[i] / theta[i]);
+                           + 1.0 - phiOverX
+                           - 5.0 * this.Species[i].Q * (lnPhiTheta + 1.0 - phiOverTheta);
             }
             return result;
         }
@@ -265,9 +273,8 @@ namespace ExtendedUNIQUAC
             double[] result = new double[n];
             for (int i = 0; i < n; i++)
             {
-                // Zero-fraction species skip the residual term, matching the skip in the
+                // Zero-fraction species keep their finite residual term, as in the
                 // combinatorial part.
-                if (x[i] < 1e-300) continue;    // ideal dilute – skip
 
                 // Σ_j θ_j τ_ji
                 double sumThetaTau = 0;
