@@ -167,14 +167,14 @@ public class EdwardsModel : IActivityCoefficientBase
         // One-sided forward difference with a 1 mK step. Each call rebuilds the model and the
         // Henry constants at T and at T + dT.
         var dT = 0.001;
-        // These values are gamma itself, not ln gamma, so the difference below is dγ/dT and not d
-        // ln γ/dT.
+        // These values are gamma itself, not ln gamma, so the difference below takes ln γ of each
+        // to give d ln γ/dT.
         var lngammas0 = (double[])(object)(CalcActivityCoefficients(T, Vx, otherargs));
         var lngammas1 = (double[])(object)(CalcActivityCoefficients(T + dT, Vx, otherargs));
         var dlngammas_dT = new double[lngammas0.Length];
         for (var i = 0; i < lngammas0.Length; i++)
         {
-            dlngammas_dT[i] = (lngammas1[i] - lngammas0[i]) / dT;
+            dlngammas_dT[i] = (Math.Log(lngammas1[i]) - Math.Log(lngammas0[i])) / dT;
         }
         return dlngammas_dT;
     }
