@@ -134,6 +134,18 @@ namespace WELNOLIO.Tests
             Assert.InRange(After(run.Out.ToString(), "PT", "pH"), pH - 0.05, pH + 0.05);
         }
 
+        [Fact]
+        public void SourWaterVaporFractionFlashesNeedNoEstimate()
+        {
+            // 0.1 mol/kg NH3: 20 % vapour at 1.2 bar and 10 % vapour at 80 C, with an estimate and with none (0).
+            var run = Flowsheet("SourWaterPropertyPackage", "<Calculate object='S'/>", "Water, Ammonia", "Water:0.99820174, Ammonia:0.00179826", "T='353.15' P='120000'");
+            var pp = (SourWaterPropertyPackage)run.Flowsheet.PropertyPackages["PP"];
+            double T(double estimate) => pp.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureVaporFraction, 120000, 0.2, estimate).CalculatedTemperature.Value;
+            double P(double estimate) => pp.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.TemperatureVaporFraction, 353.15, 0.1, estimate).CalculatedPressure.Value;
+            Assert.Equal(T(373.15), T(0), 0.01);
+            Assert.Equal(P(50000), P(0), 0.001 * P(50000));
+        }
+
         /// <summary>Runs examples/NAME on the Host as its start command does; returns the error count and the print.</summary>
         static (int Errors, string Output) Example(string name)
         {

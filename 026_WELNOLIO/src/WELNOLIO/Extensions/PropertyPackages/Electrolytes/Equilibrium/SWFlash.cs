@@ -92,7 +92,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Equilibrium
             if (!(PP is SourWaterPropertyPackage)) return base.Flash_PV(Vz, P, Vtgt, Tref, PP, ReuseKI, PrevKi);
             // The temperature bracket is Tref minus 80 K to Tref plus 120 K, held within 273.15 to
             // 623.15 K; the loops below widen it when it fails to enclose the target.
-            double lo = Math.Max(273.15, Tref - 80), hi = Math.Min(623.15, Tref + 120);
+            double lo = Math.Max(273.15, (Tref > 0 ? Tref : 313.15) - 80), hi = Math.Min(623.15, (Tref > 0 ? Tref : 313.15) + 120);
             double T = Tref > 0 ? Clamp(Tref, lo, hi) : 313.15;
             double fl = VaporFrac(Vz, P, lo, PP), fh = VaporFrac(Vz, P, hi, PP);
             for (int k = 0; k < 25 && fh < Vtgt && hi < 800; k++) { hi += 30; fh = VaporFrac(Vz, P, hi, PP); }
@@ -117,7 +117,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Equilibrium
             if (!(PP is SourWaterPropertyPackage)) return base.Flash_TV(Vz, T, Vtgt, Pref, PP, ReuseKI, PrevKi);
             // The pressure bracket is 1% to 15 times Pref, held within 1 kPa to 20 MPa; a low end
             // short of the target is cut tenfold and a high end above it is doubled.
-            double lo = Math.Max(1e3, Pref * 0.01), hi = Math.Min(2e7, Pref * 15);
+            double lo = Math.Max(1e3, (Pref > 0 ? Pref : 101325) * 0.01), hi = Math.Min(2e7, (Pref > 0 ? Pref : 101325) * 15);
             double P = Pref > 0 ? Clamp(Pref, lo, hi) : 101325;
             double fl = VaporFrac(Vz, lo, T, PP), fh = VaporFrac(Vz, hi, T, PP);
             for (int k = 0; k < 20 && fl < Vtgt && lo > 1; k++) { lo *= 0.1; fl = VaporFrac(Vz, lo, T, PP); }
