@@ -201,6 +201,30 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ENRTLEditorAppliesItsNumbersUnderACommaCulture()
+        {
+            var pp = new ElectrolyteNRTLPropertyPackage();
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                using (var f = new WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.Forms.FormENRTLEditor { PropertyPackage = pp })
+                {
+                    f.Show();
+                    System.Windows.Forms.Application.DoEvents();
+                    var apply = f.Controls.Find("btnApply", true).Single();
+                    apply.GetType().GetMethod("PerformClick").Invoke(apply, null);
+                    f.Close();
+                }
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+            // The default file's NaCl pair (Chen et al. 1982) comes back as loaded.
+            var nacl = Newtonsoft.Json.JsonConvert.DeserializeObject<ENRTLData.ENRTLDatabaseRoot>(pp.CustomParametersJson).WaterElectrolytePairs.Single(p => p.Salt == "NaCl");
+            Assert.Equal(0.2, nacl.Alpha);
+            Assert.Equal(8.885, nacl.TauWaterCa);
+        }
+
+        [Fact]
         public void ExUNIQUACEditorLoadsAndAppliesParameters()
         {
             var pp = new ExtendedUNIQUACPropertyPackage();

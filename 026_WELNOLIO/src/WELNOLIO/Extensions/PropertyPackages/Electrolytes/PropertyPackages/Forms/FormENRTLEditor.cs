@@ -581,9 +581,9 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
                     _loading = true;
                     try
                     {
-                        PopulateWEGrid(db.WaterElectrolytePairs);
+                        PopulateWEGrid(db.WaterElectrolytePairs ?? new List<ENRTLData.WaterElectrolytePair>());
                         PopulateTDGrid(db.TemperatureDependence?.Pairs ?? new List<ENRTLData.TemperaturePair>());
-                        PopulateEEGrid(db.ElectrolyteElectrolytePairs);
+                        PopulateEEGrid(db.ElectrolyteElectrolytePairs ?? new List<ENRTLData.ElectrolyteElectrolytePair>());
                     }
                     finally { _loading = false; }
                 }
@@ -636,9 +636,9 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
             {
                 // LoadDefaultDatabase never returns null, but its sections may be null.
                 var db = LoadDefaultDatabase();
-                PopulateWEGrid(db.WaterElectrolytePairs);
+                PopulateWEGrid(db.WaterElectrolytePairs ?? new List<ENRTLData.WaterElectrolytePair>());
                 PopulateTDGrid(db.TemperatureDependence?.Pairs ?? new List<ENRTLData.TemperaturePair>());
-                PopulateEEGrid(db.ElectrolyteElectrolytePairs);
+                PopulateEEGrid(db.ElectrolyteElectrolytePairs ?? new List<ENRTLData.ElectrolyteElectrolytePair>());
                 // These are the same values the designer gives the controls at start-up.
                 numAlpha.Value      = 0.2000m;
                 numDielectric.Value = 78.54m;
@@ -680,6 +680,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
         private static double ParseDouble(object val, double fallback)
         {
             if (val == null) return fallback;
+            if (val is double dv) return dv;
             return double.TryParse(val.ToString(),
                 System.Globalization.NumberStyles.Any,
                 System.Globalization.CultureInfo.InvariantCulture,
