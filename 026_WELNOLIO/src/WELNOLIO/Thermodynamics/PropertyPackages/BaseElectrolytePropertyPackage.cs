@@ -251,7 +251,7 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
                     else
                     {
                         result = m_id.CpCv(st, T, P, RET_VMOL(phase), RET_VKij(), RET_VMAS(phase), RET_VTC(), RET_VPC(), RET_VCP(T), RET_VMM(), RET_VW(), RET_VZRa());
-                        CurrentMaterialStream.Phases[state].Properties.heatCapacityCv = m_elec.HeatCapacityCp(T, RET_VMOL(phase), cprops2);
+                        CurrentMaterialStream.Phases[state].Properties.heatCapacityCv = phase == Phase.Vapor ? (double)((dynamic)result)[2] : m_elec.HeatCapacityCp(T, RET_VMOL(phase), cprops2);
                     }
                     break;
                 case "enthalpy":
