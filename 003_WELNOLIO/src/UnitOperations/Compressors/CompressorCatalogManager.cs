@@ -575,9 +575,9 @@ namespace WELNOLIO.UnitOperations.Compressors
                 // This takes discharge pressure and k directly, with no gas reference and no Z.
                 // The default k of 1.4 differs from the 1.3 used on the reciprocating tab.
                 ScrewOperatingPoint op = _catalog.EvaluateScrew(frame,
-                    double.Parse(_txtSQ.Text), double.Parse(_txtSN.Text),
-                    double.Parse(_txtSPs.Text), double.Parse(_txtSPd.Text),
-                    double.Parse(_txtSTs.Text), double.Parse(_txtSk.Text));
+                    double.Parse(_txtSQ.Text, CultureInfo.InvariantCulture), double.Parse(_txtSN.Text, CultureInfo.InvariantCulture),
+                    double.Parse(_txtSPs.Text, CultureInfo.InvariantCulture), double.Parse(_txtSPd.Text, CultureInfo.InvariantCulture),
+                    double.Parse(_txtSTs.Text, CultureInfo.InvariantCulture), double.Parse(_txtSk.Text, CultureInfo.InvariantCulture));
                 // The text contains a newline, which is why this label is 50 pixels high instead
                 // of 26.
                 _lblScrewResult.Text =
