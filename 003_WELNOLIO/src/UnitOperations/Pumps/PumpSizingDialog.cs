@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Globalization;
 using System.Windows.Forms;
 using System.Data;
 using WELNOLIO.Extensions.EquipmentDB.Properties;
@@ -119,12 +120,13 @@ namespace WELNOLIO.UnitOperations.Pumps
         {
             try
             {
-                // All four inputs are parsed with the current culture. Any bad or empty entry
-                // throws, the message box below reports it, and the previous results stay shown.
-                double q = double.Parse(_txtFlow.Text);
-                double h = double.Parse(_txtHead.Text);
-                double npsha = double.Parse(_txtNPSHa.Text);
-                double sg = double.Parse(_txtSG.Text);
+                // All four inputs are parsed invariant, as their defaults are written. Any bad or
+                // empty entry throws, the message box below reports it, and the previous results
+                // stay shown.
+                double q = double.Parse(_txtFlow.Text, CultureInfo.InvariantCulture);
+                double h = double.Parse(_txtHead.Text, CultureInfo.InvariantCulture);
+                double npsha = double.Parse(_txtNPSHa.Text, CultureInfo.InvariantCulture);
+                double sg = double.Parse(_txtSG.Text, CultureInfo.InvariantCulture);
 
                 // Units are m³/h for flow, m for head and NPSHa, and specific gravity relative to
                 // water. The default duty is 100 m³/h, 50 m, 10 m and 1.0.
