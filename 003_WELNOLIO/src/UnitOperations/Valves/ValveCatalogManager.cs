@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Drawing;
+using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
 
@@ -593,7 +594,7 @@ namespace WELNOLIO.UnitOperations.Valves
 
         // Helpers
 
-        private static double D(TextBox t) => double.Parse(t.Text);
+        private static double D(TextBox t) => double.Parse(t.Text, CultureInfo.InvariantCulture);
 
         /// <summary>
         /// Every grid is read-only, single-row and full-row-select, so CurrentRow always identifies
