@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -274,7 +275,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
         {
             ExportCsv(_lastSolubility?.Points,
                 "T_C,Solubility_mol_kg",
-                p => string.Format("{0:F2},{1:F4}", p.Temperature - 273.15, p.Concentration));
+                p => string.Format(CultureInfo.InvariantCulture, "{0:F2},{1:F4}", p.Temperature - 273.15, p.Concentration));
         }
 
         private void btnSolExportPng_Click(object sender, EventArgs e)
@@ -322,7 +323,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
         {
             ExportCsv(_lastActivity?.Points,
                 "Molality,Gamma,LogGamma,GammaMean,LogGammaMean",
-                p => string.Format("{0:F4},{1:F6},{2:F6},{3:F6},{4:F6}",
+                p => string.Format(CultureInfo.InvariantCulture, "{0:F4},{1:F6},{2:F6},{3:F6},{4:F6}",
                     p.Molality, p.Gamma, p.LogGamma, p.MeanIonicGamma, p.LogMeanIonicGamma));
         }
 
@@ -380,8 +381,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
                     sw.WriteLine("Reaction,T_C,MassFraction,Molality_mol_per_kg");
                     foreach (var branch in _lastBinary.Branches)
                         foreach (var pt in branch.Points)
-                            sw.WriteLine($"{branch.ReactionName},{pt.Temperature - 273.15:F2}," +
-                                         string.Format("{0:F5},{1:F4}", pt.MassFraction, pt.Molality));
+                            sw.WriteLine(string.Format(CultureInfo.InvariantCulture, "{0},{1:F2},", branch.ReactionName, pt.Temperature - 273.15) +
+                                         string.Format(CultureInfo.InvariantCulture, "{0:F5},{1:F4}", pt.MassFraction, pt.Molality));
                 }
             }
         }
