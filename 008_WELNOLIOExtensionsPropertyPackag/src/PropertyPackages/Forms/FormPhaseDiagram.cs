@@ -196,8 +196,9 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
         }
 
         /// <summary>
-        /// Toggles the progress bar, the status text and all four Calculate buttons together. The
-        /// disabled buttons are what keep a single worker running at a time.
+        /// Toggles the progress bar, the status text, all four Calculate buttons and the package
+        /// and stream selectors together. The disabled buttons are what keep a single worker
+        /// running at a time; the disabled selectors keep its package and stream in place.
         /// </summary>
         private void SetBusy(bool busy, string message = "")
         {
@@ -207,6 +208,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
             btnActCalc.Enabled = !busy;
             btnBinCalc.Enabled = !busy;
             btnTernCalc.Enabled = !busy;
+            cmbPropertyPackage.Enabled = !busy;
+            cmbMaterialStream.Enabled = !busy;
         }
 
         #endregion
