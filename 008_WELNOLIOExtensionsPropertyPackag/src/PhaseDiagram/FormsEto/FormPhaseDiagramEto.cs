@@ -604,7 +604,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram.FormsEt
 
         private void RunBinary()
         {
-            if (PropertyPackage == null) return;
+            if (PropertyPackage?.CurrentMaterialStream == null) return;
             // The binary diagram covers all precipitation reactions, so it needs no species
             // selection, only a temperature range.
             double Tmin = _nudBinTmin.Value + 273.15;
