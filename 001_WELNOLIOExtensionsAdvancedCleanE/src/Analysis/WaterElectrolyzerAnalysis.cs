@@ -340,7 +340,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
             // The fourth bar is a 0–1 fraction scaled by 100, so it shares the percentage axis
             // with the other bars.
             sb.AppendLine($"  x-axis [\"η_LHV\", \"η_HHV\", \"η_Faradaic\", \"η_Voltage ×100\"]");
-            sb.AppendLine($"  bar [{etaLHV:F1}, {etaHHV:F1}, {etaF:F1}, {etaV*100:F1}]");
+            sb.AppendLine(FormattableString.Invariant($"  bar [{etaLHV:F1}, {etaHHV:F1}, {etaF:F1}, {etaV*100:F1}]"));
             sb.AppendLine("```");
             sb.AppendLine();
 
