@@ -494,7 +494,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
             sb.AppendLine("xychart-beta");
             sb.AppendLine("  title \"Power Budget Breakdown [kW]\"");
             sb.AppendLine("  x-axis [\"P_STC\", \"P_irr-corrected\", \"P_T-corrected\", \"P_system\"]");
-            sb.AppendLine($"  bar [{P_stc:F1}, {P_stc*G_kWm2:F1}, {P_Tcorr:F1}, {P_system:F1}]");
+            sb.AppendLine(FormattableString.Invariant($"  bar [{P_stc:F1}, {P_stc*G_kWm2:F1}, {P_Tcorr:F1}, {P_system:F1}]"));
             sb.AppendLine("```");
             sb.AppendLine();
 
