@@ -301,7 +301,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
             sb.AppendLine("xychart-beta");
             sb.AppendLine("  title \"Efficiency Metrics [%]\"");
             sb.AppendLine("  x-axis [\"η_el LHV\", \"η_el HHV\", \"η_CHP LHV\", \"η_CHP HHV\"]");
-            sb.AppendLine($"  bar [{etaElLHV:F1}, {etaElHHV:F1}, {etaCHPLHV:F1}, {etaCHPHHV:F1}]");
+            sb.AppendLine(FormattableString.Invariant($"  bar [{etaElLHV:F1}, {etaElHHV:F1}, {etaCHPLHV:F1}, {etaCHPHHV:F1}]"));
             sb.AppendLine("```");
             sb.AppendLine();
 
@@ -371,7 +371,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
                             {
                                 double current = x != null ? x[i] : i;
                                 xl.Add($"\"{current:F0}A\"");
-                                vl.Add(V[i].ToString("F2"));
+                                vl.Add(V[i].ToString("F2", System.Globalization.CultureInfo.InvariantCulture));
                             }
                             sb.AppendLine("  x-axis [" + string.Join(", ", xl) + "]");
                             sb.AppendLine("  line [" + string.Join(", ", vl) + "]");
