@@ -1,6 +1,8 @@
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Threading;
 using WELNOLIO.Extensions.AdvancedCleanEnergies;
 using WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis;
 using WELNOLIO.Host;
@@ -80,6 +82,18 @@ namespace WELNOLIO.Tests
             WindTurbineAnalysis.Analyze(wt);
             Assert.Equal(4500e3 / (3 * 6361.7), (double)Extra(r, "WT-1")["ACE_Wind_SpecificPower_Wm2"], 1);
             Assert.Contains(r.Flowsheet.Messages, m => m.Item2.Contains("exceeds Betz limit"));
+        }
+
+        [Fact]
+        public void ChartValuesKeepTheirDecimalPointOnACommaLocale()
+        {
+            var r = Units();
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try { WindTurbineAnalysis.Analyze((WindTurbine)r.Flowsheet.SimulationObjects["WT-1"]); }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
+            // Two bars for the two labels: Cp and the Betz limit 16/27.
+            Assert.Matches(@"bar \[\d+\.\d{4}, 0\.5926\]", (string)Extra(r, "WT-1")["ACE_MarkdownReport"]);
         }
     }
 }

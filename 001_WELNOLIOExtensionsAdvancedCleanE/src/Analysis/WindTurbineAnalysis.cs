@@ -253,7 +253,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
             // The mermaid xychart pairs these two labels with the two bar values in order, so both
             // lists must stay the same length.
             sb.AppendLine($"  x-axis [\"Cp (actual)\", \"Cp_Betz (limit)\"]");
-            sb.AppendLine($"  bar [{Cp:F4}, {CP_BETZ:F4}]");
+            sb.AppendLine(FormattableString.Invariant($"  bar [{Cp:F4}, {CP_BETZ:F4}]"));
             sb.AppendLine("```");
             sb.AppendLine();
 
