@@ -246,7 +246,7 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Analysis
                 {
                     double gwp = u.Impacts.TryGetValue(ImpactCategoryType.GWP, out var v) ? v : 0;
                     if (gwp > 0)
-                        sb.AppendLine($"    \"{u.Tag}\" : {gwp:F1}");
+                        sb.AppendLine(FormattableString.Invariant($"    \"{u.Tag}\" : {gwp:F1}"));
                 }
                 sb.AppendLine("```");
                 sb.AppendLine();
