@@ -1,5 +1,7 @@
+using System.Globalization;
 using System.IO;
 using System.Text.RegularExpressions;
+using System.Threading;
 using Newtonsoft.Json.Linq;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ENRTL;
@@ -36,6 +38,19 @@ namespace WELNOLIO.Tests
             Assert.InRange((double)json["_metadata"]["chi2"], 0, System.Math.Min(start / 1.5, 0.02));
             Assert.InRange((double)json["fitted_parameters"]["tau_wca"], 8.5, 9.5);
             Assert.InRange((double)json["fitted_parameters"]["tau_caw"], -5.0, -4.2);
+        }
+
+        [Fact]
+        public void OnACommaLocaleTheFitStartsFromTheParameterGridsValues()
+        {
+            const string sidecar = "/tmp/007-enrtl_parameters_user.json";
+            File.Delete(sidecar);
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try { F004LifeCycleAssessmentTests.Example("007-enrtl-fit.xml", typeof(ENRTLFitHandler).Assembly); }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
+            // Started from the database's 8.885 and -4.549, not from 0 (which ends near tau_wca = -6).
+            Assert.InRange((double)JObject.Parse(File.ReadAllText(sidecar))["fitted_parameters"]["tau_wca"], 8.5, 9.5);
         }
     }
 }

@@ -502,6 +502,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit
         {
             d = 0;
             if (v == null) return false;
+            if (v is double dv) { d = dv; return true; }
             return double.TryParse(v.ToString(), NumberStyles.Float, CultureInfo.InvariantCulture, out d);
         }
 
