@@ -89,7 +89,8 @@ namespace WELNOLIO.Extensions
 
         /// <summary>
         /// Runs the analysis off the UI thread and shows its result (or its error, in the summary
-        /// line) back on it.
+        /// line) back on it. The window's tabs stay disabled until then, so no second run or edit
+        /// meets the running one.
         /// </summary>
         internal static void RunInBackground<T>(Form form, IFlowsheet flowsheet, string title, Label summary, Func<T> analyze, Action<T> show)
         {
@@ -98,6 +99,8 @@ namespace WELNOLIO.Extensions
                 MessageBox.Show(form, "No active flowsheet.", title, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 return;
             }
+            var tabs = form.Controls.OfType<TabControl>().First();
+            tabs.Enabled = false;
             summary.Text = "Running analysis...";
             System.Threading.Tasks.Task.Run(() =>
             {
@@ -109,6 +112,7 @@ namespace WELNOLIO.Extensions
                 {
                     form.BeginInvoke((Action)(() =>
                     {
+                        tabs.Enabled = true;
                         if (error != null) summary.Text = "Error: " + error;
                         else show(result);
                     }));

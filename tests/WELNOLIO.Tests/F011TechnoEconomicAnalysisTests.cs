@@ -169,5 +169,22 @@ namespace WELNOLIO.Tests
                 F004LifeCycleAssessmentTests.Shots(form, "011-tea-window", 0, 1, 4);
             }
         }
+
+        [Fact]
+        public void WindowTakesNoEditsNorASecondRunWhileARunWorks()
+        {
+            using (var form = new TEAMainForm(Plant().Flowsheet))
+            {
+                form.Show();
+                var run = (Button)form.Controls.Find("btnRun", true)[0];
+                run.PerformClick();
+                Assert.False(form.Controls.Find("gvEquipment", true)[0].Enabled);
+                Assert.False(run.Enabled);
+                var summary = form.Controls.Find("lblSummary", true)[0];
+                var until = DateTime.Now.AddSeconds(60);
+                while (!summary.Text.StartsWith("NPV") && DateTime.Now < until) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+                Assert.True(run.Enabled);
+            }
+        }
     }
 }
