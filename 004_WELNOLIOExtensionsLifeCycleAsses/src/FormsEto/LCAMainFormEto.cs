@@ -256,10 +256,10 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.FormsEto
                 MessageBox.Show(this, "No active flowsheet.", "LCA", MessageBoxButtons.OK, MessageBoxType.Warning);
                 return;
             }
+            _tabs.Enabled = false;
             _lblSummary.Text = "Running analysis...";
-            // The analysis runs off the UI thread; _settings is read there while the settings
-            // controls can still change it, so edits made during a run may or may not be seen by
-            // that run.
+            // The analysis runs off the UI thread; the tabs stay disabled until it ends, so the
+            // settings it reads cannot change and no second run starts meanwhile.
             System.Threading.Tasks.Task.Run(() =>
             {
                 LCAApiResult result = null;
@@ -275,6 +275,7 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.FormsEto
                 // worker.
                 Eto.Forms.Application.Instance.Invoke(() =>
                 {
+                    _tabs.Enabled = true;
                     if (error != null)
                     {
                         _lblSummary.Text = "Error: " + error;
