@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
+using static System.FormattableString;
 using WELNOLIO.Interfaces;
 using WELNOLIO.SharedClasses.SystemsOfUnits;
 using WELNOLIO.Thermodynamics.Streams;
@@ -98,7 +99,7 @@ namespace WELNOLIO.Extensions.MarkdownReports
 
             string BuildGrade(int k)
             {
-                return $"{nodeX[k]:F1},{nodeY[k]:F1}";
+                return Invariant($"{nodeX[k]:F1},{nodeY[k]:F1}");
             }
 
             // The plot area bounds (x 90..610, y 90..305) are repeated as literals in the scale
@@ -138,11 +139,11 @@ namespace WELNOLIO.Extensions.MarkdownReports
                 double elevSI = minElev + g * stepElev;
                 double svgY = BuildYFunc(elevSI);
                 double elevDisplay = Converter.ConvertFromSI(su.distance, elevSI);
-                sb.AppendLine($"  <line x1=\"{90}\" y1=\"{svgY:F1}\" x2=\"{610}\" y2=\"{svgY:F1}\" " +
+                sb.AppendLine(Invariant($"  <line x1=\"{90}\" y1=\"{svgY:F1}\" x2=\"{610}\" y2=\"{svgY:F1}\" ") +
                               $"stroke=\"#c8d6e4\" stroke-width=\"0.8\" stroke-dasharray=\"4,3\"/>");
-                sb.AppendLine($"  <line x1=\"{86}\" y1=\"{svgY:F1}\" x2=\"{90}\" y2=\"{svgY:F1}\" " +
+                sb.AppendLine(Invariant($"  <line x1=\"{86}\" y1=\"{svgY:F1}\" x2=\"{90}\" y2=\"{svgY:F1}\" ") +
                               $"stroke=\"#3c5068\" stroke-width=\"1\"/>");
-                sb.AppendLine($"  <text x=\"{84}\" y=\"{svgY + 3:F1}\" text-anchor=\"end\" " +
+                sb.AppendLine(Invariant($"  <text x=\"{84}\" y=\"{svgY + 3:F1}\" text-anchor=\"end\" ") +
                               $"fill=\"#4a6670\" font-size=\"8\">{elevDisplay:N1}</text>");
             }
 
@@ -150,9 +151,9 @@ namespace WELNOLIO.Extensions.MarkdownReports
             if (minElev < 0 && maxElev > 0)
             {
                 double seaY = BuildYFunc(0);
-                sb.AppendLine($"  <line x1=\"{90}\" y1=\"{seaY:F1}\" x2=\"{610}\" y2=\"{seaY:F1}\" " +
+                sb.AppendLine(Invariant($"  <line x1=\"{90}\" y1=\"{seaY:F1}\" x2=\"{610}\" y2=\"{seaY:F1}\" ") +
                               $"stroke=\"#a08060\" stroke-width=\"1\" stroke-dasharray=\"6,3\"/>");
-                sb.AppendLine($"  <text x=\"{93}\" y=\"{seaY - 3:F1}\" fill=\"#a08060\" font-size=\"8\">Grade</text>");
+                sb.AppendLine(Invariant($"  <text x=\"{93}\" y=\"{seaY - 3:F1}\" fill=\"#a08060\" font-size=\"8\">Grade</text>"));
             }
 
             // Section polygons
@@ -173,7 +174,7 @@ namespace WELNOLIO.Extensions.MarkdownReports
                 double x3 = nodeX[i] + ux * pipeThickness;
                 double y3 = nodeY[i] + uy * pipeThickness;
 
-                sb.AppendLine($"  <polygon points=\"{x0:F1},{y0:F1} {x1:F1},{y1:F1} {x2:F1},{y2:F1} {x3:F1},{y3:F1}\" " +
+                sb.AppendLine(Invariant($"  <polygon points=\"{x0:F1},{y0:F1} {x1:F1},{y1:F1} {x2:F1},{y2:F1} {x3:F1},{y3:F1}\" ") +
                               $"fill=\"" + fills[i % 2] + "\" stroke=\"#4a6680\" stroke-width=\"1.2\"/>");
 
                 // Highlight band
@@ -183,7 +184,7 @@ namespace WELNOLIO.Extensions.MarkdownReports
                 double hy1 = nodeY[i + 1] - uy * pipeThickness * 0.35;
                 // The highlight reuses the outer edge vertices x0..x1 from the section polygon
                 // above, so it must stay after their computation.
-                sb.AppendLine($"  <polygon points=\"{x0:F1},{y0:F1} {x1:F1},{y1:F1} {hx1:F1},{hy1:F1} {hx0:F1},{hy0:F1}\" " +
+                sb.AppendLine(Invariant($"  <polygon points=\"{x0:F1},{y0:F1} {x1:F1},{y1:F1} {hx1:F1},{hy1:F1} {hx0:F1},{hy0:F1}\" ") +
                               $"fill=\"white\" fill-opacity=\"0.25\"/>");
             }
 
@@ -197,7 +198,7 @@ namespace WELNOLIO.Extensions.MarkdownReports
             {
                 double jx = nodeX[j];
                 double jy = nodeY[j];
-                sb.AppendLine($"  <circle cx=\"{jx:F1}\" cy=\"{jy:F1}\" r=\"3.5\" " +
+                sb.AppendLine(Invariant($"  <circle cx=\"{jx:F1}\" cy=\"{jy:F1}\" r=\"3.5\" ") +
                               $"fill=\"#ffffff\" stroke=\"#3c5068\" stroke-width=\"1.5\"/>");
             }
 
@@ -218,12 +219,12 @@ namespace WELNOLIO.Extensions.MarkdownReports
                 // This keeps the 82 px wide box inside the plot, with 2 px to spare: 90 + 41 + 2 =
                 // 133 and 610 - 41 - 2 = 567.
                 labelX = Math.Max(133, Math.Min(567, labelX));
-                sb.AppendLine($"  <rect x=\"{labelX - 41:F1}\" y=\"{labelY - 32 + 4:F1}\" " +
+                sb.AppendLine(Invariant($"  <rect x=\"{labelX - 41:F1}\" y=\"{labelY - 32 + 4:F1}\" ") +
                               $"width=\"{82}\" height=\"{32}\" rx=\"3\" " +
                               $"fill=\"white\" fill-opacity=\"0.90\" stroke=\"#7a92a4\" stroke-width=\"0.8\"/>");
-                sb.AppendLine($"  <text x=\"{labelX:F1}\" y=\"{labelY - 32 + 15:F1}\" text-anchor=\"middle\" " +
+                sb.AppendLine(Invariant($"  <text x=\"{labelX:F1}\" y=\"{labelY - 32 + 15:F1}\" text-anchor=\"middle\" ") +
                               $"fill=\"#2c3e50\" font-size=\"8\" font-weight=\"bold\">§{i + 1}: {FormatLength(ordered[i].Comprimento)}</text>");
-                sb.AppendLine($"  <text x=\"{labelX:F1}\" y=\"{labelY - 32 + 27:F1}\" text-anchor=\"middle\" " +
+                sb.AppendLine(Invariant($"  <text x=\"{labelX:F1}\" y=\"{labelY - 32 + 27:F1}\" text-anchor=\"middle\" ") +
                               $"fill=\"#4a6670\" font-size=\"8\">Ø " + FormatDiameter(ordered[i].DI) + "</text>");
             }
 
@@ -232,29 +233,29 @@ namespace WELNOLIO.Extensions.MarkdownReports
             double ay = nodeY[0] + (nodeY[1] - nodeY[0]) * 0.12;
             double aex = nodeX[0] + (nodeX[1] - nodeX[0]) * 0.38;
             double aey = nodeY[0] + (nodeY[1] - nodeY[0]) * 0.38;
-            sb.AppendLine($"  <line x1=\"{ax:F1}\" y1=\"{ay:F1}\" x2=\"{aex:F1}\" y2=\"{aey:F1}\" " +
+            sb.AppendLine(Invariant($"  <line x1=\"{ax:F1}\" y1=\"{ay:F1}\" x2=\"{aex:F1}\" y2=\"{aey:F1}\" ") +
                           $"stroke=\"#2c7bb6\" stroke-width=\"2\" marker-end=\"url(#pfa)\"/>");
 
             // Inlet / Outlet markers
-            sb.AppendLine($"  <circle cx=\"{nodeX[0]:F1}\" cy=\"{nodeY[0]:F1}\" r=\"5\" " +
+            sb.AppendLine(Invariant($"  <circle cx=\"{nodeX[0]:F1}\" cy=\"{nodeY[0]:F1}\" r=\"5\" ") +
                           $"fill=\"#2c7bb6\" stroke=\"white\" stroke-width=\"1.5\"/>");
-            sb.AppendLine($"  <circle cx=\"{nodeX[n]:F1}\" cy=\"{nodeY[n]:F1}\" r=\"5\" " +
+            sb.AppendLine(Invariant($"  <circle cx=\"{nodeX[n]:F1}\" cy=\"{nodeY[n]:F1}\" r=\"5\" ") +
                           $"fill=\"#b03020\" stroke=\"white\" stroke-width=\"1.5\"/>");
 
             // Labels
             double inY = 329;
             double outY = 329;
-            sb.AppendLine($"  <text x=\"{nodeX[0]:F1}\" y=\"{inY:F1}\" text-anchor=\"middle\" " +
+            sb.AppendLine(Invariant($"  <text x=\"{nodeX[0]:F1}\" y=\"{inY:F1}\" text-anchor=\"middle\" ") +
                           $"fill=\"#2c7bb6\" font-size=\"10\" font-weight=\"bold\">Inlet</text>");
-            sb.AppendLine($"  <text x=\"{nodeX[0]:F1}\" y=\"{inY + 13:F1}\" text-anchor=\"middle\" " +
+            sb.AppendLine(Invariant($"  <text x=\"{nodeX[0]:F1}\" y=\"{inY + 13:F1}\" text-anchor=\"middle\" ") +
                           $"fill=\"#2c7bb6\" font-size=\"9\">{inT}</text>");
-            sb.AppendLine($"  <text x=\"{nodeX[0]:F1}\" y=\"{inY + 25:F1}\" text-anchor=\"middle\" " +
+            sb.AppendLine(Invariant($"  <text x=\"{nodeX[0]:F1}\" y=\"{inY + 25:F1}\" text-anchor=\"middle\" ") +
                           $"fill=\"#2c7bb6\" font-size=\"9\">{inP}</text>");
-            sb.AppendLine($"  <text x=\"{nodeX[n]:F1}\" y=\"{outY:F1}\" text-anchor=\"middle\" " +
+            sb.AppendLine(Invariant($"  <text x=\"{nodeX[n]:F1}\" y=\"{outY:F1}\" text-anchor=\"middle\" ") +
                           $"fill=\"#b03020\" font-size=\"10\" font-weight=\"bold\">Outlet</text>");
-            sb.AppendLine($"  <text x=\"{nodeX[n]:F1}\" y=\"{outY + 13:F1}\" text-anchor=\"middle\" " +
+            sb.AppendLine(Invariant($"  <text x=\"{nodeX[n]:F1}\" y=\"{outY + 13:F1}\" text-anchor=\"middle\" ") +
                           $"fill=\"#b03020\" font-size=\"9\">{outT}</text>");
-            sb.AppendLine($"  <text x=\"{nodeX[n]:F1}\" y=\"{outY + 25:F1}\" text-anchor=\"middle\" " +
+            sb.AppendLine(Invariant($"  <text x=\"{nodeX[n]:F1}\" y=\"{outY + 25:F1}\" text-anchor=\"middle\" ") +
                           $"fill=\"#b03020\" font-size=\"9\">{outP}</text>");
 
             // Total length label
