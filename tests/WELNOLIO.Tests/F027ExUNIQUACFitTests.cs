@@ -1,8 +1,12 @@
+using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Text.RegularExpressions;
+using System.Windows.Forms;
 using Newtonsoft.Json.Linq;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit;
+using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ExUNIQUAC;
 using Xunit;
 
 namespace WELNOLIO.Tests
@@ -26,6 +30,27 @@ namespace WELNOLIO.Tests
             // From 0.0096 (the database's Thomsen pairs) to 0.0080 with the database's r, q of Na+ and Cl-
             // (picked from its ions); with the ion lists left empty they stay 1 and the fit ends at 0.068.
             Assert.InRange((double)json["_metadata"]["chi2"], 0, 0.009);
+        }
+
+        [Fact]
+        public void ListedParameterStartsKeepTheirValuesOnACommaDecimalLocale()
+        {
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                using (var form = new FormExUNIQUACFit())
+                {
+                    const BindingFlags own = BindingFlags.NonPublic | BindingFlags.Instance;
+                    var grid = (DataGridView)typeof(FormExUNIQUACFit).GetField("_gridParams", own).GetValue(form);
+                    // A row as "Populate parameter list" writes it: the database's u0 of H2O-Na+ and the bounds.
+                    grid.Rows.Add("H2O", "Na+", "u0", 733.286, -5000.5, 5000d, true);
+                    var core = (FittingCoreExUNIQUAC)typeof(FormExUNIQUACFit).GetMethod("BuildCore", own).Invoke(form, null);
+                    Assert.Equal(733.286, core.Parameters[0].Initial);
+                    Assert.Equal(-5000.5, core.Parameters[0].Lower);
+                }
+            }
+            finally { CultureInfo.CurrentCulture = culture; }
         }
     }
 }

@@ -532,6 +532,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
         {
             d = 0;
             if (v == null) return false;
+            if (v is double dv) { d = dv; return true; }
             return double.TryParse(v.ToString(), NumberStyles.Float, CultureInfo.InvariantCulture, out d);
         }
 
