@@ -267,6 +267,7 @@ namespace WELNOLIO.Tests
 
         [Theory]
         [InlineData("PR", "Use Inlet Temperature", "No")]
+        [InlineData("NR", "Use Inlet Pressure", "No")]
         public void AComboPickedInAnEditorRebuildsItsParameterRows(string unit, string row, string value)
         {
             // The user picks the other item, then moves to another row, which commits the pick.

@@ -380,7 +380,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                     // The grid is rebuilt so the Outlet Temperature row is greyed or ungreyed for
                     // the new mode. Loaded is cleared around the rebuild so the new rows do not
                     // re-enter this handler.
-                    Loaded = false; PopulateParameters(); Loaded = true;
+                    BeginInvoke((Action)(() => { Loaded = false; PopulateParameters(); Loaded = true; }));
                     break;
 
                 case P_TOUT:
@@ -393,7 +393,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                 case P_USEP:
                     // Must match the "Yes" option string exactly.
                     SimObject.Config.UseInletPressure = val == "Yes";
-                    Loaded = false; PopulateParameters(); Loaded = true;
+                    BeginInvoke((Action)(() => { Loaded = false; PopulateParameters(); Loaded = true; }));
                     break;
 
                 case P_PFIX:
