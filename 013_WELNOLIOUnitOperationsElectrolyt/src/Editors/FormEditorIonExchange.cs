@@ -500,7 +500,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                     // Rebuilds the parameter rows so the stage row's grey state follows the new
                     // mode. Loaded is cleared around the rebuild so rows added there don't raise
                     // this handler again.
-                    Loaded = false; PopulateParameters(); Loaded = true;
+                    BeginInvoke((Action)(() => { Loaded = false; PopulateParameters(); Loaded = true; }));
                     break;
                 case P_NSTAGES:
                     if (int.TryParse(value, out int ns))
