@@ -267,6 +267,7 @@ namespace WELNOLIO.Tests
 
         [Theory]
         [InlineData("PR", "Use Inlet Temperature", "No")]
+        [InlineData("RO", "Pressure Spec", "Fixed Feed Pressure")]
         [InlineData("IX", "Operation Mode", "Staged Countercurrent")]
         [InlineData("NR", "Use Inlet Pressure", "No")]
         public void AComboPickedInAnEditorRebuildsItsParameterRows(string unit, string row, string value)

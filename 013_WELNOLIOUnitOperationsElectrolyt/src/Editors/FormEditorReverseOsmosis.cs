@@ -516,9 +516,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                 case P_PSPEC:
                     SimObject.Config.PressureSpec = val == "Fixed TMP" ? ROPressureSpec.FixedTransmembrane : ROPressureSpec.FixedFeedPressure;
                     // Refresh the fixed/disabled state of the other pressure rows
-                    Loaded = false;
-                    PopulateParameters();
-                    Loaded = true;
+                    BeginInvoke((Action)(() =>
+                    {
+                        Loaded = false;
+                        PopulateParameters();
+                        Loaded = true;
+                    }));
                     break;
 
                 case P_TMP:
