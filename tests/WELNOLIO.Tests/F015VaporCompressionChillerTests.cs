@@ -168,8 +168,9 @@ namespace WELNOLIO.Tests
             try
             {
                 var r = Run("", "<Editor object='VCC' keepOpen='true'/><EditorInput control='gridInput' row='Isentropic Efficiency' value='0,7'/>" +
-                            "<CloseEditors/>");
+                            "<EditorInput control='gridRefrigerant' row='Ammonia' value='0,5'/><CloseEditors/>");
                 Assert.Equal(0.7, Vcc(r).IsentropicEfficiencies[0], 9);
+                Assert.Equal(0.5, Vcc(r).RefrigerantComposition["Ammonia"], 9);
             }
             finally { CultureInfo.CurrentCulture = culture; }
         }

@@ -588,7 +588,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             // refreshed.
             if (double.TryParse(row.Cells[1].Value?.ToString() ?? "0",
                 System.Globalization.NumberStyles.Any,
-                System.Globalization.CultureInfo.InvariantCulture, out double val))
+                System.Globalization.CultureInfo.CurrentCulture, out double val))
             {
                 // A null composition is replaced by a new dictionary holding only this entry.
                 // Fractions are stored as typed and are not normalised.
