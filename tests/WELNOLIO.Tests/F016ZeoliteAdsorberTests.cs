@@ -143,8 +143,11 @@ namespace WELNOLIO.Tests
             CultureInfo.CurrentCulture = new CultureInfo("de-DE");
             try
             {
-                var za = Za(Run("<Editor object='ZA' keepOpen='true'/><EditorInput control='gridInput' row='Void Fraction' value='0,4'/><CloseEditors/>"));
+                var za = Za(Run("<Editor object='ZA' keepOpen='true'/><EditorInput control='gridInput' row='Void Fraction' value='0,4'/>" +
+                                "<EditorInput control='gridIsotherm' row='Nitrogen' value='3,5'/><CloseEditors/>"));
                 Assert.Equal(0.4, za.Config.Bed.VoidFraction, 9);
+                // An edit reads back every cell of its row.
+                Assert.Equal(new[] { 3.5, 4.93e-10, 17200 }, new[] { za.Config.ComponentData[0].qSat1, za.Config.ComponentData[0].b0_1, za.Config.ComponentData[0].dH1 });
             }
             finally { CultureInfo.CurrentCulture = culture; }
         }

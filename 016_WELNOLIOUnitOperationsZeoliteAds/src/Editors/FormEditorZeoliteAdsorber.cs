@@ -624,7 +624,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
             {
                 return double.TryParse(row.Cells[col].Value?.ToString(),
                     System.Globalization.NumberStyles.Any,
-                    System.Globalization.CultureInfo.InvariantCulture, out v);
+                    System.Globalization.CultureInfo.CurrentCulture, out v);
             }
 
             if (s(1, out double q1)) cd.qSat1 = q1;
