@@ -202,6 +202,7 @@ namespace WELNOLIO.Tests
         [InlineData("CokerUnitOperation")]
         [InlineData("FCCUnitOperation")]
         [InlineData("HCRUnitOperation")]
+        [InlineData("AlkylationUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };
@@ -361,6 +362,7 @@ namespace WELNOLIO.Tests
         [InlineData("CokerUnitOperation", "Dry Gas of Total Gas", "DryGasOfTotalGas", 0.955)]
         [InlineData("HCRUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
         [InlineData("IsomerizationUnitOperation", "Base Isomerate", "BaseIsomerate", 0.955)]
+        [InlineData("AlkylationUnitOperation", "Olefin Conversion", "OlefinConversion", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;
