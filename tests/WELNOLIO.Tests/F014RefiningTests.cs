@@ -203,6 +203,7 @@ namespace WELNOLIO.Tests
         [InlineData("FCCUnitOperation")]
         [InlineData("HCRUnitOperation")]
         [InlineData("AlkylationUnitOperation")]
+        [InlineData("AmineUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };

@@ -164,10 +164,11 @@ namespace WELNOLIO.UnitOperations.Refining.Amine.Editor
             if (string.IsNullOrEmpty(tag)) return;
             var c = SimObject.Config;
             double num;
+            // Text that does not parse as a number leaves a numeric parameter unchanged.
+            if (tag != P_H2S_CPD && tag != P_CO2_CPD && !double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num)) return;
             switch (tag)
             {
-                // Input is parsed with the current culture, matching how values are displayed. If
-                // parsing fails, num is 0, and 0 is what gets converted and stored.
+                // Input is parsed with the current culture, matching how values are displayed.
                 case P_T: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.OperatingTemperature = num.ConvertToSI(units.temperature); break;
                 case P_P: double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out num); c.OperatingPressure = num.ConvertToSI(units.pressure); break;
                 // The grid shows percent and Config stores a fraction: entering 99.5 stores 0.995,
@@ -254,6 +255,8 @@ namespace WELNOLIO.UnitOperations.Refining.Amine.Editor
             var other = flowsheet.GetFlowsheetSimulationObject(text).GraphicObject;
             if (direction == "In")
             {
+                if (connector.IsEnergyConnector ? other.InputConnectors[0].IsAttached : other.OutputConnectors[0].IsAttached)
+                { flowsheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 if (connector.IsAttached)
                 {
                     try { flowsheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, gobj); }
