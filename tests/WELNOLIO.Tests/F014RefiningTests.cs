@@ -204,6 +204,7 @@ namespace WELNOLIO.Tests
         [InlineData("HCRUnitOperation")]
         [InlineData("AlkylationUnitOperation")]
         [InlineData("AmineUnitOperation")]
+        [InlineData("ClausUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };

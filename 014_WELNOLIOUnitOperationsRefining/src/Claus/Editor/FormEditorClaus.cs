@@ -285,6 +285,8 @@ namespace WELNOLIO.UnitOperations.Refining.Claus.Editor
             var go = fs.GetFlowsheetSimulationObject(newValue).GraphicObject;
             if (direction == "In")
             {
+                if (connector.IsEnergyConnector ? go.InputConnectors[0].IsAttached : go.OutputConnectors[0].IsAttached)
+                { fs.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 // Any stream already on this inlet is disconnected first, so replacing a stream is
                 // a disconnect followed by a connect.
                 if (connector.IsAttached)
