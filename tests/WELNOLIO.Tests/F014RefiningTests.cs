@@ -365,6 +365,7 @@ namespace WELNOLIO.Tests
         [InlineData("HCRUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
         [InlineData("IsomerizationUnitOperation", "Base Isomerate", "BaseIsomerate", 0.955)]
         [InlineData("AlkylationUnitOperation", "Olefin Conversion", "OlefinConversion", 0.955)]
+        [InlineData("FCCUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

@@ -303,9 +303,8 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
             if (string.IsNullOrEmpty(tag)) return;
             var cfg = SimObject.Config;
             double d;
-            // Typed values are read with the invariant culture, so "." is the decimal separator
-            // whatever number format is used for display.
-            if (!double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out d)
+            // Typed values are read with the current culture, the one the values are shown in.
+            if (!double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.CurrentCulture, out d)
                 && tag != P_YMETHOD && !tag.EndsWith("Surrogate")) return;
             switch (tag)
             {
