@@ -211,9 +211,9 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
         {
             if (string.IsNullOrEmpty(tag)) return;
             var c = SimObject.Config;
-            // Text that does not parse leaves d at 0, and that 0 is what gets assigned below.
+            // Text that does not parse leaves a numeric parameter unchanged.
             // Parsing uses the current culture, the same culture the values are shown in.
-            double d; double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out d);
+            double d; if (!double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out d) && !tag.EndsWith("Surrogate")) return;
             switch (tag)
             {
                 // Converts from the display unit back to SI, the inverse of PopulateParameters.
