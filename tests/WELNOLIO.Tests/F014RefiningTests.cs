@@ -205,6 +205,7 @@ namespace WELNOLIO.Tests
         [InlineData("AlkylationUnitOperation")]
         [InlineData("AmineUnitOperation")]
         [InlineData("ClausUnitOperation")]
+        [InlineData("HDSUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };
@@ -366,6 +367,7 @@ namespace WELNOLIO.Tests
         [InlineData("IsomerizationUnitOperation", "Base Isomerate", "BaseIsomerate", 0.955)]
         [InlineData("AlkylationUnitOperation", "Olefin Conversion", "OlefinConversion", 0.955)]
         [InlineData("FCCUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
+        [InlineData("HDSUnitOperation", "Mercaptan Conversion", "MercaptanConversion", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

@@ -235,10 +235,10 @@ namespace WELNOLIO.UnitOperations.Refining.HDS.Editor
             // nothing.
             if (string.IsNullOrEmpty(tag)) return;
             var cfg = SimObject.Config;
-            // The return value is ignored. Text that does not parse leaves v at 0, and that 0 is
-            // what gets stored. Parsing uses the invariant culture, so '.' is the decimal
-            // separator. NumberStyles.Any also accepts thousands separators, signs and exponents.
-            double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out double v);
+            // Text that does not parse leaves a numeric parameter unchanged. Parsing uses the
+            // current culture, the one the values are shown in. NumberStyles.Any also accepts
+            // thousands separators, signs and exponents.
+            if (!double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.CurrentCulture, out double v) && tag != P_HDN) return;
             switch (tag)
             {
                 // Pressure and temperature are edited in the flowsheet's selected unit system and
@@ -344,6 +344,8 @@ namespace WELNOLIO.UnitOperations.Refining.HDS.Editor
             var end = fs.GetFlowsheetSimulationObject(newval).GraphicObject;
             if (direction == "In")
             {
+                if (connector.IsEnergyConnector ? end.InputConnectors[0].IsAttached : end.OutputConnectors[0].IsAttached)
+                { fs.ShowMessage("Selected object already connected.", WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 if (connector.IsAttached)
                 {
                     try { fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, gO); }
