@@ -206,6 +206,7 @@ namespace WELNOLIO.Tests
         [InlineData("AmineUnitOperation")]
         [InlineData("ClausUnitOperation")]
         [InlineData("HDSUnitOperation")]
+        [InlineData("IsomerizationUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };

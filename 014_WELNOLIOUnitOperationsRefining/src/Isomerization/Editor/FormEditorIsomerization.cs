@@ -234,10 +234,9 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
         {
             if (string.IsNullOrEmpty(tag)) return;
             var cfg = SimObject.Config;
-            // An entry that does not parse leaves d at 0, so a numeric parameter is then set to
-            // zero in display units. Text is read with the current culture, the same culture the
-            // values are shown in.
-            double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out double d);
+            // An entry that does not parse leaves a numeric parameter unchanged. Text is read with
+            // the current culture, the same culture the values are shown in.
+            if (!double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out double d) && tag != P_ISOSUR && tag != P_LESUR) return;
             switch (tag)
             {
                 case P_T:     cfg.ReactorTemperature = d.ConvertToSI(units.temperature); break;
@@ -334,8 +333,10 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
 
             if (direction == "In")
             {
-                // The existing link is dropped before the new stream is checked, so a refused
-                // stream leaves this port unconnected.
+                // The new stream is checked before the existing link is dropped, so a refused
+                // stream leaves this port connected as it was.
+                if (connector.IsEnergyConnector ? d2.InputConnectors[0].IsAttached : d2.OutputConnectors[0].IsAttached)
+                { f.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 if (connector.IsAttached)
                 { try { f.DisconnectObjects(connector.AttachedConnector.AttachedFrom, o); } catch (Exception ex) { f.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); } }
                 if (connector.IsEnergyConnector)
