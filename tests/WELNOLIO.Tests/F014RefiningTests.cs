@@ -207,6 +207,7 @@ namespace WELNOLIO.Tests
         [InlineData("ClausUnitOperation")]
         [InlineData("HDSUnitOperation")]
         [InlineData("IsomerizationUnitOperation")]
+        [InlineData("ReformerUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };
@@ -369,6 +370,7 @@ namespace WELNOLIO.Tests
         [InlineData("AlkylationUnitOperation", "Olefin Conversion", "OlefinConversion", 0.955)]
         [InlineData("FCCUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
         [InlineData("HDSUnitOperation", "Mercaptan Conversion", "MercaptanConversion", 0.955)]
+        [InlineData("ReformerUnitOperation", "Base Reformate", "BaseReformate", 0.955)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

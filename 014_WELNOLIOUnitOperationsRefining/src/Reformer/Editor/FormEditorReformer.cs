@@ -179,9 +179,9 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
             // Rows without a Tag hold no parameter key and are ignored.
             if (string.IsNullOrEmpty(tag)) return;
             var c = SimObject.Config;
-            // Text is read with the invariant culture, so '.' is the decimal separator. Each case
+            // Text is read with the current culture, the one the values are shown in. Each case
             // below undoes the display scaling in PopulateParameters.
-            bool parsed = double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out double d);
+            bool parsed = double.TryParse(val, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.CurrentCulture, out double d);
             if (!parsed && tag != P_H2SUR && tag != P_LESUR && tag != P_REFSUR) return;
             switch (tag)
             {
@@ -285,7 +285,9 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
             var obj2 = sheet.GetFlowsheetSimulationObject(tag).GraphicObject;
             if (direction == "In")
             {
-                // The old feed is unlinked before the new stream's outlet is checked.
+                // The new stream is checked before the old feed is unlinked.
+                if (connector.IsEnergyConnector ? obj2.InputConnectors[0].IsAttached : obj2.OutputConnectors[0].IsAttached)
+                { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 if (connector.IsAttached)
                 {
                     try { sheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, obj1); }
