@@ -208,6 +208,7 @@ namespace WELNOLIO.Tests
         [InlineData("HDSUnitOperation")]
         [InlineData("IsomerizationUnitOperation")]
         [InlineData("ReformerUnitOperation")]
+        [InlineData("ShortcutCDUUnitOperation")]
         public void EditorKeepsTheFeedWhenAPickIsRefused(string type)
         {
             var fs = new Flowsheet { Log = TextWriter.Null };
@@ -371,6 +372,7 @@ namespace WELNOLIO.Tests
         [InlineData("FCCUnitOperation", "Target Conversion", "TargetConversion", 0.955)]
         [InlineData("HDSUnitOperation", "Mercaptan Conversion", "MercaptanConversion", 0.955)]
         [InlineData("ReformerUnitOperation", "Base Reformate", "BaseReformate", 0.955)]
+        [InlineData("ShortcutCDUUnitOperation", "Overlap width", "OverlapK", 95.5)]
         public void EditorReadsAValueInTheCultureItShowsIt(string type, string row, string member, double expected)
         {
             var culture = CultureInfo.CurrentCulture;

@@ -227,8 +227,8 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             if (tag == null || tag == "") return;
             var cfg = SimObject.Config;
             double d;
-            // A failed parse leaves d at 0, and that 0 is converted and stored.
-            double.TryParse(val, NumberStyles.Any, CultureInfo.InvariantCulture, out d);
+            // A failed parse leaves the parameter unchanged.
+            if (!double.TryParse(val, NumberStyles.Any, CultureInfo.CurrentCulture, out d)) return;
             // Unknown tags fall through without changing anything.
             switch (tag)
             {
@@ -272,10 +272,10 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
 
         private static double ParseDouble(object v)
         {
-            // Null and unparsable input both give 0. Parsing uses the invariant culture with
-            // NumberStyles.Any, so a comma is read as a group separator, e.g. "1,5" parses as 15.
+            // Null and unparsable input both give 0. Parsing uses the current culture, the one the
+            // cells are shown in.
             if (v == null) return 0;
-            double d; double.TryParse(v.ToString(), NumberStyles.Any, CultureInfo.InvariantCulture, out d); return d;
+            double d; double.TryParse(v.ToString(), NumberStyles.Any, CultureInfo.CurrentCulture, out d); return d;
         }
 
         private void gridAny_CurrentCellDirtyStateChanged(object sender, EventArgs e)
@@ -344,7 +344,12 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             var dobj2 = fs.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
-                // The current feed is dropped before the target stream is checked.
+                // The target stream is checked before the current feed is dropped.
+                if (connector.IsEnergyConnector ? dobj2.InputConnectors[0].IsAttached : dobj2.OutputConnectors[0].IsAttached)
+                {
+                    fs.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
+                    return;
+                }
                 if (connector.IsAttached)
                 {
                     try { fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, thisObject); }
