@@ -225,6 +225,27 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ExUNIQUACEditorAppliesItsNumbersUnderACommaCulture()
+        {
+            var pp = new ExtendedUNIQUACPropertyPackage();
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                using (var f = new WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.Forms.FormExUNIQUACEditor { PropertyPackage = pp })
+                {
+                    f.Show();
+                    System.Windows.Forms.Application.DoEvents();
+                    var apply = f.Controls.Find("btnApply", true).Single();
+                    apply.GetType().GetMethod("PerformClick").Invoke(apply, null);
+                    f.Close();
+                }
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+            Assert.Equal(0.1363, pp.Parameters().GetSpecies("H+").R);
+        }
+
+        [Fact]
         public void ExUNIQUACEditorLoadsAndAppliesParameters()
         {
             var pp = new ExtendedUNIQUACPropertyPackage();

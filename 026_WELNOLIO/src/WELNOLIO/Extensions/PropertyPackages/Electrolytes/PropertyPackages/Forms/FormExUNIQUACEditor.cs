@@ -234,6 +234,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.For
 
         /// <summary>Blank or unparseable cells give null (an unknown r, q or u).</summary>
         private static double? ParseNullable(object val) =>
+            val is double dv ? dv :
             double.TryParse(val?.ToString(), System.Globalization.NumberStyles.Any, Inv, out double d)
                 ? d : (double?)null;
     }
