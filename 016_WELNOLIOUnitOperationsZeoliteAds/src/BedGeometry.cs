@@ -12,12 +12,12 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
         public double AdsorbentMass    { get; set; } = 1000.0;  // kg
         /// <summary>
         /// The cycle model also multiplies BedVolume by this to get the free gas volume; defaults
-        /// give 2.38 × 0.4 ≈ 0.95 m3.
+        /// give 1.43 × 0.4 ≈ 0.57 m3.
         /// </summary>
         public double VoidFraction     { get; set; } = 0.4;
         /// <summary>
-        /// BulkDensity must be positive and VoidFraction below 1, or BedVolume is infinite or
-        /// negative; defaults give 1000 / 700 / 0.6 ≈ 2.38 m3.
+        /// BulkDensity must be positive, or BedVolume is infinite or negative; defaults give
+        /// 1000 / 700 ≈ 1.43 m3.
         /// </summary>
         public double BulkDensity      { get; set; } = 700.0;   // kg/m3
         public int    NumberOfBeds     { get; set; } = 2;
@@ -27,7 +27,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
         public double ParticleSphericity { get; set; } = 1.0;
 
         /// <summary>Total bed volume (per bed) computed from mass and bulk density.</summary>
-        public double BedVolume => AdsorbentMass / BulkDensity / (1.0 - VoidFraction);
+        public double BedVolume => AdsorbentMass / BulkDensity;
 
         public List<XElement> SaveData() =>
             XMLSerializer.XMLSerializer.Serialize(this);

@@ -41,7 +41,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             double P_des   = cfg.DesorptionPressure;
             double mAds    = cfg.Bed.AdsorbentMass;           // kg
             double eps     = cfg.Bed.VoidFraction;
-            // BedVolume × eps is the gas-filled volume; defaults give 2.38 × 0.4 ≈ 0.95 m3.
+            // BedVolume × eps is the gas-filled volume; defaults give 1.43 × 0.4 ≈ 0.57 m3.
             double V_bed   = cfg.Bed.BedVolume * eps;         // m3  free volume
             double t_cycle = cfg.CycleTime;                   // s
             double tPres   = cfg.PressurisationTimeFraction;  // fraction of cycle
