@@ -404,7 +404,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             double Dt_i = rad.TubeInnerDiameter;
             int rad_n = rad.NumberOfTubes;
             int rad_np = rad.NumberOfPasses;
-            double Nt_rad = rad.TubeEffectiveLength;
+            double L_rad = rad.TubeEffectiveLength;
 
             // Integer division is exact here only because ValidateGeometry already rejected tube
             // counts that do not divide evenly by the pass count. The area is the flow section of
@@ -417,7 +417,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
 
             // A fixed Darcy friction factor, independent of Reynolds number and roughness.
             double f = 0.02;
-            double L_rad_total = Nt_rad * rad_np;
+            double L_rad_total = L_rad * rad_np;
             // Each of the np − 1 return bends counts as 30 inner diameters of straight tube.
             // Example: 4 passes with Di = 0.1 m add 3 × 30 × 0.1 = 9 m.
             double L_return = (rad_np - 1) * 30 * Dt_i;
@@ -426,11 +426,11 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
 
             var conv = Config.ConvectionSection;
             int conv_np = conv.NumberOfPasses;
-            double Nt_conv = conv.TubeEffectiveLength;
+            double L_conv = conv.TubeEffectiveLength;
 
             // The convection drop reuses the radiant-tube diameter and velocity, with length set
             // to effective length times convection passes.
-            double dP_conv = f * Nt_conv * conv_np / Dt_i * rho * Vel_rad * Vel_rad / 2;
+            double dP_conv = f * L_conv * conv_np / Dt_i * rho * Vel_rad * Vel_rad / 2;
 
             return dP_rad + dP_conv;
         }
