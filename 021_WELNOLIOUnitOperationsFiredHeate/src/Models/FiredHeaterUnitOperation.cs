@@ -159,7 +159,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             var fuelCompounds = FuelInlet.Phases[0].Compounds.Keys;
             var fuelMolFrac = FuelInlet.GetOverallComposition();
             for (int i = 0; i < fuelCompounds.Count; i++)
-                fuelComp[fuelCompounds.ElementAt(i)] = fuelMolFrac[(int)i];
+                fuelComp[fuelCompounds.ElementAt(i)] = fuelMolFrac[i];
 
             // Combustion air is taken at the stack ambient temperature and fuel at its stream
             // temperature.
@@ -170,7 +170,6 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             Results.TotalHeatReleased = combustion.HeatReleased;
 
             Results.FuelConsumption = fuelMolFlow * FuelInlet.GetMassFlow() / FuelInlet.GetMolarFlow();
-            Results.FuelConsumption = (fuelMolFlow * FuelInlet.GetMassFlow() / FuelInlet.GetMolarFlow());
 
             if (Config.SpecMode == Enums.FurnaceSpecMode.FuelFlowRate)
             {
@@ -293,7 +292,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             var fuelCompounds = FuelInlet.Phases[0].Compounds.Keys;
             var fuelMolFrac = FuelInlet.GetOverallComposition();
             for (int i = 0; i < fuelCompounds.Count; i++)
-                fuelComp[fuelCompounds.ElementAt(i)] = fuelMolFrac[(int)i];
+                fuelComp[fuelCompounds.ElementAt(i)] = fuelMolFrac[i];
 
             // Reference LHV on a 1.0 flow basis with air and fuel at 300.15 K. It stays fixed
             // while the efficiency estimate below is refined. Example: Q_required 1.0e7 and lhvRef
@@ -589,7 +588,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
         public void Draw(object g)
         {
             var canvas = (SKCanvas)g;
-            float x = (float)GraphicObject.X, y = (float)GraphicObject.Y;
+            float x = GraphicObject.X, y = GraphicObject.Y;
             float w = GraphicObject.Width, h = GraphicObject.Height;
             // DrawMode 1 draws the schematic in greys, mode 2 draws the stored bitmap, and any
             // other mode draws in colour.
