@@ -287,7 +287,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
         private double FindRequiredFuelFlow(double Q_required)
         {
             // First-guess overall efficiency, used only to size the starting fuel flow.
-            double eFt = 0.85;
+            double eGuess = 0.85;
             var fuelComp = new Dictionary<string, double>();
             var fuelCompounds = FuelInlet.Phases[0].Compounds.Keys;
             var fuelMolFrac = FuelInlet.GetOverallComposition();
@@ -298,7 +298,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             // while the efficiency estimate below is refined. Example: Q_required 1.0e7 and lhvRef
             // 8.0e5 give a first guess of 1.0e7 / (8.0e5 × 0.85) ≈ 14.7.
             double lhvRef = CombustionModel.Calculate(fuelComp, 1.0, Config.ExcessAir, 300.15, 300.15).LHV;
-            double totalFuelNeeded = Q_required / (lhvRef * eFt);
+            double totalFuelNeeded = Q_required / (lhvRef * eGuess);
 
             for (int iter = 0; iter < 10; iter++)
             {
