@@ -75,11 +75,11 @@ namespace WELNOLIO.CorrosionScaling
                 return new HeatExchangerAnalysisResult();
 
             // ── Identify the two inlet streams ──────────────────────────────────────
-            var cpIn  = gobj.InputConnectors[0]; // inlet 1
-            var cpOut = gobj.InputConnectors[1]; // inlet 2
+            var cpHot  = gobj.InputConnectors[0]; // inlet 1
+            var cpCold = gobj.InputConnectors[1]; // inlet 2
 
-            var hotStream = cpIn?.AttachedConnector?.AttachedFrom?.Owner  as MaterialStream;
-            var coldStream = cpOut?.AttachedConnector?.AttachedFrom?.Owner as MaterialStream;
+            var hotStream = cpHot?.AttachedConnector?.AttachedFrom?.Owner  as MaterialStream;
+            var coldStream = cpCold?.AttachedConnector?.AttachedFrom?.Owner as MaterialStream;
 
             if (hotStream == null || coldStream == null) return new HeatExchangerAnalysisResult();
 
@@ -296,10 +296,10 @@ namespace WELNOLIO.CorrosionScaling
             if (gobj?.InputConnectors == null || gobj.InputConnectors.Count < 2)
                 return new HeatExchangerAnalysisResult();
 
-            var cpIn   = gobj.InputConnectors[0];
-            var cpOut  = gobj.InputConnectors[1];
-            var hotStream  = cpIn?.AttachedConnector?.AttachedFrom?.Owner  as MaterialStream;
-            var coldStream = cpOut?.AttachedConnector?.AttachedFrom?.Owner as MaterialStream;
+            var cpHot   = gobj.InputConnectors[0];
+            var cpCold  = gobj.InputConnectors[1];
+            var hotStream  = cpHot?.AttachedConnector?.AttachedFrom?.Owner  as MaterialStream;
+            var coldStream = cpCold?.AttachedConnector?.AttachedFrom?.Owner as MaterialStream;
 
             if (hotStream == null || coldStream == null)
                 return new HeatExchangerAnalysisResult();
