@@ -6,7 +6,7 @@ using WELNOLIO.ExtensionMethods;
 namespace WELNOLIO.CorrosionScaling.Models
 {
     // =========================================================================
-    // SEÇÃO 8 — INHIBITOR DOSING RECOMMENDATION
+    // INHIBITOR DOSING RECOMMENDATION
     // Dimensionamento de inibidores de corrosão e incrustação com base nos
     // resultados do modelo de corrosão e scaling.
     //

@@ -3,7 +3,7 @@ using System;
 namespace WELNOLIO.CorrosionScaling.Models
 {
     // =========================================================================
-    // SEÇÃO 7 — REMAINING LIFE ANALYSIS
+    // REMAINING LIFE ANALYSIS
     // Estimativa de vida útil restante do componente tubular e determinação
     // dos critérios de retirement conforme procedimentos de integridade.
     //
