@@ -117,10 +117,10 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 double Do = TubeOuterDiameter + 2 * FinHeight;
                 double Af = Math.PI / 2 * (Do * Do - TubeOuterDiameter * TubeOuterDiameter);
                 // Fins on one whole tube: density per metre times tube length.
-                double nFinsPerMeter = FinDensity * TubeEffectiveLength;
+                double nFinsPerTube = FinDensity * TubeEffectiveLength;
                 // Tube surface not covered by fin roots.
                 double Ab = Math.PI * TubeOuterDiameter * TubeEffectiveLength * (1 - FinDensity * FinThickness);
-                double Aeff_total = NumberOfTubes * (Ab + nFinsPerMeter * Af);
+                double Aeff_total = NumberOfTubes * (Ab + nFinsPerTube * Af);
                 return Aeff_total;
             }
         }
