@@ -1314,8 +1314,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 case Interfaces.Enums.PropertyType.WR:
                     return _inputProps;
                 default:
-                    var list = _inputProps.Concat(_outputProps).Concat(baseProperties).ToArray();
-                    return list;
+                    return _inputProps.Concat(_outputProps).Concat(baseProperties).ToArray();
             }
         }
 
