@@ -96,8 +96,8 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             // beam length.
             double surfaceArea = 2 * (geometry.Length * geometry.Height + geometry.Width * geometry.Height) +
                                  geometry.Length * geometry.Width;
-            double L = FlueGasProperties.MeanBeamLength(volume, surfaceArea);
-            results.MeanBeamLength = L;
+            double Lm = FlueGasProperties.MeanBeamLength(volume, surfaceArea);
+            results.MeanBeamLength = Lm;
 
             // Exchange areas
             double Ac = geometry.TubePlaneArea;
@@ -123,9 +123,6 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             // Get flue gas mole fractions for emissivity calculation
             (double yCO2, double yH2O, double, double, double) xFG =
                 combustion.FlueGasMoleFractions;
-
-            // Mean beam length
-            double Lm = L;
 
             // Reference temperature for flue gas sensible heat
             double T_ref = 298.15;
