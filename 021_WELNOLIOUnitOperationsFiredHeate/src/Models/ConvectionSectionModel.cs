@@ -144,8 +144,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
                 }
                 else
                 {
-                    double A_finned = A_eff;
-                    A_for_LMTD = A_finned * etaFin; // effective design surface
+                    A_for_LMTD = A_eff * etaFin; // effective design surface
                 }
 
                 double Di = geometry.TubeInnerDiameter;
