@@ -51,7 +51,7 @@ namespace WELNOLIO.Extensions.EquipmentDB
                 curveSet.ImpellerDiameterUnit = "mm";
 
                 if (data.SpeedRpm.HasValue)
-                    curveSet.ImpellerSpeed = (double)data.SpeedRpm.Value;
+                    curveSet.ImpellerSpeed = data.SpeedRpm.Value;
 
                 // Generate Head Curve from polynomial
                 int points = 20;
