@@ -86,8 +86,6 @@ namespace WELNOLIO.Extensions.AI.ConvergenceAssistant.Forms
         /// </summary>
         private bool Busy = false;
 
-        private bool Loaded1 = false;
-
         /// <summary>
         /// The timer is started after Init so that its first tick finds every label already built.
         /// Its Elapsed handler runs on a thread-pool thread, so every control update it makes goes
@@ -470,7 +468,6 @@ namespace WELNOLIO.Extensions.AI.ConvergenceAssistant.Forms
                     {
                         updating = true;
                         lbClock.Text = clock.Elapsed.ToString(@"hh\:mm\:ss");
-                        lblCPU.Text = cpu.ToString("N2") + "%";
                         lblCPU.Text = cpu.ToString("N2") + "%";
                         lblMEM.Text = mem.ToString("N2") + " MB";
                         updating = false;
