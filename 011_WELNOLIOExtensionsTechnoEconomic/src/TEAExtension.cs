@@ -62,9 +62,9 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis
                 _engine = new EquipmentCostEngine();
             }
 
-            double wsf = 1.464960058097313;
+            double compositeCorrectionEquipment = 1.464960058097313;
 
-            UnitOpCostAnalyzers.Analyze(UnitOperation, _engine, wsf);
+            UnitOpCostAnalyzers.Analyze(UnitOperation, _engine, compositeCorrectionEquipment);
         }
 
         public string Name { get; set; } = "Techno-Economic Analysis";
