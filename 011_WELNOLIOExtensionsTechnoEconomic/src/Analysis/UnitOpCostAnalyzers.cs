@@ -358,9 +358,8 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                     {
                         try
                         {
-                            object eux = uo;
-                            double voltage = (double)((dynamic)eux).Voltage;
-                            double current = (double)((dynamic)eux).Current;
+                            double voltage = (double)((dynamic)uo).Voltage;
+                            double current = (double)((dynamic)uo).Current;
                             // Voltage times current gives power in watts, divided by 1000 for kW.
                             // For example, 2 V × 1000 A = 2000 W = 2 kW.
                             capacityParam = Math.Abs(voltage * current) / 1000; // W to kW
@@ -374,8 +373,7 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                     {
                         try
                         {
-                            object gnf = uo;
-                            double genPow = Math.Abs((double)((dynamic)gnf).GeneratedPower);
+                            double genPow = Math.Abs((double)((dynamic)uo).GeneratedPower);
                             capacityParam = genPow;
                             capacityUnit = "kW";
                             comments = $"Generated power = {capacityParam:N1} kW";
@@ -387,10 +385,9 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                     {
                         try
                         {
-                            object hux = uo;
                             // This single-entry path prices only the heat load. GetCostEntries
                             // adds a separate fan entry for the same unit type.
-                            double q = Math.Abs((double)((dynamic)hux).HeatLoad);
+                            double q = Math.Abs((double)((dynamic)uo).HeatLoad);
                             capacityParam = q;
                             capacityUnit = "kW";
                             comments = $"Heat load = {capacityParam:N1} kW";
