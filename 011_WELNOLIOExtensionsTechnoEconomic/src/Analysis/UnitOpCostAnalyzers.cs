@@ -613,8 +613,8 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                 try
                 {
                     // Cooler equipment = air cooler
-                    dynamic uokc = obj;
-                    double duty = Math.Abs((double)uokc.HeatLoad);
+                    dynamic airCooler = obj;
+                    double duty = Math.Abs((double)airCooler.HeatLoad);
                     if (duty > 1e-10)
                     {
                         entries.Add(new EquipmentCostEntry
@@ -627,10 +627,9 @@ namespace WELNOLIO.Extensions.TechnoEconomicAnalysis.Analysis
                         });
                     }
                     // Fan
-                    dynamic uo = obj;
                     // A missing ElectricalPowerLoad throws into the catch after the cooler entry
                     // is already added, so the list then holds only the cooler.
-                    double power = Math.Abs((double)uo.ElectricalPowerLoad);
+                    double power = Math.Abs((double)airCooler.ElectricalPowerLoad);
                     if (power > 1e-10)
                     {
                         entries.Add(new EquipmentCostEntry
