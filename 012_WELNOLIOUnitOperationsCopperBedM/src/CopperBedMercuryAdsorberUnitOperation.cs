@@ -193,7 +193,7 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
             double Q_standard_nm3h = n_total * 8.314462 * 273.15 / 101325.0 * 3600;
 
             // Molar density at actual conditions (mol/m³) for concentration normalization
-            double Q_std_actual = (Q_actual > 0) ? n_total / Q_actual : 0;
+            double gasMolarDensity = (Q_actual > 0) ? n_total / Q_actual : 0;
 
             // Identify Hg compound
             var compoundKeys = FeedInlet.Phases[0].Compounds.Keys.ToList();
@@ -221,11 +221,11 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
             // the configured µg/Nm³ value instead of using a zero mole fraction.
             if (Config.UseStreamHgConcentration && hgKey != null)
             {
-                C_in = MercuryAdsorptionModel.MoleFractionToConcentration(X_Hg_feed, Q_std_actual);
+                C_in = MercuryAdsorptionModel.MoleFractionToConcentration(X_Hg_feed, gasMolarDensity);
             }
             else
             {
-                C_in = MercuryAdsorptionModel.NormalToActual(Config.InletHgConcentrationNm3, Q_std_actual);
+                C_in = MercuryAdsorptionModel.NormalToActual(Config.InletHgConcentrationNm3, gasMolarDensity);
             }
 
             // Initialize results
@@ -237,17 +237,17 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
                 ActualVolumetricFlow = Q_actual,
                 StandardVolumetricFlowNm3h = Q_standard_nm3h,
                 InletHgConcentration = C_in,
-                InletHgConcentrationNm3 = MercuryAdsorptionModel.ActualToNormal(C_in, Q_std_actual)
+                InletHgConcentrationNm3 = MercuryAdsorptionModel.ActualToNormal(C_in, gasMolarDensity)
             };
 
             // Equilibrium / kinetics calculation
-            MercuryAdsorptionModel.Calculate(Config, C_in, P, T, Q_std_actual, Q_actual, Results);
+            MercuryAdsorptionModel.Calculate(Config, C_in, P, T, gasMolarDensity, Q_actual, Results);
 
             // Pressure drop
-            var T_hat = FeedInlet.GetOverallComposition();
+            var moleFracs = FeedInlet.GetOverallComposition();
             // The pressure drop is evaluated at inlet composition, flow, temperature and pressure.
             Results.PressureDrop = CalculateErgunPressureDrop(
-                Config.Bed, compoundKeys, T_hat, n_total, T, P);
+                Config.Bed, compoundKeys, moleFracs, n_total, T, P);
 
             // A non-positive outlet pressure throws before SetOutletStream runs, so the outlet
             // stream is not written in this pass.
