@@ -395,11 +395,11 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
             if (MW <= 0) return 0;
 
             double A_cross = Math.PI / 4.0 * D * D;
-            // Despite the name G, this is superficial velocity in m/s: n·MW gives kg/s, dividing
+            // This is the superficial velocity in m/s: n·MW gives kg/s, dividing
             // by rho gives m³/s, and dividing by area gives m/s. For example, 10 mol/s × 0.017
             // kg/mol = 0.17 kg/s; over 50 kg/m³ that is 0.0034 m³/s, and over 0.785 m² (D = 1 m)
             // about 0.0043 m/s.
-            double G = n_total * MW / rho / A_cross; // superficial velocity
+            double u = n_total * MW / rho / A_cross; // superficial velocity
 
             // Sphericity scales the particle size to an effective diameter used in both Ergun
             // terms.
@@ -409,13 +409,13 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
             double om_eps2 = om_eps * om_eps;
 
             // Kozeny-Carman (laminar)
-            double dp_laminar = 150.0 * mu * G * om_eps2 / (Dp_eff * Dp_eff * eps3);
+            double dp_laminar = 150.0 * mu * u * om_eps2 / (Dp_eff * Dp_eff * eps3);
 
             // Burke-Plummer (turbulent) + inertial (Ergun 1953)
-            double dp_turbulent = 1.75 * rho * G * G * om_eps / (Dp_eff * eps3);
+            double dp_turbulent = 1.75 * rho * u * u * om_eps / (Dp_eff * eps3);
 
             // The two terms are pressure gradients in Pa/m, so multiplying by bed length gives Pa.
-            // For example, with mu = 2e-5 Pa·s, G = 0.1 m/s, eps = 0.4, Dp_eff = 4 mm and rho = 50
+            // For example, with mu = 2e-5 Pa·s, u = 0.1 m/s, eps = 0.4, Dp_eff = 4 mm and rho = 50
             // kg/m³, the laminar term is about 105 Pa/m and the inertial term about 2051 Pa/m.
             // Over a 2 m bed that is roughly 4.3 kPa.
             return (dp_laminar + dp_turbulent) * H;
