@@ -123,13 +123,13 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
 
         // ---- Outlet concentration (overloaded bed scenario) -----------------
         public static double WheelerJonasOutletConcentration(
-            double C_in, double t_b, double k_v, double t)
+            double C_in, double t_s, double k_v, double t)
         {
             if (C_in <= 0.0) return 0.0;
-            if (k_v <= 0.0) return (t >= t_b) ? C_in : 0.0;
-            // On this logistic curve C_out = C_in/2 at t = t_b. The ±700 cut-offs keep Math.Exp
-            // below double overflow near 709. An infinite t_b lands in the zero branch.
-            double arg = k_v * (t_b - t);
+            if (k_v <= 0.0) return (t >= t_s) ? C_in : 0.0;
+            // On this logistic curve C_out = C_in/2 at t = t_s. The ±700 cut-offs keep Math.Exp
+            // below double overflow near 709. An infinite t_s lands in the zero branch.
+            double arg = k_v * (t_s - t);
             if (arg > 700.0) return 0.0;
             if (arg < -700.0) return C_in;
             return Math.Min(C_in, Math.Max(0.0, C_in / (1.0 + Math.Exp(arg))));
