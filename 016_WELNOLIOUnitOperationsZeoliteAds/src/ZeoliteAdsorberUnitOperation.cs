@@ -216,7 +216,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             };
 
             // Feed molar flow over feed volumetric flow
-            double effectiveCycleTime = 0.0;
+            double gasMolarDensity = 0.0;
             double rhoGas = 0.0;
             // Density comes from phase 2, falling back to phase 0 when it is missing, zero or
             // throws. Exceptions are swallowed, so a missing phase leaves the value at 0.
@@ -226,7 +226,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             // Stays 0 unless both density and mass flow are positive.
             if (rhoGas > 0 && massFlow > 0)
             {
-                effectiveCycleTime = feedFlow / (massFlow / rhoGas);
+                gasMolarDensity = feedFlow / (massFlow / rhoGas);
             }
 
             // Run cycle/equilibrium calculation
@@ -234,7 +234,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             {
                 // Both models append to Results.ComponentResults in dataList order, which is why
                 // Results is created first. The loops below index the results with the same i.
-                PSACycleModel.Calculate(Config, dataList, feedFlows, T_ads, P_ads, effectiveCycleTime, Results);
+                PSACycleModel.Calculate(Config, dataList, feedFlows, T_ads, P_ads, gasMolarDensity, Results);
             }
             else
             {
