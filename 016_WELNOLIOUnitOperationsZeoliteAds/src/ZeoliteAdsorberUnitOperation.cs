@@ -200,8 +200,8 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
 
             // Feed partial pressures (P_total * y_i)
             var pFeedArr = new double[N];
-            // These partial pressures drive only the equilibrium model. The PSA model reads
-            // PartialPressure from the data entries instead.
+            // These partial pressures drive only the equilibrium model. The PSA model derives
+            // its own from feedFlows and P_ads.
             for (int i = 0; i < N; i++)
                 pFeedArr[i] = yFeed[i] * P_ads;
 
