@@ -581,7 +581,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
 
                     if (_image == null)
                     {
-                        DrawAdsorberIcon(canvas, (float)GraphicObject.X, (float)GraphicObject.Y,
+                        DrawAdsorberIcon(canvas, GraphicObject.X, GraphicObject.Y,
                             GraphicObject.Width, GraphicObject.Height);
                         return;
                     }
@@ -602,18 +602,18 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
                     FilterQuality = SKFilterQuality.High
                 };
                 canvas.DrawImage(_image,
-                    new SKRect((float)GraphicObject.X, (float)GraphicObject.Y,
-                        (float)GraphicObject.X + (float)GraphicObject.Width,
-                        (float)GraphicObject.Y + (float)GraphicObject.Height), paint);
+                    new SKRect(GraphicObject.X, GraphicObject.Y,
+                        GraphicObject.X + GraphicObject.Width,
+                        GraphicObject.Y + GraphicObject.Height), paint);
             }
             else if (GraphicObject.DrawMode == 1)
             {
-                DrawAdsorberSilhouette(canvas, (float)GraphicObject.X, (float)GraphicObject.Y,
+                DrawAdsorberSilhouette(canvas, GraphicObject.X, GraphicObject.Y,
                     GraphicObject.Width, GraphicObject.Height);
             }
             else
             {
-                DrawAdsorberIcon(canvas, (float)GraphicObject.X, (float)GraphicObject.Y,
+                DrawAdsorberIcon(canvas, GraphicObject.X, GraphicObject.Y,
                     GraphicObject.Width, GraphicObject.Height);
             }
         }
@@ -904,7 +904,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
                         CallSolverIfNeeded();
                     }
                 });
-            Common.CreateAndAddTextBoxRow(bedContainer, nf, "Number of Beds (PSA)", (double)Config.Bed.NumberOfBeds,
+            Common.CreateAndAddTextBoxRow(bedContainer, nf, "Number of Beds (PSA)", Config.Bed.NumberOfBeds,
                 (tb, e) =>
                 {
                     if (tb.Text.IsValidDoubleExpression())
