@@ -620,23 +620,21 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
 
             // Every edit re-reads all eight value cells, not only the changed one. A cell whose
             // text does not parse leaves its field as it was.
-            bool s(int col, out double v)
+            bool TryReadCell(int col, out double v)
             {
                 return double.TryParse(row.Cells[col].Value?.ToString(),
                     System.Globalization.NumberStyles.Any,
                     System.Globalization.CultureInfo.CurrentCulture, out v);
             }
 
-            if (s(1, out double q1)) cd.qSat1 = q1;
-            if (s(2, out double b1)) cd.b0_1 = b1;
-            if (s(3, out double dhh1)) cd.dH1 = dhh1;
-            if (s(4, out double q2)) cd.qSat2 = q2;
-            if (s(5, out double b2)) cd.b0_2 = b2;
-            if (s(6, out double dh2)) cd.dH2 = dh2;
-            if (s(7, out double kf)) cd.KF = kf;
-            // Inside this method nf is the parsed local, which hides the number-format field of
-            // the same name.
-            if (s(8, out double nf)) cd.nF = nf;
+            if (TryReadCell(1, out double q1)) cd.qSat1 = q1;
+            if (TryReadCell(2, out double b1)) cd.b0_1 = b1;
+            if (TryReadCell(3, out double dh1)) cd.dH1 = dh1;
+            if (TryReadCell(4, out double q2)) cd.qSat2 = q2;
+            if (TryReadCell(5, out double b2)) cd.b0_2 = b2;
+            if (TryReadCell(6, out double dh2)) cd.dH2 = dh2;
+            if (TryReadCell(7, out double kf)) cd.KF = kf;
+            if (TryReadCell(8, out double nF)) cd.nF = nF;
         }
 
         // ──────────────────────────────────────────────────────────
