@@ -404,7 +404,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
         /// <summary>Pressure at each interstage junction [Pa], length = NumberOfStages + 1</summary>
         [System.Xml.Serialization.XmlIgnore]
         [Newtonsoft.Json.JsonIgnore]
-        public double[] InterstagePresssures { get; private set; } = new double[0];
+        public double[] InterstagePressures { get; private set; } = new double[0];
 
         /// <summary>State points at all cycle junctions</summary>
         [System.Xml.Serialization.XmlIgnore]
@@ -548,7 +548,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             int N = NumberOfStages;
 
             // ─── Intermediate pressures (equal compression ratios between stages) ───
-            InterstagePresssures = ComputeInterstagePresssures(P_evap, P_cond, N);
+            InterstagePressures = ComputeInterstagePressures(P_evap, P_cond, N);
 
             // ─── Evaporator outlet state (saturated vapor) ───
             var pt1 = CalcSaturatedVapor(refPP, P_evap);
@@ -662,8 +662,8 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
 
             for (int stage = 1; stage <= N; stage++)
             {
-                double Ps = InterstagePresssures[stage - 1];
-                double Pd = InterstagePresssures[stage];
+                double Ps = InterstagePressures[stage - 1];
+                double Pd = InterstagePressures[stage];
                 double etaIs_stage = etaIs[stage - 1];
                 double etaM_stage  = etaMs[stage - 1];
 
@@ -735,13 +735,13 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
                 {
                     // An economizer is placed only if the stage is not the last one. With N = 1
                     // there is never an economizer, and with N = 2 only bit 0 is consulted.
-                    double P_econ = InterstagePresssures[stage];
+                    double P_econ = InterstagePressures[stage];
                     // The liquid reaching this economizer comes from the one above it (after the
                     // next stage), else from the condenser, and is throttled isenthalpically to the
                     // interstage pressure. Its vapour fraction is the vapour flow injected per
                     // unit of evaporator flow.
                     var inletLiquid = stage + 1 < N && HasEconomizerAfterStage(stage + 1)
-                        ? CalcSaturatedLiquid(refPP, InterstagePresssures[stage + 1]) : ptCondLiq;
+                        ? CalcSaturatedLiquid(refPP, InterstagePressures[stage + 1]) : ptCondLiq;
                     var econPt = CalcFlash(refPP, inletLiquid, P_econ);
 
                     var econ = new EconomizerResult
@@ -798,7 +798,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
         /// Compute intermediate pressures using equal compression ratios between N stages.
         /// Returns array of length N+1: [P_evap, P_1, P_2, ..., P_{N-1}, P_cond]
         /// </summary>
-        private double[] ComputeInterstagePresssures(double P_evap, double P_cond, int N)
+        private double[] ComputeInterstagePressures(double P_evap, double P_cond, int N)
         {
             var P = new double[N + 1];
             P[0] = P_evap;
@@ -1386,7 +1386,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             // and its negative power infinite. Clamping to 0.001–0.99 keeps the correlation
             // finite.
             double P_crit_ref = EstimateCriticalPressure();
-            double Pr_evap    = InterstagePresssures[0] / P_crit_ref;
+            double Pr_evap    = InterstagePressures[0] / P_crit_ref;
             Pr_evap           = Math.Max(0.001, Math.Min(Pr_evap, 0.99));
 
             // h_ref (nucleate boiling): Cooper correlation with heat flux q = h·LMTD,
@@ -1460,7 +1460,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
 
             // Condenser refrigerant-side: Shah correlation
             double P_crit_ref = EstimateCriticalPressure();
-            double Pr_cond    = InterstagePresssures[InterstagePresssures.Length - 1] / P_crit_ref;
+            double Pr_cond    = InterstagePressures[InterstagePressures.Length - 1] / P_crit_ref;
             Pr_cond           = Math.Max(0.001, Math.Min(Pr_cond, 0.99));
             // Same 0.001–0.99 clamp as on the evaporator side, here applied at the top interstage
             // pressure.
@@ -1578,8 +1578,8 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
 
             // Pressure chain
             sb.AppendLine("  Interstage pressures:");
-            for (int i = 0; i < InterstagePresssures.Length; i++)
-                sb.AppendLine($"    P[{i}] = {InterstagePresssures[i] / 1e5:F4} bar");
+            for (int i = 0; i < InterstagePressures.Length; i++)
+                sb.AppendLine($"    P[{i}] = {InterstagePressures[i] / 1e5:F4} bar");
             sb.AppendLine();
 
             // Per-stage results
@@ -1665,7 +1665,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             CondenserDuty     = 0;
             COP               = 0;
             RefrigerantMolarFlow = 0;
-            InterstagePresssures = new double[0];
+            InterstagePressures = new double[0];
             StatePoints       = new RefrigerantStatePoint[0];
 
             // Reset outlet streams to empty state — prevents reusing stale values
@@ -2258,10 +2258,10 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             Common.CreateAndAddLabelRow(layout, "Interstage Pressures");
             // Labels here are 1-based, P_1 to P_{N+1}. The debug text uses 0-based P[i] for the
             // same array.
-            if (InterstagePresssures != null)
-                for (int i = 0; i < InterstagePresssures.Length; i++)
+            if (InterstagePressures != null)
+                for (int i = 0; i < InterstagePressures.Length; i++)
                     Common.CreateAndAddTwoLabelsRow(layout, $"P_{i + 1}",
-                        (InterstagePresssures[i].ConvertFromSI(su.pressure)).ToString(nf) + " " + su.pressure);
+                        (InterstagePressures[i].ConvertFromSI(su.pressure)).ToString(nf) + " " + su.pressure);
 
             Common.CreateAndAddLabelRow(layout, "Stage Results");
             if (StageResults != null)

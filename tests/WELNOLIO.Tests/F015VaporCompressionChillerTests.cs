@@ -59,7 +59,7 @@ namespace WELNOLIO.Tests
                 Assert.Equal(2 * n + 3, sp.Length);
                 Assert.Equal(243.15, sp[0].Temperature, 3);
                 Assert.Equal(308.15, sp[sp.Length - 2].Temperature, 3);
-                Assert.Equal(n + 1, v.InterstagePresssures.Length);
+                Assert.Equal(n + 1, v.InterstagePressures.Length);
                 Assert.All(v.StageResults, s => Assert.Equal(v.StageResults[0].PressureRatio, s.PressureRatio, 9));
                 Assert.Equal(v.EvaporatorDuty / (sp[0].Enthalpy - sp[sp.Length - 1].Enthalpy), v.RefrigerantMolarFlow, 9);
                 Assert.Equal(v.StageResults.Sum(s => s.ShaftPower), v.TotalShaftPower, 6);

@@ -329,11 +329,11 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
                 SimObject.RefrigerantMolarFlow.ConvertFromSI(units.molarflow).ToString("F4"), units.molarflow);
 
             // One row per entry, labelled by its index: P[0], P[1] and so on.
-            if (SimObject.InterstagePresssures?.Length > 0)
+            if (SimObject.InterstagePressures?.Length > 0)
             {
                 EditorGridHelpers.AddResultHeader(gridOutput, "Pressures");
-                for (int i = 0; i < SimObject.InterstagePresssures.Length; i++)
-                    EditorGridHelpers.AddResultRow(gridOutput, $"P[{i}]", SimObject.InterstagePresssures[i].ConvertFromSI(units.pressure).ToString("F4"), units.pressure);
+                for (int i = 0; i < SimObject.InterstagePressures.Length; i++)
+                    EditorGridHelpers.AddResultRow(gridOutput, $"P[{i}]", SimObject.InterstagePressures[i].ConvertFromSI(units.pressure).ToString("F4"), units.pressure);
             }
 
             if (SimObject.StageResults?.Count > 0)
