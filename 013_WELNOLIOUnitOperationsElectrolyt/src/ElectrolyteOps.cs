@@ -122,22 +122,22 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             s.AppendLine("=== Reverse Osmosis Results ===");
             s.AppendLine();
             // Pascals are divided by 1e5 to give bar.
-            s.AppendLine("  Feed osmotic pressure   : " + bg(FeedOsmoticPressure / 1e5, "F3") + " bar");
-            s.AppendLine("  Brine osmotic pressure  : " + bg(BrineOsmoticPressure / 1e5, "F3") + " bar");
-            s.AppendLine("  Permeate osmotic press. : " + bg(PermeateOsmoticPressure / 1e5, "F3") + " bar");
-            s.AppendLine("  Net driving pressure    : " + bg(NetDrivingPressure / 1e5, "F3") + " bar");
+            s.AppendLine("  Feed osmotic pressure   : " + FormatOrDash(FeedOsmoticPressure / 1e5, "F3") + " bar");
+            s.AppendLine("  Brine osmotic pressure  : " + FormatOrDash(BrineOsmoticPressure / 1e5, "F3") + " bar");
+            s.AppendLine("  Permeate osmotic press. : " + FormatOrDash(PermeateOsmoticPressure / 1e5, "F3") + " bar");
+            s.AppendLine("  Net driving pressure    : " + FormatOrDash(NetDrivingPressure / 1e5, "F3") + " bar");
             s.AppendLine();
             // The factor 3.6e6 is 1000 L/m³ × 3600 s/h. For example, a flux of 1e-5 m³·m⁻²·s⁻¹
             // prints as 36 L/(m²·h).
-            s.AppendLine("  Water flux              : " + bg(WaterFlux * 3.6e6, "G4") + " L/(m²·h)");
-            s.AppendLine("  Permeate flow           : " + bg(PermeateFlow * 1e3, "G4") + " L/s");
-            s.AppendLine("  Brine flow              : " + bg(BrineFlow * 1e3, "G4") + " L/s");
-            s.AppendLine("  Permeate molar flow     : " + bg(PermeateMolarFlow, "G4") + " mol/s");
-            s.AppendLine("  Brine molar flow        : " + bg(BrineMolarFlow, "G4") + " mol/s");
+            s.AppendLine("  Water flux              : " + FormatOrDash(WaterFlux * 3.6e6, "G4") + " L/(m²·h)");
+            s.AppendLine("  Permeate flow           : " + FormatOrDash(PermeateFlow * 1e3, "G4") + " L/s");
+            s.AppendLine("  Brine flow              : " + FormatOrDash(BrineFlow * 1e3, "G4") + " L/s");
+            s.AppendLine("  Permeate molar flow     : " + FormatOrDash(PermeateMolarFlow, "G4") + " mol/s");
+            s.AppendLine("  Brine molar flow        : " + FormatOrDash(BrineMolarFlow, "G4") + " mol/s");
             s.AppendLine();
-            s.AppendLine("  Recovery                : " + bg(Recovery * 100, "F1") + " %");
-            s.AppendLine("  Salt passage            : " + bg(SaltPassage * 100, "F2") + " %");
-            s.AppendLine("  Energy consumption      : " + bg(EnergyConsumption / 1e3, "F2") + " kW");
+            s.AppendLine("  Recovery                : " + FormatOrDash(Recovery * 100, "F1") + " %");
+            s.AppendLine("  Salt passage            : " + FormatOrDash(SaltPassage * 100, "F2") + " %");
+            s.AppendLine("  Energy consumption      : " + FormatOrDash(EnergyConsumption / 1e3, "F2") + " kW");
             return s.ToString();
         }
 
@@ -145,7 +145,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         /// Only NaN becomes a dash, while infinities print as numbers. Formatting follows the
         /// current culture.
         /// </summary>
-        internal static string bg(double v, string fmt = "G4") =>
+        internal static string FormatOrDash(double v, string fmt = "G4") =>
             double.IsNaN(v) ? "—" : v.ToString(fmt);
     }
 
