@@ -139,13 +139,11 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             // Falls back to 1000 kg/m³ when density is unset or not positive, so the flow
             // conversion never divides by zero.
             if (rho <= 0.0) rho = 1000.0;
-            double volFlowM3s = massFlowKgS / rho * 1000.0;                 // m³/s → L/s
-
-            double volFlowL_s = volFlowM3s * 1.0;                           // effective L/s
+            double volFlowL_s = massFlowKgS / rho * 1000.0;                 // m³/s → L/s
 
             // Total resin capacity in L_eff/s (bed volume in m³→L, capacity eq/L).
-            double resinCapL_s = Config.BedVolume * 1000.0;                  // m³ → effective L
-            double capacityL_s = Config.ResinCapacity * 1000.0;              // eq/L → eq/m³
+            double bedVolumeL = Config.BedVolume * 1000.0;                  // m³ → effective L
+            double capacityMeqL = Config.ResinCapacity * 1000.0;              // eq/L → eq/m³
 
             // Feed ion concentrations in meq/effective-L.
             var feedConcMeqL = new double[nIons];
@@ -157,7 +155,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 int i = chargedIdx[k];
                 double z = Math.Abs(chargedZ[k]);
                 double molPerSec = n_feed_compound[i];
-                double molPerL = volFlowL_s > 0.0 ? molPerSec / volFlowM3s : 0.0;  // mol / effective-L
+                double molPerL = volFlowL_s > 0.0 ? molPerSec / volFlowL_s : 0.0;  // mol / effective-L
                 // Equivalent concentration is mol/L times |z| times 1000; for example 0.002 mol/L
                 // of a divalent ion gives 4 meq/L.
                 feedConcMeqL[k] = molPerL * z * 1000.0;                            // meq / effective-L
@@ -198,13 +196,13 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             if (Config.OperationMode == IXOperationMode.StagedCountercurrent && Config.NumberOfStages > 1)
             {
                 Ce = IonExchangeModel.ComputeKremser(feedConcMeqL, selectivity,
-                                                     Config.NumberOfStages, capacityL_s,
-                                                     resinCapL_s, volFlowL_s, out Cs);
+                                                     Config.NumberOfStages, capacityMeqL,
+                                                     bedVolumeL, volFlowL_s, out Cs);
             }
             else
             {
-                IonExchangeModel.ComputeEquilibrium(feedConcMeqL, selectivity, capacityL_s,
-                                                    resinCapL_s, volFlowL_s, out Cs, out Ce);
+                IonExchangeModel.ComputeEquilibrium(feedConcMeqL, selectivity, capacityMeqL,
+                                                    bedVolumeL, volFlowL_s, out Cs, out Ce);
             }
 
             // 6. Write effluent stream.
@@ -242,10 +240,10 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 double regenRatio = 0.1;  // regenerant volume as 10% of the feed volume
                 double spentTotal = 0.0;
                 var spentIonFlow = new double[nComp];
-                // Because volFlowM3s cancels, this evaluates to regenRatio (0.1) whenever
-                // volFlowM3s is above 1e-15; the floor only keeps a zero flow from dividing by
+                // Because volFlowL_s cancels, this evaluates to regenRatio (0.1) whenever
+                // volFlowL_s is above 1e-15; the floor only keeps a zero flow from dividing by
                 // zero.
-                double regenFraction = volFlowM3s * regenRatio / Math.Max(volFlowM3s, 1e-15);
+                double regenFraction = volFlowL_s * regenRatio / Math.Max(volFlowL_s, 1e-15);
                 // The spent stream starts as the regenerant inlet (inlet 1) where one is connected;
                 // without one, every compound, charged or not, starts at 10% of its feed molar flow.
                 double[] regen = spentStr?.GetOverallComposition();
@@ -276,7 +274,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             // Clamped to 0..1 so the reported saturation percentage stays between 0 and 100.
             esf = Math.Max(0.0, Math.Min(1.0, esf));
 
-            double bedVol = IonExchangeModel.BedVolumesToBreakthrough(capacityL_s, resinCapL_s,
+            double bedVolumes = IonExchangeModel.BedVolumesToBreakthrough(capacityMeqL, bedVolumeL,
                                                                        totalFeedMeq, selectivity,
                                                                        solFractions);
 
@@ -317,7 +315,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 FeedTotalHardness = feedHardness,
                 EffluentTotalHardness = effHardness,
                 ResinSaturationFraction = esf,
-                BedVolumesToBreakthrough = bedVol,
+                BedVolumesToBreakthrough = bedVolumes,
                 IonResults = resultsList
             };
         }
