@@ -651,7 +651,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
         void ShowIXParametersForm(string nf)
         {
-            var ionExchange = Config;
+            var cfg = Config;
             var layout = Common.GetDefaultContainer();
 
             layout.CreateAndAddLabelRow("Resin");
@@ -659,33 +659,33 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             // is cast straight to the enum.
             layout.CreateAndAddDropDownRow("Resin Type",
                 new List<string> { "Strong Acid Cation", "Weak Acid Cation", "Strong Base Anion", "Weak Base Anion" },
-                (int)ionExchange.ResinType,
-                (dd, e) => { ionExchange.ResinType = (IXResinType)dd.SelectedIndex; CallSolverIfNeededIX(); });
-            layout.CreateAndAddTextBoxRow(nf, "Resin Capacity (eq/L wet resin)", ionExchange.ResinCapacity,
-                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { ionExchange.ResinCapacity = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
-            layout.CreateAndAddTextBoxRow(nf, "Bed Volume (m³)", ionExchange.BedVolume,
-                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { ionExchange.BedVolume = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
+                (int)cfg.ResinType,
+                (dd, e) => { cfg.ResinType = (IXResinType)dd.SelectedIndex; CallSolverIfNeededIX(); });
+            layout.CreateAndAddTextBoxRow(nf, "Resin Capacity (eq/L wet resin)", cfg.ResinCapacity,
+                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { cfg.ResinCapacity = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
+            layout.CreateAndAddTextBoxRow(nf, "Bed Volume (m³)", cfg.BedVolume,
+                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { cfg.BedVolume = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
 
             layout.CreateAndAddLabelRow("Operation");
             // The list order must match IXOperationMode, since the selected index is cast to the
             // enum.
             layout.CreateAndAddDropDownRow("Operation Mode",
                 new List<string> { "Equilibrium", "Staged Counter-current" },
-                (int)ionExchange.OperationMode,
-                (dd, e) => { ionExchange.OperationMode = (IXOperationMode)dd.SelectedIndex; CallSolverIfNeededIX(); });
+                (int)cfg.OperationMode,
+                (dd, e) => { cfg.OperationMode = (IXOperationMode)dd.SelectedIndex; CallSolverIfNeededIX(); });
             // A fractional entry is truncated by the cast; for example 3.7 becomes 3 stages.
-            layout.CreateAndAddTextBoxRow("N0", "Number of Stages", (double)ionExchange.NumberOfStages,
-                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { ionExchange.NumberOfStages = (int)tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
+            layout.CreateAndAddTextBoxRow("N0", "Number of Stages", (double)cfg.NumberOfStages,
+                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { cfg.NumberOfStages = (int)tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
             // The list order must match IXRegenerantIon, since the selected index is cast to the
             // enum.
             layout.CreateAndAddDropDownRow("Regenerant Ion",
                 new List<string> { "H⁺", "Na⁺", "OH⁻", "Cl⁻" },
-                (int)ionExchange.RegenerantIon,
-                (dd, e) => { ionExchange.RegenerantIon = (IXRegenerantIon)dd.SelectedIndex; CallSolverIfNeededIX(); });
+                (int)cfg.RegenerantIon,
+                (dd, e) => { cfg.RegenerantIon = (IXRegenerantIon)dd.SelectedIndex; CallSolverIfNeededIX(); });
 
             layout.CreateAndAddLabelRow("Design");
-            layout.CreateAndAddTextBoxRow(nf, "Design Flow Rate (m³/s)", ionExchange.DesignFlowRate,
-                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { ionExchange.DesignFlowRate = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
+            layout.CreateAndAddTextBoxRow(nf, "Design Flow Rate (m³/s)", cfg.DesignFlowRate,
+                (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { cfg.DesignFlowRate = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
 
             var form = Common.GetDefaultEditorForm("Ion Exchange — Parameters", 560, 520, layout);
             form.Show();
@@ -693,22 +693,22 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
         void ShowIXSelectivityForm(string nf)
         {
-            var ionExchange = Config;
+            var cfg = Config;
             var layout = Common.GetDefaultContainer();
 
             layout.CreateAndAddLabelRow("Selectivity Coefficients (relative to regenerant)");
             layout.CreateAndAddDescriptionRow("Key = ion name (case-insensitive substring); Value = selectivity coefficient K_i (regenerant = 1.0).");
             // A null dictionary is replaced with an empty one; only keys already present get an
             // edit row.
-            if (ionExchange.SelectivityCoefficients == null)
-                ionExchange.SelectivityCoefficients = new Dictionary<string, double>();
+            if (cfg.SelectivityCoefficients == null)
+                cfg.SelectivityCoefficients = new Dictionary<string, double>();
 
-            var keys = ionExchange.SelectivityCoefficients.Keys.OrderBy(k => k).ToList();
+            var keys = cfg.SelectivityCoefficients.Keys.OrderBy(k => k).ToList();
             foreach (var key in keys)
             {
                 var k = key;
-                layout.CreateAndAddTextBoxRow(nf, k, ionExchange.SelectivityCoefficients[k],
-                    (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { ionExchange.SelectivityCoefficients[k] = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
+                layout.CreateAndAddTextBoxRow(nf, k, cfg.SelectivityCoefficients[k],
+                    (tb, e) => { if (tb.Text.IsValidDoubleExpression()) { cfg.SelectivityCoefficients[k] = tb.Text.ParseExpressionToDouble(); CallSolverIfNeededIX(); } });
             }
 
             var form = Common.GetDefaultEditorForm("Ion Exchange — Selectivity", 520, 560, layout);
