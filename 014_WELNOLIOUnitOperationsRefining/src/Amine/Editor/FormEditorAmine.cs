@@ -233,12 +233,11 @@ namespace WELNOLIO.UnitOperations.Refining.Amine.Editor
 
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            string text = value;
             var gobj = SimObject.GraphicObject;
             var flowsheet = SimObject.GetFlowsheet();
             // An empty choice on an attached port only disconnects it. An empty choice on a free
             // port does nothing (see the early return below).
-            if (connector.IsAttached && text == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -250,9 +249,9 @@ namespace WELNOLIO.UnitOperations.Refining.Amine.Editor
                 return;
             }
 
-            if (text == "") return;
+            if (value == "") return;
             // The chosen tag is resolved back to a flowsheet object.
-            var other = flowsheet.GetFlowsheetSimulationObject(text).GraphicObject;
+            var other = flowsheet.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
                 if (connector.IsEnergyConnector ? other.InputConnectors[0].IsAttached : other.OutputConnectors[0].IsAttached)

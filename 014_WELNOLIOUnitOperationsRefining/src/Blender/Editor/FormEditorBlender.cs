@@ -268,12 +268,11 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
 
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            string objID = value;
             IGraphicObject graphicObject = SimObject.GraphicObject;
             IFlowsheet flowsheet = SimObject.GetFlowsheet();
             // An empty selection on an attached port means disconnect. An empty selection on a
             // free port falls through both branches and does nothing.
-            if (connector.IsAttached && objID == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -294,9 +293,9 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                 }
                 flowsheet.UpdateInterface();
             }
-            else if (!(objID == ""))
+            else if (!(value == ""))
             {
-                IGraphicObject graphicObject2 = flowsheet.GetFlowsheetSimulationObject(objID).GraphicObject;
+                IGraphicObject graphicObject2 = flowsheet.GetFlowsheetSimulationObject(value).GraphicObject;
                 if (direction == "In")
                 {
                     // For an energy connector the link runs the other way: this object connects

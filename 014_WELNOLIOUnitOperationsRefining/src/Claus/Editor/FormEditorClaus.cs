@@ -264,12 +264,11 @@ namespace WELNOLIO.UnitOperations.Refining.Claus.Editor
 
         private void ConnectionChanged(WELNOLIO.Interfaces.IConnectionPoint connector, string direction, string value)
         {
-            string newValue = value;
             var gobj = SimObject.GraphicObject;
             var fs = SimObject.GetFlowsheet();
             // Choosing the empty entry on an attached port disconnects it. Failures are reported,
             // not thrown.
-            if (connector.IsAttached && newValue == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -281,8 +280,8 @@ namespace WELNOLIO.UnitOperations.Refining.Claus.Editor
                 return;
             }
             // Choosing the empty entry on a port that is not attached does nothing.
-            if (newValue == "") return;
-            var go = fs.GetFlowsheetSimulationObject(newValue).GraphicObject;
+            if (value == "") return;
+            var go = fs.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
                 if (connector.IsEnergyConnector ? go.InputConnectors[0].IsAttached : go.OutputConnectors[0].IsAttached)

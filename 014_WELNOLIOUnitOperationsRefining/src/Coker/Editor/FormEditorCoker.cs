@@ -332,12 +332,11 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
             // value is the stream tag picked in the grid. An empty string means "no stream".
-            string oldvalue = value;
             var myGO = this.SimObject.GraphicObject;
             var myFS = this.SimObject.GetFlowsheet();
 
             // Empty selection on an attached port: disconnect it and stop.
-            if (connector.IsAttached && oldvalue == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -352,9 +351,9 @@ namespace WELNOLIO.UnitOperations.Refining.Coker.Editor
                 return;
             }
             // Empty selection on a free port: nothing to do.
-            if (oldvalue == "") return;
+            if (value == "") return;
 
-            var selGO = myFS.GetFlowsheetSimulationObject(oldvalue).GraphicObject;
+            var selGO = myFS.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
                 if (connector.IsEnergyConnector)

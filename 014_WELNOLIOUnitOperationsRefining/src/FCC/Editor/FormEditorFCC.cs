@@ -394,13 +394,12 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
 
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            var tag = value;
             var myGO = SimObject.GraphicObject;
             var fs = SimObject.GetFlowsheet();
 
             // An empty choice on a linked port detaches it in the given direction. Errors are
             // shown as flowsheet messages rather than thrown.
-            if (connector.IsAttached && tag == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -412,11 +411,11 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
                 return;
             }
 
-            if (tag == "") return;
+            if (value == "") return;
 
             // The tag comes from the material-stream list built in UpdateInfo, so the lookup is by
             // current stream tag.
-            var obj = fs.GetFlowsheetSimulationObject(tag).GraphicObject;
+            var obj = fs.GetFlowsheetSimulationObject(value).GraphicObject;
 
             if (direction == "In")
             {

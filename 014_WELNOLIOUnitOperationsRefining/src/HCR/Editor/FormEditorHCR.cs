@@ -289,12 +289,11 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
 
         void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            var val = value;
             var graphicobject = SimObject.GraphicObject;
             var fObj = SimObject.GetFlowsheet();
             // An empty selection on an attached port disconnects it. An empty selection on a free
             // port does nothing.
-            if (connector.IsAttached && val == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -309,8 +308,8 @@ namespace WELNOLIO.UnitOperations.Refining.HCR.Editor
             else
             {
                 // The selected tag must name an existing flowsheet object.
-                if (val == "") return;
-                var selobj = fObj.GetFlowsheetSimulationObject(val);
+                if (value == "") return;
+                var selobj = fObj.GetFlowsheetSimulationObject(value);
                 var gobj = selobj.GraphicObject;
                 if (direction == "In")
                 {

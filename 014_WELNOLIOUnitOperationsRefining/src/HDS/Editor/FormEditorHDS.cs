@@ -323,12 +323,11 @@ namespace WELNOLIO.UnitOperations.Refining.HDS.Editor
 
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            var newval = value;
             var gO = SimObject.GraphicObject;
             var fs = SimObject.GetFlowsheet();
             // An empty selection on an attached port disconnects it. An empty selection on a free
             // port does nothing.
-            if (connector.IsAttached && newval == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -339,9 +338,9 @@ namespace WELNOLIO.UnitOperations.Refining.HDS.Editor
                 fs.UpdateInterface();
                 return;
             }
-            if (newval == "") return;
+            if (value == "") return;
             // The stream is looked up by its tag, which is the text shown in the combo.
-            var end = fs.GetFlowsheetSimulationObject(newval).GraphicObject;
+            var end = fs.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
                 if (connector.IsEnergyConnector ? end.InputConnectors[0].IsAttached : end.OutputConnectors[0].IsAttached)

@@ -312,23 +312,22 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
         /// </summary>
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            string correctedvalue = value;
             IGraphicObject o  = SimObject.GraphicObject;
             IFlowsheet f      = SimObject.GetFlowsheet();
 
             // Choosing the blank entry on a linked port disconnects it. Choosing it on an unlinked
             // port does nothing.
-            if (connector.IsAttached && correctedvalue == "")
+            if (connector.IsAttached && value == "")
             {
                 try { if (direction == "In") f.DisconnectObjects(connector.AttachedConnector.AttachedFrom, o); else f.DisconnectObjects(o, connector.AttachedConnector.AttachedTo); }
                 catch (Exception ex) { f.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 f.UpdateInterface(); return;
             }
-            if (correctedvalue == "") return;
+            if (value == "") return;
 
             // The value comes from the combo list of material stream tags, so it names an existing
             // flowsheet object.
-            ISimulationObject d = f.GetFlowsheetSimulationObject(correctedvalue);
+            ISimulationObject d = f.GetFlowsheetSimulationObject(value);
             IGraphicObject d2   = d.GraphicObject;
 
             if (direction == "In")

@@ -265,12 +265,11 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
 
         private void ConnectionChanged(WELNOLIO.Interfaces.IConnectionPoint connector, string direction, string value)
         {
-            var tag = value;
             var obj1 = SimObject.GraphicObject;
             var sheet = SimObject.GetFlowsheet();
             // Choosing the blank entry on a linked port only unlinks it. A blank entry on a free
             // port changes nothing.
-            if (connector.IsAttached && tag == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -281,8 +280,8 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
                 sheet.UpdateInterface();
                 return;
             }
-            if (tag == "") return;
-            var obj2 = sheet.GetFlowsheetSimulationObject(tag).GraphicObject;
+            if (value == "") return;
+            var obj2 = sheet.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
                 // The new stream is checked before the old feed is unlinked.

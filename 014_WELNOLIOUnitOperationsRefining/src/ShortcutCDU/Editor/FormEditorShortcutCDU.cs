@@ -320,12 +320,11 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
 
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            var previousValue = value;
             var thisObject = SimObject.GraphicObject;
             var fs = SimObject.GetFlowsheet();
             // An empty choice on an attached port only disconnects. An empty choice on a free port
             // does nothing.
-            if (connector.IsAttached && previousValue == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
