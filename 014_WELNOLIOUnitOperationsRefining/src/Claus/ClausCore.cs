@@ -440,9 +440,9 @@ namespace WELNOLIO.UnitOperations.Refining.Claus
                 try { if (System.IO.File.Exists(_imagePath)) System.IO.File.Delete(_imagePath); } catch { }
                 using (var p = new SkiaSharp.SKPaint { IsAntialias = WELNOLIO.GlobalSettings.Settings.DrawingAntiAlias, FilterQuality = SkiaSharp.SKFilterQuality.High })
                     g.DrawImage(_image,
-                        new SkiaSharp.SKRect((float)GraphicObject.X, (float)GraphicObject.Y,
-                                              (float)(GraphicObject.X + GraphicObject.Width),
-                                              (float)(GraphicObject.Y + GraphicObject.Height)), p);
+                        new SkiaSharp.SKRect(GraphicObject.X, GraphicObject.Y,
+                                              GraphicObject.X + GraphicObject.Width,
+                                              GraphicObject.Y + GraphicObject.Height), p);
             }
             else if (GraphicObject.DrawMode == 1)
             {

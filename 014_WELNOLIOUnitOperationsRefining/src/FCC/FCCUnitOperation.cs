@@ -194,14 +194,14 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
         {
             // Feed is inlet 0. Outlets 0–4 must follow _outletNames, because yields, surrogates
             // and products are indexed the same way.
-            var feed = (MaterialStream)this.GetInletMaterialStream(0);
+            var feed = this.GetInletMaterialStream(0);
             if (feed == null)
                 throw new InvalidOperationException("Feed inlet stream not connected.");
 
             MaterialStream[] outlet = new MaterialStream[5];
             for (var i = 0; i < 5; i++)
             {
-                outlet[i] = (MaterialStream)this.GetOutletMaterialStream(i);
+                outlet[i] = this.GetOutletMaterialStream(i);
                 if (outlet[i] == null)
                     throw new InvalidOperationException($"Outlet {i} ({_outletNames[i]}) not connected.");
             }
@@ -533,7 +533,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
 
             // Coke burn duty in the regenerator.
             var regenDuty = cokeMassPerTimeKg * Config.CokeCombustionHeat;
-            var energy = (EnergyStream)this.GetEnergyStream();
+            var energy = this.GetEnergyStream();
             if (energy != null)
             {
                 energy.EnergyFlow = regenDuty / 1000.0;
@@ -586,11 +586,11 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
 
             for (var i = 0; i < 5; i++)
             {
-                var s = (MaterialStream)this.GetOutletMaterialStream(i);
+                var s = this.GetOutletMaterialStream(i);
                 s?.ClearAllProps();
             }
 
-            var energy = (EnergyStream)this.GetEnergyStream();
+            var energy = this.GetEnergyStream();
             if (energy != null)
                 energy.EnergyFlow = 0.0;
         }
@@ -837,7 +837,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
 
                 using (var paint = new SKPaint { IsAntialias = GlobalSettings.Settings.DrawingAntiAlias, FilterQuality = SKFilterQuality.High })
                 {
-                    canvas.DrawImage(_image, new SKRect((float)GraphicObject.X, (float)GraphicObject.Y, (float)(GraphicObject.X + GraphicObject.Width), (float)(GraphicObject.Y + GraphicObject.Height)), paint);
+                    canvas.DrawImage(_image, new SKRect(GraphicObject.X, GraphicObject.Y, GraphicObject.X + GraphicObject.Width, GraphicObject.Y + GraphicObject.Height), paint);
                 }
             }
             else if (GraphicObject.DrawMode == 1) // silhouette mode

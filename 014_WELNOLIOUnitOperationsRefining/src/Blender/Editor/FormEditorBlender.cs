@@ -166,10 +166,10 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
             EditorGridHelpers.AddResultHeader(gridOutput, "Pool");
             EditorGridHelpers.AddResultRow(gridOutput, "Inlets Connected", r.InletsConnected.ToString(), "");
             // Results are kept in SI units and converted here to the flowsheet's selected units.
-            EditorGridHelpers.AddResultRow(gridOutput, "Total Mass Flow", ((double)r.TotalMassFlow.ConvertFromSI(units.massflow)).ToString(nf), units.massflow);
-            EditorGridHelpers.AddResultRow(gridOutput, "Total Molar Flow", ((double)r.TotalMolarFlow.ConvertFromSI(units.molarflow)).ToString(nf), units.molarflow);
-            EditorGridHelpers.AddResultRow(gridOutput, "Outlet Temperature", ((double)r.OutletTemperature.ConvertFromSI(units.temperature)).ToString(nf), units.temperature);
-            EditorGridHelpers.AddResultRow(gridOutput, "Outlet Pressure", ((double)r.OutletPressure.ConvertFromSI(units.pressure)).ToString(nf), units.pressure);
+            EditorGridHelpers.AddResultRow(gridOutput, "Total Mass Flow", r.TotalMassFlow.ConvertFromSI(units.massflow).ToString(nf), units.massflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Total Molar Flow", r.TotalMolarFlow.ConvertFromSI(units.molarflow).ToString(nf), units.molarflow);
+            EditorGridHelpers.AddResultRow(gridOutput, "Outlet Temperature", r.OutletTemperature.ConvertFromSI(units.temperature).ToString(nf), units.temperature);
+            EditorGridHelpers.AddResultRow(gridOutput, "Outlet Pressure", r.OutletPressure.ConvertFromSI(units.pressure).ToString(nf), units.pressure);
 
             EditorGridHelpers.AddResultHeader(gridOutput, "Contaminants (pooled)");
             // Contaminant values are shown as stored, with fixed unit labels and no unit
