@@ -312,64 +312,64 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization.Editor
         /// </summary>
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            IGraphicObject o  = SimObject.GraphicObject;
-            IFlowsheet f      = SimObject.GetFlowsheet();
+            IGraphicObject gobj = SimObject.GraphicObject;
+            IFlowsheet fs = SimObject.GetFlowsheet();
 
             // Choosing the blank entry on a linked port disconnects it. Choosing it on an unlinked
             // port does nothing.
             if (connector.IsAttached && value == "")
             {
-                try { if (direction == "In") f.DisconnectObjects(connector.AttachedConnector.AttachedFrom, o); else f.DisconnectObjects(o, connector.AttachedConnector.AttachedTo); }
-                catch (Exception ex) { f.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
-                f.UpdateInterface(); return;
+                try { if (direction == "In") fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, gobj); else fs.DisconnectObjects(gobj, connector.AttachedConnector.AttachedTo); }
+                catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
+                fs.UpdateInterface(); return;
             }
             if (value == "") return;
 
             // The value comes from the combo list of material stream tags, so it names an existing
             // flowsheet object.
-            ISimulationObject d = f.GetFlowsheetSimulationObject(value);
-            IGraphicObject d2   = d.GraphicObject;
+            ISimulationObject sel = fs.GetFlowsheetSimulationObject(value);
+            IGraphicObject selGO = sel.GraphicObject;
 
             if (direction == "In")
             {
                 // The new stream is checked before the existing link is dropped, so a refused
                 // stream leaves this port connected as it was.
-                if (connector.IsEnergyConnector ? d2.InputConnectors[0].IsAttached : d2.OutputConnectors[0].IsAttached)
-                { f.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                if (connector.IsEnergyConnector ? selGO.InputConnectors[0].IsAttached : selGO.OutputConnectors[0].IsAttached)
+                { fs.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 if (connector.IsAttached)
-                { try { f.DisconnectObjects(connector.AttachedConnector.AttachedFrom, o); } catch (Exception ex) { f.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); } }
+                { try { fs.DisconnectObjects(connector.AttachedConnector.AttachedFrom, gobj); } catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); } }
                 if (connector.IsEnergyConnector)
                 {
                     // An energy port makes this unit the source, so the energy stream's first
                     // inlet must be free.
-                    if (d2.InputConnectors[0].IsAttached) { f.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
-                    try { f.ConnectObjects(o, d2, 0, 0); } catch (Exception ex) { f.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
+                    if (selGO.InputConnectors[0].IsAttached) { fs.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                    try { fs.ConnectObjects(gobj, selGO, 0, 0); } catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
                 else
                 {
                     // A material feed connects the stream's first outlet to this port, so that
                     // outlet must be free.
-                    if (d2.OutputConnectors[0].IsAttached) { f.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                    if (selGO.OutputConnectors[0].IsAttached) { fs.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                     // The port's position in the inlet list selects which inlet of this unit
                     // receives the stream.
-                    try { f.ConnectObjects(d2, o, 0, o.InputConnectors.IndexOf(connector)); } catch (Exception ex) { f.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
+                    try { fs.ConnectObjects(selGO, gobj, 0, gobj.InputConnectors.IndexOf(connector)); } catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
             }
             else
             {
                 // The check comes before the old link is removed, so a refused stream keeps the
                 // current outlet connection.
-                if (d2.InputConnectors[0].IsAttached) { f.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                if (selGO.InputConnectors[0].IsAttached) { fs.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 try
                 {
-                    if (connector.IsAttached) f.DisconnectObjects(o, connector.AttachedConnector.AttachedTo);
+                    if (connector.IsAttached) fs.DisconnectObjects(gobj, connector.AttachedConnector.AttachedTo);
                     // The outlet's position selects the source port, and the stream's first inlet
                     // is the target.
-                    f.ConnectObjects(o, d2, o.OutputConnectors.IndexOf(connector), 0);
+                    fs.ConnectObjects(gobj, selGO, gobj.OutputConnectors.IndexOf(connector), 0);
                 }
-                catch (Exception ex) { f.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
+                catch (Exception ex) { fs.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
             }
-            f.UpdateInterface();
+            fs.UpdateInterface();
         }
 
         private void lblTag_TextChanged(object sender, EventArgs e)
