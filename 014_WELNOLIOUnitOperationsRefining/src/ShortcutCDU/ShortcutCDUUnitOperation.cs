@@ -18,7 +18,6 @@ using System.Linq;
 using Eto.Forms;
 using WELNOLIO.Drawing.SkiaSharp;
 using WELNOLIO.DrawingTools.Point;
-using TcpConnectionPoint = WELNOLIO.Drawing.SkiaSharp.GraphicObjects.ConnectionPoint;
 
 namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
 {
@@ -570,7 +569,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
             // connector object is kept.
             if (this.GraphicObject.InputConnectors.Count == 0)
             {
-                this.GraphicObject.InputConnectors.Add(new TcpConnectionPoint()
+                this.GraphicObject.InputConnectors.Add(new ConnectionPoint()
                 {
                     Position = new Point(gx, gy + 0.5f * refHeight),
                     Type = ConType.ConIn,
@@ -589,7 +588,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
             {
                 // Connectors are only appended or removed at the end. Lower indices keep their
                 // objects, so outlet i still maps to cut i.
-                this.GraphicObject.OutputConnectors.Add(new TcpConnectionPoint()
+                this.GraphicObject.OutputConnectors.Add(new ConnectionPoint()
                 {
                     Type = ConType.ConOut,
                     Direction = ConDir.Right
