@@ -522,13 +522,13 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
             this.TabPage5.UseVisualStyleBackColor = true;
 
             // gridFeeds
-            Conn(gridFeeds, colFId, colFName, colFStream);
+            ConfigureConnectionGrid(gridFeeds, colFId, colFName, colFStream);
             this.gridFeeds.CellValueChanged += new System.Windows.Forms.DataGridViewCellEventHandler(this.gridFeeds_CellValueChanged);
             this.gridFeeds.CurrentCellDirtyStateChanged += new System.EventHandler(this.gridAny_CurrentCellDirtyStateChanged);
             this.gridFeeds.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.gridAny_DataError);
 
             // gridProducts
-            Conn(gridProducts, colPId, colPName, colPStream);
+            ConfigureConnectionGrid(gridProducts, colPId, colPName, colPStream);
             this.gridProducts.CellValueChanged += new System.Windows.Forms.DataGridViewCellEventHandler(this.gridProducts_CellValueChanged);
             this.gridProducts.CurrentCellDirtyStateChanged += new System.EventHandler(this.gridAny_CurrentCellDirtyStateChanged);
             this.gridProducts.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.gridAny_DataError);
@@ -538,7 +538,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
             this.tabPageParams.Padding = new System.Windows.Forms.Padding(3);
             this.tabPageParams.Text = "Parameters";
             this.tabPageParams.UseVisualStyleBackColor = true;
-            Pvu(gridInput, colIP, colIV, colIU);
+            ConfigurePVUGrid(gridInput, colIP, colIV, colIU);
             this.gridInput.CellValueChanged += new System.Windows.Forms.DataGridViewCellEventHandler(this.gridInput_CellValueChanged);
             this.gridInput.CurrentCellDirtyStateChanged += new System.EventHandler(this.gridAny_CurrentCellDirtyStateChanged);
             this.gridInput.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.gridAny_DataError);
@@ -548,7 +548,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
             this.tabPageResults.Padding = new System.Windows.Forms.Padding(3);
             this.tabPageResults.Text = "Results";
             this.tabPageResults.UseVisualStyleBackColor = true;
-            Pvu(gridOutput, colOP, colOV, colOU);
+            ConfigurePVUGrid(gridOutput, colOP, colOV, colOU);
             this.gridOutput.ReadOnly = true;
 
             // tabPage3
@@ -621,7 +621,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
         /// Sets up a connection grid. The column order id, name, stream fixes the indices 0 and 2
         /// that the CellValueChanged handlers read.
         /// </summary>
-        private static void Conn(DataGridView g, DataGridViewTextBoxColumn id, DataGridViewTextBoxColumn name, DataGridViewComboBoxColumn stream)
+        private static void ConfigureConnectionGrid(DataGridView g, DataGridViewTextBoxColumn id, DataGridViewTextBoxColumn name, DataGridViewComboBoxColumn stream)
         {
             g.AllowUserToAddRows = false;
             g.AllowUserToDeleteRows = false;
@@ -640,7 +640,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
         /// Sets up a three-column grid: Parameter, Value, Units. Only Value (index 1) is editable,
         /// and gridInput_CellValueChanged depends on that index.
         /// </summary>
-        private static void Pvu(DataGridView g, DataGridViewTextBoxColumn p, DataGridViewTextBoxColumn v, DataGridViewTextBoxColumn u)
+        private static void ConfigurePVUGrid(DataGridView g, DataGridViewTextBoxColumn p, DataGridViewTextBoxColumn v, DataGridViewTextBoxColumn u)
         {
             g.AllowUserToAddRows = false;
             g.AllowUserToDeleteRows = false;
