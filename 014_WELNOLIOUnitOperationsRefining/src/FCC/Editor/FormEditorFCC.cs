@@ -8,7 +8,6 @@ using WeifenLuo.WinFormsUI.Docking;
 using WELNOLIO.Interfaces;
 using System.Collections.Generic;
 using WELNOLIO.UnitOperations.Refining.Shared;
-using Grid = System.Windows.Forms.DataGridView;
 
 namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
 {
@@ -719,7 +718,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
             this.ResumeLayout(false);
         }
 
-        private static void ConfigureConnectionGrid(Grid g, DataGridViewTextBoxColumn id,
+        private static void ConfigureConnectionGrid(DataGridView g, DataGridViewTextBoxColumn id,
             DataGridViewTextBoxColumn name, DataGridViewComboBoxColumn stream)
         {
             g.AllowUserToAddRows = false;
@@ -736,7 +735,7 @@ namespace WELNOLIO.UnitOperations.Refining.FCC.Editor
             g.Columns.AddRange(new DataGridViewColumn[] { id, name, stream });
         }
 
-        private static void ConfigurePVUGrid(Grid g, DataGridViewTextBoxColumn p,
+        private static void ConfigurePVUGrid(DataGridView g, DataGridViewTextBoxColumn p,
             DataGridViewTextBoxColumn v, DataGridViewTextBoxColumn u)
         {
             g.AllowUserToAddRows = false;
