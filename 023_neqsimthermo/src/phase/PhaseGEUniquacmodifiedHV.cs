@@ -52,7 +52,7 @@ namespace neqsim.thermo.phase
 		public override double getExessGibbsEnergy(PhaseInterface phase, int numberOfComponents, double temperature, double pressure, int phasetype)
 		{
 			double chemPotential = 0f;
-			return 8.3144621 * (double) temperature * chemPotential * ((Phase) this).numberOfMolesInPhase;
+			return 8.3144621 * temperature * chemPotential * ((Phase) this).numberOfMolesInPhase;
 		}
 		
 		/// <summary>
@@ -206,9 +206,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  removeComponent(System.String str, double d1, double d2, int i)
 		{
-			// The (double) casts on d1 and d2 are identity conversions because both are already
-			// double. The same holds in the other forwarders that cast their double arguments.
-			base.removeComponent(str, (double) d1, (double) d2, i);
+			base.removeComponent(str, d1, d2, i);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -235,7 +233,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double getb(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.getb(pi, (double) d1, (double) d2, i);
+			return base.getb(pi, d1, d2, i);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -243,7 +241,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double geta(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.geta(pi, (double) d1, (double) d2, i);
+			return base.geta(pi, d1, d2, i);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -423,7 +421,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  setTotalVolume(double d)
 		{
-			base.setTotalVolume((double) d);
+			base.setTotalVolume(d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -519,7 +517,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  setPressure(double d)
 		{
-			base.setPressure((double) d);
+			base.setPressure(d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -559,7 +557,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  addMolesChemReac(int i, double d1, double d2)
 		{
-			base.addMolesChemReac(i, (double) d1, (double) d2);
+			base.addMolesChemReac(i, d1, d2);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -567,7 +565,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  addMolesChemReac(int i, double d)
 		{
-			base.addMolesChemReac(i, (double) d);
+			base.addMolesChemReac(i, d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -583,7 +581,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcAij(int i1, int i2, PhaseInterface pi, double d1, double d2, int i3)
 		{
-			return base.calcAij(i1, i2, pi, (double) d1, (double) d2, i3);
+			return base.calcAij(i1, i2, pi, d1, d2, i3);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -623,7 +621,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcAiT(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcAiT(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcAiT(i1, pi, d1, d2, i2);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -657,7 +655,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  setTemperature(double d)
 		{
-			base.setTemperature((double) d);
+			base.setTemperature(d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -665,7 +663,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcDiElectricConstant(double d)
 		{
-			return base.calcDiElectricConstant((double) d);
+			return base.calcDiElectricConstant(d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -859,7 +857,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  setMolarVolume(double d)
 		{
-			base.setMolarVolume((double) d);
+			base.setMolarVolume(d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -979,7 +977,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcBi(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcBi(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcBi(i1, pi, d1, d2, i2);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1043,7 +1041,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  addMoles(int i, double d)
 		{
-			base.addMoles(i, (double) d);
+			base.addMoles(i, d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1051,7 +1049,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcBij(int i1, int i2, PhaseInterface pi, double d1, double d2, int i3)
 		{
-			return base.calcBij(i1, i2, pi, (double) d1, (double) d2, i3);
+			return base.calcBij(i1, i2, pi, d1, d2, i3);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1091,7 +1089,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcAi(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcAi(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcAi(i1, pi, d1, d2, i2);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1139,7 +1137,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double getAntoineVaporPressure(double d)
 		{
-			return base.getAntoineVaporPressure((double) d);
+			return base.getAntoineVaporPressure(d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1203,7 +1201,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcAT(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcAT(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcAT(i1, pi, d1, d2, i2);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1349,7 +1347,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  addcomponent(double d)
 		{
-			base.addcomponent((double) d);
+			base.addcomponent(d);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1477,7 +1475,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcB(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.calcB(pi, (double) d1, (double) d2, i);
+			return base.calcB(pi, d1, d2, i);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1501,7 +1499,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcA(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcA(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcA(i1, pi, d1, d2, i2);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1509,7 +1507,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calcA(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.calcA(pi, (double) d1, (double) d2, i);
+			return base.calcA(pi, d1, d2, i);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]

@@ -70,7 +70,7 @@ namespace neqsim.thermo.phase
 		{
 			// The base call must come first. Whatever the base assigns during initialisation, the
 			// name written on the next line is the last value set before init returns.
-			base.init((double) totalNumberOfMoles, numberOfComponents, type, phase, (double) beta);
+			base.init(totalNumberOfMoles, numberOfComponents, type, phase, beta);
 			// Moving this assignment above the base call would let the base overwrite it. The
 			// phase could then report the plain solid-phase name after init.
 			this.phaseTypeName = "solidComplex";
@@ -198,7 +198,7 @@ namespace neqsim.thermo.phase
 		public override void setTemperature(double d)
 		{
 			// Temperature goes straight to the base, with no range check here.
-			base.setTemperature((double) d);
+			base.setTemperature(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -244,7 +244,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override void setMolarVolume(double d)
 		{
-			base.setMolarVolume((double) d);
+			base.setMolarVolume(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -295,7 +295,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcBij(int i1, int i2, PhaseInterface phaseinterface, double d1, double d2, int i3)
 		{
-			return base.calcBij(i1, i2, phaseinterface, (double) d1, (double) d2, i3);
+			return base.calcBij(i1, i2, phaseinterface, d1, d2, i3);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -357,10 +357,7 @@ namespace neqsim.thermo.phase
 		
 		public override double molarVolume(double d1, double d2, double d3, double d4, int i)
 		{
-			// Casting an already double value to double changes nothing. All four doubles and the
-			// int reach the base exactly as passed. The same holds for every (double) cast in this
-			// class.
-			return base.molarVolume((double) d1, (double) d2, (double) d3, (double) d4, i);
+			return base.molarVolume(d1, d2, d3, d4, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -430,13 +427,13 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double getb(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.getb(pi, (double) d1, (double) d2, i);
+			return base.getb(pi, d1, d2, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double geta(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.geta(pi, (double) d1, (double) d2, i);
+			return base.geta(pi, d1, d2, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -538,7 +535,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double getAntoineVaporPressure(double d)
 		{
-			return base.getAntoineVaporPressure((double) d);
+			return base.getAntoineVaporPressure(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -562,7 +559,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcBi(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcBi(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcBi(i1, pi, d1, d2, i2);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -574,13 +571,13 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcDiElectricConstantdT(double d)
 		{
-			return base.calcDiElectricConstantdT((double) d);
+			return base.calcDiElectricConstantdT(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcATT(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.calcATT(pi, (double) d1, (double) d2, i);
+			return base.calcATT(pi, d1, d2, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -610,7 +607,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcAi(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcAi(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcAi(i1, pi, d1, d2, i2);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -673,13 +670,13 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcAT(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.calcAT(pi, (double) d1, (double) d2, i);
+			return base.calcAT(pi, d1, d2, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcAT(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcAT(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcAT(i1, pi, d1, d2, i2);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -698,7 +695,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double molarVolume2(double d1, double d2, double d3, double d4, int i)
 		{
-			return base.molarVolume2((double) d1, (double) d2, (double) d3, (double) d4, i);
+			return base.molarVolume2(d1, d2, d3, d4, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -724,7 +721,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcAij(int i1, int i2, PhaseInterface pi, double d1, double d2, int i3)
 		{
-			return base.calcAij(i1, i2, pi, (double) d1, (double) d2, i3);
+			return base.calcAij(i1, i2, pi, d1, d2, i3);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -772,7 +769,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcAiT(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcAiT(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcAiT(i1, pi, d1, d2, i2);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -892,13 +889,13 @@ namespace neqsim.thermo.phase
 		{
 			// Both doubles and the index go to the base unchanged. This override adds no
 			// validation of its own.
-			base.addMolesChemReac(i, (double) d1, (double) d2);
+			base.addMolesChemReac(i, d1, d2);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override void addMolesChemReac(int i, double d)
 		{
-			base.addMolesChemReac(i, (double) d);
+			base.addMolesChemReac(i, d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -958,7 +955,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override void addcomponent(double d)
 		{
-			base.addcomponent((double) d);
+			base.addcomponent(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -982,7 +979,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcB(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.calcB(pi, (double) d1, (double) d2, i);
+			return base.calcB(pi, d1, d2, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1000,13 +997,13 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcA(PhaseInterface pi, double d1, double d2, int i)
 		{
-			return base.calcA(pi, (double) d1, (double) d2, i);
+			return base.calcA(pi, d1, d2, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcA(int i1, PhaseInterface pi, double d1, double d2, int i2)
 		{
-			return base.calcA(i1, pi, (double) d1, (double) d2, i2);
+			return base.calcA(i1, pi, d1, d2, i2);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1087,7 +1084,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcDiElectricConstantdTdT(double d)
 		{
-			return base.calcDiElectricConstantdTdT((double) d);
+			return base.calcDiElectricConstantdTdT(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1275,7 +1272,7 @@ namespace neqsim.thermo.phase
 		{
 			// The component index and mole amount are forwarded with no check here. A negative
 			// amount or a bad index reaches the base as is.
-			base.addMoles(i, (double) d);
+			base.addMoles(i, d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1350,13 +1347,13 @@ namespace neqsim.thermo.phase
 		public override void setPressure(double d)
 		{
 			// Pressure goes straight to the base, with no range check here.
-			base.setPressure((double) d);
+			base.setPressure(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double calcDiElectricConstant(double d)
 		{
-			return base.calcDiElectricConstant((double) d);
+			return base.calcDiElectricConstant(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1512,7 +1509,7 @@ namespace neqsim.thermo.phase
 		{
 			// The name, both amounts and the index reach the base unchanged, and no check is made
 			// here that the component exists.
-			base.removeComponent(str, (double) d1, (double) d2, i);
+			base.removeComponent(str, d1, d2, i);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1552,7 +1549,7 @@ namespace neqsim.thermo.phase
 		{
 			// The volume is forwarded unchanged, so zero or negative totals are accepted or
 			// rejected only by the base.
-			base.setTotalVolume((double) d);
+			base.setTotalVolume(d);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
