@@ -168,9 +168,7 @@ namespace neqsim.thermo.component
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
 		public override void setSolidCheck(bool b)
 		{
-			// Converting to an int and back yields the original flag unchanged.
-			int num = (b ? 1 : 0);
-			base.setSolidCheck(num != 0);
+			base.setSolidCheck(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -360,8 +358,7 @@ namespace neqsim.thermo.component
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
 		public override void setIsNormalComponent(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setIsNormalComponent(num != 0);
+			base.setIsNormalComponent(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -583,16 +580,14 @@ namespace neqsim.thermo.component
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
 		public override void setIsHydrateFormer(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setIsHydrateFormer(num != 0);
+			base.setIsHydrateFormer(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
 		public override void setWaxFormer(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setWaxFormer(num != 0);
+			base.setWaxFormer(b);
 		}
 
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
@@ -981,8 +976,7 @@ namespace neqsim.thermo.component
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override void setIsPlusFraction(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setIsPlusFraction(num != 0);
+			base.setIsPlusFraction(b);
 		}
 
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
@@ -1157,8 +1151,7 @@ namespace neqsim.thermo.component
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
 		public override void setIsIon(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setIsIon(num != 0);
+			base.setIsIon(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1375,8 +1368,7 @@ namespace neqsim.thermo.component
 		[ModifiersAttribute(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
 		public override void setIsTBPfraction(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setIsTBPfraction(num != 0);
+			base.setIsTBPfraction(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

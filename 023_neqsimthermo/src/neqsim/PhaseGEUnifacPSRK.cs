@@ -338,8 +338,7 @@ namespace phase
 		[HideFromJava]
 		public override void setConstantPhaseVolume(bool b)
 		{
-			int num = b ? 1 : 0;
-			base.setConstantPhaseVolume(num != 0);
+			base.setConstantPhaseVolume(b);
 		}
 
 		[HideFromJava]
@@ -417,8 +416,7 @@ namespace phase
 		[HideFromJava]
 		public override double getPureComponentFugacity(int i, bool b)
 		{
-			int num = b ? 1 : 0;
-			return base.getPureComponentFugacity(i, num != 0);
+			return base.getPureComponentFugacity(i, b);
 		}
 
 		[HideFromJava]
@@ -682,8 +680,7 @@ namespace phase
 		[HideFromJava]
 		public override void useVolumeCorrection(bool b)
 		{
-			int num = b ? 1 : 0;
-			base.useVolumeCorrection(num != 0);
+			base.useVolumeCorrection(b);
 		}
 
 		[HideFromJava]
@@ -1025,8 +1022,7 @@ namespace phase
 		[HideFromJava]
 		public override void setMixingRuleDefined(bool b)
 		{
-			int num = b ? 1 : 0;
-			base.setMixingRuleDefined(num != 0);
+			base.setMixingRuleDefined(b);
 		}
 
 		[HideFromJava]
@@ -1142,15 +1138,13 @@ namespace phase
 		[HideFromJava]
 		public override void initRefPhases(bool b, string str)
 		{
-			int num = b ? 1 : 0;
-			base.initRefPhases(num != 0, str);
+			base.initRefPhases(b, str);
 		}
 
 		[HideFromJava]
 		public override void initRefPhases(bool b)
 		{
-			int num = b ? 1 : 0;
-			base.initRefPhases(num != 0);
+			base.initRefPhases(b);
 		}
 
 		[HideFromJava]
@@ -1276,8 +1270,7 @@ namespace phase
 		[HideFromJava]
 		public override double getLogPureComponentFugacity(int i, bool b)
 		{
-			int num = b ? 1 : 0;
-			return base.getLogPureComponentFugacity(i, num != 0);
+			return base.getLogPureComponentFugacity(i, b);
 		}
 
 		[HideFromJava]
@@ -1343,8 +1336,7 @@ namespace phase
 		[HideFromJava]
 		public override void calcMolarVolume(bool b)
 		{
-			int num = b ? 1 : 0;
-			base.calcMolarVolume(num != 0);
+			base.calcMolarVolume(b);
 		}
 
 		[HideFromJava]

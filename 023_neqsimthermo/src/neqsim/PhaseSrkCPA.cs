@@ -60,10 +60,7 @@ namespace neqsim
 				/// </summary>
 				public override void setConstantPhaseVolume(bool b)
 				{
-					// The flag goes through an int and back to bool before reaching the base; true
-					// stays true and false stays false, so the value the base sees is unchanged.
-					int num = b ? 1 : 0;
-					base.setConstantPhaseVolume(num != 0);
+					base.setConstantPhaseVolume(b);
 				}
 
 				public override double getFugacity(string str)
@@ -140,10 +137,7 @@ namespace neqsim
 
 				public override double getPureComponentFugacity(int i, bool b)
 				{
-					// The bool argument takes the same int round trip as in
-					// setConstantPhaseVolume, and the base receives the caller's value unchanged.
-					int num = b ? 1 : 0;
-					return base.getPureComponentFugacity(i, num != 0);
+					return base.getPureComponentFugacity(i, b);
 				}
 
 				public override double getPureComponentFugacity(int i)

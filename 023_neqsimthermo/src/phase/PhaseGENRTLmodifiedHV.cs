@@ -298,8 +298,7 @@ namespace neqsim.thermo.phase
 
 		public override double getPureComponentFugacity(int i, bool b)
 		{
-			int num = (b ? 1 : 0);
-			return base.getPureComponentFugacity(i, (byte)num != 0);
+			return base.getPureComponentFugacity(i, b);
 		}
 
 		public override double getPureComponentFugacity(int i)
@@ -401,8 +400,7 @@ namespace neqsim.thermo.phase
 
 		public override void setConstantPhaseVolume(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setConstantPhaseVolume((byte)num != 0);
+			base.setConstantPhaseVolume(b);
 		}
 
 		public override double getHelmholtzEnergy()
@@ -442,8 +440,7 @@ namespace neqsim.thermo.phase
 
 		public override void setMixingRuleDefined(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setMixingRuleDefined((byte)num != 0);
+			base.setMixingRuleDefined(b);
 		}
 
 		public override double fVV()
@@ -458,14 +455,12 @@ namespace neqsim.thermo.phase
 
 		public override void initRefPhases(bool b, string str)
 		{
-			int num = (b ? 1 : 0);
-			base.initRefPhases((byte)num != 0, str);
+			base.initRefPhases(b, str);
 		}
 
 		public override void initRefPhases(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.initRefPhases((byte)num != 0);
+			base.initRefPhases(b);
 		}
 
 		public override double getJouleThomsonCoefficient(string str)
@@ -560,8 +555,7 @@ namespace neqsim.thermo.phase
 
 		public override void useVolumeCorrection(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.useVolumeCorrection((byte)num != 0);
+			base.useVolumeCorrection(b);
 		}
 
 		public override void setTemperature(double d)
@@ -626,8 +620,7 @@ namespace neqsim.thermo.phase
 
 		public override void calcMolarVolume(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.calcMolarVolume((byte)num != 0);
+			base.calcMolarVolume(b);
 		}
 
 		public override double fv()
@@ -947,8 +940,7 @@ namespace neqsim.thermo.phase
 
 		public override double getLogPureComponentFugacity(int i, bool b)
 		{
-			int num = (b ? 1 : 0);
-			return base.getLogPureComponentFugacity(i, (byte)num != 0);
+			return base.getLogPureComponentFugacity(i, b);
 		}
 
 		public override double getLogPureComponentFugacity(int i)

@@ -219,8 +219,7 @@ public class PhaseGEUniquac : PhaseGE
 
 	public override double getPureComponentFugacity(int i, bool b)
 	{
-		int flag = (b ? 1 : 0);
-		return base.getPureComponentFugacity(i, flag != 0);
+		return base.getPureComponentFugacity(i, b);
 	}
 
 	public override double getPureComponentFugacity(int i)
@@ -322,8 +321,7 @@ public class PhaseGEUniquac : PhaseGE
 
 	public override void setConstantPhaseVolume(bool b)
 	{
-		int flag = (b ? 1 : 0);
-		base.setConstantPhaseVolume(flag != 0);
+		base.setConstantPhaseVolume(b);
 	}
 
 	public override double getHelmholtzEnergy()
@@ -368,8 +366,7 @@ public class PhaseGEUniquac : PhaseGE
 
 	public override void setMixingRuleDefined(bool b)
 	{
-		int flag = (b ? 1 : 0);
-		base.setMixingRuleDefined(flag != 0);
+		base.setMixingRuleDefined(b);
 	}
 
 	public override double fVV()
@@ -384,14 +381,12 @@ public class PhaseGEUniquac : PhaseGE
 
 	public override void initRefPhases(bool b, string str)
 	{
-		int flag = (b ? 1 : 0);
-		base.initRefPhases(flag != 0, str);
+		base.initRefPhases(b, str);
 	}
 
 	public override void initRefPhases(bool b)
 	{
-		int flag = (b ? 1 : 0);
-		base.initRefPhases(flag != 0);
+		base.initRefPhases(b);
 	}
 
 	public override double getJouleThomsonCoefficient(string str)
@@ -486,8 +481,7 @@ public class PhaseGEUniquac : PhaseGE
 
 	public override void useVolumeCorrection(bool b)
 	{
-		int flag = (b ? 1 : 0);
-		base.useVolumeCorrection(flag != 0);
+		base.useVolumeCorrection(b);
 	}
 
 	public override void setTemperature(double d)
@@ -552,8 +546,7 @@ public class PhaseGEUniquac : PhaseGE
 
 	public override void calcMolarVolume(bool b)
 	{
-		int flag = (b ? 1 : 0);
-		base.calcMolarVolume(flag != 0);
+		base.calcMolarVolume(b);
 	}
 
 	public override double fv()
@@ -883,8 +876,7 @@ public class PhaseGEUniquac : PhaseGE
 
 	public override double getLogPureComponentFugacity(int i, bool b)
 	{
-		int flag = (b ? 1 : 0);
-		return base.getLogPureComponentFugacity(i, flag != 0);
+		return base.getLogPureComponentFugacity(i, b);
 	}
 
 	public override double getLogPureComponentFugacity(int i)

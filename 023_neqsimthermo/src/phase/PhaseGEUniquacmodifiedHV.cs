@@ -214,10 +214,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double getPureComponentFugacity(int i, bool b)
 		{
-			// b is turned into 1 or 0 and then compared with 0, so the base always receives
-			// exactly b. For example, true becomes 1, and 1 != 0 gives true.
-			int ifNotZ = b?1:0;
-			return base.getPureComponentFugacity(i, ifNotZ != 0);
+			return base.getPureComponentFugacity(i, b);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -379,9 +376,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  setConstantPhaseVolume(bool b)
 		{
-			// The flag goes through an int and back, so the base receives exactly b.
-			int ifNotZ = b?1:0;
-			base.setConstantPhaseVolume(ifNotZ != 0);
+			base.setConstantPhaseVolume(b);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -453,9 +448,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  setMixingRuleDefined(bool b)
 		{
-			// Same flag round trip: the base gets exactly b, whether b is true or false.
-			int ifNotZ = b?1:0;
-			base.setMixingRuleDefined(ifNotZ != 0);
+			base.setMixingRuleDefined(b);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -479,10 +472,8 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  initRefPhases(bool b, System.String str)
 		{
-			// Same round trip for the flag. The string goes to the base untouched, including when
-			// it is null.
-			int ifNotZ = b?1:0;
-			base.initRefPhases(ifNotZ != 0, str);
+			// The string goes to the base untouched, including when it is null.
+			base.initRefPhases(b, str);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -490,10 +481,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  initRefPhases(bool b)
 		{
-			// The flag reaches the base unchanged, just as in the overload that also takes a
-			// string.
-			int ifNotZ = b?1:0;
-			base.initRefPhases(ifNotZ != 0);
+			base.initRefPhases(b);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -645,9 +633,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  useVolumeCorrection(bool b)
 		{
-			// The base receives exactly b after the round trip through the int.
-			int ifNotZ = b?1:0;
-			base.useVolumeCorrection(ifNotZ != 0);
+			base.useVolumeCorrection(b);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -751,9 +737,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override void  calcMolarVolume(bool b)
 		{
-			// The base receives exactly b after the round trip through the int.
-			int ifNotZ = b?1:0;
-			base.calcMolarVolume(ifNotZ != 0);
+			base.calcMolarVolume(b);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
@@ -1289,9 +1273,7 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double getLogPureComponentFugacity(int i, bool b)
 		{
-			// The base receives exactly b after the round trip through the int.
-			int ifNotZ = b?1:0;
-			return base.getLogPureComponentFugacity(i, ifNotZ != 0);
+			return base.getLogPureComponentFugacity(i, b);
 		}
 		
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]

@@ -378,10 +378,7 @@ namespace neqsim.thermo.phase
     [LineNumberTable(1)]
     public override double getPureComponentFugacity(int i, bool b)
     {
-      // Converting the bool to an int and back returns the same value, so the base method receives
-      // exactly b.
-      int num = b ? 1 : 0;
-      return base.getPureComponentFugacity(i, num != 0);
+      return base.getPureComponentFugacity(i, b);
     }
 
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
@@ -544,8 +541,7 @@ namespace neqsim.thermo.phase
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
     public override void setConstantPhaseVolume(bool b)
     {
-      int num = b ? 1 : 0;
-      base.setConstantPhaseVolume(num != 0);
+      base.setConstantPhaseVolume(b);
     }
 
     [LineNumberTable(1)]
@@ -608,8 +604,7 @@ namespace neqsim.thermo.phase
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
     public override void setMixingRuleDefined(bool b)
     {
-      int num = b ? 1 : 0;
-      base.setMixingRuleDefined(num != 0);
+      base.setMixingRuleDefined(b);
     }
 
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
@@ -630,16 +625,14 @@ namespace neqsim.thermo.phase
     [LineNumberTable(1)]
     public override void initRefPhases(bool b, string str)
     {
-      int num = b ? 1 : 0;
-      base.initRefPhases(num != 0, str);
+      base.initRefPhases(b, str);
     }
 
     [LineNumberTable(1)]
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
     public override void initRefPhases(bool b)
     {
-      int num = b ? 1 : 0;
-      base.initRefPhases(num != 0);
+      base.initRefPhases(b);
     }
 
     [LineNumberTable(1)]
@@ -805,8 +798,7 @@ namespace neqsim.thermo.phase
     [LineNumberTable(1)]
     public override void useVolumeCorrection(bool b)
     {
-      int num = b ? 1 : 0;
-      base.useVolumeCorrection(num != 0);
+      base.useVolumeCorrection(b);
     }
 
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
@@ -908,8 +900,7 @@ namespace neqsim.thermo.phase
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
     public override void calcMolarVolume(bool b)
     {
-      int num = b ? 1 : 0;
-      base.calcMolarVolume(num != 0);
+      base.calcMolarVolume(b);
     }
 
     [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
@@ -1429,8 +1420,7 @@ namespace neqsim.thermo.phase
       int i,
       bool b)
     {
-      int num = b ? 1 : 0;
-      return base.getLogPureComponentFugacity(i, num != 0);
+      return base.getLogPureComponentFugacity(i, b);
     }
 
     [LineNumberTable(1)]

@@ -259,10 +259,7 @@ public override double getg()
         [MethodImpl(MethodImplOptions.NoInlining)]
 public override double getPureComponentFugacity(int i, bool atComposition)
         {
-            // The flag reaches the base unchanged. true becomes 1 and compares back to true; false
-            // becomes 0 and compares back to false.
-            int non_Virial = ((atComposition) ? 1 : 0);
-            return base.getPureComponentFugacity(i, non_Virial != 0);
+            return base.getPureComponentFugacity(i, atComposition);
         }
 
 
@@ -448,10 +445,7 @@ public override double FTV()
         [MethodImpl(MethodImplOptions.NoInlining)]
 public override void setConstantPhaseVolume(bool constantPhaseVolume)
         {
-            // Same round trip as in getPureComponentFugacity. The int holds 1 for true and 0 for
-            // false, and the comparison restores the original flag.
-            int num = (constantPhaseVolume ? 1 : 0);
-            base.setConstantPhaseVolume(num != 0);
+            base.setConstantPhaseVolume(constantPhaseVolume);
         }
 
 
@@ -532,9 +526,7 @@ public override ComponentInterface[] getComponents()
         [LineNumberTable((ushort)1)]
         public override void setMixingRuleDefined(bool _mixingRuleDefined)
         {
-            // The flag passes to the base unchanged through the same 1/0 round trip.
-            int num = (_mixingRuleDefined ? 1 : 0);
-            base.setMixingRuleDefined(num != 0);
+            base.setMixingRuleDefined(_mixingRuleDefined);
         }
 
 
@@ -561,9 +553,8 @@ public override double fVV()
         [MethodImpl(MethodImplOptions.NoInlining)]
 public override void initRefPhases(bool gibbsRef, string model)
         {
-            // gibbsRef reaches the base unchanged; model is passed as given.
-            int num = (gibbsRef ? 1 : 0);
-            base.initRefPhases(num != 0, model);
+            // model is passed as given.
+            base.initRefPhases(gibbsRef, model);
         }
 
 
@@ -572,9 +563,7 @@ public override void initRefPhases(bool gibbsRef, string model)
         [MethodImpl(MethodImplOptions.NoInlining)]
 public override void initRefPhases(bool gibbsRef)
         {
-            // Same unchanged pass of gibbsRef as the two-argument overload, without a model name.
-            int num = (gibbsRef ? 1 : 0);
-            base.initRefPhases(num != 0);
+            base.initRefPhases(gibbsRef);
         }
 
 
@@ -745,9 +734,7 @@ public override double getTemperature()
 [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
         public override void useVolumeCorrection(bool useCorrection)
         {
-            // The flag passes to the base unchanged through the same 1/0 round trip.
-            int num = (useCorrection ? 1 : 0);
-            base.useVolumeCorrection(num != 0);
+            base.useVolumeCorrection(useCorrection);
         }
 
 
@@ -864,9 +851,7 @@ public override double getFugacity(int i)
         [MethodImpl(MethodImplOptions.NoInlining)]
 public override void calcMolarVolume(bool preferRoot)
         {
-            // preferRoot reaches the base unchanged; the int only carries it as 1 or 0.
-            int non_Virial = ((preferRoot) ? 1 : 0);
-            base.calcMolarVolume(non_Virial != 0);
+            base.calcMolarVolume(preferRoot);
         }
 
 
@@ -1473,9 +1458,7 @@ public override double getATT()
         [Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
         public override double getLogPureComponentFugacity(int i, bool atComposition)
         {
-            // atComposition reaches the base unchanged through the same 1/0 round trip.
-            int non_Virial = ((atComposition) ? 1 : 0);
-            return base.getLogPureComponentFugacity(i, non_Virial != 0);
+            return base.getLogPureComponentFugacity(i, atComposition);
         }
 
 

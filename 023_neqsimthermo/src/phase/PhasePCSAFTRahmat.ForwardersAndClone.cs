@@ -97,10 +97,7 @@ namespace neqsim.thermo.phase
 		[Modifiers(Modifiers.Public | Modifiers.Bridge | Modifiers.Synthetic)]
 		public override void calcMolarVolume(bool pt)
 		{
-			// The flag goes through an int and back without changing its value, so
-			// base.calcMolarVolume gets the caller's pt as given.
-			int pt2 = (pt) ? 1 : 0;
-			base.calcMolarVolume(pt2 != 0);
+			base.calcMolarVolume(pt);
 		}
 
 		[LineNumberTable(1)]

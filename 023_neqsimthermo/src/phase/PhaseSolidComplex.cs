@@ -163,11 +163,7 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override void setConstantPhaseVolume(bool constantPhaseVolume)
 		{
-			// The flag goes through an int and back: true becomes 1 and then true, false becomes 0
-			// and then false. The base therefore receives exactly the caller's value. The same
-			// round trip appears in every other bool-taking override below.
-			int cpv = constantPhaseVolume ? 1 : 0;
-			base.setConstantPhaseVolume(cpv != 0);
+			base.setConstantPhaseVolume(constantPhaseVolume);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -256,10 +252,8 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double getPureComponentFugacity(int i, bool b)
 		{
-			// Same bool-to-int-to-bool round trip. The flag reaches the base unchanged, and the
-			// component index is passed on without a range check here.
-			int k = b ? 1 : 0;
-			return base.getPureComponentFugacity(i, k != 0);
+			// The component index is passed on without a range check here.
+			return base.getPureComponentFugacity(i, b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -632,9 +626,7 @@ namespace neqsim.thermo.phase
 		
 		public override void useVolumeCorrection(bool b)
 		{
-			// The flag reaches the base unchanged through the int round trip.
-			int k = b ? 1 : 0;
-			base.useVolumeCorrection(k != 0);
+			base.useVolumeCorrection(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1076,9 +1068,7 @@ namespace neqsim.thermo.phase
 		
 		public override void setMixingRuleDefined(bool b)
 		{
-			// The flag reaches the base unchanged through the int round trip.
-			int k = b ? 1 : 0;
-			base.setMixingRuleDefined(k != 0);
+			base.setMixingRuleDefined(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1234,18 +1224,14 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override void initRefPhases(bool isGibbsMinimization, string phase)
 		{
-			// isGibbsMinimization reaches the base unchanged through the int round trip, and the
-			// phase string is passed as given, null included.
-			int k = isGibbsMinimization ? 1 : 0;
-			base.initRefPhases(k != 0, phase);
+			// The phase string is passed as given, null included.
+			base.initRefPhases(isGibbsMinimization, phase);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override void initRefPhases(bool isGibbsMinimization)
 		{
-			// The flag reaches the base unchanged through the int round trip.
-			int k = isGibbsMinimization ? 1 : 0;
-			base.initRefPhases(k != 0);
+			base.initRefPhases(isGibbsMinimization);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1403,10 +1389,8 @@ namespace neqsim.thermo.phase
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public override double getLogPureComponentFugacity(int i, bool b)
 		{
-			// The flag reaches the base unchanged through the int round trip, and the index goes
-			// on unchecked.
-			int k = b ? 1 : 0;
-			return base.getLogPureComponentFugacity(i, k != 0);
+			// The index goes on unchecked.
+			return base.getLogPureComponentFugacity(i, b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1493,9 +1477,7 @@ namespace neqsim.thermo.phase
 		
 		public override void calcMolarVolume(bool b)
 		{
-			// The flag reaches the base unchanged through the int round trip.
-			int k = b ? 1 : 0;
-			base.calcMolarVolume(k != 0);
+			base.calcMolarVolume(b);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

@@ -232,10 +232,7 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(1)]
 		public override void setConstantPhaseVolume(bool b)
 		{
-			// The bool is turned into an int and back before forwarding. The value the parent
-			// receives equals b. The same pattern recurs in the other bool-taking overrides.
-			int boolean = (b ? 1 : 0);
-			base.setConstantPhaseVolume(boolean != 0);
+			base.setConstantPhaseVolume(b);
 		}
 
 		[LineNumberTable(1)]
@@ -313,8 +310,7 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(1)]
 		public override double getPureComponentFugacity(int i, bool b)
 		{
-			int boolean = (b ? 1 : 0);
-			return base.getPureComponentFugacity(i, boolean != 0);
+			return base.getPureComponentFugacity(i, b);
 		}
 
 		[LineNumberTable(1)]
@@ -638,8 +634,7 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(1)]
 		public override void useVolumeCorrection(bool b)
 		{
-			int boolean = (b ? 1 : 0);
-			base.useVolumeCorrection(boolean != 0);
+			base.useVolumeCorrection(b);
 		}
 
 		[LineNumberTable(1)]
@@ -1053,8 +1048,7 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(1)]
 		public override void setMixingRuleDefined(bool b)
 		{
-			int boolean = (b ? 1 : 0);
-			base.setMixingRuleDefined(boolean != 0);
+			base.setMixingRuleDefined(b);
 		}
 
 		[LineNumberTable(1)]
@@ -1209,15 +1203,13 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(1)]
 		public override void initRefPhases(bool b, string str)
 		{
-			int boolean = (b ? 1 : 0);
-			base.initRefPhases(boolean != 0, str);
+			base.initRefPhases(b, str);
 		}
 
 		[LineNumberTable(1)]
 		public override void initRefPhases(bool b)
 		{
-			int boolean = (b ? 1 : 0);
-			base.initRefPhases(boolean != 0);
+			base.initRefPhases(b);
 		}
 
 		[LineNumberTable(1)]
@@ -1361,8 +1353,7 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(1)]
 		public override double getLogPureComponentFugacity(int i, bool b)
 		{
-			int boolean = (b ? 1 : 0);
-			return base.getLogPureComponentFugacity(i, boolean != 0);
+			return base.getLogPureComponentFugacity(i, b);
 		}
 
 		[LineNumberTable(1)]
@@ -1428,8 +1419,7 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(1)]
 		public override void calcMolarVolume(bool b)
 		{
-			int boolean = (b ? 1 : 0);
-			base.calcMolarVolume(boolean != 0);
+			base.calcMolarVolume(b);
 		}
 
 		[LineNumberTable(1)]

@@ -282,10 +282,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void setConstantPhaseVolume(bool b)
 		{
-			// Converting to 0 or 1 and comparing with 0 gives back exactly b. The base receives
-			// the same boolean the caller passed.
-			int a = b ? 1 : 0;
-			base.setConstantPhaseVolume(a != 0);
+			base.setConstantPhaseVolume(b);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -389,10 +386,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override double getPureComponentFugacity(int i, bool b)
 		{
-			// This is the same boolean round trip: true becomes 1 and then true again, and false
-			// becomes 0 and then false again. The flag reaches the base unchanged.
-			int a = b ? 1 : 0;
-			return base.getPureComponentFugacity(i, a != 0);
+			return base.getPureComponentFugacity(i, b);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -851,10 +845,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void useVolumeCorrection(bool b)
 		{
-			// This boolean round trip leaves b unchanged. true and false pass through to the base
-			// as given.
-			int a = b ? 1 : 0;
-			base.useVolumeCorrection(a != 0);
+			base.useVolumeCorrection(b);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1433,10 +1424,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void setMixingRuleDefined(bool b)
 		{
-			// This boolean round trip has no effect on the value, so the base sees exactly the
-			// flag passed in.
-			int a = b ? 1 : 0;
-			base.setMixingRuleDefined(a != 0);
+			base.setMixingRuleDefined(b);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1646,9 +1634,8 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void initRefPhases(bool b, string str)
 		{
-			// The flag survives the int conversion unchanged, and str is passed through as given.
-			int a = b ? 1 : 0;
-			base.initRefPhases(a != 0, str);
+			// str is passed through as given.
+			base.initRefPhases(b, str);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1656,9 +1643,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void initRefPhases(bool b)
 		{
-			// This is the same no-op boolean round trip as the two-argument initRefPhases.
-			int a = b ? 1 : 0;
-			base.initRefPhases(a != 0);
+			base.initRefPhases(b);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1858,9 +1843,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override double getLogPureComponentFugacity(int i, bool b)
 		{
-			// This boolean round trip leaves b unchanged for the base call.
-			int a = b ? 1 : 0;
-			return base.getLogPureComponentFugacity(i, a != 0);
+			return base.getLogPureComponentFugacity(i, b);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1972,9 +1955,8 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void calcMolarVolume(bool b)
 		{
-			// This boolean round trip leaves b unchanged. The base decides what the flag does.
-			int a = b ? 1 : 0;
-			base.calcMolarVolume(a != 0);
+			// The base decides what the flag does.
+			base.calcMolarVolume(b);
 		}
 		
 		/// <summary>

@@ -242,11 +242,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void setConstantPhaseVolume(bool b)
 		{
-			// The flag is turned into 1 or 0 and back with != 0, which gives the same value: true
-			// arrives as true and false as false. If this mapping is edited, both directions must
-			// stay matched, or the parent receives the opposite setting.
-			int num = (b ? 1 : 0);
-			base.setConstantPhaseVolume(num != 0);
+			base.setConstantPhaseVolume(b);
 		}
 
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -375,10 +371,8 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override double getPureComponentFugacity(int i, bool b)
 		{
-			// The flag makes the same value-preserving round trip as in the other boolean members.
 			// The index i goes to the parent unchecked, so any range check is the parent's.
-			int num = (b ? 1 : 0);
-			return base.getPureComponentFugacity(i, num != 0);
+			return base.getPureComponentFugacity(i, b);
 		}
 
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -896,8 +890,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void useVolumeCorrection(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.useVolumeCorrection(num != 0);
+			base.useVolumeCorrection(b);
 		}
 
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1499,15 +1492,14 @@ namespace neqsim.thermo.phase
 		}
 
 		/// <summary>
-		/// The flag round trip keeps the value as given. No mixing rule is checked or built here.
+		/// No mixing rule is checked or built here.
 		/// </summary>
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void setMixingRuleDefined(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.setMixingRuleDefined(num != 0);
+			base.setMixingRuleDefined(b);
 		}
 
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1723,8 +1715,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void initRefPhases(bool b, string str)
 		{
-			int num = (b ? 1 : 0);
-			base.initRefPhases(num != 0, str);
+			base.initRefPhases(b, str);
 		}
 
 		/// <summary>
@@ -1735,8 +1726,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void initRefPhases(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.initRefPhases(num != 0);
+			base.initRefPhases(b);
 		}
 
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -1947,16 +1937,14 @@ namespace neqsim.thermo.phase
 		}
 
 		/// <summary>
-		/// Same round trip of the flag as in getPureComponentFugacity. The index passes through
-		/// unchecked here.
+		/// The index passes through unchecked here.
 		/// </summary>
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		[global::IKVM.Attributes.Modifiers(global::IKVM.Attributes.Modifiers.Public | global::IKVM.Attributes.Modifiers.Bridge | global::IKVM.Attributes.Modifiers.Synthetic)]
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override double getLogPureComponentFugacity(int i, bool b)
 		{
-			int num = (b ? 1 : 0);
-			return base.getLogPureComponentFugacity(i, num != 0);
+			return base.getLogPureComponentFugacity(i, b);
 		}
 
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -2078,8 +2066,7 @@ namespace neqsim.thermo.phase
 		[global::IKVM.Attributes.LineNumberTable(1)]
 		public override void calcMolarVolume(bool b)
 		{
-			int num = (b ? 1 : 0);
-			base.calcMolarVolume(num != 0);
+			base.calcMolarVolume(b);
 		}
 
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

@@ -36,11 +36,7 @@ namespace neqsim.thermo.phase
 		[IKVM.Attributes.LineNumberTable(1)]
 		public override void useVolumeCorrection(bool bool1)
 		{
-			// The flag makes a round trip through an int: true becomes 1 and false becomes 0. The
-			// comparison with zero restores the same value, so the base always receives what the
-			// caller passed.
-			int b = (bool1 ? 1 : 0);
-			base.useVolumeCorrection(b != 0);
+			base.useVolumeCorrection(bool1);
 		}
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -626,10 +622,7 @@ namespace neqsim.thermo.phase
 		[IKVM.Attributes.LineNumberTable(1)]
 		public override void setMixingRuleDefined(bool b)
 		{
-			// The same int round trip as in useVolumeCorrection. The base always receives the
-			// caller's value unchanged.
-			int b2 = (b ? 1 : 0);
-			base.setMixingRuleDefined(b2 != 0);
+			base.setMixingRuleDefined(b);
 		}
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
