@@ -506,14 +506,14 @@ namespace ExtendedUNIQUAC
             var gamma = (double[])this.CalcActivityCoefficients(T, Vx, otherargs);
             // Forward difference with a 0.001 K step; each call reruns the complete model.
             var gamma2 = (double[])this.CalcActivityCoefficients(T + 0.001, Vx, otherargs);
-            var dgamma = new double[gamma.Length];
+            var dlngamma = new double[gamma.Length];
             for (int i = 0; i < gamma.Length; i++)
             {
                 // γ is exponentiated and then logged again; an underflowed γ of 0 gives -infinity
                 // here.
-                dgamma[i] = (Math.Log(gamma2[i]) - Math.Log(gamma[i])) / 0.001;
+                dlngamma[i] = (Math.Log(gamma2[i]) - Math.Log(gamma[i])) / 0.001;
             }
-            return dgamma;
+            return dlngamma;
         }
 
         /// <summary>
@@ -521,13 +521,13 @@ namespace ExtendedUNIQUAC
         /// </summary>
         public double CalcExcessEnthalpy(double T, Array Vx, object otherargs)
         {
-            var dgammadT = this.DLNGAMMA_DT(T, Vx, otherargs);
+            var dlngammadT = this.DLNGAMMA_DT(T, Vx, otherargs);
             double H = 0.0;
             for (int i = 0; i < Vx.Length; i++)
             {
                 // H^E = −R T² Σ x_i ∂ln γ_i/∂T; x_i is unboxed per element, as in
                 // CalcActivityCoefficients.
-                H += -R_GAS * T * T * (double)Vx.GetValue(i) * dgammadT[i];
+                H += -R_GAS * T * T * (double)Vx.GetValue(i) * dlngammadT[i];
             }
             return H;
         }

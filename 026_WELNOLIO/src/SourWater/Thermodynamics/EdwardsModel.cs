@@ -169,12 +169,12 @@ public class EdwardsModel : IActivityCoefficientBase
         var dT = 0.001;
         // These values are gamma itself, not ln gamma, so the difference below takes ln γ of each
         // to give d ln γ/dT.
-        var lngammas0 = (double[])(object)(CalcActivityCoefficients(T, Vx, otherargs));
-        var lngammas1 = (double[])(object)(CalcActivityCoefficients(T + dT, Vx, otherargs));
-        var dlngammas_dT = new double[lngammas0.Length];
-        for (var i = 0; i < lngammas0.Length; i++)
+        var gammas0 = (double[])(object)(CalcActivityCoefficients(T, Vx, otherargs));
+        var gammas1 = (double[])(object)(CalcActivityCoefficients(T + dT, Vx, otherargs));
+        var dlngammas_dT = new double[gammas0.Length];
+        for (var i = 0; i < gammas0.Length; i++)
         {
-            dlngammas_dT[i] = (Math.Log(lngammas1[i]) - Math.Log(lngammas0[i])) / dT;
+            dlngammas_dT[i] = (Math.Log(gammas1[i]) - Math.Log(gammas0[i])) / dT;
         }
         return dlngammas_dT;
     }
