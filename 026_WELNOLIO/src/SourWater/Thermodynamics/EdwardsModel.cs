@@ -169,8 +169,8 @@ public class EdwardsModel : IActivityCoefficientBase
         var dT = 0.001;
         // These values are gamma itself, not ln gamma, so the difference below takes ln γ of each
         // to give d ln γ/dT.
-        var gammas0 = (double[])(object)(CalcActivityCoefficients(T, Vx, otherargs));
-        var gammas1 = (double[])(object)(CalcActivityCoefficients(T + dT, Vx, otherargs));
+        var gammas0 = (double[])CalcActivityCoefficients(T, Vx, otherargs);
+        var gammas1 = (double[])CalcActivityCoefficients(T + dT, Vx, otherargs);
         var dlngammas_dT = new double[gammas0.Length];
         for (var i = 0; i < gammas0.Length; i++)
         {
