@@ -399,8 +399,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             {
                 double u = y;
                 if (u >= 1.0) return 0.1;
-                F = Pow(u / (1.0 - u) * Sqrt(2.0) / Log((2.0 - u * (2.0 - Sqrt(2.0))) /
-                    (2.0 - u * (2.0 + Sqrt(2.0)))), 1.0);
+                F = u / (1.0 - u) * Sqrt(2.0) / Log((2.0 - u * (2.0 - Sqrt(2.0))) /
+                    (2.0 - u * (2.0 + Sqrt(2.0))));
                 return Max(Min(F, 1.0), 0.1);
             }
 
