@@ -963,8 +963,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             bool converged = false;
             int iter = 0;
 
-            double tem = t0;
-            double tField1 = t1;
+            double tHot = t0;
+            double tCold = t1;
 
             // hotS and coldS always remain the inlet streams; only clones of them are flashed for
             // local properties.
@@ -989,8 +989,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 hIn_c = inStream1.Phases[0].Properties.enthalpy.GetValueOrDefault() +
                     (FlowDir == FlowDirection.CounterCurrent ? Q_prev / (m1 * 1000.0 + 1e-30) : 0.0);
 
-                tem = t0;
-                tField1 = t1;
+                tHot = t0;
+                tCold = t1;
                 double vf_hot_prev = inStream0.Phases[2].Properties.molarfraction.GetValueOrDefault();
                 double vf_cold_prev = inStream1.Phases[2].Properties.molarfraction.GetValueOrDefault();
 
@@ -1024,7 +1024,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     }
                 }
                 if (FlowDir == FlowDirection.CounterCurrent)
-                    tField1 = TemperatureProfileCold[0];
+                    tCold = TemperatureProfileCold[0];
 
                 for (int inc = 0; inc < incs; inc++)
                 {
@@ -1291,45 +1291,45 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                         // This PH flash runs at the hot inlet pressure and is seeded with the
                         // previous increment temperature. A non-positive result keeps the previous
                         // temperature.
-                        var flashres = inStream0.PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureEnthalpy, p0, hIn_h, tem);
+                        var flashres = inStream0.PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureEnthalpy, p0, hIn_h, tHot);
                         double tNew = flashres.CalculatedTemperature.GetValueOrDefault();
-                        if (tNew > 0.0) tem = tNew;
+                        if (tNew > 0.0) tHot = tNew;
                         vf_hot_prev = flashres.GetVaporPhaseMoleFraction();
                     }
                     catch
                     {
                         // This fallback runs only when the PH flash throws; the temperature is
                         // then stepped from a sensible-heat estimate.
-                        tem = tem - Q_loc / (m0 * cpHot + 1e-30);
+                        tHot = tHot - Q_loc / (m0 * cpHot + 1e-30);
                     }
                     // A non-physical temperature stops the rating here rather than carrying into
                     // later increments and the outlet streams.
-                    if (tem <= 0.0 || double.IsNaN(tem) || double.IsInfinity(tem))
-                        throw new Exception(string.Format("Hot-side temperature became invalid ({0} K) at increment {1}. Check stream conditions and geometry.", tem, inc + 1));
+                    if (tHot <= 0.0 || double.IsNaN(tHot) || double.IsInfinity(tHot))
+                        throw new Exception(string.Format("Hot-side temperature became invalid ({0} K) at increment {1}. Check stream conditions and geometry.", tHot, inc + 1));
 
                     try
                     {
                         inStream1.AssignSelfToPP();
                         // The cold side is flashed the same way, seeded with its previous
                         // temperature and kept at the cold inlet pressure.
-                        var flashres1 = inStream1.PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureEnthalpy, p1, hIn_c, tField1);
+                        var flashres1 = inStream1.PropertyPackage.CalculateEquilibrium2(WELNOLIO.Interfaces.Enums.FlashCalculationType.PressureEnthalpy, p1, hIn_c, tCold);
                         double tNew1 = flashres1.CalculatedTemperature.GetValueOrDefault();
-                        if (tNew1 > 0.0) tField1 = tNew1;
+                        if (tNew1 > 0.0) tCold = tNew1;
                         vf_cold_prev = flashres1.GetVaporPhaseMoleFraction();
                     }
                     catch
                     {
-                        tField1 = tField1 + (FlowDir == FlowDirection.CounterCurrent ? -Q_loc : Q_loc) / (m1 * cpCold + 1e-30);
+                        tCold = tCold + (FlowDir == FlowDirection.CounterCurrent ? -Q_loc : Q_loc) / (m1 * cpCold + 1e-30);
                     }
-                    if (tField1 <= 0.0 || double.IsNaN(tField1) || double.IsInfinity(tField1))
-                        throw new Exception(string.Format("Cold-side temperature became invalid ({0} K) at increment {1}. Check stream conditions and geometry.", tField1, inc + 1));
+                    if (tCold <= 0.0 || double.IsNaN(tCold) || double.IsInfinity(tCold))
+                        throw new Exception(string.Format("Cold-side temperature became invalid ({0} K) at increment {1}. Check stream conditions and geometry.", tCold, inc + 1));
 
-                    TemperatureProfileHot[inc + 1] = tem;
+                    TemperatureProfileHot[inc + 1] = tHot;
                     VaporFractionProfileHot[inc + 1] = vf_hot_prev;
                     VaporFractionProfileCold[inc] = vf_cold_prev;
                     // The cold temperature is written at the far end of the increment, together
                     // with the hot one.
-                    TemperatureProfileCold[inc + 1] = tField1;
+                    TemperatureProfileCold[inc + 1] = tCold;
                     // DutyProfile[0] stays 0, so the profile is cumulative from index 0.
                     DutyProfile[inc + 1] = Q_cum;
 
@@ -1349,8 +1349,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 hShell_sum /= incs;
                 hTube_sum /= incs;
 
-                T_hot_out = tem;
-                T_cold_out = FlowDir == FlowDirection.CounterCurrent ? TemperatureProfileCold[0] : tField1;
+                T_hot_out = tHot;
+                T_cold_out = FlowDir == FlowDirection.CounterCurrent ? TemperatureProfileCold[0] : tCold;
                 if (FlowDir == FlowDirection.CounterCurrent)
                     hIn_c = inStream1.Phases[0].Properties.enthalpy.GetValueOrDefault() + Q_cum / (m1 * 1000.0 + 1e-30);
 
