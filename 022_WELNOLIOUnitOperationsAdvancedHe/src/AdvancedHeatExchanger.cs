@@ -1001,7 +1001,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 {
                     for (int i = 0; i <= incs; i++)
                     {
-                        double ratio = (double)i / (double)incs;
+                        double ratio = (double)i / incs;
                         TemperatureProfileHot[i] = t0 - ratio * (t0 - T_hot_out_est);
                         // In counter-current flow, index 0 is where the hot fluid enters and the
                         // cold fluid leaves. The cold seed therefore runs from the estimated cold
@@ -1206,7 +1206,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     // Tube flow area per pass is tubes divided by passes, times the bore area. For
                     // example, 100 tubes, 2 passes and Di 0.016 m give 50 × 0.7854 × 0.000256 ≈
                     // 0.01005 m2. At 10 kg/s and 1000 kg/m3 the velocity is then about 0.99 m/s.
-                    double Ac = (double)Nt / (double)passes * Math.PI / 4.0 * Di * Di;
+                    double Ac = (double)Nt / passes * Math.PI / 4.0 * Di * Di;
                     double Vt = mTube / (rhoT * Ac + 1e-30);
                     double Re_T = rhoT * Vt * Di / (muT + 1e-30);
 
@@ -1339,7 +1339,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                         // multiplied by the pass count. Summed over all increments it covers the
                         // tube length once per pass. It is skipped when Re_T is zero, where
                         // Re^-0.25 would be infinite.
-                        double f = 0.316 * Math.Pow(Re_T, -0.25) * (L / (double)incs) / Di * rhoT * Vt * Vt / 2.0 * passes;
+                        double f = 0.316 * Math.Pow(Re_T, -0.25) * (L / incs) / Di * rhoT * Vt * Vt / 2.0 * passes;
                         TubePD += f;
                     }
                 }
@@ -1422,7 +1422,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
 
             // This is the same per-pass flow area as in the march, now with the mean tube-side
             // density.
-            double Ac_tube = (double)Nt / (double)passes * Math.PI / 4.0 * Di * Di;
+            double Ac_tube = (double)Nt / passes * Math.PI / 4.0 * Di * Di;
             double m_tube = (shellSideHot ? m1 : m0);
             double Vt_tube = m_tube / (rho_tube_mean * Ac_tube + 1e-30);
             // Return losses are four velocity heads per pass, added to the friction summed during
