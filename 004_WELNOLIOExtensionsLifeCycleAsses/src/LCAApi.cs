@@ -164,7 +164,7 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment
 
             var inventory = result.Inventory;
             // Items of any flow type not listed here count only toward TotalItems.
-            var inventorySumy = new LCAInventorySummary
+            var inventorySummary = new LCAInventorySummary
             {
                 TotalItems = inventory.Count,
                 RawMaterials = inventory.Count(i => i.FlowType == InventoryFlowType.RawMaterial),
@@ -199,7 +199,7 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment
                 Impacts = impacts,
                 Contributions = contributions,
                 Hotspots = top3UnitOps,
-                InventorySummary = inventorySumy,
+                InventorySummary = inventorySummary,
                 Inventory = result.Inventory,
                 MarkdownReport = report,
                 Settings = settings,

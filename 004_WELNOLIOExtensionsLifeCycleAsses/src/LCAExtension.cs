@@ -80,10 +80,10 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment
 
             // The direct cast throws InvalidCastException if the unit operation does not implement
             // ISimulationObject.
-            var msgr = (ISimulationObject)UnitOperation;
+            var simObj = (ISimulationObject)UnitOperation;
 
             // Skip stream objects
-            var objType = msgr.GraphicObject.ObjectType;
+            var objType = simObj.GraphicObject.ObjectType;
             // Streams return here, before the inventory is built.
             if (objType == ObjectType.MaterialStream || objType == ObjectType.EnergyStream)
             {
@@ -103,11 +103,11 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment
 
             // Build full inventory to extract this unit op's items
             var builder = new InventoryBuilder(_efDb, _utilEmissions);
-            var fs = msgr.GetFlowsheet();
+            var fs = simObj.GetFlowsheet();
             // Each run builds the inventory of the whole flowsheet, then keeps only this unit's
             // items.
             var items = builder.Build(fs, settings);
-            var unitOpTag = msgr.GraphicObject.Tag;
+            var unitOpTag = simObj.GraphicObject.Tag;
             // Tags are matched by exact, case-sensitive string equality.
             var unitOpInventory = items.Where(i => i.SourceUnitOp == unitOpTag).ToList();
 

@@ -408,17 +408,17 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Inventory
                 case "Zeolite Adsorber":
                 {
                     // PSA feed compression
-                    double pwrSlip = 0;
+                    double compressionKw = 0;
                     // An unreadable result leaves the power at zero, so no item is added.
-                    try { pwrSlip = Math.Abs((double)d.Results.CompressionPower) / 1000.0; } catch { }
-                    if (pwrSlip > 1e-10)
+                    try { compressionKw = Math.Abs((double)d.Results.CompressionPower) / 1000.0; } catch { }
+                    if (compressionKw > 1e-10)
                     {
                         inventory.Add(new InventoryItem
                         {
                             Name = $"{tag} - PSA Compression Electricity",
                             FlowType = InventoryFlowType.Electricity,
-                            FlowRate = pwrSlip,
-                            AnnualAmount = pwrSlip * hoursPerYear,
+                            FlowRate = compressionKw,
+                            AnnualAmount = compressionKw * hoursPerYear,
                             SourceUnitOp = tag,
                             MatchedFactor = elecFactor
                         });
@@ -726,15 +726,15 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment.Inventory
                     double feedFlow = 0;
                     try { feedFlow = Math.Abs((double)d.Results.FeedMassFlow); } catch { }
                     // Rough estimate: crude heating ~ 300 kJ/kg for fired heater
-                    double craftedHeat = feedFlow * 300.0;
-                    if (craftedHeat > 1e-10)
+                    double furnaceKw = feedFlow * 300.0;
+                    if (furnaceKw > 1e-10)
                     {
                         inventory.Add(new InventoryItem
                         {
                             Name = $"{tag} - Crude Furnace",
                             FlowType = InventoryFlowType.Heating,
-                            FlowRate = craftedHeat,
-                            AnnualAmount = craftedHeat * hoursPerYear,
+                            FlowRate = furnaceKw,
+                            AnnualAmount = furnaceKw * hoursPerYear,
                             SourceUnitOp = tag,
                             MatchedFactor = heatFactor
                         });
