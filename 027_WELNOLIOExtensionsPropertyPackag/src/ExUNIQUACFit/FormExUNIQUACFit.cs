@@ -415,15 +415,15 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
             foreach (DataGridViewRow row in _gridData.Rows)
             {
                 if (row.IsNewRow) continue;
-                if (!TryD(row.Cells["m"].Value, out double mm)) continue;
+                if (!TryD(row.Cells["m"].Value, out double m)) continue;
                 var dp = new Fitting.ExUNIQUAC.DataPoint
                 {
-                    Molality = mm,
-                    Weight = TryD(row.Cells["w"].Value, out double ww) ? ww : 1.0
+                    Molality = m,
+                    Weight = TryD(row.Cells["w"].Value, out double w) ? w : 1.0
                 };
-                if (TryD(row.Cells["gamma"].Value, out double gg)) { dp.HasGamma = true; dp.GammaPm = gg; }
-                if (TryD(row.Cells["phi"].Value, out double ff)) { dp.HasPhi = true; dp.Phi = ff; }
-                if (TryD(row.Cells["ksp"].Value, out double kk)) { dp.HasSolubility = true; dp.Ksp = kk; }
+                if (TryD(row.Cells["gamma"].Value, out double g)) { dp.HasGamma = true; dp.GammaPm = g; }
+                if (TryD(row.Cells["phi"].Value, out double f)) { dp.HasPhi = true; dp.Phi = f; }
+                if (TryD(row.Cells["ksp"].Value, out double ksp)) { dp.HasSolubility = true; dp.Ksp = ksp; }
                 core.Data.Add(dp);
             }
 
@@ -438,9 +438,9 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
                     SpeciesI = row.Cells["i"].Value?.ToString(),
                     SpeciesJ = row.Cells["j"].Value?.ToString(),
                     IsU0 = (row.Cells["kind"].Value?.ToString() ?? "u0") == "u0",
-                    Initial = TryD(row.Cells["init"].Value, out var i0) ? i0 : 0,
-                    Lower = TryD(row.Cells["lo"].Value, out var i1) ? i1 : double.NegativeInfinity,
-                    Upper = TryD(row.Cells["hi"].Value, out var i2) ? i2 : double.PositiveInfinity
+                    Initial = TryD(row.Cells["init"].Value, out var ini) ? ini : 0,
+                    Lower = TryD(row.Cells["lo"].Value, out var lo) ? lo : double.NegativeInfinity,
+                    Upper = TryD(row.Cells["hi"].Value, out var hi) ? hi : double.PositiveInfinity
                 };
                 core.Parameters.Add(fp);
             }
