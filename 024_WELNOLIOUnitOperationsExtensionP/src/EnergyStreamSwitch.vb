@@ -8,8 +8,6 @@ Imports WELNOLIO.Thermodynamics
 Imports WELNOLIO.Thermodynamics.BaseClasses
 Imports WELNOLIO.UnitOperations.UnitOperations
 Imports SkiaSharp
-Imports Unv = WELNOLIO.UnitOperations
-Imports Ucompounds = WELNOLIO.Thermodynamics
 Imports WELNOLIO.DrawingTools.Point
 Imports WELNOLIO.SharedClasses
 Imports WELNOLIO.Thermodynamics.Streams
@@ -20,7 +18,7 @@ Imports WELNOLIO.UI.[Shared]
 <System.Serializable()> _
 Public Class EnergyStreamSwitch
 
-    Inherits Unv.UnitOperations.UnitOpBaseClass
+    Inherits UnitOpBaseClass
 
     Implements Interfaces.IExternalUnitOperation
 
