@@ -286,7 +286,7 @@ Public Class EnergyStreamSwitch
         m_eopt.Variables.Clear()
 
         ' If the inlet has no energy flow value, GetValueOrDefault makes HF zero.
-        m_eopt.Variables.Add("HF", Double.Parse(ein.EnergyFlow.GetValueOrDefault()))
+        m_eopt.Variables.Add("HF", ein.EnergyFlow.GetValueOrDefault())
 
         Try
 
