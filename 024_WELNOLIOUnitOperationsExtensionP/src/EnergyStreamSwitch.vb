@@ -109,13 +109,10 @@ Public Class EnergyStreamSwitch
     End Function
 
     Public Overrides Function GetIconBitmapBytes() As Byte()
-        Dim ic As System.Drawing.Image = My.Resources.switch_energy
-        Dim imageBytes As Byte()
         Using ms As New MemoryStream()
-            ic.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
-            imageBytes = ms.ToArray()
+            My.Resources.switch_energy.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
+            Return ms.ToArray()
         End Using
-        Return imageBytes
     End Function
 
     Public Overrides Sub CloseEditForm()
