@@ -74,9 +74,9 @@ Public Module ConsoleUI
         ' Math.Min keeps the bar at 36 cells when percent exceeds 100; 33% gives 11.88, rounded to
         ' 12 filled cells.
         Dim filled As Integer = CInt(Math.Min(barWidth, barWidth * percent / 100.0))
-        Dim empty2 As Integer = barWidth - filled
+        Dim empty As Integer = barWidth - filled
 
-        Dim barPart As String = New String(CharFull, filled) & New String(CharEmpty, empty2)
+        Dim barPart As String = New String(CharFull, filled) & New String(CharEmpty, empty)
         Dim dlMb As Double = downloaded / (1024.0 * 1024.0)
         Dim sizeStr As String
         ' A total of zero or less means the size is unknown, so only the downloaded amount is
