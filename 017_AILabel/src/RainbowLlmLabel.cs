@@ -224,14 +224,14 @@ public partial class RainbowLlmLabel : UserControl
                     int glowAlpha = (int)Math.Round(100.0 + 60.0 * Math.Sin(_glowPulse));
                     float flashBoost = (_state == LlmAnimationState.Connected) ? 0.35f : 0f;
                     float penX = x;
-                    for (int i = 0, loopTo = text.Length - 1; i <= loopTo; i++)
+                    for (int i = 0; i < text.Length; i++)
                     {
                         string ch = text[i].ToString();
                         // A letter's hue comes from the global phase plus its position. For
                         // example, phase π with spread 0.1 puts letter 3 at hue 0.5 + 0.3 = 0.8.
                         float hue = (_phase / ((float)Math.PI * 2f) + i * _hueSpread) % 1.0f;
                         if (hue < 0f) hue += 1f;
-                        if ((flashBoost > 0f))
+                        if (flashBoost > 0f)
                         {
                             // Connected pulls every hue 35% toward 0.33, so the whole line leans
                             // green.
@@ -253,7 +253,7 @@ public partial class RainbowLlmLabel : UserControl
                                 {
                                     if (dx != 0 || dy != 0)
                                     {
-                                        g.DrawString(ch, font, glowBrush, (float)(penX + dx), (float)(y + dy));
+                                        g.DrawString(ch, font, glowBrush, penX + dx, y + dy);
                                     }
                                 }
                             }
