@@ -41,17 +41,14 @@ public partial class RainbowLlmLabel : UserControl
         [MethodImpl(MethodImplOptions.Synchronized)]
         set
         {
-            EventHandler handler = OnTick;
-            var timerVal = __timer;
-            if (timerVal != null)
+            if (__timer != null)
             {
-                timerVal.Tick -= handler;
+                __timer.Tick -= OnTick;
             }
             __timer = value;
-            timerVal = __timer;
-            if (timerVal != null)
+            if (__timer != null)
             {
-                timerVal.Tick += handler;
+                __timer.Tick += OnTick;
             }
         }
     }
