@@ -62,18 +62,18 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         }
 
         /// <summary>
-        /// Returns the amount removed per ion, in c_feed units, from the fraction left by N stages.
-        /// For example, K*A = 2 with N = 1 gives (4-2)/(4-1) = 0.667 left and 0.333 removed.
+        /// Returns the amount left per ion, in c_feed units, from the fraction taken up by N stages.
+        /// For example, K*A = 2 with N = 1 gives (4-2)/(4-1) = 0.667 taken up and 0.333 left.
         /// </summary>
         public static double[] ComputeKremser(double[] c_feed, double[] K,
             int N_stages, double resinCapacity_meqL, double bedVolume_L,
             double liquidVolume_L, out double[] x_resin)
         {
             int Nions = c_feed.Length;
-            double[] removed = new double[Nions];
+            double[] remaining = new double[Nions];
             x_resin = new double[Nions];
 
-            if (Nions == 0) return removed;
+            if (Nions == 0) return remaining;
 
             // Zero or negative stage counts are treated as a single stage.
             int N = Math.Max(1, N_stages);
@@ -84,21 +84,21 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             for (int i = 0; i < Nions; i++)
             {
                 double K_A = K[i] * A;
-                double frac_out;
+                double frac_taken;
 
                 // At K*A = 1 the general formula becomes 0/0; N/(N+1) is its limit there.
                 if (Math.Abs(K_A - 1d) < 1e-9)
                 {
-                    frac_out = (double)N / (N + 1);
+                    frac_taken = (double)N / (N + 1);
                 }
                 else
                 {
                     double KAN1 = Math.Pow(K_A, N + 1);
-                    frac_out = (KAN1 - K_A) / (KAN1 - 1);
+                    frac_taken = (KAN1 - K_A) / (KAN1 - 1);
                 }
 
-                frac_out = Math.Max(0, Math.Min(1, frac_out));
-                removed[i] = c_feed[i] * (1 - frac_out);
+                frac_taken = Math.Max(0, Math.Min(1, frac_taken));
+                remaining[i] = c_feed[i] * (1 - frac_taken);
             }
 
             double CT = 0;
@@ -120,7 +120,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                     x_resin[i] = 1d / Nions;
             }
 
-            return removed;
+            return remaining;
         }
 
         /// <summary>
