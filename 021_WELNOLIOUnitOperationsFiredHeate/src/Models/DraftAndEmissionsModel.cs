@@ -96,7 +96,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
 
             double Tflame = combustion.AdiabaticFlameTemperature;
             double O2moleFrac = combustion.FlueGasMoleFractions.O2 * 100;
-            // O2 enters as a percentage, and the result is clamped to 20–500 ppm.
+            // O2 enters as a percentage, and the result is clamped to 20–500 mg/Nm³.
             double noxConc = 4e-8 * Math.Exp(0.01 * Tflame) * Math.Sqrt(O2moleFrac);
             noxConc = Math.Max(20, Math.Min(noxConc, 500));
             results.NOxConcentration = noxConc;
