@@ -200,24 +200,29 @@ namespace WELNOLIO.Tests
             Assert.Equal(80.0, clone.Parameters().GetInteraction("Na+", "Cl-").U0);
         }
 
-        [Fact]
-        public void ENRTLEditorAppliesItsNumbersUnderACommaCulture()
+        /// <summary>Shows the editor under de-DE and presses its Apply.</summary>
+        static void ApplyUnderACommaCulture(System.Windows.Forms.Form editor)
         {
-            var pp = new ElectrolyteNRTLPropertyPackage();
             var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
             System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
             try
             {
-                using (var f = new WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.Forms.FormENRTLEditor { PropertyPackage = pp })
+                using (editor)
                 {
-                    f.Show();
+                    editor.Show();
                     System.Windows.Forms.Application.DoEvents();
-                    var apply = f.Controls.Find("btnApply", true).Single();
-                    apply.GetType().GetMethod("PerformClick").Invoke(apply, null);
-                    f.Close();
+                    ((System.Windows.Forms.Button)editor.Controls.Find("btnApply", true).Single()).PerformClick();
+                    editor.Close();
                 }
             }
             finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+        }
+
+        [Fact]
+        public void ENRTLEditorAppliesItsNumbersUnderACommaCulture()
+        {
+            var pp = new ElectrolyteNRTLPropertyPackage();
+            ApplyUnderACommaCulture(new WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.Forms.FormENRTLEditor { PropertyPackage = pp });
             // The default file's NaCl pair (Chen et al. 1982) comes back as loaded.
             var nacl = Newtonsoft.Json.JsonConvert.DeserializeObject<ENRTLData.ENRTLDatabaseRoot>(pp.CustomParametersJson).WaterElectrolytePairs.Single(p => p.Salt == "NaCl");
             Assert.Equal(0.2, nacl.Alpha);
@@ -228,20 +233,7 @@ namespace WELNOLIO.Tests
         public void ExUNIQUACEditorAppliesItsNumbersUnderACommaCulture()
         {
             var pp = new ExtendedUNIQUACPropertyPackage();
-            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
-            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
-            try
-            {
-                using (var f = new WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.Forms.FormExUNIQUACEditor { PropertyPackage = pp })
-                {
-                    f.Show();
-                    System.Windows.Forms.Application.DoEvents();
-                    var apply = f.Controls.Find("btnApply", true).Single();
-                    apply.GetType().GetMethod("PerformClick").Invoke(apply, null);
-                    f.Close();
-                }
-            }
-            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+            ApplyUnderACommaCulture(new WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages.Forms.FormExUNIQUACEditor { PropertyPackage = pp });
             Assert.Equal(0.1363, pp.Parameters().GetSpecies("H+").R);
         }
 
