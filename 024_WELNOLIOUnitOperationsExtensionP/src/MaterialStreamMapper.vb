@@ -283,6 +283,8 @@ Public Class MaterialStreamMapper
                     EditForm.BeginInvoke(New Action(Sub()
                                                         EditForm.UpdateInfo()
                                                     End Sub))
+                Else
+                    EditForm.UpdateInfo()
                 End If
             End If
         End If
