@@ -73,9 +73,11 @@ Public Class ThermoPropertyEditor
         If EditForm IsNot Nothing Then
             If Not EditForm.IsDisposed Then
                 ' The refresh is queued only when this is called from a thread other than the
-                ' form's. A call on the form's thread does nothing.
+                ' form's. A call on the form's thread refreshes it directly.
                 If EditForm.InvokeRequired Then
                     EditForm.BeginInvoke(Sub() EditForm.UpdateInfo())
+                Else
+                    EditForm.UpdateInfo()
                 End If
             End If
         End If
