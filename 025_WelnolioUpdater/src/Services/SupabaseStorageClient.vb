@@ -57,7 +57,7 @@ Namespace Services
             Dim response As HttpResponseMessage
             Try
                 response = Await _http.PostAsync(url, content, cancellationToken)
-            Catch ex As TaskCanceledException
+            Catch ex As TaskCanceledException When Not cancellationToken.IsCancellationRequested
                 Throw New Exception("Timeout reached while listing files.")
             Catch ex As HttpRequestException
                 Throw New Exception($"Network error connecting to server: {ex.Message}")
@@ -160,6 +160,7 @@ Namespace Services
             End Try
 
             If Not response.IsSuccessStatusCode Then
+                response.Dispose()
                 Throw New Exception($"Download of '{fileName}' failed: HTTP {CInt(response.StatusCode)}")
             End If
 
