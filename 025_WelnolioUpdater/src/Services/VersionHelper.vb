@@ -131,7 +131,8 @@ Namespace Services
             If Not m.Success Then Return Nothing
 
             Try
-                Return Version.Parse(m.Value)
+                Dim parsed = Version.Parse(m.Value)
+                Return New Version(parsed.Major, parsed.Minor, Math.Max(0, parsed.Build), Math.Max(0, parsed.Revision))
             Catch
                 Return Nothing
             End Try
