@@ -98,6 +98,8 @@ Public Class EnergyStreamSwitch
             If Not EditForm.IsDisposed Then
                 If EditForm.InvokeRequired Then
                     EditForm.BeginInvoke(New VoidCallback(Sub() EditForm.UpdateInfo()))
+                Else
+                    EditForm.UpdateInfo()
                 End If
             End If
         End If
