@@ -145,8 +145,22 @@ Public Class F024ExtensionPackTests
         Assert.Equal(300.0, outlet.GetTemperature(), 6)
     End Sub
 
+    Private Shared Function Labels(c As System.Windows.Forms.Control) As IEnumerable(Of String)
+        Return c.Controls.Cast(Of System.Windows.Forms.Control)().SelectMany(Function(x) If(TypeOf x Is System.Windows.Forms.Label, {x.Text}, Labels(x)))
+    End Function
+
     <Fact>
     Public Sub EditorsOpenAndAnEditChangesTheResult()
+        ' An editor left open shows the status of a calculation run after it opened.
+        Dim open = "<Editor object='{0}' keepOpen='true'/><Calculate/>"
+        Dim esw As EnergyStreamSwitch = Obj(Switch(150, "HF &gt; 100", String.Format(open, "ESW")), "ESW")
+        Dim msmap As MaterialStreamMapper = Obj(Mapper("", String.Format(open, "MSMAP")), "MSMAP")
+        Dim tpv As ThermoPropertyEditor = Obj(Editor(String.Format(open, "TPV")), "TPV")
+        Assert.Contains(Labels(esw.EditForm), Function(t) t.StartsWith("Calculated ("))
+        Assert.Contains(Labels(msmap.EditForm), Function(t) t.StartsWith("Calculated ("))
+        Assert.Contains(Labels(tpv.EditForm), Function(t) t.StartsWith("Error (Unable to retrieve"))
+        Editors.CloseAll(Nothing)
+
         Dim png = Path.Combine(Path.GetTempPath(), "f024-")
         Dim r = Switch(150, "HF &gt; 100", "<Calculate/><Editor object='ESW' png='" & png & "esw.png' keepOpen='true'/>" &
                        "<EditorInput control='gridInput' row='Expression' value='HF &lt; 100'/><CloseEditors/>")
