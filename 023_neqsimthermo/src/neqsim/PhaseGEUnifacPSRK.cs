@@ -1403,7 +1403,7 @@ namespace phase
 		/// Serialization constructor. State is restored only through the base.
 		/// </summary>
 		[HideFromJava]
-		protected PhaseGEUnifacPSRK(SerializationInfo A_0, StreamingContext A_1) : base(A_0, A_1)
+		protected PhaseGEUnifacPSRK(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
 		}
 

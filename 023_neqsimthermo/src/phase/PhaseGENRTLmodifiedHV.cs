@@ -1133,8 +1133,8 @@ namespace neqsim.thermo.phase
 		}
 
 		[HideFromJava]
-		protected PhaseGENRTLmodifiedHV(SerializationInfo A_1, StreamingContext A_2)
-			: base(A_1, A_2)
+		protected PhaseGENRTLmodifiedHV(SerializationInfo info, StreamingContext context)
+			: base(info, context)
 		{
 		}
 	}

@@ -40,8 +40,8 @@ namespace neqsim.thermo.phase
     /// constructor.
     /// </summary>
     [HideFromJava]
-    protected PhaseHydrate(SerializationInfo arg_1, StreamingContext arg_2)
-      : base(arg_1, arg_2)
+    protected PhaseHydrate(SerializationInfo info, StreamingContext context)
+      : base(info, context)
     {
     }
 

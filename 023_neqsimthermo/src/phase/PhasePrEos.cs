@@ -43,8 +43,8 @@ namespace neqsim.thermo.phase
 			componentArray[compNumber] = new neqsim.thermo.component.ComponentPR(componentName, moles, molesInPhase, compNumber);
 		}
 
-		protected PhasePrEos(global::System.Runtime.Serialization.SerializationInfo A_0, global::System.Runtime.Serialization.StreamingContext A_1)
-			: base(A_0, A_1)
+		protected PhasePrEos(global::System.Runtime.Serialization.SerializationInfo info, global::System.Runtime.Serialization.StreamingContext context)
+			: base(info, context)
 		{
 		}
 	}

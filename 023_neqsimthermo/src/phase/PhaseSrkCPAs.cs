@@ -1499,8 +1499,8 @@ namespace neqsim.thermo.phase
 		/// class declares no instance fields of its own.
 		/// </summary>
 		[HideFromJava]
-		protected PhaseSrkCPAs(SerializationInfo A_1, StreamingContext A_2)
-			: base(A_1, A_2)
+		protected PhaseSrkCPAs(SerializationInfo info, StreamingContext context)
+			: base(info, context)
 		{
 		}
 
