@@ -24,7 +24,7 @@ namespace neqsim.thermo.component
 				}
 				java.lang.Exception ex = ex3;
 				// On failure this logs the error and returns null.
-				logger.error("Cloning failed.", (System.Exception)ex);
+				logger.error("Cloning failed.", ex);
 			}
 			return component;
 		}

@@ -3,7 +3,6 @@ using System.Runtime.CompilerServices;
 using ikvm.@internal;
 using IKVM.Attributes;
 using IKVM.Runtime;
-using cl = global::java.lang.Class;
 using System.Runtime.Serialization;
 using neqsim.thermo.component;
 using neqsim.thermo.system;
@@ -225,7 +224,7 @@ namespace phase
 		{
 			// One logger shared by all instances. It reports per-pair lookup failures and the end
 			// of each matrix load.
-			PhaseGEUnifacPSRK.logger = LogManager.getLogger((cl) ClassLiteral<PhaseGEUnifacPSRK>.Value);
+			PhaseGEUnifacPSRK.logger = LogManager.getLogger(ClassLiteral<PhaseGEUnifacPSRK>.Value);
 		}
 
 		[LineNumberTable(new byte[]

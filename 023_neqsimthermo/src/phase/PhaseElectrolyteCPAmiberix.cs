@@ -33,7 +33,7 @@ namespace neqsim.thermo.phase
 			// The base call runs first, and its entry at compNumber is then replaced with the
 			// component type that matches this phase.
 			base.addcomponent(componentName, moles, molesInPhase, compNumber);
-			((Phase)this).componentArray[compNumber] = new ComponentElectrolyteCPAmiberix(componentName, moles, molesInPhase, compNumber);
+			this.componentArray[compNumber] = new ComponentElectrolyteCPAmiberix(componentName, moles, molesInPhase, compNumber);
 		}
 
 		public override double calc_g()

@@ -58,7 +58,7 @@ namespace neqsim.thermo.phase
 			PhaseGERG2004Eos phaseGERG2004Eos = null;
 			try
 			{
-				phaseGERG2004Eos = (PhaseGERG2004Eos)(object)base.clone();
+				phaseGERG2004Eos = (PhaseGERG2004Eos)base.clone();
 			}
 			catch (java.lang.Exception ex)
 			{

@@ -44,13 +44,13 @@ public class PhaseGEUniquac : PhaseGE
 		// With this constructor, the capacity is fixed at 100 slots. An addcomponent call with
 		// compNumber of 100 or more throws IndexOutOfRangeException.
 		GE = 0.0;
-		((Phase)this).componentArray = new neqsim.thermo.component.ComponentGEInterface[100];
+		this.componentArray = new neqsim.thermo.component.ComponentGEInterface[100];
 	}
 
 	public PhaseGEUniquac(PhaseInterface phase, double[][] alpha, double[][] Dij, string[][] mixRule, double[][] intparam)
 	{
 		GE = 0.0;
-		((Phase)this).componentArray = new neqsim.thermo.component.ComponentGEUniquac[alpha[0].Length];
+		this.componentArray = new neqsim.thermo.component.ComponentGEUniquac[alpha[0].Length];
 		// These four arrays are stored by reference, not copied. Any later change the caller makes
 		// to them changes the activity coefficients this phase computes.
 		this.mixRule = mixRule;
@@ -61,8 +61,8 @@ public class PhaseGEUniquac : PhaseGE
 		// if it was zero before the loop.
 		for (int j = 0; j < alpha[0].Length; j++)
 		{
-			((Phase)this).numberOfComponents++;
-			neqsim.thermo.component.ComponentInterface[] componentArray = ((Phase)this).componentArray;
+			this.numberOfComponents++;
+			neqsim.thermo.component.ComponentInterface[] componentArray = this.componentArray;
 			int num = j;
 			// Name, total moles, moles in phase and component number are copied from the source
 			// component at index j. Each new component sits at slot j and keeps the source's
@@ -77,7 +77,7 @@ public class PhaseGEUniquac : PhaseGE
 		// compNumber. compNumber is used directly as the array index, so adding the same number
 		// twice replaces the earlier component.
 		base.addcomponent(molesInPhase);
-		((Phase)this).componentArray[compNumber] = new neqsim.thermo.component.ComponentGEUniquac(componentName, moles, molesInPhase, compNumber);
+		this.componentArray[compNumber] = new neqsim.thermo.component.ComponentGEUniquac(componentName, moles, molesInPhase, compNumber);
 	}
 
 	public override void setMixingRule(int type)
@@ -102,13 +102,13 @@ public class PhaseGEUniquac : PhaseGE
 			// must implement ComponentGEInterface, or the cast throws InvalidCastException. If
 			// gamma is zero, Math.Log returns negative infinity; if it is negative, it returns
 			// NaN.
-			GE += phase.getComponents()[i].getx() * Math.Log(((neqsim.thermo.component.ComponentGEInterface)((Phase)this).componentArray[i]).getGamma(phase, numberOfComponents, temperature, pressure, phasetype, alpha, Dij, intparam, mixRule));
+			GE += phase.getComponents()[i].getx() * Math.Log(((neqsim.thermo.component.ComponentGEInterface)this.componentArray[i]).getGamma(phase, numberOfComponents, temperature, pressure, phasetype, alpha, Dij, intparam, mixRule));
 		}
 		// 8.3144621 is the gas constant in J/(mol·K). The field GE stays dimensionless, and only
 		// this return value is scaled by R·T·n. For example, x = 0.5/0.5 with gamma = 2/1 gives GE
 		// = 0.5·ln 2 ≈ 0.3466. At T = 300 and n = 1 mol, the result is 8.3144621·300·0.3466 ≈
 		// 864.5.
-		return 8.3144621 * temperature * ((Phase)this).numberOfMolesInPhase * GE;
+		return 8.3144621 * temperature * this.numberOfMolesInPhase * GE;
 	}
 
 	public override double getGibbsEnergy()
@@ -117,7 +117,7 @@ public class PhaseGEUniquac : PhaseGE
 		// not recompute gamma, so it is stale after composition or temperature changes and is 0
 		// before the first such call. A pressure of zero or below makes Math.Log return negative
 		// infinity or NaN.
-		return 8.3144621 * temperature * ((Phase)this).numberOfMolesInPhase * (GE + Math.Log(pressure));
+		return 8.3144621 * temperature * this.numberOfMolesInPhase * (GE + Math.Log(pressure));
 	}
 
 	public override double getExessGibbsEnergy()

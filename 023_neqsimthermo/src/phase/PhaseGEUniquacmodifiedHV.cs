@@ -18,7 +18,7 @@ namespace neqsim.thermo.phase
 		/// Java serialization compares this value when reading a stream. Changing it from 1000
 		/// makes objects serialized under the old value fail to deserialize.
 		/// </summary>
-		private const long serialVersionUID = (long) 1000;
+		private const long serialVersionUID = 1000L;
 		
 		/// <summary>
 		/// The body is empty. Because the class has an explicit static constructor, the first call
@@ -52,7 +52,7 @@ namespace neqsim.thermo.phase
 		public override double getExessGibbsEnergy(PhaseInterface phase, int numberOfComponents, double temperature, double pressure, int phasetype)
 		{
 			double chemPotential = 0f;
-			return 8.3144621 * temperature * chemPotential * ((Phase) this).numberOfMolesInPhase;
+			return 8.3144621 * temperature * chemPotential * this.numberOfMolesInPhase;
 		}
 		
 		/// <summary>

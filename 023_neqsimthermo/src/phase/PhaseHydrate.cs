@@ -74,7 +74,7 @@ namespace neqsim.thermo.phase
       {
         this.hydrateModel = "PVTsimHydrateModel";
       }
-      else if (java.lang.String.instancehelper_equals(fluidModel, (object) "CPAs-SRK-EOS-miberix") || java.lang.String.instancehelper_equals(fluidModel, (object) "CPAs-SRK-EOS") || java.lang.String.instancehelper_equals(fluidModel, (object) "CPA-SRK-EOS"))
+      else if (java.lang.String.instancehelper_equals(fluidModel, "CPAs-SRK-EOS-miberix") || java.lang.String.instancehelper_equals(fluidModel, "CPAs-SRK-EOS") || java.lang.String.instancehelper_equals(fluidModel, "CPA-SRK-EOS"))
       {
         this.hydrateModel = "CPAHydrateModel";
       }
@@ -164,7 +164,7 @@ namespace neqsim.thermo.phase
         if (exception == null)
           throw;
         java.lang.Exception ex2 = exception;
-        Phase.logger.error("Cloning failed.", (System.Exception) ex2);
+        Phase.logger.error("Cloning failed.", ex2);
       }
       // When the base clone fails with a Java exception, the error is logged and null is returned.
       // Callers must be ready to receive null instead of a copy.
@@ -190,10 +190,10 @@ namespace neqsim.thermo.phase
       // The model string is checked on every add. If hydrateModel changes after some components
       // are added, the array can end up holding a mix of ComponentHydrateGF and
       // ComponentHydratePVTsim entries. The comparison is exact and case-sensitive.
-      if (java.lang.String.instancehelper_equals(this.hydrateModel, (object) "CPAHydrateModel"))
-        this.componentArray[compNumber] = (ComponentInterface) new ComponentHydrateGF(componentName, moles, molesInPhase, compNumber);
+      if (java.lang.String.instancehelper_equals(this.hydrateModel, "CPAHydrateModel"))
+        this.componentArray[compNumber] = new ComponentHydrateGF(componentName, moles, molesInPhase, compNumber);
       else
-        this.componentArray[compNumber] = (ComponentInterface) new ComponentHydratePVTsim(componentName, moles, molesInPhase, compNumber);
+        this.componentArray[compNumber] = new ComponentHydratePVTsim(componentName, moles, molesInPhase, compNumber);
     }
 
     [LineNumberTable(new byte[] {59, 113})]
@@ -229,7 +229,7 @@ namespace neqsim.thermo.phase
       {
         // Only components named exactly "water" receive the reference phase, matched
         // case-sensitively. If no component has that name, the call changes nothing.
-        if (java.lang.String.instancehelper_equals(this.componentArray[index].getName(), (object) "water"))
+        if (java.lang.String.instancehelper_equals(this.componentArray[index].getName(), "water"))
           ((ComponentHydrate) this.componentArray[index]).setSolidRefFluidPhase(refPhase);
       }
     }

@@ -14,7 +14,7 @@ namespace neqsim.thermo.phase
 			global::neqsim.thermo.phase.PhaseSrkCPAsOld tmpPhase = null;
 			try
 			{
-				tmpPhase = (global::neqsim.thermo.phase.PhaseSrkCPAsOld)(object)base.clone();
+				tmpPhase = (global::neqsim.thermo.phase.PhaseSrkCPAsOld)base.clone();
 			}
 			catch (global::System.Exception x)
 			{

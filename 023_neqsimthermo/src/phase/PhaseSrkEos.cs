@@ -170,7 +170,7 @@ namespace neqsim.thermo.phase
 			// The componentArray getter returns the base array itself, so this store lands in the
 			// phase's own storage. compNumber must be a valid index into that array, or the store
 			// throws before the component is placed. A component already in that slot is replaced.
-			this.componentArray[compNumber] = (neqsim.thermo.component.ComponentInterface)new neqsim.thermo.component.ComponentSrk(componentName, moles, molesInPhase, compNumber);
+			this.componentArray[compNumber] = new neqsim.thermo.component.ComponentSrk(componentName, moles, molesInPhase, compNumber);
 		}
 		
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

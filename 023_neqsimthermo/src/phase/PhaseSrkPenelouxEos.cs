@@ -62,7 +62,7 @@ namespace neqsim.thermo.phase
 				// The logger is the static one declared on PhaseEos, shared by every instance.
 				// After logging, control falls through to the return, so the exception does not
 				// reach the caller.
-				global::neqsim.thermo.phase.PhaseEos.logger.error("Cloning failed.", (global::System.Exception)ex);
+				global::neqsim.thermo.phase.PhaseEos.logger.error("Cloning failed.", ex);
 			}
 			// A null result means the copy failed and was logged, or the parent's clone itself
 			// returned null. The cast lets null through without error.
