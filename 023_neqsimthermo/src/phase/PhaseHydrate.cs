@@ -160,7 +160,7 @@ namespace neqsim.thermo.phase
       {
         // Only exceptions that map to java.lang.Exception are handled here. Anything else is
         // rethrown unchanged by the check below.
-        java.lang.Exception exception = ByteCodeHelper.MapException<java.lang.Exception>(ex, (ByteCodeHelper.MapFlags) 0);
+        java.lang.Exception exception = ByteCodeHelper.MapException<java.lang.Exception>(ex, ByteCodeHelper.MapFlags.None);
         if (exception == null)
           throw;
         java.lang.Exception ex2 = exception;
