@@ -14,15 +14,14 @@ namespace neqsim.thermo.component
 			{
 				component = (neqsim.thermo.component.ComponentPR)base.clone();
 			}
-			catch (System.Exception ex2)
+			catch (System.Exception exception)
 			{
-				java.lang.Exception ex3 = IKVM.Runtime.ByteCodeHelper.MapException<java.lang.Exception
-					>(ex2, IKVM.Runtime.ByteCodeHelper.MapFlags.None);
-				if (ex3 == null)
+				java.lang.Exception ex = IKVM.Runtime.ByteCodeHelper.MapException<java.lang.Exception
+					>(exception, IKVM.Runtime.ByteCodeHelper.MapFlags.None);
+				if (ex == null)
 				{
 					throw;
 				}
-				java.lang.Exception ex = ex3;
 				// On failure this logs the error and returns null.
 				logger.error("Cloning failed.", ex);
 			}

@@ -23,9 +23,8 @@ namespace neqsim.thermo.component
 				{
 					throw;
 				}
-				java.lang.Exception ex = mapped;
 				// Logged only, so callers get null.
-				ComponentEos.logger.error("Cloning failed.", ex);
+				ComponentEos.logger.error("Cloning failed.", mapped);
 			}
 			return result;
 		}

@@ -163,8 +163,7 @@ namespace neqsim.thermo.phase
         java.lang.Exception exception = ByteCodeHelper.MapException<java.lang.Exception>(ex, ByteCodeHelper.MapFlags.None);
         if (exception == null)
           throw;
-        java.lang.Exception ex2 = exception;
-        Phase.logger.error("Cloning failed.", ex2);
+        Phase.logger.error("Cloning failed.", exception);
       }
       // When the base clone fails with a Java exception, the error is logged and null is returned.
       // Callers must be ready to receive null instead of a copy.

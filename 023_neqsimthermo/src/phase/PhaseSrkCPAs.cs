@@ -44,8 +44,7 @@ namespace neqsim.thermo.phase
 				{
 					throw;
 				}
-				java.lang.Exception cloneNotSupportedException = e;
-				PhaseSrkCPA.logger.error("Cloning failed.", cloneNotSupportedException);
+				PhaseSrkCPA.logger.error("Cloning failed.", e);
 			}
 			// Still null here if the clone failed and the error was logged.
 			return result;
