@@ -16,16 +16,16 @@ namespace neqsim.thermo.phase
 			{
 				tmpPhase = (global::neqsim.thermo.phase.PhaseSrkCPAsOld)base.clone();
 			}
-			catch (global::System.Exception x)
+			catch (global::System.Exception exception)
 			{
 				// Exceptions that don't map to java.lang.Exception are rethrown unchanged. Mapped
 				// ones are only logged, so clone then returns null and callers must check for it.
-				global::java.lang.Exception ee = global::IKVM.Runtime.ByteCodeHelper.MapException<global::java.lang.Exception>(x, global::IKVM.Runtime.ByteCodeHelper.MapFlags.None);
-				if (ee == null)
+				global::java.lang.Exception ex = global::IKVM.Runtime.ByteCodeHelper.MapException<global::java.lang.Exception>(exception, global::IKVM.Runtime.ByteCodeHelper.MapFlags.None);
+				if (ex == null)
 				{
 					throw;
 				}
-				global::neqsim.thermo.phase.PhaseSrkCPA.logger.error("Cloning failed.", ee);
+				global::neqsim.thermo.phase.PhaseSrkCPA.logger.error("Cloning failed.", ex);
 			}
 			return tmpPhase;
 		}

@@ -47,11 +47,11 @@ namespace neqsim.thermo.phase
 				phaseSrkPenelouxEos = ((global::neqsim.thermo.phase.PhaseSrkPenelouxEos)base.clone()
 					);
 			}
-			catch (global::System.Exception obj)
+			catch (global::System.Exception exception)
 			{
 				// Converts the caught .NET exception to its Java counterpart. The result is null
 				// when that counterpart is not a java.lang.Exception.
-				global::java.lang.Exception ex = global::IKVM.Runtime.ByteCodeHelper.MapException<global::java.lang.Exception>(obj, global::IKVM.Runtime.ByteCodeHelper.MapFlags.None);
+				global::java.lang.Exception ex = global::IKVM.Runtime.ByteCodeHelper.MapException<global::java.lang.Exception>(exception, global::IKVM.Runtime.ByteCodeHelper.MapFlags.None);
 				if (ex == null)
 				{
 					// A bare throw keeps the original exception object and its stack trace.
