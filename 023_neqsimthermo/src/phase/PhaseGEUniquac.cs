@@ -62,12 +62,10 @@ public class PhaseGEUniquac : PhaseGE
 		for (int j = 0; j < alpha[0].Length; j++)
 		{
 			this.numberOfComponents++;
-			neqsim.thermo.component.ComponentInterface[] componentArray = this.componentArray;
-			int num = j;
 			// Name, total moles, moles in phase and component number are copied from the source
 			// component at index j. Each new component sits at slot j and keeps the source's
 			// component number.
-			componentArray[num] = new neqsim.thermo.component.ComponentGEUniquac(phase.getComponents()[j].getName(), phase.getComponents()[j].getNumberOfmoles(), phase.getComponents()[j].getNumberOfMolesInPhase(), phase.getComponents()[j].getComponentNumber());
+			this.componentArray[j] = new neqsim.thermo.component.ComponentGEUniquac(phase.getComponents()[j].getName(), phase.getComponents()[j].getNumberOfmoles(), phase.getComponents()[j].getNumberOfMolesInPhase(), phase.getComponents()[j].getComponentNumber());
 		}
 	}
 

@@ -101,21 +101,16 @@ namespace neqsim.thermo.phase
 			// argument is not passed to it. It must come before the slot write below, so the new
 			// component is what stays in the slot whatever this call does to the array.
 			base.addcomponent(molesInPhase);
-			// The cast reaches the componentArray field declared on Phase. Only the array
-			// reference is copied into the local, so the store below lands in the phase's own
-			// array. The field is read after the parent call, so if that call put a new array in
-			// place, the new one is the array written to.
-			global::neqsim.thermo.component.ComponentInterface[] componentArray = ((global::neqsim.thermo.phase.Phase)this).componentArray;
-			global::neqsim.thermo.component.ComponentInterface[] array = componentArray;
-			int num = compNumber;
+			// The cast reaches the componentArray field declared on Phase. The field is read after
+			// the parent call, so if that call put a new array in place, the new one is the array
+			// written to.
 			// A fresh component object is built on every call. Calling twice with the same
 			// compNumber replaces the first component with the second. Nothing here checks for a
 			// repeated name.
-			global::neqsim.thermo.component.ComponentInterface obj = new global::neqsim.thermo.component.ComponentSrkPeneloux(componentName, moles, molesInPhase, compNumber);
 			// compNumber must lie from 0 to length minus 1 of the current array. Otherwise the
 			// store throws IndexOutOfRangeException, and the parent call above has already run and
 			// its effects stay. A null array throws NullReferenceException at the same point.
-			array[num] = obj;
+			((global::neqsim.thermo.phase.Phase)this).componentArray[compNumber] = new global::neqsim.thermo.component.ComponentSrkPeneloux(componentName, moles, molesInPhase, compNumber);
 		}
 
 		/// <summary>
