@@ -283,7 +283,7 @@ namespace phase
 			// argument goes only to getGamma. G^E = R·T·n·Σ x_i ln γ_i with R = 8.3144621
 			// J/(mol·K). Example: x = 0.5 and 0.5, γ = 1.2 and 1.5 give a sum of 0.2939. At 300 K
 			// and 2 mol this is 8.3144621 × 300 × 0.2939 × 2 ≈ 1466 J.
-			return 8.3144621 * phase.getTemperature() * num * phase.getNumberOfMolesInPhase();
+			return R * phase.getTemperature() * num * phase.getNumberOfMolesInPhase();
 		}
 
 		[HideFromJava]

@@ -125,11 +125,11 @@ namespace neqsim.thermo.phase
 				GE = GE + phase.getComponents()[i].getx() * Math.Log(((ComponentGeDuanSun)componentArray[i]).getGammaPitzer(phase, numberOfComponents, temperature, pressure, phasetype, IS));
 			}
 
-			// 8.3144621 is the gas constant in J/(mol K). The result is R*T*n*GE, scaled by this
+			// R = 8.3144621 is the gas constant in J/(mol K). The result is R*T*n*GE, scaled by this
 			// object's mole count rather than that of the phase argument, while the field GE keeps
 			// the unscaled sum. Example: T = 298.15 K, n = 1 mol and GE = -0.0693 give about
 			// -171.8 J.
-			return 8.3144621 * temperature * numberOfMolesInPhase * GE;
+			return R * temperature * numberOfMolesInPhase * GE;
 		}
 		public override double getGibbsEnergy()
 		{
@@ -137,7 +137,7 @@ namespace neqsim.thermo.phase
 			// has run yet, plus ln of the pressure, with the same R*T*n scaling. A pressure of
 			// zero gives negative infinity and a negative one gives NaN. Example: GE = -0.0693, P
 			// = 1, T = 298.15 K and n = 1 mol give about -171.8 J, since ln 1 = 0.
-			return 8.3144621 * temperature * numberOfMolesInPhase * (GE + Math.Log(pressure));
+			return R * temperature * numberOfMolesInPhase * (GE + Math.Log(pressure));
 		}
 		public override double getExessGibbsEnergy()
 		{

@@ -80,7 +80,7 @@ namespace neqsim.thermo.phase
 			// this scaling uses phase.getTemperature(). Example: x = 0.5/0.5 with γ = 2 and 1
 			// gives GE = 0.5·ln 2 ≈ 0.3466. At T = 300 and n = 1 that is 8.3144621·300·0.3466 ≈
 			// 864.5.
-			return 8.3144621 * phase.getTemperature() * GE * phase.getNumberOfMolesInPhase();
+			return R * phase.getTemperature() * GE * phase.getNumberOfMolesInPhase();
 		}
 
 		[LineNumberTable(new byte[] { 24, 239, 14, 231, 115, 111, 103, 104, 100, 121, 109, 109, 242, 61, 33, 235, 70 })]
@@ -194,7 +194,7 @@ namespace neqsim.thermo.phase
 			}
 			// G = R·T·(Σ nᵢ·ln φᵢ + n·ln P), so pressure must be positive. Example: one mole with
 			// ln φ = −0.1 at P = 10 and T = 300 gives 8.3144621·300·(−0.1 + 2.3026) ≈ 5494.
-			return 8.3144621 * temperature * (num + java.lang.Math.log(pressure) * base.numberOfMolesInPhase);
+			return R * temperature * (num + java.lang.Math.log(pressure) * base.numberOfMolesInPhase);
 		}
 
 		[LineNumberTable(new byte[] { 109, 102, 100, 61, 173 })]
@@ -208,7 +208,7 @@ namespace neqsim.thermo.phase
 				// −8.3144621·90000·0.002 ≈ −1496.6.
 				num -= getComponent(i).getNumberOfMolesInPhase() * getComponent(i).getdfugdt();
 			}
-			return 8.3144621 * temperature * temperature * num;
+			return R * temperature * temperature * num;
 		}
 
 		public override double getdPdTVn()

@@ -102,11 +102,11 @@ public class PhaseGEUniquac : PhaseGE
 			// NaN.
 			GE += phase.getComponents()[i].getx() * Math.Log(((neqsim.thermo.component.ComponentGEInterface)this.componentArray[i]).getGamma(phase, numberOfComponents, temperature, pressure, phasetype, alpha, Dij, intparam, mixRule));
 		}
-		// 8.3144621 is the gas constant in J/(mol·K). The field GE stays dimensionless, and only
+		// R = 8.3144621 is the gas constant in J/(mol·K). The field GE stays dimensionless, and only
 		// this return value is scaled by R·T·n. For example, x = 0.5/0.5 with gamma = 2/1 gives GE
 		// = 0.5·ln 2 ≈ 0.3466. At T = 300 and n = 1 mol, the result is 8.3144621·300·0.3466 ≈
 		// 864.5.
-		return 8.3144621 * temperature * this.numberOfMolesInPhase * GE;
+		return R * temperature * this.numberOfMolesInPhase * GE;
 	}
 
 	public override double getGibbsEnergy()
@@ -115,7 +115,7 @@ public class PhaseGEUniquac : PhaseGE
 		// not recompute gamma, so it is stale after composition or temperature changes and is 0
 		// before the first such call. A pressure of zero or below makes Math.Log return negative
 		// infinity or NaN.
-		return 8.3144621 * temperature * this.numberOfMolesInPhase * (GE + Math.Log(pressure));
+		return R * temperature * this.numberOfMolesInPhase * (GE + Math.Log(pressure));
 	}
 
 	public override double getExessGibbsEnergy()

@@ -52,7 +52,7 @@ namespace neqsim.thermo.phase
 		public override double getExessGibbsEnergy(PhaseInterface phase, int numberOfComponents, double temperature, double pressure, int phasetype)
 		{
 			double chemPotential = 0f;
-			return 8.3144621 * temperature * chemPotential * this.numberOfMolesInPhase;
+			return R * temperature * chemPotential * this.numberOfMolesInPhase;
 		}
 		
 		/// <summary>

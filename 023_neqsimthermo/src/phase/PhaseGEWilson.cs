@@ -131,13 +131,13 @@ namespace neqsim.thermo.phase
 				// and an empty slot throws NullReferenceException when the method is called on it.
 				this.GE += phase.getComponents()[i].getx() * global::System.Math.Log(((global::neqsim.thermo.component.ComponentGEWilson)this.componentArray[i]).getWilsonActivityCoefficient(phase));
 			}
-			// 8.3144621 is the gas constant in J/(mol K). It scales the dimensionless sum by T and
+			// R = 8.3144621 is the gas constant in J/(mol K). It scales the dimensionless sum by T and
 			// by the moles in this phase. Example: x = 0.5 and 0.5 with gamma = 1.2 and 1.5 gives
 			// GE = 0.5*0.18232 + 0.5*0.40547 = 0.29389. At T = 300 and 2 mol this returns
 			// 8.3144621*300*2*0.29389, about 1466.1. Temperature here comes from the argument,
 			// while getGibbsEnergy uses the phase's temperature field, so the two results agree
 			// only when those values match.
-			return 8.3144621 * temperature * this.numberOfMolesInPhase * this.GE;
+			return R * temperature * this.numberOfMolesInPhase * this.GE;
 		}
 
 		/// <summary>
@@ -153,7 +153,7 @@ namespace neqsim.thermo.phase
 			// excess term. Example: GE = 0.29389, P = 10 (ln 10 = 2.302585), T = 300 and 2 mol
 			// gives 8.3144621*300*2*2.59648, about 12953. A pressure of 0 gives negative infinity
 			// and a negative pressure gives NaN, because Math.Log does not throw.
-			return 8.3144621 * this.temperature * this.numberOfMolesInPhase * (this.GE + global::System.Math.Log(this.pressure));
+			return R * this.temperature * this.numberOfMolesInPhase * (this.GE + global::System.Math.Log(this.pressure));
 		}
 
 		/// <summary>
