@@ -49,15 +49,15 @@ namespace neqsim.thermo.component
 		public override double calc_lngidV(PhaseInterface phase)
 		{
 			// Volume derivative of calc_lngi; keep the factor identical in all three methods.
-			double num = phase.getTotalVolume() - 0.475 * phase.getB();
-			return -0.475 * getBi() / (num * num);
+			double freeVolume = phase.getTotalVolume() - 0.475 * phase.getB();
+			return -0.475 * getBi() / (freeVolume * freeVolume);
 		}
 
 		public override double calc_lngij(int j, PhaseInterface phase)
 		{
-			double num = phase.getTotalVolume() - 0.475 * phase.getB();
+			double freeVolume = phase.getTotalVolume() - 0.475 * phase.getB();
 			// Composition derivative; component j must implement ComponentEosInterface.
-			return (0.475 * getBij(j) * num + 0.475 * ((ComponentEosInterface)phase.getComponent(j)).getBi() * 0.475 * getBi()) / (num * num);
+			return (0.475 * getBij(j) * freeVolume + 0.475 * ((ComponentEosInterface)phase.getComponent(j)).getBi() * 0.475 * getBi()) / (freeVolume * freeVolume);
 		}
 	}
 }

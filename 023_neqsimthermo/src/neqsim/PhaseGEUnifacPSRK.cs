@@ -267,7 +267,7 @@ namespace phase
 		})]
 		public override double getExessGibbsEnergy(PhaseInterface phase, int numberOfComponents, double temperature, double pressure, int phasetype)
 		{
-			double num = 0.0;
+			double sum = 0.0;
 			// Sums over the first numberOfComponents entries. Both the phase argument and this
 			// object's array must hold at least that many.
 			for (int i = 0; i < numberOfComponents; i++)
@@ -277,13 +277,13 @@ namespace phase
 				// cast throws InvalidCastException. A γ of 0 makes the logarithm negative
 				// infinity. A component with x = 0 adds nothing as long as its γ is finite and
 				// positive.
-				num += phase.getComponents()[i].getx() * Math.Log(((ComponentGEUniquac)this.componentArray[i]).getGamma(phase, numberOfComponents, temperature, pressure, phasetype));
+				sum += phase.getComponents()[i].getx() * Math.Log(((ComponentGEUniquac)this.componentArray[i]).getGamma(phase, numberOfComponents, temperature, pressure, phasetype));
 			}
 			// The prefactor uses the phase's own temperature and moles, while the temperature
 			// argument goes only to getGamma. G^E = R·T·n·Σ x_i ln γ_i with R = 8.3144621
 			// J/(mol·K). Example: x = 0.5 and 0.5, γ = 1.2 and 1.5 give a sum of 0.2939. At 300 K
 			// and 2 mol this is 8.3144621 × 300 × 0.2939 × 2 ≈ 1466 J.
-			return R * phase.getTemperature() * num * phase.getNumberOfMolesInPhase();
+			return R * phase.getTemperature() * sum * phase.getNumberOfMolesInPhase();
 		}
 
 		[HideFromJava]

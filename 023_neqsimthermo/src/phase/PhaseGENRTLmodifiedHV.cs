@@ -185,30 +185,30 @@ namespace neqsim.thermo.phase
 		[LineNumberTable(new byte[] { 98, 102, 100, 97, 28, 205 })]
 		public override double getGibbsEnergy()
 		{
-			double num = 0.0;
+			double sum = 0.0;
 			// Goes over base.numberOfComponents. Every index below that count must hold a
 			// component that has a log fugacity coefficient already set.
 			for (int i = 0; i < base.numberOfComponents; i++)
 			{
-				num += getComponent(i).getNumberOfMolesInPhase() * getComponent(i).getLogFugacityCoefficient();
+				sum += getComponent(i).getNumberOfMolesInPhase() * getComponent(i).getLogFugacityCoefficient();
 			}
 			// G = R·T·(Σ nᵢ·ln φᵢ + n·ln P), so pressure must be positive. Example: one mole with
 			// ln φ = −0.1 at P = 10 and T = 300 gives 8.3144621·300·(−0.1 + 2.3026) ≈ 5494.
-			return R * temperature * (num + java.lang.Math.log(pressure) * base.numberOfMolesInPhase);
+			return R * temperature * (sum + java.lang.Math.log(pressure) * base.numberOfMolesInPhase);
 		}
 
 		[LineNumberTable(new byte[] { 109, 102, 100, 61, 173 })]
 		public override double getHresTP()
 		{
-			double num = 0.0;
+			double sum = 0.0;
 			for (int i = 0; i < base.numberOfComponents; i++)
 			{
 				// Residual enthalpy is −R·T²·Σ nᵢ·(∂ln φᵢ/∂T). The minus sign is applied while
 				// summing. Example: one mole with ∂ln φ/∂T = 0.002 at T = 300 gives
 				// −8.3144621·90000·0.002 ≈ −1496.6.
-				num -= getComponent(i).getNumberOfMolesInPhase() * getComponent(i).getdfugdt();
+				sum -= getComponent(i).getNumberOfMolesInPhase() * getComponent(i).getdfugdt();
 			}
-			return R * temperature * temperature * num;
+			return R * temperature * temperature * sum;
 		}
 
 		public override double getdPdTVn()

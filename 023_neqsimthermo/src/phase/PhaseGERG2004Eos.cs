@@ -106,7 +106,7 @@ namespace neqsim.thermo.phase
 			// getters return the values left from the last such init, or 0 before any.
 			if (type >= 1)
 			{
-				double[] array = GERG2004EOS.SPHIOTPX(this.temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
+				double[] fugacityCoefficients = GERG2004EOS.SPHIOTPX(this.temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
 				for (int i = 0; i < this.gergEOS.getNameList().Length; i++)
 				{
 					if (hasComponent(this.gergEOS.getNameList()[i]))
@@ -114,11 +114,11 @@ namespace neqsim.thermo.phase
 						// Only components present in the phase are checked. A flag from a later
 						// component overrides an earlier one, so the last flagged entry decides
 						// IPHASE for the second call.
-						if (array[i] == -1111.0)
+						if (fugacityCoefficients[i] == -1111.0)
 						{
 							this.IPHASE = -2;
 						}
-						if (array[i] == -2222.0)
+						if (fugacityCoefficients[i] == -2222.0)
 						{
 							this.IPHASE = -1;
 						}
@@ -126,21 +126,21 @@ namespace neqsim.thermo.phase
 				}
 				// This repeats the call with the IPHASE that may have just been corrected, so the
 				// fugacity coefficients come from the accepted root.
-				array = GERG2004EOS.SPHIOTPX(this.temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
+				fugacityCoefficients = GERG2004EOS.SPHIOTPX(this.temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
 				for (int i = 0; i < this.gergEOS.getNameList().Length; i++)
 				{
 					if (hasComponent(this.gergEOS.getNameList()[i]))
 					{
-						getComponent(this.gergEOS.getNameList()[i]).setFugacityCoefficient(array[i]);
+						getComponent(this.gergEOS.getNameList()[i]).setFugacityCoefficient(fugacityCoefficients[i]);
 					}
 				}
-				double[] array3 = GERG2004EOS.SALLOTPX(this.temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
-				this.gibbsEnergy = array3[10];
-				this.internalEnery = array3[9];
-				this.enthalpy = array3[2];
-				this.entropy = array3[3];
-				this.CpGERG = array3[4];
-				this.CvGERG = array3[5];
+				double[] properties = GERG2004EOS.SALLOTPX(this.temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
+				this.gibbsEnergy = properties[10];
+				this.internalEnery = properties[9];
+				this.enthalpy = properties[2];
+				this.entropy = properties[3];
+				this.CpGERG = properties[4];
+				this.CvGERG = properties[5];
 				base.init(totalNumberOfMoles, numberOfComponents, type, phase, beta);
 			}
 		}
@@ -190,11 +190,11 @@ namespace neqsim.thermo.phase
 		public override double molarVolume(double pressure, double temperature, double A, double B, int phase)
 		{
 			// The molar volume is Z·8.314·T/P. For example, Z = 1, T = 300 and P = 10 give 249.42.
-			double num2 = GERG2004EOS.ZOTPX(temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
+			double z = GERG2004EOS.ZOTPX(temperature, pressure / 10.0, this.xFracGERG[0], this.xFracGERG[1], this.xFracGERG[2], this.xFracGERG[3], this.xFracGERG[4], this.xFracGERG[5], this.xFracGERG[6], this.xFracGERG[7], this.xFracGERG[8], this.xFracGERG[9], this.xFracGERG[10], this.xFracGERG[11], this.xFracGERG[12], this.xFracGERG[13], this.xFracGERG[14], this.xFracGERG[15], this.xFracGERG[16], this.xFracGERG[17], this.IPHASE);
 			// A result within 0.1 of -2222 or -1111 marks the volume as failed, and init then
 			// retries with the other IPHASE value.
-			this.okVolume = !(System.Math.Abs(2222.0 + num2) < 0.1 || System.Math.Abs(1111.0 + num2) < 0.1);
-			return num2 * 8.314 * temperature / pressure;
+			this.okVolume = !(System.Math.Abs(2222.0 + z) < 0.1 || System.Math.Abs(1111.0 + z) < 0.1);
+			return z * 8.314 * temperature / pressure;
 		}
 	}
 }

@@ -112,36 +112,36 @@ namespace neqsim.thermo.phase
     {
       // The sum starts at 1.0, not 0.0. With no cavity contributions, the numerator is therefore 1
       // and the result is the inverse of getMolarVolumeHydrate.
-      double num1 = 1.0;
+      double numerator = 1.0;
       // The structure is read from component 0 only and then used for every component and both
       // cavities. Component 0 must therefore exist and be a ComponentHydrate, even when the loops
       // below would add nothing. If the phase has no components, this call fails before any sum is
       // formed.
       int hydrateStructure = ((ComponentHydrate) this.getComponent(0)).getHydrateStructure();
-      int index1 = 0;
+      int cavityType = 0;
       // The index runs over exactly two cavity types, 0 and 1, for whichever structure was read
       // above. Any getCavprwat or calcYKI implementation must accept both indices for that
       // structure.
-      while (index1 < 2)
+      while (cavityType < 2)
       {
-        int index2 = 0;
-        while (index2 < this.numberOfComponents)
+        int componentIndex = 0;
+        while (componentIndex < this.numberOfComponents)
         {
           // Each product is added into the running total, so the order of the loops does not
           // affect the result beyond floating-point rounding. Every component, not only water,
           // takes part. This means every entry in the component array must cast to
           // ComponentHydrate, or this line throws.
-          double num2 = num1 + ((ComponentHydrate) this.getComponent(index2)).getCavprwat(hydrateStructure, index1) * ((ComponentHydrate) this.getComponent(index2)).calcYKI(hydrateStructure, index1, this);
-          ++index2;
-          num1 = num2;
+          double num2 = numerator + ((ComponentHydrate) this.getComponent(componentIndex)).getCavprwat(hydrateStructure, cavityType) * ((ComponentHydrate) this.getComponent(componentIndex)).calcYKI(hydrateStructure, cavityType, this);
+          ++componentIndex;
+          numerator = num2;
         }
-        ++index1;
+        ++cavityType;
       }
       // The result is (1 + Σ over both cavities and all components of getCavprwat × calcYKI)
       // divided by getMolarVolumeHydrate for the structure and temperature. For example, if the
       // products add up to 0.1 and 0.05 in cavity 0 and 0.2 in cavity 1, the numerator is 1.35.
       // With a getMolarVolumeHydrate result of 2.7, the method returns 0.5.
-      return num1 / ((ComponentHydrate) this.getComponent(0)).getMolarVolumeHydrate(hydrateStructure, temperature);
+      return numerator / ((ComponentHydrate) this.getComponent(0)).getMolarVolumeHydrate(hydrateStructure, temperature);
     }
 
     /// <summary>
