@@ -71,21 +71,21 @@ namespace neqsim.thermo.phase
 		{
 			// Needs V > 0.475·B for a finite positive g. At V = 0.475·B the division yields
 			// infinity, and below it g turns negative. A zero volume makes η infinite or NaN.
-			double num = 0.475 * getB() / getTotalVolume();
+			double eta = 0.475 * getB() / getTotalVolume();
 			// The same 0.475 factor is repeated in calc_lngV, calc_lngVV and calc_lngVVV, and
 			// calc_lngVVV folds it into its constants. Changing it here means changing all four.
-			double num2 = 1.0 / (1.0 - num);
-			return num2;
+			double g = 1.0 / (1.0 - eta);
+			return g;
 		}
 
 		[LineNumberTable(new byte[] { 10, 121, 114 })]
 		public override double calc_lngV()
 		{
-			double num = 0.475 * getB() / getTotalVolume();
+			double eta = 0.475 * getB() / getTotalVolume();
 			// η/(V·(1 − η)). With B = 1 and V = 4.75 this is 0.1/4.75/0.9 ≈ 0.023392, so the
 			// method returns about −0.023392.
-			double num2 = num / getTotalVolume() / (1.0 - num);
-			return -num2;
+			double result = eta / getTotalVolume() / (1.0 - eta);
+			return -result;
 		}
 
 		[LineNumberTable(new byte[]
@@ -94,17 +94,17 @@ namespace neqsim.thermo.phase
 		})]
 		public override double calc_lngVV()
 		{
-			double num = 0.475 * getB() / getTotalVolume();
+			double eta = 0.475 * getB() / getTotalVolume();
 			// dη/dV = −0.475·B/V². It is written out rather than taken from calc_lngV because the
 			// product rule below needs it on its own.
-			double num2 = -0.475 * getB() / (getTotalVolume() * getTotalVolume());
-			double num3 = 1.0 - num;
+			double etaDerivative = -0.475 * getB() / (getTotalVolume() * getTotalVolume());
+			double oneMinusEta = 1.0 - eta;
 			// Product-rule derivative with respect to V of the quantity η/(V·(1 − η)) used in
 			// calc_lngV. The three terms come from the 1/V factor, from η in the numerator, and
 			// from 1/(1 − η). The "* -1.0" belongs to the derivative of (1 − η)^−1.
-			double num4 = -num / (getTotalVolume() * getTotalVolume() * num3) + num2 / (getTotalVolume() * num3) - num / (getTotalVolume() * num3 * num3) * -1.0 * num2;
+			double result = -eta / (getTotalVolume() * getTotalVolume() * oneMinusEta) + etaDerivative / (getTotalVolume() * oneMinusEta) - eta / (getTotalVolume() * oneMinusEta * oneMinusEta) * -1.0 * etaDerivative;
 			// Negated because calc_lngV returns the negative of the quantity differentiated above.
-			return -num4;
+			return -result;
 		}
 
 		[LineNumberTable(new byte[]
@@ -114,16 +114,17 @@ namespace neqsim.thermo.phase
 		})]
 		public override double calc_lngVVV()
 		{
-			double num = getTotalVolume();
-			// num2 is V⁴ and num3 is V⁵; the first term below divides by num3·num, that is V⁶.
-			double num2 = num * num * num * num;
-			double num3 = num2 * num;
-			double num4 = 1.0 - 0.475 * getB() / getTotalVolume();
+			double volume = getTotalVolume();
+			// volume4 is V⁴ and volume5 is V⁵; the first term below divides by volume5·volume,
+			// that is V⁶.
+			double volume4 = volume * volume * volume * volume;
+			double volume5 = volume4 * volume;
+			double oneMinusEta = 1.0 - 0.475 * getB() / getTotalVolume();
 			// The constants are the 0.475 factor already folded in: 0.21434375 = 2·0.475³, 1.35375
 			// = 6·0.475², 2.85 = 6·0.475. Unlike the lower derivatives, no sign flip follows. The
 			// three terms sum to 2/V³ − 2/(V − c)³ once (1 − η) is rewritten as (V − c)/V.
-			double num5 = -0.21434375 / (num4 * num4 * num4) * getB() * getB() * getB() / (num3 * num) - 1.35375 / (num4 * num4) * getB() * getB() / num3 - 2.85 / num4 * getB() / num2;
-			return num5;
+			double result = -0.21434375 / (oneMinusEta * oneMinusEta * oneMinusEta) * getB() * getB() * getB() / (volume5 * volume) - 1.35375 / (oneMinusEta * oneMinusEta) * getB() * getB() / volume5 - 2.85 / oneMinusEta * getB() / volume4;
+			return result;
 		}
 
 		[LineNumberTable(1)]

@@ -84,13 +84,13 @@ namespace neqsim.thermo.phase
 		[global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public override double calc_lngVVV()
 		{
-			double y = this.getTotalVolume();
-			double volume4 = y * y * y * y;
-			double volume5 = volume4 * y;
+			double volume = this.getTotalVolume();
+			double volume4 = volume * volume * volume * volume;
+			double volume5 = volume4 * volume;
 			double oneMinusY = 1f - 0.475 * this.getB() / this.getTotalVolume();
 			// Closed form of the third V-derivative of ln g with a = 0.475·B; the coefficients are
 			// 2·0.475³ (0.21434375), 6·0.475² (1.35375) and 6·0.475 (2.85).
-			double result = -0.21434375 / (oneMinusY * oneMinusY * oneMinusY) * this.getB() * this.getB() * this.getB() / (volume5 * y) - 1.35375 / (oneMinusY * oneMinusY) * this.getB() * this.getB() / volume5 - 2.85 / oneMinusY * this.getB() / volume4;
+			double result = -0.21434375 / (oneMinusY * oneMinusY * oneMinusY) * this.getB() * this.getB() * this.getB() / (volume5 * volume) - 1.35375 / (oneMinusY * oneMinusY) * this.getB() * this.getB() / volume5 - 2.85 / oneMinusY * this.getB() / volume4;
 			return result;
 		}
 	}
