@@ -46,8 +46,7 @@ namespace neqsim.thermo.component
 				(this));
 			// Entries 0 and 1 set k1, and entries 2 and 3 set k2, in the surface-tension
 			// parameter.
-			double[] @params = new double[] { 1.319200, 1.6606e0, 1.1173e0, 0.8443e0 };
-			surfTensInfluenceParam = @params;
+			surfTensInfluenceParam = new double[] { 1.319200, 1.6606e0, 1.1173e0, 0.8443e0 };
 		}
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

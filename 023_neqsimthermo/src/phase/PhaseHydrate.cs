@@ -131,9 +131,8 @@ namespace neqsim.thermo.phase
           // affect the result beyond floating-point rounding. Every component, not only water,
           // takes part. This means every entry in the component array must cast to
           // ComponentHydrate, or this line throws.
-          double num2 = numerator + ((ComponentHydrate) this.getComponent(componentIndex)).getCavprwat(hydrateStructure, cavityType) * ((ComponentHydrate) this.getComponent(componentIndex)).calcYKI(hydrateStructure, cavityType, this);
+          numerator += ((ComponentHydrate) this.getComponent(componentIndex)).getCavprwat(hydrateStructure, cavityType) * ((ComponentHydrate) this.getComponent(componentIndex)).calcYKI(hydrateStructure, cavityType, this);
           ++componentIndex;
-          numerator = num2;
         }
         ++cavityType;
       }
