@@ -43,7 +43,7 @@ namespace neqsim.thermo.phase
 			base.addcomponent(molesInPhase);
 			// The base call gets only molesInPhase; slot compNumber always ends up holding a
 			// ComponentWax.
-			this.@componentArray[compNumber] = new ComponentWax(componentName, moles, molesInPhase, compNumber);
+			this.componentArray[compNumber] = new ComponentWax(componentName, moles, molesInPhase, compNumber);
 		}
 
 		protected PhaseWax(SerializationInfo info, StreamingContext context)
