@@ -61,7 +61,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
                 if (rho <= 0) rho = 1.225;
                 if (v_ms < 0.1) v_ms = 0.1;
 
-                // ── FEATURE 1 — Power Coefficient (Cp) ──────────────────────────
+                // ── Power Coefficient (Cp) ──────────────────────────────────────
                 // P_kinetic_available = 0.5 * rho * A * v³ (total, all turbines)
                 double P_kinetic_kW = 0.5 * rho * A * v_ms * v_ms * v_ms * N / 1000.0;
 
@@ -81,7 +81,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
                 // Per-turbine generated power
                 double Ptk_single = (N > 0) ? P_kW / N : P_kW;
 
-                // ── FEATURE 2 — Wind shear & hub height extrapolation (Hellmann) ─
+                // ── Wind shear & hub height extrapolation (Hellmann) ─────────────
                 // Determine equipment subtype for shear exponent
                 string equipType = "";
                 // A failing or missing subtype lookup is swallowed and leaves the type empty, so
@@ -101,7 +101,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
                 double CAPEX_kW = isOffshore ? CAPEX_OFFSHORE_USD_kW : CAPEX_ONSHORE_USD_kW;
                 double OPEX_kW_yr = isOffshore ? OPEX_OFFSHORE_USD_kW_yr : OPEX_ONSHORE_USD_kW_yr;
 
-                // ── FEATURE 3 — Annual Energy Production (AEP) ──────────────────
+                // ── Annual Energy Production (AEP) ──────────────────────────────
                 // Weibull k=2 (Rayleigh): f(v) = (π/2)(v/v_mean²) exp(-π/4 (v/v_mean)²)
                 // Mean wind speed from current operating wind speed
                 double v_mean = v_ms;
