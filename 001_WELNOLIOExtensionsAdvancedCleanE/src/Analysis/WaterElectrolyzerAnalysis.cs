@@ -235,7 +235,7 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
                 extra["ACE_Elec_OperatingHours_yr"]        = OPERATING_HOURS_YR;
 
                 // ── Markdown report ───────────────────────────────────────────
-                string report = BuildReport(uo,
+                extra["ACE_MarkdownReport"] = BuildReport(uo,
                     P_in, n_H2_mol_s, m_H2_kg_h, m_H2_kg_day, m_H2_Nm3_h,
                     m_O2_kg_h, m_H2O_kg_h, L_water_kg,
                     SEC_kWh_kg, eta_LHV, eta_HHV, eta_F, eta_V_tn,
@@ -243,8 +243,6 @@ namespace WELNOLIO.Extensions.AdvancedCleanEnergies.Analysis
                     H2_purity, iso14687_grade,
                     LCOH_USD_kgH2, capex_ann, opex_ann, elec_ann, water_ann,
                     CI_grid, CI_renewable);
-
-                extra["ACE_MarkdownReport"] = report;
 
                 // ── WELNOLIO messages ────────────────────────────────────────────
                 var fs = uo.GetFlowsheet();
