@@ -141,20 +141,20 @@ namespace WELNOLIO.Extensions.LifeCycleAssessment
             var contributions = new List<LCAContributionItem>();
             // The contributions list is sorted by GWP, highest first. The hotspot list below
             // depends on this order.
-            foreach (var utd in result.UnitOpBreakdown.OrderByDescending(u =>
+            foreach (var u in result.UnitOpBreakdown.OrderByDescending(u =>
             {
                 double gwp; return u.Impacts.TryGetValue(ImpactCategoryType.GWP, out gwp) ? gwp : 0;
             }))
             {
-                double gwp; gwp = utd.Impacts.TryGetValue(ImpactCategoryType.GWP, out gwp) ? gwp : 0;
+                double gwp; gwp = u.Impacts.TryGetValue(ImpactCategoryType.GWP, out gwp) ? gwp : 0;
                 contributions.Add(new LCAContributionItem
                 {
-                    UnitOperation = utd.Tag,
-                    ObjectType = utd.ObjectType,
+                    UnitOperation = u.Tag,
+                    ObjectType = u.ObjectType,
                     GWP_kgCO2eq = gwp,
                     ContributionPercent = totalGWP > 0 ? (gwp / totalGWP) * 100.0 : 0,
-                    DominantCategory = utd.DominantCategory,
-                    AllImpacts = utd.Impacts.ToDictionary(
+                    DominantCategory = u.DominantCategory,
+                    AllImpacts = u.Impacts.ToDictionary(
                         kvp => kvp.Key.ToString(), kvp => kvp.Value)
                 });
             }
