@@ -401,8 +401,8 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             }
 
             // Segmental baffles with cut, alternating top and bottom
-            int tightRise = (int)(118.0 * geo.Shell_BaffleCut / 100.0);
-            if (tightRise < 1) tightRise = 1;
+            int cutPx = (int)(118.0 * geo.Shell_BaffleCut / 100.0);
+            if (cutPx < 1) cutPx = 1;
 
             for (int i = 0; i < drawnBaffles; i++)
             {
@@ -414,13 +414,13 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 if (i % 2 == 0)
                 {
                     // Open gap at TOP
-                    s.AppendLine($"  <line x1=\"{bx}\" y1=\"{145 + tightRise}\" x2=\"{bx}\" y2=\"{145 + 118}\" " +
+                    s.AppendLine($"  <line x1=\"{bx}\" y1=\"{145 + cutPx}\" x2=\"{bx}\" y2=\"{145 + 118}\" " +
                                  "stroke=\"#4d6e87\" stroke-width=\"2.5\"/>");
                 }
                 else
                 {
                     // Open gap at BOTTOM
-                    s.AppendLine($"  <line x1=\"{bx}\" y1=\"{145}\" x2=\"{bx}\" y2=\"{145 + 118 - tightRise}\" " +
+                    s.AppendLine($"  <line x1=\"{bx}\" y1=\"{145}\" x2=\"{bx}\" y2=\"{145 + 118 - cutPx}\" " +
                                  "stroke=\"#4d6e87\" stroke-width=\"2.5\"/>");
                 }
             }
@@ -499,11 +499,11 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
 
             // TEMA type + shell geometry box
             int rcx = 380;
-            int rbx = 200;
+            int rbw = 200;
             int rby = 184;
             int rbh = 46;
-            s.AppendLine($"  <rect x=\"{rcx - rbx / 2}\" y=\"{rby}\" " +
-                         $"width=\"{rbx}\" height=\"{rbh}\" fill=\"white\" fill-opacity=\"0.80\" rx=\"4\"/>");
+            s.AppendLine($"  <rect x=\"{rcx - rbw / 2}\" y=\"{rby}\" " +
+                         $"width=\"{rbw}\" height=\"{rbh}\" fill=\"white\" fill-opacity=\"0.80\" rx=\"4\"/>");
             s.AppendLine($"  <text x=\"{rcx}\" y=\"{200}\" text-anchor=\"middle\" " +
                          $"fill=\"#4d6e87\" font-size=\"11\" font-weight=\"bold\">{temaLabel}</text>");
             s.AppendLine($"  <text x=\"{rcx}\" y=\"{214}\" text-anchor=\"middle\" " +
