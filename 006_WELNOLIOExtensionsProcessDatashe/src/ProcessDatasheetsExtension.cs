@@ -548,9 +548,9 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             var geo = ahx.STProperties;
 
             sb.AppendLine("# Process Datasheet — Advanced Shell-and-Tube Heat Exchanger");
-            sb.AppendLine("## " + ((UnitOpBaseClass)ahx).GraphicObject.Tag);
-            if (!string.IsNullOrWhiteSpace(((UnitOpBaseClass)ahx).ComponentDescription))
-                sb.AppendLine("\n_" + ((UnitOpBaseClass)ahx).ComponentDescription + "_");
+            sb.AppendLine("## " + ahx.GraphicObject.Tag);
+            if (!string.IsNullOrWhiteSpace(ahx.ComponentDescription))
+                sb.AppendLine("\n_" + ahx.ComponentDescription + "_");
             sb.AppendLine();
             sb.AppendLine("## Schematic");
             sb.AppendLine();
@@ -705,7 +705,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 sb.AppendLine("## Temperature Profile");
                 sb.AppendLine();
                 sb.Append(MermaidLineChart(
-                    "Temperature Profile — " + ((UnitOpBaseClass)ahx).GraphicObject.Tag,
+                    "Temperature Profile — " + ahx.GraphicObject.Tag,
                     tLabels,
                     "T [" + su.temperature + "]",
                     ("Hot Side",  tH),
@@ -726,7 +726,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 sb.AppendLine("## Vapor Fraction Profile");
                 sb.AppendLine();
                 sb.Append(MermaidLineChart(
-                    "Vapor Fraction Profile — " + ((UnitOpBaseClass)ahx).GraphicObject.Tag,
+                    "Vapor Fraction Profile — " + ahx.GraphicObject.Tag,
                     vLabels,
                     "Vapor Mole Fraction [–]",
                     ("Hot Side",  vH),
@@ -765,9 +765,9 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             var r   = fh.Results;
 
             sb.AppendLine("# Process Datasheet — Fired Heater");
-            sb.AppendLine("## " + ((UnitOpBaseClass)fh).GraphicObject.Tag);
-            if (!string.IsNullOrWhiteSpace(((UnitOpBaseClass)fh).ComponentDescription))
-                sb.AppendLine("\n_" + ((UnitOpBaseClass)fh).ComponentDescription + "_");
+            sb.AppendLine("## " + fh.GraphicObject.Tag);
+            if (!string.IsNullOrWhiteSpace(fh.ComponentDescription))
+                sb.AppendLine("\n_" + fh.ComponentDescription + "_");
             sb.AppendLine();
 
             sb.Append(StreamBlock("Process — Inlet", GetInlet(fh, 0), su));
@@ -1029,7 +1029,7 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
                 sb.AppendLine("## Temperature Profile");
                 sb.AppendLine();
                 sb.Append(MermaidLineChart(
-                    "Temperature Profile — " + ((UnitOpBaseClass)fh).GraphicObject.Tag,
+                    "Temperature Profile — " + fh.GraphicObject.Tag,
                     tpLabels,
                     "T [" + su.temperature + "]",
                     ("Process Fluid", tpProc),
@@ -1054,9 +1054,9 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             var r   = za.Results;
 
             sb.AppendLine("# Process Datasheet — Zeolite Adsorber");
-            sb.AppendLine("## " + ((UnitOpBaseClass)za).GraphicObject.Tag);
-            if (!string.IsNullOrWhiteSpace(((UnitOpBaseClass)za).ComponentDescription))
-                sb.AppendLine("\n_" + ((UnitOpBaseClass)za).ComponentDescription + "_");
+            sb.AppendLine("## " + za.GraphicObject.Tag);
+            if (!string.IsNullOrWhiteSpace(za.ComponentDescription))
+                sb.AppendLine("\n_" + za.ComponentDescription + "_");
             sb.AppendLine();
 
             sb.Append(StreamBlock("Feed — Inlet", GetInlet(za, 0), su));
@@ -1240,9 +1240,9 @@ namespace WELNOLIO.Extensions.ProcessDatasheets
             var r   = cb.Results;
 
             sb.AppendLine("# Process Datasheet — Copper Bed Mercury Adsorber");
-            sb.AppendLine("## " + ((UnitOpBaseClass)cb).GraphicObject.Tag);
-            if (!string.IsNullOrWhiteSpace(((UnitOpBaseClass)cb).ComponentDescription))
-                sb.AppendLine("\n_" + ((UnitOpBaseClass)cb).ComponentDescription + "_");
+            sb.AppendLine("## " + cb.GraphicObject.Tag);
+            if (!string.IsNullOrWhiteSpace(cb.ComponentDescription))
+                sb.AppendLine("\n_" + cb.ComponentDescription + "_");
             sb.AppendLine();
 
             sb.Append(StreamBlock("Feed — Inlet", GetInlet(cb, 0), su));
