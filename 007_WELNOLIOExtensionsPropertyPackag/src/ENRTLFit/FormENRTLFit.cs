@@ -449,11 +449,11 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit
             for (int i = 0; i < core.Data.Count; i++)
             {
                 var dp = core.Data[i];
-                var (mOrd, gCalc, pCalc) = r.Curve[i];
+                var (m, gCalc, pCalc) = r.Curve[i];
                 if (dp.HasGamma) scatterG.Points.Add(new ScatterPoint(dp.Molality, dp.GammaPm));
-                lineG.Points.Add(new OxyPlot.DataPoint(mOrd, gCalc));
+                lineG.Points.Add(new OxyPlot.DataPoint(m, gCalc));
                 if (dp.HasPhi) scatterP.Points.Add(new ScatterPoint(dp.Molality, dp.Phi));
-                lineP.Points.Add(new OxyPlot.DataPoint(mOrd, pCalc));
+                lineP.Points.Add(new OxyPlot.DataPoint(m, pCalc));
             }
             _plotGamma.Model = BuildPlot("γ± calc vs exp", "m (mol/kg)", "γ±");
             _plotGamma.Model.Series.Add(lineG); _plotGamma.Model.Series.Add(scatterG);
