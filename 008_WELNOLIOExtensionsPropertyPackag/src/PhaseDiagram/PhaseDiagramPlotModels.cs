@@ -437,14 +437,14 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram
 
                 // Solid + Liquid labels. Salts are ordered by the mass fraction at the
                 // middle of their branch; each label is placed right of its branch.
-                var saltBypEncoding = saltBranches
+                var saltBranchesByMidFraction = saltBranches
                     .OrderBy(lb => lb.pts[lb.pts.Count / 2].MassFraction)
                     .ToList();
 
-                int saltOrder = saltBypEncoding.Count;
+                int saltOrder = saltBranchesByMidFraction.Count;
                 for (int si = 0; si < saltOrder; si++)
                 {
-                    var lb = saltBypEncoding[si];
+                    var lb = saltBranchesByMidFraction[si];
 
                     // Anchor point between 25% and 85% along the branch, spread by salt order.
                     double targetFrac = saltOrder > 1
@@ -466,7 +466,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram
                     // search, so the label is squeezed toward the nearest neighbour on the right.
                     for (int j = si + 1; j < saltOrder; j++)
                     {
-                        var other = saltBypEncoding[j];
+                        var other = saltBranchesByMidFraction[j];
                         var closest = other.pts
                             .OrderBy(p => Math.Abs(p.Temperature - 273.15 - tAt))
                             .First();
