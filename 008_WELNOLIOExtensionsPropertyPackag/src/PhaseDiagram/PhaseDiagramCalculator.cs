@@ -510,12 +510,12 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram
                 const double mwWater = 18.015;
                 if (stoich.TryGetValue(speciesInfo[iWater].Name, out double waterCoeff))
                     hydrationCount = (int)Math.Round(Math.Abs(waterCoeff));
-                double xDryCan = mwSalt / (mwSalt + hydrationCount * mwWater);
+                double solidComposition = mwSalt / (mwSalt + hydrationCount * mwWater);
 
                 var branch = new BinaryPhaseBranch
                 {
                     ReactionName = rxnName,
-                    SolidComposition = xDryCan,
+                    SolidComposition = solidComposition,
                     HydrationNumber = hydrationCount,
                     Cation = cationName, Anion = anionName,
                     NuCat = nuCat, NuAn = nuAn, MwSalt = mwSalt, IsIce = false
