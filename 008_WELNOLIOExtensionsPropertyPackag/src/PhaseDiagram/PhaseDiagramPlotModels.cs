@@ -451,8 +451,8 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PhaseDiagram
                         ? 0.25 + 0.6 * (double)si / (saltOrder - 1)
                         : 0.55;
                     // The index is clamped to the valid range. Example: with 11 points and
-                    // targetFrac 0.25, idx = round(0.25 × 10) = 3 (2.5 rounds to even, giving 2;
-                    // 0.25 × 10 is exactly 2.5, so idx = 2).
+                    // targetFrac 0.25, idx = round(0.25 × 10) = round(2.5) = 2, as halves round
+                    // to even.
                     int idx = Math.Max(0, Math.Min(lb.pts.Count - 1,
                         (int)Math.Round(targetFrac * (lb.pts.Count - 1))));
                     double anchorX = lb.pts[idx].MassFraction;
