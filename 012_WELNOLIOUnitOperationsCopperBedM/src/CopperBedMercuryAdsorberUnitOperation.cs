@@ -569,10 +569,10 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
                 {
                 using var paint = new SKPaint() { IsAntialias = WELNOLIO.GlobalSettings.Settings.DrawingAntiAlias, FilterQuality = SKFilterQuality.High };
                 graphics.DrawImage(_photoImage, new SKRect(
-                    (float)base.GraphicObject.X,
-                    (float)base.GraphicObject.Y,
-                    (float)(base.GraphicObject.X + base.GraphicObject.Width),
-                    (float)(base.GraphicObject.Y + base.GraphicObject.Height)), paint);
+                    base.GraphicObject.X,
+                    base.GraphicObject.Y,
+                    base.GraphicObject.X + base.GraphicObject.Width,
+                    base.GraphicObject.Y + base.GraphicObject.Height), paint);
                 }
             }
             else
