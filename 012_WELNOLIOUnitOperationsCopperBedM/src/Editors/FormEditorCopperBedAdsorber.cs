@@ -480,13 +480,12 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
         /// </summary>
         private void ConnectionChanged(WELNOLIO.Interfaces.IConnectionPoint connector, string direction, string value)
         {
-            string newVal = value;
             var myGO = SimObject.GraphicObject;
             var fs   = SimObject.GetFlowsheet();
 
             // An empty selection means disconnect. It only has effect when the port is currently
             // attached.
-            if (connector.IsAttached && newVal == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -498,10 +497,10 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber.Editors
                 catch (Exception ex) { fs.ShowMessage(ex.Message, WELNOLIO.Interfaces.IFlowsheet.MessageType.GeneralError); }
                 fs.UpdateInterface();
             }
-            else if (newVal != "")
+            else if (value != "")
             {
                 // The combo holds tags, so the object is looked up by tag.
-                var target = fs.GetFlowsheetSimulationObject(newVal).GraphicObject;
+                var target = fs.GetFlowsheetSimulationObject(value).GraphicObject;
                 if (direction == "In")
                 {
                     // A feed must come from the target's first output connector. If that connector
