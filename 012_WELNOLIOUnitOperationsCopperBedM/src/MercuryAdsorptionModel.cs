@@ -198,12 +198,12 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
             }
             else
             {
-                // Despite its name, this is the Hg partial pressure in Pa (mole fraction × P),
-                // which is what the isotherms take.
-                double y_Hg = gasMolarDensity > 0.0
+                // This is the Hg partial pressure in Pa (mole fraction × P), which is what the
+                // isotherms take.
+                double p_Hg = gasMolarDensity > 0.0
                   ? C_in_actual * P / (gasMolarDensity * M_Hg * 1e6)
                   : 0.0;
-                q_e_molkg = ComputeEquilibriumLoading(cfg, y_Hg, T);
+                q_e_molkg = ComputeEquilibriumLoading(cfg, p_Hg, T);
             }
 
             q_e_mgg = MolPerKgToMgPerG(q_e_molkg);             // mg Hg / g sorbent
