@@ -22,7 +22,7 @@ namespace WELNOLIO.UnitOperations.CopperBedMercuryAdsorber
 
         /// <summary>
         /// Mole fraction to mass concentration (ug Hg / m3).
-        /// vCO = yHg x rho_molar x M_Hg x 1e6
+        /// C = yHg x rho_molar x M_Hg x 1e6
         /// </summary>
         public static double MoleFractionToConcentration(double y_Hg, double gasMolarDensity)
         {
