@@ -83,7 +83,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 throw new InvalidOperationException("Treated Effluent stream (outlet 0) not connected.");
 
             // 3. Get regenerant (inlet 1) and spent regenerant (outlet 1) streams.
-            var spentStr = this.GetInletMaterialStream(1);
+            var regenStr = this.GetInletMaterialStream(1);
             // Outlet 1 is optional; when it is not connected, the spent regenerant block is
             // skipped and only the effluent is written.
             var spentOut = this.GetOutletMaterialStream(1);
@@ -246,8 +246,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 double regenFraction = volFlowL_s * regenRatio / Math.Max(volFlowL_s, 1e-15);
                 // The spent stream starts as the regenerant inlet (inlet 1) where one is connected;
                 // without one, every compound, charged or not, starts at 10% of its feed molar flow.
-                double[] regen = spentStr?.GetOverallComposition();
-                for (int i = 0; i < nComp; i++) spentIonFlow[i] = regen != null ? regen[i] * spentStr.GetMolarFlow() : n_feed_compound[i] * regenFraction;
+                double[] regen = regenStr?.GetOverallComposition();
+                for (int i = 0; i < nComp; i++) spentIonFlow[i] = regen != null ? regen[i] * regenStr.GetMolarFlow() : n_feed_compound[i] * regenFraction;
 
                 // Ions removed from the feed leave with the spent regenerant.
                 for (int k = 0; k < nIons; k++)
@@ -280,14 +280,14 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
             // Uses the same formula matching as the feed hardness, so effluent and feed hardness
             // pick the same ions.
-            double effCaMg = 0.0, effMg = 0.0;
+            double effCa = 0.0, effMg = 0.0;
             for (int k = 0; k < nIons; k++)
             {
                 var name = ionFormulas[k];
-                if (name == "Ca+2") effCaMg = Ce[k];
+                if (name == "Ca+2") effCa = Ce[k];
                 if (name == "Mg+2") effMg = Ce[k];
             }
-            double effHardness = 50.0 * (effCaMg + effMg);
+            double effHardness = 50.0 * (effCa + effMg);
 
             var resultsList = new List<IonExchangeResult>();
             for (int k = 0; k < nIons; k++)
