@@ -490,7 +490,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         /// is calculated.
         /// </summary>
         public override object CloneJSON() => JsonConvert.DeserializeObject<NeutralizationReactorUnitOperation>(JsonConvert.SerializeObject(this));
-        public override object CloneXML() { var newObj = new NeutralizationReactorUnitOperation(); ((WELNOLIO.SharedClasses.UnitOperations.BaseClass)newObj).LoadData(this.SaveData()); return newObj; }
+        public override object CloneXML() { var newObj = new NeutralizationReactorUnitOperation(); newObj.LoadData(this.SaveData()); return newObj; }
         public override List<System.Xml.Linq.XElement> SaveData()
         {
             // Below access level 3 this throws. CloneXML also goes through SaveData, so it throws
