@@ -521,8 +521,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                             _imagePath = Path.GetTempFileName();
                             res.Save(_imagePath, System.Drawing.Imaging.ImageFormat.Png);
                             using (var fs = new FileStream(_imagePath, FileMode.Open))
-                            using (var bmp2 = SKBitmap.Decode(fs))
-                                _image = SKImage.FromBitmap(bmp2);
+                            using (var skBitmap = SKBitmap.Decode(fs))
+                                _image = SKImage.FromBitmap(skBitmap);
                         }
                     }
                     catch { }
