@@ -641,10 +641,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
         public void PopulateEditorPanel(object ctner)
         {
-            ctner = (Eto.Forms.DynamicLayout)ctner;
+            var dl = (Eto.Forms.DynamicLayout)ctner;
             var su = FlowSheet.FlowsheetOptions.SelectedUnitSystem;
             string nf = FlowSheet.FlowsheetOptions.NumberFormat;
-            var dl = (ctner as Eto.Forms.DynamicLayout)!;
 
             WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(dl, "Precipitation Reactor");
             WELNOLIO.UI.Shared.Common.CreateAndAddDescriptionRow(dl, "Mixes feed and precipitant, applies Ksp-based precipitation of sparingly soluble salts.", false);
