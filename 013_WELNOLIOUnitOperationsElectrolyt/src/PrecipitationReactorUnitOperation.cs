@@ -428,8 +428,8 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         /// <summary>pH from a charge balance over the ions in the liquid phase other than H+ and OH-.</summary>
         private static double EstimatePH(List<string> names, double[] cLiquid, double T, MaterialStream refStream)
         {
-            double cation = 0;
-            bool hasCation = false;
+            double netCharge = 0;
+            bool hasIon = false;
             for (int i = 0; i < names.Count; i++)
             {
                 var cp = refStream.Phases[0].Compounds[names[i]].ConstantProperties;
@@ -441,18 +441,18 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 bool isHPlus = z > 0.5 && cp.Molar_Weight < 2;
                 bool isOH = z < -0.5 && cp.Molar_Weight > 16 && cp.Molar_Weight < 18;
                 if (isHPlus || isOH) continue;
-                // Despite its name, this sums the signed charge of every ion other than H+ and
-                // OH-, so anions reduce it.
-                cation += z * cLiquid[i];
-                hasCation = true;
+                // This sums the signed charge of every ion other than H+ and OH-, so anions
+                // reduce it.
+                netCharge += z * cLiquid[i];
+                hasIon = true;
             }
             // Without any ion other than H+ or OH-, no pH is reported.
-            if (!hasCation) return double.NaN;
+            if (!hasIon) return double.NaN;
 
             double kw = ComputeKw(T);
             // charge balance: H+ + cation = OH- + anion
-            // approximate: H+ = (-cation + sqrt(cation^2 + 4Kw)) / 2
-            double b = cation;
+            // approximate: H+ = (-netCharge + sqrt(netCharge^2 + 4Kw)) / 2
+            double b = netCharge;
             // Solves the charge balance h + b = Kw/h, that is h² + b·h − Kw = 0, and keeps the
             // positive root. With b = 0 and Kw = 1e-14 this gives h = 1e-7 and pH 7.
             double hConc = (-b + Math.Sqrt(b * b + 4 * kw)) / 2.0;
