@@ -332,13 +332,13 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             return g;
         }
 
-        private static void ComputeIonProduct(PrecipitateDefinition ppt, List<string> names,
+        private static void ComputeIonProduct(PrecipitateDefinition ppt, List<string> formulas,
             double[] c, double[] gamma, double T, out double Q, out double Ksp_T)
         {
             Q = 1.0;
             foreach (var kv in ppt.IonPatterns)
             {
-                int idx = KspDatabase.FindCompoundIndex(kv.Key, names);
+                int idx = KspDatabase.FindCompoundIndex(kv.Key, formulas);
                 // If any ion of the salt is absent from the compound list, Q is 0 and the salt
                 // never precipitates.
                 if (idx < 0) { Q = 0; break; }
@@ -355,7 +355,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         /// Bisects to find the amount of solid that just brings Q down to Ksp.
         /// Returns the reduction in molar concentration of the limiting ion [mol/L].
         /// </summary>
-        private static double SolvePrecipitation(PrecipitateDefinition ppt, List<string> names,
+        private static double SolvePrecipitation(PrecipitateDefinition ppt, List<string> formulas,
             double[] c, double[] gamma, double T, double volumeL, PrecipitationReactorConfig cfg)
         {
             double QAt(double x)
@@ -363,7 +363,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 double q = 1.0;
                 foreach (var kv in ppt.IonPatterns)
                 {
-                    int i = KspDatabase.FindCompoundIndex(kv.Key, names);
+                    int i = KspDatabase.FindCompoundIndex(kv.Key, formulas);
                     if (i < 0) return 0;
                     // x is the amount of salt removed per litre; each ion drops by x times its
                     // coefficient.
@@ -379,7 +379,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             double maxDelta = double.MaxValue;
             foreach (var kv in ppt.IonPatterns)
             {
-                int i = KspDatabase.FindCompoundIndex(kv.Key, names);
+                int i = KspDatabase.FindCompoundIndex(kv.Key, formulas);
                 // The upper bound is the smallest c/coefficient over the ions, with coefficients
                 // below 1 treated as 1. Example: Ca 0.01 and F 0.03 with coefficient 2 give
                 // min(0.01, 0.015) = 0.01.
