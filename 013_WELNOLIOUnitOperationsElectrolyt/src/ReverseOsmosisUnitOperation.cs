@@ -668,7 +668,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 {
                     // Casts the dropdown index straight to the enum, so the list order must match
                     // the ROMembraneType member order.
-                    c.MembraneType = (ROMembraneType)(sender2 as DropDown).SelectedIndex;
+                    c.MembraneType = (ROMembraneType)sender2.SelectedIndex;
                     CallSolverIfNeededRO();
                 });
 
@@ -677,9 +677,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 {
                     // Text that is not a valid expression is ignored and the previous value is
                     // kept.
-                    if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                    if (sender2.Text.IsValidDoubleExpression())
                     {
-                        c.MembraneArea = (sender2 as TextBox).Text.ParseExpressionToDouble();
+                        c.MembraneArea = sender2.Text.ParseExpressionToDouble();
                         CallSolverIfNeededRO();
                     }
                 });
@@ -687,9 +687,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             Common.CreateAndAddTextBoxRow(container, nf, "Water Permeability Lp (m/(s·Pa))",
                 c.WaterPermeability, (sender2, e2) =>
                 {
-                    if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                    if (sender2.Text.IsValidDoubleExpression())
                     {
-                        c.WaterPermeability = (sender2 as TextBox).Text.ParseExpressionToDouble();
+                        c.WaterPermeability = sender2.Text.ParseExpressionToDouble();
                         CallSolverIfNeededRO();
                     }
                 });
@@ -706,7 +706,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 {
                     // Index 0 must be FixedTransmembrane and index 1 FixedFeedP, because the index
                     // is cast directly.
-                    c.PressureSpec = (ROPressureSpec)(sender2 as DropDown).SelectedIndex;
+                    c.PressureSpec = (ROPressureSpec)sender2.SelectedIndex;
                     CallSolverIfNeededRO();
                 });
 
@@ -715,9 +715,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 c.TransmembranePressure.ConvertFromSI(su.pressure),
                 (sender2, e2) =>
                 {
-                    if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                    if (sender2.Text.IsValidDoubleExpression())
                     {
-                        c.TransmembranePressure = (sender2 as TextBox).Text.ParseExpressionToDouble().ConvertToSI(su.pressure);
+                        c.TransmembranePressure = sender2.Text.ParseExpressionToDouble().ConvertToSI(su.pressure);
                         CallSolverIfNeededRO();
                     }
                 });
@@ -726,9 +726,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 c.FeedPressure.ConvertFromSI(su.pressure),
                 (sender2, e2) =>
                 {
-                    if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                    if (sender2.Text.IsValidDoubleExpression())
                     {
-                        c.FeedPressure = (sender2 as TextBox).Text.ParseExpressionToDouble().ConvertToSI(su.pressure);
+                        c.FeedPressure = sender2.Text.ParseExpressionToDouble().ConvertToSI(su.pressure);
                         CallSolverIfNeededRO();
                     }
                 });
@@ -737,9 +737,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 c.PermeatePressure.ConvertFromSI(su.pressure),
                 (sender2, e2) =>
                 {
-                    if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                    if (sender2.Text.IsValidDoubleExpression())
                     {
-                        c.PermeatePressure = (sender2 as TextBox).Text.ParseExpressionToDouble().ConvertToSI(su.pressure);
+                        c.PermeatePressure = sender2.Text.ParseExpressionToDouble().ConvertToSI(su.pressure);
                         CallSolverIfNeededRO();
                     }
                 });
@@ -751,9 +751,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 c.ConcentrationPolarizationFactor,
                 (sender2, e2) =>
                 {
-                    if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                    if (sender2.Text.IsValidDoubleExpression())
                     {
-                        c.ConcentrationPolarizationFactor = (sender2 as TextBox).Text.ParseExpressionToDouble();
+                        c.ConcentrationPolarizationFactor = sender2.Text.ParseExpressionToDouble();
                         CallSolverIfNeededRO();
                     }
                 });
@@ -773,9 +773,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 c.DefaultRejection,
                 (sender2, e2) =>
                 {
-                    if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                    if (sender2.Text.IsValidDoubleExpression())
                     {
-                        c.DefaultRejection = (sender2 as TextBox).Text.ParseExpressionToDouble();
+                        c.DefaultRejection = sender2.Text.ParseExpressionToDouble();
                         CallSolverIfNeededRO();
                     }
                 });
@@ -796,9 +796,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                     c.SpecificRejections[k],
                     (sender2, e2) =>
                     {
-                        if ((sender2 as TextBox).Text.IsValidDoubleExpression())
+                        if (sender2.Text.IsValidDoubleExpression())
                         {
-                            c.SpecificRejections[k] = (sender2 as TextBox).Text.ParseExpressionToDouble();
+                            c.SpecificRejections[k] = sender2.Text.ParseExpressionToDouble();
                             CallSolverIfNeededRO();
                         }
                     });
@@ -871,7 +871,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
         {
             // Copies through SaveData, so it carries the same access-level requirement.
             var obj = new ReverseOsmosisUnitOperation();
-            ((ICustomXMLSerialization)obj).LoadData(SaveData());
+            obj.LoadData(SaveData());
             return obj;
         }
 
