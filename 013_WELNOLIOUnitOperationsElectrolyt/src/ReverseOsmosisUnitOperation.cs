@@ -167,12 +167,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             double[] brineC_guess = BuildSoluteArray(feedC_polarized, soluteIndices, nc);
             // Starts at zero. Each pass then fills it with the osmotic pressure of the permeate
             // concentrations, and it is reported as PermeateOsmoticPressure.
-            double pi_brine_surface = 0;
-            double pi_brine_bulk = OsmoticPressureModel.Compute(brineC_guess, T);
+            double pi_perm = 0;
+            double pi_brine_surface = OsmoticPressureModel.Compute(brineC_guess, T);
 
             // Net driving pressure at surface: TMP - (π_brine_surface - π_perm)
             // π_perm = 0 (permeate side assumed pure water)
-            double NDP_surface = Math.Max(TMP - (pi_brine_bulk - pi_brine_surface), 0.0);
+            double NDP_surface = Math.Max(TMP - (pi_brine_surface - pi_perm), 0.0);
 
             // Permeate molar flow (mol/s) per compound
             double[] permMolar = new double[nc];
@@ -206,15 +206,15 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
                 }
 
                 // Recompute permeate osmotic pressure
-                double[] permC_occ = BuildSoluteArray(permMolar, soluteIndices, nc);
-                pi_brine_surface = OsmoticPressureModel.Compute(permC_occ, T);
+                double[] permC = BuildSoluteArray(permMolar, soluteIndices, nc);
+                pi_perm = OsmoticPressureModel.Compute(permC, T);
 
                 // Recompute NDP
                 double[] feedPolarized = new double[nc];
                 for (int i = 0; i < nc; i++)
                     feedPolarized[i] = c_all[i] * cpFactor;
-                pi_brine_bulk = OsmoticPressureModel.Compute(BuildSoluteArray(feedPolarized, soluteIndices, nc), T);
-                NDP_surface = Math.Max(TMP - (pi_brine_bulk - pi_brine_surface), 0.0);
+                pi_brine_surface = OsmoticPressureModel.Compute(BuildSoluteArray(feedPolarized, soluteIndices, nc), T);
+                NDP_surface = Math.Max(TMP - (pi_brine_surface - pi_perm), 0.0);
             }
 
             // Final water permeate flux
@@ -314,7 +314,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
             {
                 FeedOsmoticPressure = pi_feed,
                 BrineOsmoticPressure = pi_brine_final,
-                PermeateOsmoticPressure = pi_brine_surface,
+                PermeateOsmoticPressure = pi_perm,
                 NetDrivingPressure = NDP_surface,
                 WaterFlux = permWaterFlux,
                 PermeateFlow = waterPermFlux,
