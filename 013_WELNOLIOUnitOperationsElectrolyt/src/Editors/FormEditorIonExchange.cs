@@ -42,7 +42,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
         private const string P_BEDVOL     = "BedVolume";
         private const string P_OPMODE     = "OperationMode";
         private const string P_NSTAGES    = "NumberOfStages";
-        private const string P_REGION     = "RegenerantIon";
+        private const string P_REGEN_ION  = "RegenerantIon";
         private const string P_FLOWRATE   = "DesignFlowRate";
 
         private System.ComponentModel.IContainer components;
@@ -238,7 +238,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                 "", !isStaged);
 
             // ── Regenerant ────────────────────────────────────────────────────
-            AddComboRow(gridInput, "Regenerant Ion", P_REGION,
+            AddComboRow(gridInput, "Regenerant Ion", P_REGEN_ION,
                 new[] { "H⁺ (Acid)", "Na⁺ (Salt)", "OH⁻ (Alkali)", "Cl⁻ (Brine)" },
                 (int)SimObject.Config.RegenerantIon);
 
@@ -506,7 +506,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                     if (int.TryParse(value, out int ns))
                         SimObject.Config.NumberOfStages = Math.Max(1, ns);
                     break;
-                case P_REGION:
+                case P_REGEN_ION:
                     SimObject.Config.RegenerantIon = (IXRegenerantIon)Array.IndexOf(
                         new[] { "H⁺ (Acid)", "Na⁺ (Salt)", "OH⁻ (Alkali)", "Cl⁻ (Brine)" }, value);
                     break;
