@@ -198,10 +198,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
             AddComboRow(gridInput, "Use Inlet Temperature", P_USEIT,
                 new[] { "Yes", "No" }, SimObject.Config.UseInletTemperature ? 0 : 1);
 
-            var tRow = SimObject.Config.OutletTemperature;
             // Values are shown in the flowsheet's unit system and written back in SI on edit. Both
             // directions use the units captured in UpdateInfo.
-            var tOut = Converter.ConvertFromSI(units.temperature, tRow);
+            var tOut = Converter.ConvertFromSI(units.temperature, SimObject.Config.OutletTemperature);
             // Formatting with the invariant culture matches the invariant parse in
             // gridInput_CellValueChanged, so a value round-trips on any locale.
             AddTextRow(gridInput, "Outlet Temperature", P_TOUT,
@@ -212,8 +211,7 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
             AddComboRow(gridInput, "Use Inlet Pressure", P_USEP,
                 new[] { "Yes", "No" }, SimObject.Config.UseInletPressure ? 0 : 1);
 
-            var pVal = SimObject.Config.FixedPressure;
-            var pOut = Converter.ConvertFromSI(units.pressure, pVal);
+            var pOut = Converter.ConvertFromSI(units.pressure, SimObject.Config.FixedPressure);
             AddTextRow(gridInput, "Outlet Pressure", P_PFIX,
                 pOut.ToString(nf, CultureInfo.InvariantCulture),
                 units.pressure,
