@@ -338,25 +338,25 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
                 return;
             }
 
-            bl("Feed Osmotic Pressure",   r.FeedOsmoticPressure,  units.pressure, convertP: true);
-            bl("Brine Osmotic Pressure",  r.BrineOsmoticPressure, units.pressure, convertP: true);
-            bl("Net Driving Pressure",    r.NetDrivingPressure,   units.pressure, convertP: true);
+            AddResultRow("Feed Osmotic Pressure",   r.FeedOsmoticPressure,  units.pressure, convertP: true);
+            AddResultRow("Brine Osmotic Pressure",  r.BrineOsmoticPressure, units.pressure, convertP: true);
+            AddResultRow("Net Driving Pressure",    r.NetDrivingPressure,   units.pressure, convertP: true);
             // A flux in m/s becomes L/(m²·h) through 3600 s/h × 1000 L/m³ = 3.6e6. For example,
             // 1e-5 becomes 36.
-            bl("Water Flux",              r.WaterFlux,            "L/(m²·h)",     scale: 3.6e6);
+            AddResultRow("Water Flux",              r.WaterFlux,            "L/(m²·h)",     scale: 3.6e6);
             // Recovery and salt passage are stored as fractions, so 0.45 shows as 45 %.
-            bl("Recovery",                r.Recovery * 100,       "%");
-            bl("Salt Passage",            r.SaltPassage * 100,    "%");
+            AddResultRow("Recovery",                r.Recovery * 100,       "%");
+            AddResultRow("Salt Passage",            r.SaltPassage * 100,    "%");
             // Flows are in m³/s and shown in m³/h, so 0.001 becomes 3.6.
-            bl("Permeate Flow",           r.PermeateFlow * 3600,  "m³/h");
-            bl("Brine Flow",              r.BrineFlow * 3600,     "m³/h");
-            bl("Energy Consumption",      Converter.ConvertFromSI(units.heatflow, r.EnergyConsumption / 1000.0),
-               units.heatflow);
+            AddResultRow("Permeate Flow",           r.PermeateFlow * 3600,  "m³/h");
+            AddResultRow("Brine Flow",              r.BrineFlow * 3600,     "m³/h");
+            AddResultRow("Energy Consumption",      Converter.ConvertFromSI(units.heatflow, r.EnergyConsumption / 1000.0),
+                         units.heatflow);
 
             ApplyTooltips(gridOutput, _tooltipResults);
         }
 
-        private void bl(string name, double valSI, string unit, bool convertP = false, double scale = 1.0)
+        private void AddResultRow(string name, double valSI, string unit, bool convertP = false, double scale = 1.0)
         {
             // NaN is passed through unchanged so it shows as "—". When convertP is true, scale is
             // ignored.
