@@ -66,12 +66,11 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             // Changing an element does not persist until the array is assigned back.
             get
             {
-                var ie = new double[] {
+                return new double[] {
                     GetParameterValue("IsentropicEfficiency_1", 0.75),
                     GetParameterValue("IsentropicEfficiency_2", 0.75),
                     GetParameterValue("IsentropicEfficiency_3", 0.75)
                 };
-                return ie;
             }
             set
             {
@@ -88,12 +87,11 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
         {
             get
             {
-                var me = new double[] {
+                return new double[] {
                     GetParameterValue("MechanicalEfficiency_1", 0.95),
                     GetParameterValue("MechanicalEfficiency_2", 0.95),
                     GetParameterValue("MechanicalEfficiency_3", 0.95)
                 };
-                return me;
             }
             set
             {
@@ -198,12 +196,11 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
         {
             get
             {
-                var cr = new double[] {
+                return new double[] {
                     GetParameterValue("ClearanceRatio_1", 0.05),
                     GetParameterValue("ClearanceRatio_2", 0.05),
                     GetParameterValue("ClearanceRatio_3", 0.05)
                 };
-                return cr;
             }
             set
             {
@@ -218,12 +215,11 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
         {
             get
             {
-                var cs = new double[] {
+                return new double[] {
                     GetParameterValue("CompressorSpeed_1", 3000.0),
                     GetParameterValue("CompressorSpeed_2", 3000.0),
                     GetParameterValue("CompressorSpeed_3", 3000.0)
                 };
-                return cs;
             }
             set
             {
