@@ -159,27 +159,27 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
             // Both grids use cell1 as the column template, so their rows list material streams.
             gridFeeds.Rows.Clear();
             int idx = 0;
-            foreach (var qp in SimObject.GraphicObject.InputConnectors)
+            foreach (var cp in SimObject.GraphicObject.InputConnectors)
             {
                 // Column 0 holds the connector index as an int. gridFeeds_CellValueChanged casts
                 // it back to index InputConnectors, so it must stay an int.
                 gridFeeds.Rows.Add(new object[]
                 {
                     idx,
-                    qp.ConnectorName,
-                    qp.IsAttached ? qp.AttachedConnector.AttachedFrom.Tag : ""
+                    cp.ConnectorName,
+                    cp.IsAttached ? cp.AttachedConnector.AttachedFrom.Tag : ""
                 });
 
                 // Energy ports get their own combo cell listing energy streams. This replaces the
                 // material-stream template cell in the row just added.
-                if (qp.IsEnergyConnector && idx < gridFeeds.Rows.Count)
+                if (cp.IsEnergyConnector && idx < gridFeeds.Rows.Count)
                 {
                     var c = new DataGridViewComboBoxCell();
                     c.Items.Add("");
                     // Skip(1) drops cell2's leading empty entry, because this cell already has
                     // one.
                     c.Items.AddRange(cell2.Items.Cast<object>().Skip(1).ToArray());
-                    c.Value = qp.IsAttached ? qp.AttachedConnector.AttachedFrom.Tag : "";
+                    c.Value = cp.IsAttached ? cp.AttachedConnector.AttachedFrom.Tag : "";
                     gridFeeds.Rows[gridFeeds.Rows.Count - 1].Cells[2] = c;
                 }
                 idx++;
@@ -187,13 +187,13 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
 
             gridProducts.Rows.Clear();
             idx = 0;
-            foreach (var qp in SimObject.GraphicObject.OutputConnectors)
+            foreach (var cp in SimObject.GraphicObject.OutputConnectors)
             {
                 gridProducts.Rows.Add(new object[]
                 {
                     idx,
-                    qp.ConnectorName,
-                    qp.IsAttached ? qp.AttachedConnector.AttachedTo.Tag : ""
+                    cp.ConnectorName,
+                    cp.IsAttached ? cp.AttachedConnector.AttachedTo.Tag : ""
                 });
                 idx++;
             }
