@@ -638,13 +638,12 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
 
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            var val = value;
             var myGO = SimObject.GraphicObject;
             var flowsheet = SimObject.GetFlowsheet();
 
             // Choosing the empty entry on an attached port only disconnects it. Choosing the empty
             // entry on a free port changes nothing.
-            if (connector.IsAttached && val == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -661,9 +660,9 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller.Editors
                 return;
             }
 
-            if (val == "") return;
+            if (value == "") return;
             // The grid stores tags, so the target is looked up by tag.
-            var targetGO = flowsheet.GetFlowsheetSimulationObject(val).GraphicObject;
+            var targetGO = flowsheet.GetFlowsheetSimulationObject(value).GraphicObject;
 
             if (direction == "In")
             {
