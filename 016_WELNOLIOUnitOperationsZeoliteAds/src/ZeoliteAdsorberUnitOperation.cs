@@ -421,7 +421,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             if (MW <= 0) return 0.0;
 
             // Cross-section π/4·D². Example: D = 1 m gives 0.785 m².
-            double A = 0.7853981633974483 * D * D;
+            double A = Math.PI / 4.0 * D * D;
             // Superficial velocity per bed, with the volumetric flow split evenly across
             // NumberOfBeds. Example: 10 mol/s at 0.029 kg/mol and 1.2 kg/m³ is 0.242 m³/s; one bed
             // of 0.785 m² gives about 0.31 m/s.
