@@ -192,9 +192,9 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             double nAdsPurgeTotal = 0.0;
             foreach (var d in nAdsPurge) nAdsPurgeTotal += d;
             double nPurgeCount = nPurgeThrough + nAdsPurgeTotal;
-            var nPurgePost   = new double[n];
+            var yPurge       = new double[n];
             for (int i = 0; i < n; i++)
-                nPurgePost[i] = nPurgeCount > 0.0 ? (nDilute[i] + nAdsPurge[i]) / nPurgeCount : 0.0;
+                yPurge[i] = nPurgeCount > 0.0 ? (nDilute[i] + nAdsPurge[i]) / nPurgeCount : 0.0;
 
             var stepD = new CycleStepResult
             {
@@ -203,7 +203,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
                 EndPressure   = P_des,
                 MolesExchanged = nPurgeCount
             };
-            for (int i = 0; i < n; i++) stepD.Composition[componentData[i].ComponentName] = nPurgePost[i];
+            for (int i = 0; i < n; i++) stepD.Composition[componentData[i].ComponentName] = yPurge[i];
             results.CycleSteps.Add(stepD);
 
             // ── Overall stream balances ───────────────────────────────────────
@@ -211,7 +211,7 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber
             var desorbateFlows = new double[n];
             // Step moles divided by t_cycle give flows averaged over the whole cycle.
             for (int i = 0; i < n; i++)
-                desorbateFlows[i] = (nBD * yBD[i] + nPurgeCount * nPurgePost[i]) / t_cycle;
+                desorbateFlows[i] = (nBD * yBD[i] + nPurgeCount * yPurge[i]) / t_cycle;
 
             // Raffinate = feed-step product less the part used as purge gas (mol/s)
             var raffinateFlows = new double[n];
