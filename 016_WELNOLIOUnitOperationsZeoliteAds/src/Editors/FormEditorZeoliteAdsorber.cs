@@ -710,11 +710,10 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
 
         private void ConnectionChanged(IConnectionPoint connector, string direction, string value)
         {
-            string a = value;
             var mygraphic = SimObject.GraphicObject;
             var flowsheet = SimObject.GetFlowsheet();
 
-            if (connector.IsAttached && a == "")
+            if (connector.IsAttached && value == "")
             {
                 try
                 {
@@ -728,10 +727,10 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
                 return;
             }
 
-            if (a == "") return;
+            if (value == "") return;
 
             // The chosen stream is looked up by the tag text taken from the combo.
-            var otherGraphic = flowsheet.GetFlowsheetSimulationObject(a).GraphicObject;
+            var otherGraphic = flowsheet.GetFlowsheetSimulationObject(value).GraphicObject;
 
             if (direction == "In")
             {
