@@ -264,17 +264,17 @@ namespace WELNOLIO.UnitOperations.ZeoliteAdsorber.Editors
                 lblConnectedTo.Text = SimObject.FlowSheet.SimulationObjects[SimObject.AttachedAdjustId].GraphicObject.Tag;
 
             // ── Connection combos ─────────────────────────────────
-            var pp = new DataGridViewComboBoxCell();
+            var cellTpl = new DataGridViewComboBoxCell();
             // The empty first item is how a connection is cleared: ConnectionChanged treats an
             // empty value as a disconnect.
-            pp.Items.Add("");
-            pp.Items.AddRange(SimObject.FlowSheet.SimulationObjects.Values
+            cellTpl.Items.Add("");
+            cellTpl.Items.AddRange(SimObject.FlowSheet.SimulationObjects.Values
                 .Where(x => x.GraphicObject.ObjectType == ObjectType.MaterialStream)
                 .Select(x => x.GraphicObject.Tag)
                 .ToArray());
 
-            ((DataGridViewComboBoxColumn)gridFeeds.Columns[2]).CellTemplate    = pp;
-            ((DataGridViewComboBoxColumn)gridProducts.Columns[2]).CellTemplate = pp;
+            ((DataGridViewComboBoxColumn)gridFeeds.Columns[2]).CellTemplate    = cellTpl;
+            ((DataGridViewComboBoxColumn)gridProducts.Columns[2]).CellTemplate = cellTpl;
 
             gridFeeds.Rows.Clear();
             int i = 0;
