@@ -123,10 +123,8 @@ namespace WELNOLIO.UnitOperations.Refining.Alkylation
             WriteSingleSurrogateOutlet(purge,    purgeCompounds, Config.PurgeSurrogate,    mPurge     * 1000.0 / mwPurge, T, P);
 
             // Ratio + heat release metrics
-            double iLoad = mIso;
-            double oLoad = mOlef;
             // This is a mass ratio of the two feeds, and it is 0 when the olefin flow is 0.
-            double ratio = oLoad > 0 ? iLoad / oLoad : 0;
+            double ratio = mOlef > 0 ? mIso / mOlef : 0;
             // Duty is reacted olefin mass times the configured heat release. The energy stream
             // receives a thousandth of it, while Results keeps the undivided value.
             double dutyW = mOlefinReacted * Config.HeatReleasePerKgOlefin;
