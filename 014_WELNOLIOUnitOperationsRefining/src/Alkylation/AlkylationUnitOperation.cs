@@ -132,7 +132,7 @@ namespace WELNOLIO.UnitOperations.Refining.Alkylation
             var qNode = this.GetEnergyStream();
             if (qNode != null)
             {
-                (qNode as EnergyStream).EnergyFlow = dutyW / 1000.0;
+                qNode.EnergyFlow = dutyW / 1000.0;
                 qNode.GraphicObject.Calculated = true;
             }
 
@@ -208,7 +208,7 @@ namespace WELNOLIO.UnitOperations.Refining.Alkylation
             // Only the two outlets are cleared. The inlets are left untouched.
             for (int i = 0; i < 2; i++) this.GetOutletMaterialStream(i)?.ClearAllProps();
             var q = this.GetEnergyStream();
-            if (q != null) (q as EnergyStream).EnergyFlow = 0.0;
+            if (q != null) q.EnergyFlow = 0.0;
         }
 
         public override List<XElement> SaveData()
