@@ -382,11 +382,11 @@ namespace WELNOLIO.UnitOperations.Refining.Alkylation
                 {
                     try
                     {
-                        var msg = WELNOLIO.UnitOperations.Refining.Properties.Resources.alkylation;
-                        if (msg != null)
+                        var bmp = WELNOLIO.UnitOperations.Refining.Properties.Resources.alkylation;
+                        if (bmp != null)
                         {
                             _imagePath = System.IO.Path.GetTempFileName();
-                            msg.Save(_imagePath, System.Drawing.Imaging.ImageFormat.Png);
+                            bmp.Save(_imagePath, System.Drawing.Imaging.ImageFormat.Png);
                             using (var stream = new System.IO.FileStream(_imagePath, System.IO.FileMode.Open))
                             using (var bitmap = SKBitmap.Decode(stream))
                                 _image = SKImage.FromBitmap(bitmap);
