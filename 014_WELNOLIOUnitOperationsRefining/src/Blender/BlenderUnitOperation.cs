@@ -339,11 +339,11 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
                 {
                     try
                     {
-                        var imagestr = WELNOLIO.UnitOperations.Refining.Properties.Resources.blender;
-                        if (imagestr != null)
+                        var bmp = WELNOLIO.UnitOperations.Refining.Properties.Resources.blender;
+                        if (bmp != null)
                         {
                             _imagePath = Path.GetTempFileName();
-                            imagestr.Save(_imagePath, System.Drawing.Imaging.ImageFormat.Png);
+                            bmp.Save(_imagePath, System.Drawing.Imaging.ImageFormat.Png);
                             using (var fs = new FileStream(_imagePath, FileMode.Open))
                             using (var bitmap = SKBitmap.Decode(fs))
                                 _image = SKImage.FromBitmap(bitmap);
