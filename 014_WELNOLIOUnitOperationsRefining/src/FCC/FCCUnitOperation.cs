@@ -818,9 +818,9 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
                             _imagePath = Path.GetTempFileName();
                             bmp.Save(_imagePath, System.Drawing.Imaging.ImageFormat.Png);
                             using (var stream = new FileStream(_imagePath, FileMode.Open))
-                            using (var surface = SKBitmap.Decode(stream))
+                            using (var bitmap = SKBitmap.Decode(stream))
                             {
-                                _image = SKImage.FromBitmap(surface);
+                                _image = SKImage.FromBitmap(bitmap);
                             }
                         }
                     }
@@ -863,23 +863,23 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
         public override object GetIconBitmap()
         {
             // Icons are rendered at 64×64 from the same vector drawing as the flowsheet.
-            using (var surface = new SKBitmap(new SKImageInfo(64, 64)))
-            using (var canvas = new SKCanvas(surface))
+            using (var bitmap = new SKBitmap(new SKImageInfo(64, 64)))
+            using (var canvas = new SKCanvas(bitmap))
             {
                 canvas.Clear(SKColors.Transparent);
                 DrawFccIcon(canvas, 0, 0, 64, 64);
-                return SkiaSharp.Views.Desktop.Extensions.ToBitmap(SKImage.FromBitmap(surface));
+                return SkiaSharp.Views.Desktop.Extensions.ToBitmap(SKImage.FromBitmap(bitmap));
             }
         }
 
         public override byte[] GetIconBitmapBytes()
         {
-            using (var surface = new SKBitmap(new SKImageInfo(64, 64)))
-            using (var canvas = new SKCanvas(surface))
+            using (var bitmap = new SKBitmap(new SKImageInfo(64, 64)))
+            using (var canvas = new SKCanvas(bitmap))
             {
                 canvas.Clear(SKColors.Transparent);
                 DrawFccIcon(canvas, 0, 0, 64, 64);
-                using (var image = SKImage.FromBitmap(surface))
+                using (var image = SKImage.FromBitmap(bitmap))
                 using (var data = image.Encode(SKEncodedImageFormat.Png, 100))
                     return data.ToArray();
             }

@@ -634,8 +634,8 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU
                             _imagePath = System.IO.Path.GetTempFileName();
                             bmp.Save(_imagePath, System.Drawing.Imaging.ImageFormat.Png);
                             using (var fs = new System.IO.FileStream(_imagePath, System.IO.FileMode.Open))
-                            using (var d = SkiaSharp.SKBitmap.Decode(fs))
-                                _image = SKImage.FromBitmap(d);
+                            using (var skBitmap = SkiaSharp.SKBitmap.Decode(fs))
+                                _image = SKImage.FromBitmap(skBitmap);
                         }
                     }
                     catch { }
