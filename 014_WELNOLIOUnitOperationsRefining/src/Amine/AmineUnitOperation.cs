@@ -144,10 +144,10 @@ namespace WELNOLIO.UnitOperations.Refining.Amine
             if (!h2sCompoundPresent && syntheticSulfurExceedsExplicit > 0.0)
                 throw new InvalidOperationException("Feed carries WtPctSulfur but the H₂S compound '" + Config.H2SCompound + "' is not in the compound list. Add it to the flowsheet.");
 
-            // mIn_outMol holds the acid gas flows and mOut_outMol the sweet gas flows, both in
+            // acidMol holds the acid gas flows and sweetMol the sweet gas flows, both in
             // mol/s per compound key.
-            var mIn_outMol = new Dictionary<string, double>();
-            var mOut_outMol = new Dictionary<string, double>();
+            var acidMol = new Dictionary<string, double>();
+            var sweetMol = new Dictionary<string, double>();
             double outMass_kgs = 0, acidMass_kgs = 0;
             foreach (string k in compoundKeys)
             {
@@ -166,17 +166,17 @@ namespace WELNOLIO.UnitOperations.Refining.Amine
                 }
                 // Both dictionaries get every key, because WriteOutlet indexes them for all
                 // compoundKeys without checking.
-                mIn_outMol[k] = mInto_amine_nonSulfur;
-                mOut_outMol[k] = mSlipped_nonSulfur;
+                acidMol[k] = mInto_amine_nonSulfur;
+                sweetMol[k] = mSlipped_nonSulfur;
                 outMass_kgs += mSlipped_nonSulfur * mw;
                 acidMass_kgs += mInto_amine_nonSulfur * mw;
             }
 
             // Outlets
-            WriteOutlet(sweet, compoundKeys, mOut_outMol, T, P, compLookup, true, 0.0);
+            WriteOutlet(sweet, compoundKeys, sweetMol, T, P, compLookup, true, 0.0);
             // Sweet gas keeps feed temperature and pressure. Acid gas takes
             // Config.OperatingPressure when positive, otherwise the feed pressure.
-            WriteOutlet(acid, compoundKeys, mIn_outMol, T, Config.OperatingPressure > 0 ? Config.OperatingPressure : P, compLookup, false, 0.0);
+            WriteOutlet(acid, compoundKeys, acidMol, T, Config.OperatingPressure > 0 ? Config.OperatingPressure : P, compLookup, false, 0.0);
 
             // Amine circulation + removal accounting
             double H2S_removed_kgs = syntheticSulfurExceedsExplicit + (h2sCompoundPresent ? H2S_molar_in * pH2S * MW_H2S : 0);
@@ -198,7 +198,7 @@ namespace WELNOLIO.UnitOperations.Refining.Amine
                 // Only the H₂S left in the sweet gas counts, as sulfur mass. For example, 1 mol/s
                 // at 0.995 leaves 0.005 mol/s × 0.032065 ≈ 0.00016 kg/s, which is 0.0016 wt% of a
                 // 10 kg/s sweet gas.
-                if (h2sK != null && mOut_outMol.TryGetValue(h2sK, out double left))
+                if (h2sK != null && sweetMol.TryGetValue(h2sK, out double left))
                     sweetSulfurWt = 100.0 * (left * MW_S) / outMass_kgs;
             }
 
