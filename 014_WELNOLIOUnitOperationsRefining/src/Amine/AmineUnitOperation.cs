@@ -634,7 +634,7 @@ namespace WELNOLIO.UnitOperations.Refining.Amine
         {
             // Goes through SaveData, so the same access level rule applies.
             var obj = new AmineUnitOperation();
-            ((ICustomXMLSerialization)obj).LoadData(SaveData());
+            obj.LoadData(SaveData());
             return obj;
         }
     }

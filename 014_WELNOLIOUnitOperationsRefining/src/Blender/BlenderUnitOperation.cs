@@ -556,7 +556,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
         public override object CloneXML()
         {
             var clone = new BlenderUnitOperation();
-            ((ICustomXMLSerialization)clone).LoadData(SaveData());
+            clone.LoadData(SaveData());
             return clone;
         }
     }

@@ -1127,7 +1127,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR
         {
             // This goes through SaveData, so it throws under the same access-level check.
             var obj = new HCRUnitOperation();
-            ((ICustomXMLSerialization)obj).LoadData(this.SaveData());
+            obj.LoadData(this.SaveData());
             return obj;
         }
     }

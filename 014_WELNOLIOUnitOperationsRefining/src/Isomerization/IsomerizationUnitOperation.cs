@@ -894,7 +894,7 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization
         public override object CloneXML()
         {
             var clone = new IsomerizationUnitOperation();
-            ((ICustomXMLSerialization)clone).LoadData(SaveData());
+            clone.LoadData(SaveData());
             return clone;
         }
     }
