@@ -605,19 +605,19 @@ namespace WELNOLIO.UnitOperations.Refining.Amine
 
         public void PopulateEditorPanel(object ctner)
         {
-            var eto = (DynamicLayout)ctner;
+            var container = (DynamicLayout)ctner;
             var nf = FlowSheet.FlowsheetOptions.NumberFormat;
-            WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(eto, "Shortcut Amine Treater");
-            WELNOLIO.UI.Shared.Common.CreateAndAddDescriptionRow(eto, "Sour gas → sweet gas + acid gas; H2S/CO2 removal by fraction.", false);
-            WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(eto, "Configuration");
-            WELNOLIO.UI.Shared.Common.CreateAndAddButtonRow(eto, "Amine Parameters...", null, (btn, e) =>
+            WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(container, "Shortcut Amine Treater");
+            WELNOLIO.UI.Shared.Common.CreateAndAddDescriptionRow(container, "Sour gas → sweet gas + acid gas; H2S/CO2 removal by fraction.", false);
+            WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(container, "Configuration");
+            WELNOLIO.UI.Shared.Common.CreateAndAddButtonRow(container, "Amine Parameters...", null, (btn, e) =>
             {
                 // Built at click time, so it shows the current Config and Results.
                 var layout = EtoEditorHelpers.BuildConfigLayout(Config, nf, FlowSheet, "Amine Parameters");
                 WELNOLIO.UI.Shared.Common.GetDefaultEditorForm("Amine Parameters", 560, 520, layout).Show();
             });
-            WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(eto, "Results");
-            WELNOLIO.UI.Shared.Common.CreateAndAddButtonRow(eto, "View Results...", null, (btn, e) =>
+            WELNOLIO.UI.Shared.Common.CreateAndAddLabelRow(container, "Results");
+            WELNOLIO.UI.Shared.Common.CreateAndAddButtonRow(container, "View Results...", null, (btn, e) =>
             {
                 var layout = EtoEditorHelpers.BuildResultsLayout(Results, nf, "Amine Results");
                 WELNOLIO.UI.Shared.Common.GetDefaultEditorForm("Amine Results", 560, 520, layout).Show();
