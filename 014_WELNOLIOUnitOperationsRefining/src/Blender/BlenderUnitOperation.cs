@@ -80,7 +80,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
             // accumulated for every name seen, but only these names are written to the outlet.
             List<string> compoundNames = inlets[0].Phases[0].Compounds.Keys.ToList();
             Dictionary<string, double> compoundMolarFlows = new Dictionary<string, double>();
-            Dictionary<string, ICompound> compoundFactories = new Dictionary<string, ICompound>();
+            Dictionary<string, ICompound> outletCompounds = new Dictionary<string, ICompound>();
             string[] keys = ContaminantKeys.All.Concat(ContaminantKeys.PNA).ToArray();
             Dictionary<string, double[]> keyFlows = new Dictionary<string, double[]>();
 
@@ -158,11 +158,11 @@ namespace WELNOLIO.UnitOperations.Refining.Blender
                     if (!outlet.Phases[p].Compounds.ContainsKey(cname) || !(compoundMolarFlows[cname] > 0)) continue;
                     for (int k = 0; k < keys.Length; k++)
                         ContaminantKeys.Set(outlet.Phases[p].Compounds[cname], keys[k], keyFlows[cname][k] / compoundMolarFlows[cname]);
-                    if (p == 0) compoundFactories[cname] = outlet.Phases[0].Compounds[cname];
+                    if (p == 0) outletCompounds[cname] = outlet.Phases[0].Compounds[cname];
                 }
             }
 
-            var pool = ContaminantAggregator.Aggregate(compoundMolarFlows, compoundFactories);
+            var pool = ContaminantAggregator.Aggregate(compoundMolarFlows, outletCompounds);
 
             Results = new BlenderResults
             {
