@@ -405,9 +405,9 @@ namespace WELNOLIO.UnitOperations.Refining.Claus
             GraphicObject.EnergyConnector.Active = true;
         }
 
-        public void Draw(object gg)
+        public void Draw(object g)
         {
-            var g = (SkiaSharp.SKCanvas)gg;
+            var canvas = (SkiaSharp.SKCanvas)g;
 
             if (GraphicObject.DrawMode == 2)
             {
@@ -431,7 +431,7 @@ namespace WELNOLIO.UnitOperations.Refining.Claus
                     catch { }
                     if (_image is null)
                     {
-                        DrawClausIcon(g, GraphicObject.X, GraphicObject.Y, GraphicObject.Width, GraphicObject.Height);
+                        DrawClausIcon(canvas, GraphicObject.X, GraphicObject.Y, GraphicObject.Width, GraphicObject.Height);
                         return;
                     }
                 }
@@ -439,7 +439,7 @@ namespace WELNOLIO.UnitOperations.Refining.Claus
                 // still exists.
                 try { if (System.IO.File.Exists(_imagePath)) System.IO.File.Delete(_imagePath); } catch { }
                 using (var p = new SkiaSharp.SKPaint { IsAntialias = WELNOLIO.GlobalSettings.Settings.DrawingAntiAlias, FilterQuality = SkiaSharp.SKFilterQuality.High })
-                    g.DrawImage(_image,
+                    canvas.DrawImage(_image,
                         new SkiaSharp.SKRect(GraphicObject.X, GraphicObject.Y,
                                               GraphicObject.X + GraphicObject.Width,
                                               GraphicObject.Y + GraphicObject.Height), p);
@@ -449,12 +449,12 @@ namespace WELNOLIO.UnitOperations.Refining.Claus
                 // The silhouette flag is static. Finally resets it so later icons don't stay in
                 // silhouette mode if drawing throws.
                 WELNOLIO.UnitOperations.Refining.Shared.IconDrawing.SilhouetteMode = true;
-                try { DrawClausIcon(g, GraphicObject.X, GraphicObject.Y, GraphicObject.Width, GraphicObject.Height); }
+                try { DrawClausIcon(canvas, GraphicObject.X, GraphicObject.Y, GraphicObject.Width, GraphicObject.Height); }
                 finally { WELNOLIO.UnitOperations.Refining.Shared.IconDrawing.SilhouetteMode = false; }
             }
             else
             {
-                DrawClausIcon(g, GraphicObject.X, GraphicObject.Y, GraphicObject.Width, GraphicObject.Height);
+                DrawClausIcon(canvas, GraphicObject.X, GraphicObject.Y, GraphicObject.Width, GraphicObject.Height);
             }
         }
 
