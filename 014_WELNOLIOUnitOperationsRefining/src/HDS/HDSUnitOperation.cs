@@ -140,13 +140,13 @@ namespace WELNOLIO.UnitOperations.Refining.HDS
             var compoundNames = feed.Phases[0].Compounds.Keys.ToList();
             // The overall composition is indexed with the same i as the Phases[0] compound keys,
             // so this pairing relies on both lists being in the same order.
-            var w = feed.GetOverallComposition();
+            var z = feed.GetOverallComposition();
             var compoundMap = new Dictionary<string, WELNOLIO.Interfaces.ICompound>();
             var molesIn = new Dictionary<string, double>();
             for (int i = 0; i < compoundNames.Count; i++)
             {
                 compoundMap[compoundNames[i]] = feed.Phases[0].Compounds[compoundNames[i]];
-                molesIn[compoundNames[i]] = w[i] * F;
+                molesIn[compoundNames[i]] = z[i] * F;
             }
 
             var inlet = ContaminantAggregator.Aggregate(molesIn, compoundMap);
