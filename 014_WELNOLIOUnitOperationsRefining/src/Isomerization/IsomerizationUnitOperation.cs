@@ -126,20 +126,20 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization
             var compNames = inlet.Phases[0].Compounds.Keys.ToList();
             var overall = inlet.GetOverallComposition();
 
-            var compIDs = new Dictionary<string, WELNOLIO.Interfaces.ICompound>();
+            var compoundMap = new Dictionary<string, WELNOLIO.Interfaces.ICompound>();
             var feedFlows = new Dictionary<string, double>();
             for (int i = 0; i < compNames.Count; i++)
             {
-                compIDs[compNames[i]] = inlet.Phases[0].Compounds[compNames[i]];
+                compoundMap[compNames[i]] = inlet.Phases[0].Compounds[compNames[i]];
                 // This assumes the overall composition array follows the same order as the phase-0
                 // compound keys.
                 feedFlows[compNames[i]] = overall[i] * feedMolar;
             }
 
-            var feedCont = ContaminantAggregator.Aggregate(feedFlows, compIDs);
+            var feedCont = ContaminantAggregator.Aggregate(feedFlows, compoundMap);
 
             // ---- Feed PNA ---------------------------------------------
-            var feedPNA = FeedPNAAggregator.Aggregate(feedFlows, compIDs);
+            var feedPNA = FeedPNAAggregator.Aggregate(feedFlows, compoundMap);
 
             double baseYield = Config.BaseIsomerate + Config.BaseLightEnds;
             // Base yields are rescaled to fractions of their own sum, so they need not add to 1.
@@ -207,11 +207,11 @@ namespace WELNOLIO.UnitOperations.Refining.Isomerization
 
                 // A surrogate must be one of the feed's compounds, because the outlets are built
                 // from the same compound list and the molar weight comes from the feed entry.
-                if (!compIDs.TryGetValue(surrogates[i], out var cid) || cid?.ConstantProperties == null)
+                if (!compoundMap.TryGetValue(surrogates[i], out var compound) || compound?.ConstantProperties == null)
                     throw new InvalidOperationException(
                         $"Surrogate compound '{surrogates[i]}' (for {_outletNames[i]}) was not found in the feed compound list.");
 
-                surrogateMolecularWeights[i] = cid.ConstantProperties.Molar_Weight;
+                surrogateMolecularWeights[i] = compound.ConstantProperties.Molar_Weight;
                 if (surrogateMolecularWeights[i] <= 0.0)
                     throw new InvalidOperationException(
                         $"Surrogate compound '{surrogates[i]}' has a non-positive molecular weight.");
