@@ -463,11 +463,11 @@ namespace WELNOLIO.UnitOperations.Refining.FCC
 
                 // mass[i] in kg/s × 1000 / MW in g/mol gives mol/s. Example: 10 kg/s of a
                 // surrogate with MW 100 gives 100 mol/s.
-                var surrogateKmol = outletMW[i] > 0
+                var surrogateMoles = outletMW[i] > 0
                     ? mass[i] * 1000.0 / outletMW[i]
                     : 0.0;
-                s.SetOverallCompoundMolarFlow(surrogates[i], surrogateKmol);
-                s.SetMolarFlow(surrogateKmol);
+                s.SetOverallCompoundMolarFlow(surrogates[i], surrogateMoles);
+                s.SetMolarFlow(surrogateMoles);
                 // The solver flashes the outlet at the T and P set above.
                 s.SetFlashSpec("PT");
 
