@@ -295,14 +295,14 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
             }
             else if (!(value == ""))
             {
-                IGraphicObject graphicObject2 = flowsheet.GetFlowsheetSimulationObject(value).GraphicObject;
+                IGraphicObject other = flowsheet.GetFlowsheetSimulationObject(value).GraphicObject;
                 if (direction == "In")
                 {
                     // For an energy connector the link runs the other way: this object connects
                     // into input 0 of the selected object.
                     if (connector.IsEnergyConnector)
                     {
-                        if (graphicObject2.InputConnectors[0].IsAttached)
+                        if (other.InputConnectors[0].IsAttached)
                         {
                             flowsheet.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
                             return;
@@ -313,7 +313,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                             {
                                 flowsheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, graphicObject);
                             }
-                            flowsheet.ConnectObjects(graphicObject, graphicObject2, 0, 0);
+                            flowsheet.ConnectObjects(graphicObject, other, 0, 0);
                         }
                         catch (Exception ex)
                         {
@@ -324,7 +324,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                     {
                         // On a material inlet the selected stream feeds this object, so that
                         // stream's outlet 0 has to be free.
-                        if (graphicObject2.OutputConnectors[0].IsAttached)
+                        if (other.OutputConnectors[0].IsAttached)
                         {
                             flowsheet.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
                             return;
@@ -337,7 +337,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                             }
                             // Stream outlet 0 is wired to the inlet port that matches this row,
                             // found by its position in InputConnectors.
-                            flowsheet.ConnectObjects(graphicObject2, graphicObject, 0, graphicObject.InputConnectors.IndexOf(connector));
+                            flowsheet.ConnectObjects(other, graphicObject, 0, graphicObject.InputConnectors.IndexOf(connector));
                         }
                         catch (Exception ex)
                         {
@@ -350,7 +350,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                     // The selected stream's only inlet must be free. This check comes before the
                     // current link is removed, so a rejected selection leaves the existing outlet
                     // link in place.
-                    if (graphicObject2.InputConnectors[0].IsAttached)
+                    if (other.InputConnectors[0].IsAttached)
                     {
                         flowsheet.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
                         return;
@@ -361,7 +361,7 @@ namespace WELNOLIO.UnitOperations.Refining.Blender.Editor
                         {
                             flowsheet.DisconnectObjects(graphicObject, connector.AttachedConnector.AttachedTo);
                         }
-                        flowsheet.ConnectObjects(graphicObject, graphicObject2, graphicObject.OutputConnectors.IndexOf(connector), 0);
+                        flowsheet.ConnectObjects(graphicObject, other, graphicObject.OutputConnectors.IndexOf(connector), 0);
                     }
                     catch (Exception ex)
                     {

@@ -265,7 +265,7 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
 
         private void ConnectionChanged(WELNOLIO.Interfaces.IConnectionPoint connector, string direction, string value)
         {
-            var obj1 = SimObject.GraphicObject;
+            var gobj = SimObject.GraphicObject;
             var sheet = SimObject.GetFlowsheet();
             // Choosing the blank entry on a linked port only unlinks it. A blank entry on a free
             // port changes nothing.
@@ -273,23 +273,23 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
             {
                 try
                 {
-                    if (direction == "In") sheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, obj1);
-                    else sheet.DisconnectObjects(obj1, connector.AttachedConnector.AttachedTo);
+                    if (direction == "In") sheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, gobj);
+                    else sheet.DisconnectObjects(gobj, connector.AttachedConnector.AttachedTo);
                 }
                 catch (Exception ex) { sheet.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 sheet.UpdateInterface();
                 return;
             }
             if (value == "") return;
-            var obj2 = sheet.GetFlowsheetSimulationObject(value).GraphicObject;
+            var other = sheet.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
                 // The new stream is checked before the old feed is unlinked.
-                if (connector.IsEnergyConnector ? obj2.InputConnectors[0].IsAttached : obj2.OutputConnectors[0].IsAttached)
+                if (connector.IsEnergyConnector ? other.InputConnectors[0].IsAttached : other.OutputConnectors[0].IsAttached)
                 { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 if (connector.IsAttached)
                 {
-                    try { sheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, obj1); }
+                    try { sheet.DisconnectObjects(connector.AttachedConnector.AttachedFrom, gobj); }
                     catch (Exception ex) { sheet.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
                 // For an energy port the link goes from this unit to the selected object's inlet
@@ -297,24 +297,24 @@ namespace WELNOLIO.UnitOperations.Refining.Reformer.Editor
                 // connector's own index.
                 if (connector.IsEnergyConnector)
                 {
-                    if (obj2.InputConnectors[0].IsAttached) { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
-                    try { sheet.ConnectObjects(obj1, obj2, 0, 0); } catch (Exception ex) { sheet.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
+                    if (other.InputConnectors[0].IsAttached) { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                    try { sheet.ConnectObjects(gobj, other, 0, 0); } catch (Exception ex) { sheet.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
                 else
                 {
-                    if (obj2.OutputConnectors[0].IsAttached) { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
-                    try { sheet.ConnectObjects(obj2, obj1, 0, obj1.InputConnectors.IndexOf(connector)); } catch (Exception ex) { sheet.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
+                    if (other.OutputConnectors[0].IsAttached) { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                    try { sheet.ConnectObjects(other, gobj, 0, gobj.InputConnectors.IndexOf(connector)); } catch (Exception ex) { sheet.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
                 }
             }
             else
             {
                 // The target stream's inlet is checked before the current product is unlinked, so
                 // a rejected choice leaves the existing link in place.
-                if (obj2.InputConnectors[0].IsAttached) { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
+                if (other.InputConnectors[0].IsAttached) { sheet.ShowMessage("Selected object already connected.", Interfaces.IFlowsheet.MessageType.GeneralError); return; }
                 try
                 {
-                    if (connector.IsAttached) sheet.DisconnectObjects(obj1, connector.AttachedConnector.AttachedTo);
-                    sheet.ConnectObjects(obj1, obj2, obj1.OutputConnectors.IndexOf(connector), 0);
+                    if (connector.IsAttached) sheet.DisconnectObjects(gobj, connector.AttachedConnector.AttachedTo);
+                    sheet.ConnectObjects(gobj, other, gobj.OutputConnectors.IndexOf(connector), 0);
                 }
                 catch (Exception ex) { sheet.ShowMessage(ex.Message, Interfaces.IFlowsheet.MessageType.GeneralError); }
             }

@@ -340,11 +340,11 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             }
             if (value == "") return;
             // The stream is looked up by the tag shown in the combo.
-            var dobj2 = fs.GetFlowsheetSimulationObject(value).GraphicObject;
+            var other = fs.GetFlowsheetSimulationObject(value).GraphicObject;
             if (direction == "In")
             {
                 // The target stream is checked before the current feed is dropped.
-                if (connector.IsEnergyConnector ? dobj2.InputConnectors[0].IsAttached : dobj2.OutputConnectors[0].IsAttached)
+                if (connector.IsEnergyConnector ? other.InputConnectors[0].IsAttached : other.OutputConnectors[0].IsAttached)
                 {
                     fs.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
                     return;
@@ -358,24 +358,24 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
                 // free.
                 if (connector.IsEnergyConnector)
                 {
-                    if (dobj2.InputConnectors[0].IsAttached)
+                    if (other.InputConnectors[0].IsAttached)
                     {
                         fs.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
                         return;
                     }
-                    try { fs.ConnectObjects(thisObject, dobj2, 0, 0); }
+                    try { fs.ConnectObjects(thisObject, other, 0, 0); }
                     catch (Exception ex) { fs.ShowMessage(ex.Message, IFlowsheet.MessageType.GeneralError); }
                 }
                 else
                 {
                     // For a material feed the stream's outlet 0 must be free. The port index is
                     // the connector's position in InputConnectors.
-                    if (dobj2.OutputConnectors[0].IsAttached)
+                    if (other.OutputConnectors[0].IsAttached)
                     {
                         fs.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
                         return;
                     }
-                    try { fs.ConnectObjects(dobj2, thisObject, 0, thisObject.InputConnectors.IndexOf(connector)); }
+                    try { fs.ConnectObjects(other, thisObject, 0, thisObject.InputConnectors.IndexOf(connector)); }
                     catch (Exception ex) { fs.ShowMessage(ex.Message, IFlowsheet.MessageType.GeneralError); }
                 }
             }
@@ -383,7 +383,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
             {
                 // The target inlet is checked before the current product link is dropped, so a
                 // rejected choice keeps the existing connection.
-                if (dobj2.InputConnectors[0].IsAttached)
+                if (other.InputConnectors[0].IsAttached)
                 {
                     fs.ShowMessage("Selected object already connected.", IFlowsheet.MessageType.GeneralError);
                     return;
@@ -392,7 +392,7 @@ namespace WELNOLIO.UnitOperations.Refining.ShortcutCDU.Editor
                 {
                     if (connector.IsAttached)
                         fs.DisconnectObjects(thisObject, connector.AttachedConnector.AttachedTo);
-                    fs.ConnectObjects(thisObject, dobj2, thisObject.OutputConnectors.IndexOf(connector), 0);
+                    fs.ConnectObjects(thisObject, other, thisObject.OutputConnectors.IndexOf(connector), 0);
                 }
                 catch (Exception ex)
                 {
