@@ -417,8 +417,8 @@ Public Class RestrictionOrifice
         Dim margin As Single = CSng(Math.Min(w, h) * 0.05)
         Dim iconX As Single = x + margin
         Dim iconY As Single = y + margin
-        Dim iconWidth As Single = CSng(w - 2 * margin)
-        Dim iconHeight As Single = CSng(h - 2 * margin)
+        Dim iconWidth As Single = w - 2 * margin
+        Dim iconHeight As Single = h - 2 * margin
 
         ' Orifice plate approach - horizontal pipe with plate
         Dim pipeHeight As Double = iconHeight * 0.35
