@@ -398,12 +398,7 @@ Public Class RestrictionOrifice
 
         Dim canvas = DirectCast(g, SKCanvas)
 
-        Dim x = GraphicObject.X
-        Dim y = GraphicObject.Y
-        Dim width = GraphicObject.Width
-        Dim height = GraphicObject.Height
-
-        DrawROIcon(canvas, x, y, width, height)
+        DrawROIcon(canvas, GraphicObject.X, GraphicObject.Y, GraphicObject.Width, GraphicObject.Height)
 
     End Sub
 
