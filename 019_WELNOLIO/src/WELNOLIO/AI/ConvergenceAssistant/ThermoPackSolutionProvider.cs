@@ -226,13 +226,13 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                             // betaV and betaL are phase mole fractions. Scaling each phase
                             // composition by them gives the phase flows. Example: betaV = 0.4 and
                             // y = [0.7, 0.3] give vapor flows [0.28, 0.12].
-                            double K = res.betaV;
-                            double Kl = res.betaL;
+                            double betaV = res.betaV;
+                            double betaL = res.betaL;
                             double[] xl = res.x;
                             double[] yv = res.y;
 
-                            response.VaporMolarFlows = yv.MultiplyConstY(K);
-                            response.Liquid1MolarFlows = xl.MultiplyConstY(Kl);
+                            response.VaporMolarFlows = yv.MultiplyConstY(betaV);
+                            response.Liquid1MolarFlows = xl.MultiplyConstY(betaL);
                             // K = y/x, component by component.
                             response.KValuesVL1 = yv.DivideY(xl);
 
