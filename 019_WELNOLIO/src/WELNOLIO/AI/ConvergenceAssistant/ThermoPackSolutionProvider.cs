@@ -99,8 +99,8 @@ namespace WELNOLIO.AI.ConvergenceAssistant
                     // (K, Pa).
                     var res = model.get_envelope_twophase(100000.0, request.MolarComposition);
 
-                    // ThermoPack returns the critical point in the order (T, V, P). Line 128
-                    // reorders it to (T, P, V).
+                    // ThermoPack returns the critical point in the order (T, V, P). The
+                    // CriticalPoints entry below reorders it to (T, P, V).
                     var crit = model.critical(request.MolarComposition);
 
                     double Tini, Tfim, Tc, Vc, Pc;
