@@ -14,7 +14,7 @@ using WELNOLIO.Thermodynamics.Streams;
 using WELNOLIO.DrawingTools.Point;
 using WELNOLIO.ExtensionMethods;
 using Eto.Forms;
-using UC = WELNOLIO.UnitOperations.UnitOperations.UnitOpBaseClass;
+using WELNOLIO.UnitOperations.UnitOperations;
 
 namespace WELNOLIO.UnitOperations.FiredHeater.Models
 {
@@ -23,7 +23,7 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
     /// outlets (process, flue gas). Calculate validates, sizes the fuel, runs combustion and the
     /// three heat-transfer sections, then the stack model, and finally writes the outlet streams.
     /// </summary>
-    public class FiredHeaterUnitOperation : UC, IExternalUnitOperation
+    public class FiredHeaterUnitOperation : UnitOpBaseClass, IExternalUnitOperation
     {
         private SKImage Image;
         private string ImagePath = "";
