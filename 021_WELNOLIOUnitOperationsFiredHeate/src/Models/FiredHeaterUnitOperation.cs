@@ -691,25 +691,25 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             }
 
             using (var paint = new SKPaint { Color = tubeWire, IsAntialias = aa })
-            using (var stroke = new SKPaint { Color = tubeFill, IsAntialias = aa })
+            using (var highlight = new SKPaint { Color = tubeFill, IsAntialias = aa })
             {
-                int bricksPerRow = 3;
-                int bricksPerCol = 10;
-                float brickW = (wallRight - wallLeft - 0.04f * w) / bricksPerCol;
-                float brickH = (castableBot - castableTop - 0.03f * h) / bricksPerRow;
+                int brickRows = 3;
+                int bricksPerRow = 10;
+                float brickW = (wallRight - wallLeft - 0.04f * w) / bricksPerRow;
+                float brickH = (castableBot - castableTop - 0.03f * h) / brickRows;
                 float brickR = Math.Min(brickW, brickH) * 0.35f;
                 // Odd rows are shifted half a brick for a staggered pattern. Circles that would
                 // cross the 1 % inset at either wall edge are skipped.
-                for (int r = 0; r < bricksPerRow; r++)
+                for (int r = 0; r < brickRows; r++)
                 {
                     float cy = castableTop + 0.015f * h + (r + 0.5f) * brickH;
                     float offset = (r % 2 == 0) ? 0 : brickW * 0.5f;
-                    for (int c = 0; c < bricksPerCol; c++)
+                    for (int c = 0; c < bricksPerRow; c++)
                     {
                         float cx = wallLeft + 0.02f * w + offset + (c + 0.5f) * brickW;
                         if (cx - brickR < wallLeft + 0.01f * w || cx + brickR > wallRight - 0.01f * w) continue;
                         canvas.DrawCircle(cx, cy, brickR, paint);
-                        canvas.DrawCircle(cx - brickR * 0.3f, cy - brickR * 0.3f, brickR * 0.3f, stroke);
+                        canvas.DrawCircle(cx - brickR * 0.3f, cy - brickR * 0.3f, brickR * 0.3f, highlight);
                     }
                 }
             }
