@@ -584,8 +584,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
         public void Draw(object g)
         {
             var gR = (SKCanvas)g;
-            float x = (float)GraphicObject.X;
-            float y = (float)GraphicObject.Y;
+            float x = GraphicObject.X;
+            float y = GraphicObject.Y;
             float w = GraphicObject.Width;
             float h = GraphicObject.Height;
 
