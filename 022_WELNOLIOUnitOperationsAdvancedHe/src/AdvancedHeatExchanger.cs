@@ -1068,9 +1068,9 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                             // Mixture density is the mass-fraction-weighted sum of liquid and
                             // vapor densities. Viscosity, conductivity and Cp below come from the
                             // liquid phase only.
-                            var w = (double)clone.GetPhaseMassFraction("OverallLiquid") *
+                            var w = clone.GetPhaseMassFraction("OverallLiquid") *
                                 clone.GetPhase("OverallLiquid").Properties.density.GetValueOrDefault() +
-                                (double)clone.GetPhaseMassFraction("Vapor") * clone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
+                                clone.GetPhaseMassFraction("Vapor") * clone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
                             rhoS = w;
                         }
                     if (clone.GetPhase("OverallLiquid").Properties.viscosity.HasValue)
@@ -1100,9 +1100,9 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                         VF_tube = clone.GetPhaseMolarFraction("Vapor");
                         if (clone.GetPhase("OverallLiquid").Properties.density.HasValue)
                         {
-                            var w = (double)clone.GetPhaseMassFraction("OverallLiquid") *
+                            var w = clone.GetPhaseMassFraction("OverallLiquid") *
                                 clone.GetPhase("OverallLiquid").Properties.density.GetValueOrDefault() +
-                                (double)clone.GetPhaseMassFraction("Vapor") * clone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
+                                clone.GetPhaseMassFraction("Vapor") * clone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
                             rhoT = w;
                         }
                         if (clone.GetPhase("OverallLiquid").Properties.viscosity.HasValue)
