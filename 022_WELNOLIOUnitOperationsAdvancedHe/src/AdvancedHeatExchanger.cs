@@ -1068,10 +1068,9 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                             // Mixture density is the mass-fraction-weighted sum of liquid and
                             // vapor densities. Viscosity, conductivity and Cp below come from the
                             // liquid phase only.
-                            var w = clone.GetPhaseMassFraction("OverallLiquid") *
+                            rhoS = clone.GetPhaseMassFraction("OverallLiquid") *
                                 clone.GetPhase("OverallLiquid").Properties.density.GetValueOrDefault() +
                                 clone.GetPhaseMassFraction("Vapor") * clone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
-                            rhoS = w;
                         }
                     if (clone.GetPhase("OverallLiquid").Properties.viscosity.HasValue)
                         muS = clone.GetPhase("OverallLiquid").Properties.viscosity.GetValueOrDefault();
@@ -1100,10 +1099,9 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                         VF_tube = clone.GetPhaseMolarFraction("Vapor");
                         if (clone.GetPhase("OverallLiquid").Properties.density.HasValue)
                         {
-                            var w = clone.GetPhaseMassFraction("OverallLiquid") *
+                            rhoT = clone.GetPhaseMassFraction("OverallLiquid") *
                                 clone.GetPhase("OverallLiquid").Properties.density.GetValueOrDefault() +
                                 clone.GetPhaseMassFraction("Vapor") * clone.GetPhase("Vapor").Properties.density.GetValueOrDefault();
-                            rhoT = w;
                         }
                         if (clone.GetPhase("OverallLiquid").Properties.viscosity.HasValue)
                             muT = clone.GetPhase("OverallLiquid").Properties.viscosity.GetValueOrDefault();
