@@ -913,7 +913,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             int Nt = STProperties.Tube_NumberPerShell;
             int passes = STProperties.Tube_PassesPerShell;
             int incs = NumberOfIncrements;
-            double Impl = geo.AreaPerIncrement;
+            double A_inc = geo.AreaPerIncrement;
 
             // Profiles hold incs+1 points, one per increment boundary, and are reallocated on
             // every rating call.
@@ -1271,7 +1271,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                         STProperties.Tube_ThermalConductivity, STProperties.Shell_Fouling, STProperties.Tube_Fouling);
                     // Local duty is the local U times the area of one increment times the floored
                     // driving force.
-                    double Q_loc = U_loc * Impl * dT_local;
+                    double Q_loc = U_loc * A_inc * dT_local;
                     Q_cum += Q_loc;
 
                     // Stream enthalpies are in kJ/kg, so the duty in W is divided by mass flow
@@ -1482,8 +1482,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
 
             // Mass velocity divided by density gives the shell-side velocity in m/s for the
             // vibration check.
-            double mdot_actual = mdot_shell / (rho_shell_mean + 1e-30);
-            VibrationWarnings = BellDelawareCorrelations.CheckVibration(STProperties, geo, mdot_actual, rho_shell_mean);
+            double v_crossflow = mdot_shell / (rho_shell_mean + 1e-30);
+            VibrationWarnings = BellDelawareCorrelations.CheckVibration(STProperties, geo, v_crossflow, rho_shell_mean);
 
             if (DebugMode)
                 AppendDebugLine(string.Format("AHX Rating: Q={0:F2} kW  U={1:F1} W/m²K  Converged={2}",
