@@ -1525,7 +1525,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     throw new Exception(string.Format("Cold-side outlet temperature spec ({0:F2} K) must be higher than cold-side inlet ({1:F2} K).", T_cold_out_spec, t1));
             }
 
-            double Q_dutyint;
+            double Q_duty;
             // The hot-side spec takes priority when both specs are set; the cold spec is then only
             // checked against the inlets. For example, 5 kg/s, Cp 2000 J/kg.K and a 40 K hot-side
             // drop give 400 kW.
@@ -1533,13 +1533,12 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             {
                 if (!ColdSideOutletTemperatureSpec.HasValue)
                     throw new Exception("Design mode requires outlet temperature specification.");
-                Q_dutyint = m1 * cpCold * (ColdSideOutletTemperatureSpec.Value - t1);
+                Q_duty = m1 * cpCold * (ColdSideOutletTemperatureSpec.Value - t1);
             }
             else
             {
-                Q_dutyint = m0 * cpHot * (t0 - HotSideOutletTemperatureSpec.Value);
+                Q_duty = m0 * cpHot * (t0 - HotSideOutletTemperatureSpec.Value);
             }
-            double Q_duty = Q_dutyint;
 
             double T_hot_out_est = t0 - Q_duty / (m0 * cpHot + 1e-30);
             double T_cold_out_est = t1 + Q_duty / (m1 * cpCold + 1e-30);
