@@ -117,11 +117,11 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             if (geo.Atb < 0) geo.Atb = 0;
 
             // Window area
-            double sinTheta2 = 1.0 - 2.0 * Bcut;
+            double cosTheta2 = 1.0 - 2.0 * Bcut;
             // This segment uses the full shell diameter, not Dctl; the clamp keeps Acos defined
             // for cuts outside 0 to 100%.
-            sinTheta2 = Max(-1.0, Min(1.0, sinTheta2));
-            double theta2 = 2.0 * Acos(sinTheta2);
+            cosTheta2 = Max(-1.0, Min(1.0, cosTheta2));
+            double theta2 = 2.0 * Acos(cosTheta2);
             double Aseg_outer = (PI / 4.0) * Ds * Ds * (theta2 / (2 * PI) - Sin(theta2) / (2 * PI));
             double Aseg_inner = geo.NtubesWindow * PI / 4.0 * De * De;
             // Free window area is the shell segment minus the tube cross-sections inside it. The
@@ -396,10 +396,10 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             double dP_w = geo.Nb * (2.0 + 0.6 * geo.Ntw) * u_w * u_w / (2.0 * rho) * Jl;
 
             // 3. End zone losses (Eq 7.25-7.26)
-            double Dotl = props.Shell_Di / 1000.0;
+            double Ds = props.Shell_Di / 1000.0;
             // Ncw is recomputed from shell ID and cut with the same 0.8 factor as Ntw, at least 1.
             double Pt_flow = GetFlowPitch(props.Tube_Pitch / 1000.0, props.Tube_Layout);
-            int Ncw = Max(1, (int)Math.Floor(0.8 * (props.Shell_BaffleCut / 100.0) * Dotl / Pt_flow));
+            int Ncw = Max(1, (int)Math.Floor(0.8 * (props.Shell_BaffleCut / 100.0) * Ds / Pt_flow));
             // Covers the inlet and outlet end sections. Ncl is at least 1 from the geometry, so
             // the ratio is finite.
             double dP_e = 2.0 * dP_tb * (1.0 + (double)Ncw / geo.Ncl) * Jb;
