@@ -158,20 +158,18 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             double betaOX = 1.0 / (Xtt + 1e-30);
 
             // F_tp from Chen correlation based on martinelli parameters
-            double Ftp_inv;
+            // Convective contribution factor F (Eq 8.47)
+            double F_conv;
             if (betaOX > 0.1)
             {
                 // F grows with 1/Xtt and is at least 1. Example: 1/Xtt = 1 gives 2.35 *
                 // 1.213^0.736, about 2.71.
-                Ftp_inv = Max(1.0, 2.35 * Pow(betaOX + 0.213, 0.736));
+                F_conv = Max(1.0, 2.35 * Pow(betaOX + 0.213, 0.736));
             }
             else
             {
-                Ftp_inv = 1.0;
+                F_conv = 1.0;
             }
-
-            // Convective contribution factor F (Eq 8.47)
-            double F_conv = Ftp_inv;
 
             // Nucleate boiling contribution factor S (Eq 8.48)
             double S;
@@ -214,16 +212,15 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
             double Xtt = LockhartMartinelliXtt(x, rhoL, rhoV, muL, muV);
             double OX = 1.0 / (Xtt + 1e-30);
 
-            double Fx_inv;
+            double Fx;
             if (OX > 0.1)
             {
-                Fx_inv = Max(1.0, 2.35 * Pow(OX + 0.213, 0.736));
+                Fx = Max(1.0, 2.35 * Pow(OX + 0.213, 0.736));
             }
             else
             {
-                Fx_inv = 1.0;
+                Fx = 1.0;
             }
-            double Fx = Fx_inv;
 
             // S factor (Chen)
             double ReL_adj = Re_L * Pow(Fx, 1.25);
