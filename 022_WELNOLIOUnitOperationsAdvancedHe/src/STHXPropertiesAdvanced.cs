@@ -16,7 +16,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
         public double Shell_Di = 500.0;
         public int Shell_NumberOfPasses = 1, Shell_NumberOfShellsInSeries = 1;
         public double Shell_Fouling = 0.0002;
-        public int Shell_Fluid = 0; // 0 = cold, 1 = hot
+        public int Shell_Fluid = 0; // 0 = hot, 1 = cold
         public int Shell_BaffleType = 0; // 0 = single segmental, 1 = double segmental
         public int Shell_BaffleOrientation = 0; // 0 = horizontal, 1 = vertical
         /// <summary>
@@ -44,7 +44,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
         public double Tube_Roughness = 0.046;
         public double Tube_BaffleClearance = 0.8;
         public TubeLayoutEnum Tube_Layout = TubeLayoutEnum.Triangular30;
-        public int Tube_Fluid = 1; // 0 = cold, 1 = hot
+        public int Tube_Fluid = 1; // 0 = hot, 1 = cold
 
         // Nozzle dP
         public double Nozzle_ShellIn_Di = 100.0, Nozzle_ShellOut_Di = 100.0;
