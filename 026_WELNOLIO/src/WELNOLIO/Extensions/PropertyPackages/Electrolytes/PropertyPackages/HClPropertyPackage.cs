@@ -167,7 +167,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
                 {
                     // Above the critical temperature, a Henry constant is used in place of vapour
                     // pressure.
-                    if ((double)T / vtc[i] >= 1.0)
+                    if (T / vtc[i] >= 1.0)
                         Kval[i] = AUX_KHenry(RET_VNAMES()[i], T) / P;
                     else
                         Kval[i] = AUX_PVAPi(i, T) / P;
@@ -250,7 +250,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
                     }
                     else
                     {
-                        if ((double)T / vtc[i] >= 1.0)
+                        if (T / vtc[i] >= 1.0)
                             fugcoef[i] = AUX_KHenry(this.RET_VNAMES()[i], T) / P;
                         else
                             fugcoef[i] = AUX_PVAPi(i, T) / P;
