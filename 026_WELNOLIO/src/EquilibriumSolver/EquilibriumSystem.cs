@@ -667,7 +667,7 @@ namespace EquilibriumSolver
             // gases and solids are held fixed during the inner solve.
             var freeSpecies = Aqueous.Where(s => s.Type != SpeciesType.Solvent && rxnSpeciesNames.Contains(s.Name)).ToList();
             double[] lnN = freeSpecies.Count > 0
-                ? freeSpecies.Select(s => Math.Log(Math.Max((double)s.Amount, 1e-20))).ToArray()
+                ? freeSpecies.Select(s => Math.Log(Math.Max(s.Amount, 1e-20))).ToArray()
                 : Array.Empty<double>();
 
             bool converged = false;
@@ -686,7 +686,7 @@ namespace EquilibriumSolver
                 // The solvers leave their result in the species amounts, so lnN is rebuilt from
                 // there for the next pass.
                 if (freeSpecies.Count > 0)
-                    lnN = freeSpecies.Select(s => Math.Log(Math.Max((double)s.Amount, 1e-20))).ToArray();
+                    lnN = freeSpecies.Select(s => Math.Log(Math.Max(s.Amount, 1e-20))).ToArray();
                 SolveVLE();
 
                 var prevPresent = Solids.Where(s => s.Present).Select(s => s.Name).ToList();
@@ -709,7 +709,7 @@ namespace EquilibriumSolver
                                                           StringComparer.OrdinalIgnoreCase);
                 freeSpecies = Aqueous.Where(s => s.Type != SpeciesType.Solvent && rxnSpeciesNames.Contains(s.Name)).ToList();
                 lnN = freeSpecies.Count > 0
-                    ? freeSpecies.Select(s => Math.Log(Math.Max((double)s.Amount, 1e-20))).ToArray()
+                    ? freeSpecies.Select(s => Math.Log(Math.Max(s.Amount, 1e-20))).ToArray()
                     : Array.Empty<double>();
             }
 
