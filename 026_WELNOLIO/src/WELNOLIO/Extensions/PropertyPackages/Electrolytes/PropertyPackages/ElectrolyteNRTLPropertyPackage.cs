@@ -380,11 +380,11 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
             // ── 3. Reactions ──────────────────────────────────────────────
             foreach (var rxn in _equilReactions)
             {
-                double logK;
+                double K;
                 try
                 {
-                    // Despite the name, EvaluateK gives K itself; it is converted to log10 below.
-                    logK = rxn.DwReaction.EvaluateK(T, (WELNOLIO.Interfaces.IPropertyPackage)this);
+                    // EvaluateK gives K itself; it is converted to log10 below.
+                    K = rxn.DwReaction.EvaluateK(T, (WELNOLIO.Interfaces.IPropertyPackage)this);
                 }
                 catch
                 {
@@ -393,10 +393,10 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
                 }
                 // K must be positive and finite for log10; anything else drops the reaction
                 // silently.
-                if (logK <= 0 || double.IsNaN(logK) || double.IsInfinity(logK)) continue;
-                double logK10 = Math.Log10(logK);
+                if (K <= 0 || double.IsNaN(K) || double.IsInfinity(K)) continue;
+                double log10K = Math.Log10(K);
 
-                var r = new EquilibriumSolver.Reaction(rxn.Name, rxn.Type, logK10);
+                var r = new EquilibriumSolver.Reaction(rxn.Name, rxn.Type, log10K);
                 foreach (var kv in rxn.Stoich)
                     r.Stoich[kv.Key] = kv.Value;
                 sys.AddReaction(r);
@@ -489,11 +489,11 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.PropertyPackages
             // Reactions
             foreach (var rxn in _equilReactions)
             {
-                double logK;
-                try { logK = rxn.DwReaction.EvaluateK(T, (WELNOLIO.Interfaces.IPropertyPackage)this); }
+                double K;
+                try { K = rxn.DwReaction.EvaluateK(T, (WELNOLIO.Interfaces.IPropertyPackage)this); }
                 catch { continue; }
-                if (logK <= 0 || double.IsNaN(logK) || double.IsInfinity(logK)) continue;
-                var r = new EquilibriumSolver.Reaction(rxn.Name, rxn.Type, Math.Log10(logK));
+                if (K <= 0 || double.IsNaN(K) || double.IsInfinity(K)) continue;
+                var r = new EquilibriumSolver.Reaction(rxn.Name, rxn.Type, Math.Log10(K));
                 foreach (var kv in rxn.Stoich) r.Stoich[kv.Key] = kv.Value;
                 sys.AddReaction(r);
             }
