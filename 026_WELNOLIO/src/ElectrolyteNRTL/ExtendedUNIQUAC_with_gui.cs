@@ -401,12 +401,11 @@ namespace ElectrolyteNRTL
 
             foreach (double m in molalities)
             {
-                // Despite the name this holds the molality: moles of NaCl per kilogram of water.
-                double xNaCl = m;
                 // Moles of water in 1 kg, about 55.51.
                 double nSolvent = 1.0 / MH2O;
-                double nNaCl = xNaCl;
-                double nIon = xNaCl;
+                // Moles of NaCl per kilogram of water: the molality.
+                double nNaCl = m;
+                double nIon = m;
                 // NaCl is counted as fully dissociated: m = 1 gives 55.51 + 1 + 1 = 57.51 mol in
                 // total.
                 double total = nSolvent + nNaCl + nIon;
