@@ -428,7 +428,7 @@ namespace ElectrolyteNRTL
                 // With ν+ = ν− = 1 this is exp of the plain mean, so it equals exp(lnGA) shown
                 // beside it; both on the molality scale of the literature column (the rational γ±
                 // times the water mole fraction).
-                double gMaxAct = model.MeanIonicActivityCoefficient(lnG, csp[1], 1.0, csp[2], 1.0) * xH2O;
+                double gammaPM = model.MeanIonicActivityCoefficient(lnG, csp[1], 1.0, csp[2], 1.0) * xH2O;
 
                 // Mean arithmetic of the two ion activity coefficients for display
                 double lnGA = 0.5 * (lnG["Na+"] + lnG["Cl-"]) + Math.Log(xH2O);
@@ -436,7 +436,7 @@ namespace ElectrolyteNRTL
                 // Looked up by exact double key, which works because the dictionary keys and this
                 // array share the same literals.
                 string litStr = lit.TryGetValue(m, out double litVal) ? $"{litVal:F3}" : "—";
-                Console.WriteLine($"  {m,-14:F1} {xNa + xCl,-12:F5} {lnGA,-12:F4} {gMaxAct,-14:F4} {litStr,-12}");
+                Console.WriteLine($"  {m,-14:F1} {xNa + xCl,-12:F5} {lnGA,-12:F4} {gammaPM,-14:F4} {litStr,-12}");
             }
 
             Console.WriteLine();
