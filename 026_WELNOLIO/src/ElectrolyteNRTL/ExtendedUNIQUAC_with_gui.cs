@@ -135,9 +135,8 @@ namespace ElectrolyteNRTL
             double kB = 1.3805721804483362e-23; // kB
             double epsilon0 = 8.8541878170e-12; // F/m
             double volumeUnit = (4 * Math.PI * epsilon0) * DielectricConstant;
-            double densityCorrected = SolventDensity;
 
-            double term1 = Math.Sqrt(2.0 * Math.PI * Nav * densityCorrected);
+            double term1 = Math.Sqrt(2.0 * Math.PI * Nav * SolventDensity);
             // Squared charge over 4π ε0 ε kB T; the 1.5 power follows on the next line.
             double e2 = (ElementaryCharge * ElementaryCharge) / (volumeUnit * kB * T);
             double term2 = Math.Pow(e2, 1.5);
