@@ -134,11 +134,11 @@ namespace ElectrolyteNRTL
         {
             double kB = 1.3805721804483362e-23; // kB
             double epsilon0 = 8.8541878170e-12; // F/m
-            double volumeUnit = (4 * Math.PI * epsilon0) * DielectricConstant;
+            double fourPiEpsilon = (4 * Math.PI * epsilon0) * DielectricConstant;
 
             double term1 = Math.Sqrt(2.0 * Math.PI * Nav * SolventDensity);
             // Squared charge over 4π ε0 ε kB T; the 1.5 power follows on the next line.
-            double e2 = (ElementaryCharge * ElementaryCharge) / (volumeUnit * kB * T);
+            double e2 = (ElementaryCharge * ElementaryCharge) / (fourPiEpsilon * kB * T);
             double term2 = Math.Pow(e2, 1.5);
 
             return (1.0 / 3.0) * term1 * term2;
