@@ -5,11 +5,10 @@ using System.Drawing;
 using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
-using sd3interfaces = WELNOLIO.Interfaces;
 
 namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
 {
-    public class ExUNIQUACFitHandler : sd3interfaces.IExtender, sd3interfaces.IExtender3
+    public class ExUNIQUACFitHandler : IExtender, IExtender3
     {
         public string ID => "1D4C9F2A-7B18-4D3E-9A71-5C0A3E8F1AA2";
 
@@ -23,7 +22,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
         {
         }
 
-        public void SetFlowsheet(sd3interfaces.IFlowsheet form)
+        public void SetFlowsheet(IFlowsheet form)
         {
         }
 
