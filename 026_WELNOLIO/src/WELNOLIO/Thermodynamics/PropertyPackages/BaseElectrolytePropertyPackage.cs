@@ -956,19 +956,19 @@ namespace WELNOLIO.Thermodynamics.PropertyPackages
 
             // The vapor composition is recomputed at the final T. Converged requires both a
             // residual below 1e-4 and a successful BubblePointAtT.
-            var result2 = BubblePointAtT(T);
+            var bubbleAtT = BubblePointAtT(T);
             double residual = Math.Abs(fBub(T));
-            bool okResidual = residual < 1e-4 && result2.Converged;
+            bool okResidual = residual < 1e-4 && bubbleAtT.Converged;
             return new BubblePointResult
             {
                 Temperature = T,
                 Pressure = P,
-                VaporComposition = result2.Converged ? result2.VaporComposition : new double[n],
+                VaporComposition = bubbleAtT.Converged ? bubbleAtT.VaporComposition : new double[n],
                 Converged = okResidual,
                 Message = okResidual ? ""
-                    : (string.IsNullOrEmpty(result2.Message)
+                    : (string.IsNullOrEmpty(bubbleAtT.Message)
                        ? string.Format("Resíduo final = {0:G4}", residual)
-                       : string.Format("Resíduo final = {0:G4}; {1}", residual, result2.Message))
+                       : string.Format("Resíduo final = {0:G4}; {1}", residual, bubbleAtT.Message))
             };
         }
 
