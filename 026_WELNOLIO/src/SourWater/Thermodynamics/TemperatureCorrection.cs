@@ -41,14 +41,14 @@ public static class TemperatureCorrection
     // ─── H₂O: Kw ────────────────────────────────────────────────────────
     // H2O(l) ⇌ H⁺ + OH⁻  Kw(298K) = 1.01e-14
     // ΔH = 55800 J/mol
-    public static double Kw(double T_K) => VantHoff(Kw_298, 55800, T_K);
+    public static double Kw(double T_K) => VantHoff(Kw_298, Constants.dH_Kw, T_K);
 
     // ─── H2S ─────────────────────────────────────────────────────────────
     // H2S ⇌ H⁺ + HS⁻       Ka1 = 1.02e-7
     // HS⁻ ⇌ H⁺ + S²⁻      Ka2 = 1.3e-14
     // ΔH_Ka1 = +22100 J/mol (NBS tables, Wagman et al. 1982), ΔH_Ka2 = -16000 J/mol
     public static double Ka1_H2S(double T_K) => VantHoff(Ka1_H2S_298, Constants.dH_Ka1_H2S, T_K);
-    public static double Ka2_H2S(double T_K) => VantHoff(Ka2_H2S_298, -16000, T_K);
+    public static double Ka2_H2S(double T_K) => VantHoff(Ka2_H2S_298, Constants.dH_Ka2_H2S, T_K);
 
     // ─── NH3 + H₂O ⇌ NH4⁺ + OH⁻ ─────────────────────────────────────────
     // Kb = 1.8e-5
@@ -61,12 +61,12 @@ public static class TemperatureCorrection
     // ─── CO2 ⇌ H⁺ + HCO₃⁻ ⇌ 2H⁺ + CO₃² ────────────────────────────────
     // Ka1 = 4.3e-7, Ka2 = 4.7e-11
     // ΔH_Ka1 = +4100 J/mol, ΔH_Ka2 = +14900 J/mol
-    public static double Ka1_CO2(double T_K) => VantHoff(Ka1_CO2_298, 4100, T_K);
-    public static double Ka2_CO2(double T_K) => VantHoff(Ka2_CO2_298, 14900, T_K);
+    public static double Ka1_CO2(double T_K) => VantHoff(Ka1_CO2_298, Constants.dH_Ka1_CO2, T_K);
+    public static double Ka2_CO2(double T_K) => VantHoff(Ka2_CO2_298, Constants.dH_Ka2_CO2, T_K);
 
     // ─── HCN ⇌ H⁺ + CN⁻ ────────────────────────────────────────────────
     // Ka = 6.2e-10, ΔH = +12100 J/mol
-    public static double Ka_HCN(double T_K) => VantHoff(Ka_HCN_298, 12100, T_K);
+    public static double Ka_HCN(double T_K) => VantHoff(Ka_HCN_298, Constants.dH_Ka_HCN, T_K);
 
     // ─── Henry's Law — Gases em água ────────────────────────────────────
     // H_i(T) = H_i(298.15) · exp(-C_i · (1/T - 1/298.15)), C_i em K
@@ -78,23 +78,23 @@ public static class TemperatureCorrection
     /// Lei de Henry para H₂S(aq)⇌H₂S(g).
     /// </summary>
     public static double HenryH2S(double T_K) =>
-        HenryRef(H2S_bar_L_mol298, 2100, T_K);
+        HenryRef(H2S_bar_L_mol298, Constants.CH_H2S, T_K);
 
     /// <summary>
     /// Lei de Henry para NH₃(aq)⇌NH₃(g).
     /// </summary>
     public static double HenryNH3(double T_K) =>
-        HenryRef(NH3_bar_L_mol298, 4100, T_K);
+        HenryRef(NH3_bar_L_mol298, Constants.CH_NH3, T_K);
 
     /// <summary>
     /// Lei de Henry para CO₂(aq)⇌CO₂(g).
     /// </summary>
     public static double HenryCO2(double T_K) =>
-        HenryRef(CO2_bar_L_mol298, 2400, T_K);
+        HenryRef(CO2_bar_L_mol298, Constants.CH_CO2, T_K);
 
     /// <summary>
     /// Lei de Henry para HCN(aq)⇌HCN(g).
     /// </summary>
     public static double HenryHCN(double T_K) =>
-        HenryRef(HCN_bar_L_mol298, 3300, T_K);
+        HenryRef(HCN_bar_L_mol298, Constants.CH_HCN, T_K);
 }
