@@ -183,9 +183,9 @@ public class SpeciationModel
 
         // Cations minus anions. The result is positive at low pH and negative at high pH, and
         // PHSolver relies on that direction.
-        double sum = _H + NH4_C;
+        double cations = _H + NH4_C;
         // Divalent anions count twice, matching their charge.
-        double dis = _OH + HS_C + 2 * S_C + HCO3_C + 2 * CO3_C + CN_C;
-        return sum - dis;
+        double anions = _OH + HS_C + 2 * S_C + HCO3_C + 2 * CO3_C + CN_C;
+        return cations - anions;
     }
 }
