@@ -60,14 +60,14 @@ public class ENRTLEngine : IActivityEngine
     public Dictionary<string, double> Calculate(List<ChemSpecies> aqueous, double T, double kgWater)
     {
         // Only aqueous species count toward the water mole-fraction
-        double nAqTotalMolalqueous = aqueous.Sum(s => s.Amount) + 1e-30;
+        double totalAq = aqueous.Sum(s => s.Amount) + 1e-30;
 
         var eNRTLSpecies = new List<EnRTL.Species>(aqueous.Count);
         foreach (var s in aqueous)
         {
             if (s.Type == SpeciesType.Solvent || s.IsIon)
             {
-                double xi = s.Amount / nAqTotalMolalqueous;
+                double xi = s.Amount / totalAq;
                 // ENRTL: skip negligible ions (xi ~ 0)
                 if (s.Type == SpeciesType.Solvent || xi >= 1e-10)
                 {
