@@ -72,7 +72,7 @@ namespace EquilibriumSolver
         {
             // Water amount is in mol, and 0.018015 kg/mol turns it into kg of solvent, the basis
             // for every molality. Example: 55.51 mol gives 1.000 kg.
-            _kgWater = Water.Amount * 0.018015;
+            _kgWater = Water.Amount * PhysConst.Mwater;
             // The ln γ cache is refreshed only here. Any change to species amounts must be
             // followed by this call before Activity, LogQ or SolveVLE read the cache.
             _lnGamma = ActiveEngine.Calculate(Aqueous, Temperature, _kgWater);
@@ -305,7 +305,7 @@ namespace EquilibriumSolver
         {
             UpdateActivities();
             // R in J/(mol·K). With DeltaGf0 in J/mol, G is in joules.
-            double G = 0, RT = 8.314462 * Temperature;
+            double G = 0, RT = PhysConst.R * Temperature;
             foreach (var sp in Species)
             {
                 // Species at about zero are skipped, because n·ln a → 0 there and the log would be

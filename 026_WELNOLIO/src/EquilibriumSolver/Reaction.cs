@@ -41,7 +41,7 @@ public class Reaction
         double Tref   = 298.15;
         // Integrated van't Hoff with constant ΔH°: log K(T) = log K(298.15) − ΔH°/(R ln 10)·(1/T −
         // 1/Tref).
-        double dLogK  = -this.DeltaH0 / (8.314462 * System.Math.Log(10.0)) * (1.0 / T - 1.0 / Tref);
+        double dLogK  = -this.DeltaH0 / (PhysConst.R * System.Math.Log(10.0)) * (1.0 / T - 1.0 / Tref);
         return this.LogK + dLogK;
     }
 }
