@@ -121,16 +121,16 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.Glycol
             for (int i = 0; i < n; i++)
             {
                 // first term: Sum_j x_j * tau_ji * G_ji / Sum_j x_j * G_ji
-                double s = 0, dq = 0;
+                double sumTauGx = 0, sumGx = 0;
                 for (int j = 0; j < n; j++)
                 {
                     // The indices are transposed on purpose, [j, i], giving tau_ji·G_ji.
-                    s  += Tau[j, i] * G[j, i] * x[j];
-                    dq += G[j, i] * x[j];
+                    sumTauGx += Tau[j, i] * G[j, i] * x[j];
+                    sumGx    += G[j, i] * x[j];
                 }
-                // G is always positive, so dq is zero only when the weighting compositions are all
+                // G is always positive, so sumGx is zero only when the weighting compositions are all
                 // zero. The guard then yields 0 instead of NaN.
-                double first = dq > 0 ? s / dq : 0.0;
+                double first = sumGx > 0 ? sumTauGx / sumGx : 0.0;
 
                 // second term
                 double second = 0.0;
