@@ -45,7 +45,7 @@ namespace WELNOLIO.Tests
             F004LifeCycleAssessmentTests.Errors(0, r);
             var res = Fh(r).Results;
             // The sections absorb about the duty the outlet spec asks for; the outlet stream carries the inlet's flow and water.
-            Assert.InRange(S(r, "Out").GetTemperature(), 575.5, 579.5);
+            Assert.InRange(S(r, "Out").GetTemperature(), 578, 582);
             Assert.Equal(20, S(r, "Out").GetMassFlow(), 9);
             Assert.Equal(1, S(r, "Out").Phases[0].Compounds["Water"].MoleFraction.Value, 9);
             Assert.Equal(res.TotalDutyAbsorbed / 1000, 20 * (S(r, "Out").GetMassEnthalpy() - S(r, "In").GetMassEnthalpy()), 2);
@@ -79,6 +79,16 @@ namespace WELNOLIO.Tests
             Assert.Equal(S(r, "Fuel").GetMassFlow(), res.FuelConsumption, 9);
             Assert.Equal(15 * (0.92 * 802300 + 0.05 * 1427800 + 0.01 * 518000), res.TotalHeatReleased, 3);
             Assert.True(S(r, "Out").GetTemperature() > 600);
+        }
+
+        [Fact]
+        public void SixConvectionRowsTransferAtLeastAsWellAsFive()
+        {
+            // Same 8 tubes per row: a sixth row must not lower the tube-bank film coefficient.
+            string Rows(int n) => Mode("FuelFlowRate").Replace("value='48'", "value='" + 8 * n + "'") + "<Property name='Convection Number of Rows' value='" + n + "'/>";
+            double h5 = Fh(Run(Rows(5))).Results.ConvectionSection.ExternalHeatTransferCoefficient;
+            double h6 = Fh(Run(Rows(6))).Results.ConvectionSection.ExternalHeatTransferCoefficient;
+            Assert.True(h6 >= 0.98 * h5, h5 + " -> " + h6);
         }
 
         [Fact]

@@ -229,15 +229,15 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             }
 
             double rowCorrection = 1.0;
-            // Row counts not in the table use 0.70 + 0.30·n/20, so the default of 6 rows gives
-            // 0.79.
+            // Row counts not in the table take the factor of the next smaller count in it, so the
+            // default of 6 rows gives 0.92.
             if (numberOfRows < 20)
             {
                 rowCorrection = numberOfRows == 1 ? 0.64 : numberOfRows == 2 ? 0.76 :
                                 numberOfRows == 3 ? 0.84 : numberOfRows == 4 ? 0.89 :
                                 numberOfRows == 5 ? 0.92 : numberOfRows == 7 ? 0.95 :
                                 numberOfRows == 10 ? 0.97 : numberOfRows == 13 ? 0.98 : numberOfRows == 16 ? 0.99 :
-                                0.70 + 0.30 * (numberOfRows / 20.0);
+                                numberOfRows < 7 ? 0.92 : numberOfRows < 10 ? 0.95 : numberOfRows < 13 ? 0.97 : numberOfRows < 16 ? 0.98 : 0.99;
             }
 
             double Nu = C * rowCorrection * Math.Pow(Re, m) * Math.Pow(Pr, 0.36);
