@@ -92,6 +92,14 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void NaturalDraftIsTheStackDraftLessTheLosses()
+        {
+            var d = Fh(Run(Mode("FuelFlowRate") + "<Property name='Draft Type' value='Natural'/>")).Results.DraftAndEmissions;
+            Assert.Equal(d.AvailableDraft - d.ConvectionPressureDrop - d.RadiantPressureDrop - d.StackPressureDrop, d.NetDraft, 9);
+            Assert.Equal(50, Fh(Run(Mode("FuelFlowRate"))).Results.DraftAndEmissions.NetDraft);
+        }
+
+        [Fact]
         public void InvalidGeometryGivesTheCodesOwnMessage()
         {
             // The default convection tubes (10 m) do not fit the default 3 m x 1.5 m duct.

@@ -80,9 +80,9 @@ namespace WELNOLIO.UnitOperations.FiredHeater.Models
             results.StackPressureDrop = stackDeltaP;
 
             double totalDraftLoss = convDeltaP + radiantDeltaP + stackDeltaP;
-            // For induced draft, the losses are taken from the stack draft. Every other draft type
+            // For natural draft, the losses are taken from the stack draft. Every other draft type
             // reports a fixed 50 Pa.
-            if (draftType == DraftType.Induced)
+            if (draftType == DraftType.Natural)
             {
                 results.NetDraft = availableDraft - totalDraftLoss;
             }
