@@ -1,3 +1,4 @@
+using System;
 using System.Globalization;
 using System.IO;
 using System.Text.RegularExpressions;
@@ -6,6 +7,7 @@ using Newtonsoft.Json.Linq;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ENRTL;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.FittingData;
+using WELNOLIO.Host;
 using Xunit;
 
 namespace WELNOLIO.Tests
@@ -51,6 +53,29 @@ namespace WELNOLIO.Tests
             finally { Thread.CurrentThread.CurrentCulture = culture; }
             // Started from the database's 8.885 and -4.549, not from 0 (which ends near tau_wca = -6).
             Assert.InRange((double)JObject.Parse(File.ReadAllText(sidecar))["fitted_parameters"]["tau_wca"], 8.5, 9.5);
+        }
+
+        static string Repo()
+        {
+            var dir = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            return dir;
+        }
+
+        [Fact]
+        public void TheSidecarNamesTheFittedValuesAsTheFitRanThoughTheGridChangedAfter()
+        {
+            const string sidecar = "/tmp/007-enrtl_parameters_user.json";
+            File.Delete(sidecar);
+            var xml = File.ReadAllText(Path.Combine(Repo(), "examples", "007-enrtl-fit.xml"))
+                .Replace("007_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit.dll", typeof(ENRTLFitHandler).Assembly.Location)
+                .Replace("<EditorInput control=\"Save", "<EditorInput control=\"_gridParams\" row=\"tau_wca\" column=\"4\" value=\"false\" /><EditorInput control=\"Save");
+            var r = Program.Run(xml, Path.Combine(Repo(), "examples"), new StringWriter());
+            Assert.True(r.Errors == 0, r.Out.ToString());
+            // tau_wca unticked after the fit: each fitted value still under its own name (tau_caw took tau_wca's 9.08).
+            var fit = JObject.Parse(File.ReadAllText(sidecar))["fitted_parameters"];
+            Assert.InRange((double)fit["tau_wca"], 8.5, 9.5);
+            Assert.InRange((double)fit["tau_caw"], -5.0, -4.2);
         }
     }
 }

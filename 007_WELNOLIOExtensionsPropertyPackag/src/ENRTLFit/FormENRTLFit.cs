@@ -39,6 +39,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit
         private ENRTLDatabase _baselineDb;
         private BackgroundWorker _worker;
         private FitResult _lastResult;
+        private FittingCoreENRTL _lastCore;     // the core the last result was fitted with (its parameter list)
         private volatile bool _cancelRequested;
 
         public FormENRTLFit()
@@ -361,7 +362,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit
                     _btnRun.Enabled = true; _btnCancel.Enabled = false;
                     _progress.Style = ProgressBarStyle.Continuous;
                     if (e.Error != null) { Log("ERROR: " + e.Error.Message); _lblStatus.Text = "error"; return; }
-                    _lastResult = (FitResult)e.Result;
+                    _lastResult = (FitResult)e.Result; _lastCore = core;
                     _btnSave.Enabled = true;
                     _lblStatus.Text = $"done — χ² = {_lastResult.Chi2:E4} after {_lastResult.Iterations} iter";
                     Log(_lblStatus.Text);
@@ -467,7 +468,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit
         private void OnSaveSidecar()
         {
             if (_lastResult == null) return;
-            var core = BuildCore();
+            var core = _lastCore;
             var meta = new JObject
             {
                 ["generated_by"] = "ENRTLFit",
