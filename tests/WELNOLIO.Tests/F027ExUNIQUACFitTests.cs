@@ -1,3 +1,4 @@
+using System;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -7,6 +8,7 @@ using System.Windows.Forms;
 using Newtonsoft.Json.Linq;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ExUNIQUAC;
+using WELNOLIO.Host;
 using Xunit;
 
 namespace WELNOLIO.Tests
@@ -51,6 +53,23 @@ namespace WELNOLIO.Tests
                 }
             }
             finally { CultureInfo.CurrentCulture = culture; }
+        }
+
+        [Fact]
+        public void TheSidecarNamesTheFittedValuesAsTheFitRanThoughTheGridChangedAfter()
+        {
+            const string sidecar = "/tmp/027-ExtendedUNIQUAC_Parameters_user.json";
+            File.Delete(sidecar);
+            var dir = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            var xml = File.ReadAllText(Path.Combine(dir, "examples", "027-exuniquac-fit.xml"))
+                .Replace("027_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit.dll", typeof(ExUNIQUACFitHandler).Assembly.Location)
+                .Replace("<EditorInput control=\"Save", "<EditorInput control=\"_gridParams\" row=\"H2O\" column=\"6\" value=\"false\" /><EditorInput control=\"Save");
+            var r = Program.Run(xml, Path.Combine(dir, "examples"), new StringWriter());
+            Assert.True(r.Errors == 0, r.Out.ToString());
+            // H2O-Na+ u0 unticked after the fit: the three fitted pairs are still written, each with its own u0.
+            var pairs = (JObject)JObject.Parse(File.ReadAllText(sidecar))["interaction_parameters"];
+            Assert.Equal(new[] { "H2O|Na+", "H2O|Cl-", "Na+|Cl-" }, pairs.Properties().Select(p => p.Name));
         }
     }
 }

@@ -38,6 +38,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
         private ExUNIQUACDatabase _baselineDb;
         private BackgroundWorker _worker;
         private FitResult _lastResult;
+        private FittingCoreExUNIQUAC _lastCore;     // the core the last result was fitted with (its parameter list)
         private volatile bool _cancelRequested;
 
         public FormExUNIQUACFit()
@@ -365,7 +366,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
                     _btnRun.Enabled = true; _btnCancel.Enabled = false;
                     _progress.Style = ProgressBarStyle.Continuous;
                     if (e.Error != null) { Log("ERROR: " + e.Error.Message); _lblStatus.Text = "error"; return; }
-                    _lastResult = (FitResult)e.Result;
+                    _lastResult = (FitResult)e.Result; _lastCore = core;
                     _btnSave.Enabled = true;
                     _lblStatus.Text = $"done — χ² = {_lastResult.Chi2:E4} after {_lastResult.Iterations} iter";
                     Log(_lblStatus.Text);
@@ -489,7 +490,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
         private void OnSaveSidecar()
         {
             if (_lastResult == null) return;
-            var core = BuildCore();
+            var core = _lastCore;
 
             var root = new JObject();
             root["_metadata"] = new JObject
