@@ -1,8 +1,10 @@
 using System;
 using System.Globalization;
 using System.IO;
+using System.Reflection;
 using System.Text.RegularExpressions;
 using System.Threading;
+using System.Windows.Forms;
 using Newtonsoft.Json.Linq;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit;
 using WELNOLIO.Extensions.PropertyPackages.Electrolytes.Fitting.ENRTL;
@@ -60,6 +62,18 @@ namespace WELNOLIO.Tests
             var dir = AppDomain.CurrentDomain.BaseDirectory;
             while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
             return dir;
+        }
+
+        [Fact]
+        public void AWholeNumberSpinnerStepsByOne()
+        {
+            using (var form = new FormENRTLFit())
+            {
+                const BindingFlags own = BindingFlags.NonPublic | BindingFlags.Instance;
+                ((NumericUpDown)typeof(FormENRTLFit).GetField("_numZPlus", own).GetValue(form)).UpButton();
+                var core = (FittingCoreENRTL)typeof(FormENRTLFit).GetMethod("BuildCore", own).Invoke(form, null);
+                Assert.Equal(2.0, core.System.CationCharge);  // one arrow click on z+ from 1 (was 1.1, shown as 1)
+            }
         }
 
         [Fact]

@@ -71,5 +71,17 @@ namespace WELNOLIO.Tests
             var pairs = (JObject)JObject.Parse(File.ReadAllText(sidecar))["interaction_parameters"];
             Assert.Equal(new[] { "H2O|Na+", "H2O|Cl-", "Na+|Cl-" }, pairs.Properties().Select(p => p.Name));
         }
+
+        [Fact]
+        public void AWholeNumberSpinnerStepsByOne()
+        {
+            using (var form = new FormExUNIQUACFit())
+            {
+                const BindingFlags own = BindingFlags.NonPublic | BindingFlags.Instance;
+                ((NumericUpDown)typeof(FormExUNIQUACFit).GetField("_numNuPlus", own).GetValue(form)).UpButton();
+                var core = (FittingCoreExUNIQUAC)typeof(FormExUNIQUACFit).GetMethod("BuildCore", own).Invoke(form, null);
+                Assert.Equal(2, core.System.NuPlus);  // one arrow click on nu+ from 1 (was 1.1: shown as 1, read as 1)
+            }
+        }
     }
 }

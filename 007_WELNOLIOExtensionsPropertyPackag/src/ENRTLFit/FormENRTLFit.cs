@@ -197,7 +197,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit
         }
 
         private NumericUpDown NUD(decimal min, decimal max, decimal val, int dec = 0) =>
-            new NumericUpDown { Minimum = min, Maximum = max, Value = val, DecimalPlaces = dec, Increment = 0.1m, Dock = DockStyle.Fill };
+            new NumericUpDown { Minimum = min, Maximum = max, Value = val, DecimalPlaces = dec, Increment = dec == 0 ? 1 : 0.1m, Dock = DockStyle.Fill };
 
         private static Label L(string text) => new Label { Text = text, AutoSize = true, TextAlign = ContentAlignment.MiddleLeft, Anchor = AnchorStyles.Left, Margin = new Padding(3, 7, 3, 3) };
 

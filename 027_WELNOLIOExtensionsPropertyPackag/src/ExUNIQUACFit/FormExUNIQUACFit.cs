@@ -231,7 +231,7 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
                 Maximum = max,
                 Value = val,
                 DecimalPlaces = dec,
-                Increment = 0.1m,
+                Increment = dec == 0 ? 1 : 0.1m,
                 Dock = DockStyle.Fill
             };
 
