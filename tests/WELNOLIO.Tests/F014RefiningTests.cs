@@ -295,6 +295,20 @@ namespace WELNOLIO.Tests
                 Convert.ToDouble(r.Flowsheet.SimulationObjects["U"].GetPropertyValue("Energy Balance Deviation", new SI())), 6);
         }
 
+        // A base UCO yield of 0: the unconverted oil is what the conversion leaves (was NaN).
+        [Fact]
+        public void HCRWithNoBaseUCOLeavesTheUnconvertedShare()
+        {
+            var r = Program.Run("<Host><Plugin>" + Plugin.Location + "</Plugin><Compounds>Propane, Isooctane, n-Dodecane, n-Hexadecane</Compounds><PropertyPackage name='Ideal'/>" +
+                "<MaterialStream name='F' T='600' P='3000000' massflow='10' composition='n-Hexadecane:1'/><UnitOperation name='U' type='HCRUnitOperation'><Set path='Config.BaseUCO' value='0'/></UnitOperation>" +
+                string.Concat(Enumerable.Range(0, 5).Select(i => "<MaterialStream name='P" + i + "'/><Connect from='U' to='P" + i + "' fromPort='" + i + "'/>")) +
+                "<Connect from='F' to='U'/><Calculate/></Host>", Path.GetTempPath(), new StringWriter());
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            double conv = Convert.ToDouble(r.Flowsheet.SimulationObjects["U"].GetPropertyValue("Conversion", new SI()));
+            Assert.InRange(conv, 0.05, 0.99);
+            Assert.Equal(10 * (1 - conv), ((MaterialStream)r.Flowsheet.SimulationObjects["P4"]).GetMassFlow(), 6);
+        }
+
         // Mercaptan sulfur is part of the total sulfur: the HDS takes out as H2S just the sulfur that leaves the oil.
         [Fact]
         public void HDSRemovesTheSulfurThatLeavesTheFeed()

@@ -159,7 +159,8 @@ namespace WELNOLIO.UnitOperations.Refining.HCR
             // Worked example with base yields 0.05/0.15/0.20/0.30/0.30 and convRaw 0.8: ucoR =
             // 0.70, lightGain = 1.1429 and ucoRetainedFrac = 0.6667. That gives
             // 0.0571/0.1714/0.2286/0.3429/0.2000, which sums to 1. The four lighter cuts keep
-            // their base ratios to each other.
+            // their base ratios to each other. A base UCO yield of 0 gives the UCO share
+            // 1 - convRaw, the value the product tends to.
             double ucoRetainedFrac = (1.0 - convRaw) / (1.0 - ucoR);
    
             double[] products = new[] {
@@ -167,7 +168,7 @@ namespace WELNOLIO.UnitOperations.Refining.HCR
                 natBase * lightGain,
                 kBase * lightGain,
                 dBase * lightGain,
-                ucoBase * ucoRetainedFrac
+                ucoBase != 0 ? ucoBase * ucoRetainedFrac : 1.0 - convRaw
             };
 
             double sumNorm = products.Sum();
