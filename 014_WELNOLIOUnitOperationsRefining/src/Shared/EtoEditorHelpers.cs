@@ -131,10 +131,12 @@ namespace WELNOLIO.UnitOperations.Refining.Shared
             return layout;
         }
 
-        private static void AppendResultProps(DynamicLayout layout, object obj, string nf, string prefix)
+        private static void AppendResultProps(DynamicLayout layout, object obj, string nf, string prefix, List<object> path = null)
         {
             if (obj == null)
                 return;
+            // The objects being expanded, from the top down to this one.
+            path = (path ?? new List<object>()).Append(obj).ToList();
             var props = obj.GetType().GetProperties(BindingFlags.Public | BindingFlags.Instance)
                 .Where(p => p.CanRead).ToList();
             foreach (var prop in props)
@@ -146,15 +148,16 @@ namespace WELNOLIO.UnitOperations.Refining.Shared
                 var key = string.IsNullOrEmpty(prefix) ? FormatName(prop.Name) : prefix + " / " + FormatName(prop.Name);
                 // Null values show "-". Non-null value types other than double, int and bool
                 // (enums included) get no row. Other reference types are expanded recursively
-                // under their own key.
+                // under their own key, unless the object is already being expanded above (an
+                // array's SyncRoot is the array itself), which would never end.
                 if (value == null)
                     Common.CreateAndAddTwoLabelsRow(layout, key, "-");
                 else if (prop.PropertyType == typeof(double))
                     Common.CreateAndAddTwoLabelsRow(layout, key, ((double)value).ToString(nf));
                 else if (prop.PropertyType == typeof(int) || prop.PropertyType == typeof(bool) || prop.PropertyType == typeof(string))
                     Common.CreateAndAddTwoLabelsRow(layout, key, value.ToString());
-                else if (prop.PropertyType.IsClass)
-                    AppendResultProps(layout, value, nf, key);
+                else if (prop.PropertyType.IsClass && !path.Any(o => ReferenceEquals(o, value)))
+                    AppendResultProps(layout, value, nf, key, path);
             }
         }
 
