@@ -48,11 +48,12 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps
 
         public double GetSelectivity(string ionName)
         {
-            // A null or blank name gets the neutral value 1.0, the same as unknown ions.
+            // A null or blank name gets the neutral value 1.0, the same as unknown ions, and so
+            // does every ion when there is no coefficient dictionary.
             if (string.IsNullOrWhiteSpace(ionName)) return 1.0;
             // The formula names the ion alone: "Cl-" is "cl", "Fe+3" is "fe", "SO4-2" is "so4".
             string key = ionName.Split('+', '-')[0].ToLowerInvariant();
-            if (SelectivityCoefficients.TryGetValue(key, out double val))
+            if (SelectivityCoefficients != null && SelectivityCoefficients.TryGetValue(key, out double val))
                 return val;
             return 1.0;
         }

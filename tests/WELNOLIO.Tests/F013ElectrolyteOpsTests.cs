@@ -290,6 +290,26 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void WithoutSelectivitiesEachIonTakesOneAndATypedRowStartsTheTable()
+        {
+            var r = Run("<Editor object='IX' keepOpen='true'/>");
+            try
+            {
+                var ix = U<IonExchangeUnitOperation>(r, "IX");
+                ix.Config.SelectivityCoefficients = null;
+                ix.Calculate();
+                Assert.Equal(1.0, ix.Config.GetSelectivity("Ca+2"));
+                var form = Application.OpenForms.Cast<Form>().Last(f => f.GetType().Name.StartsWith("FormEditor"));
+                var grid = (DataGridView)form.GetType().GetField("gridSelectivity", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+                var row = grid.Rows[grid.Rows.Add()];
+                row.Cells[0].Value = "Ca";
+                row.Cells[1].Value = "2.2";
+                Assert.Equal(2.2, ix.Config.GetSelectivity("Ca+2"));
+            }
+            finally { Program.Run("<Host><CloseEditors/></Host>", Path.GetTempPath(), new StringWriter()); }
+        }
+
+        [Fact]
         public void PropertiesReadAndWriteInTheUnitSystem()
         {
             var r = Run();

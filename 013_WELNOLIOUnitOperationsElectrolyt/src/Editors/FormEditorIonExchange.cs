@@ -532,6 +532,9 @@ namespace WELNOLIO.UnitOperations.ElectrolyteOps.Editors
             if (double.TryParse(val, NumberStyles.Any,
                 CultureInfo.InvariantCulture, out double k))
             {
+                // With no coefficient dictionary yet, the first row typed starts one.
+                if (SimObject.Config.SelectivityCoefficients == null)
+                    SimObject.Config.SelectivityCoefficients = new Dictionary<string, double>();
                 if (SimObject.Config.SelectivityCoefficients.ContainsKey(ion))
                     SimObject.Config.SelectivityCoefficients[ion] = k;
                 else
