@@ -489,9 +489,9 @@ Public MustInherit Class ThermoPackPropertyPackageBase
                 state = State.Liquid
             Case Phase.Solid
                 phasestr = "S"
-                ' The solid phase maps to phasestr "S" while state is set to Vapor, and the
-                ' enthalpy and entropy branches then use that state.
-                state = State.Vapor
+                ' The solid phase takes the solid state, so the enthalpy and entropy branches
+                ' follow the solid route of DW_CalcPhaseProps.
+                state = State.Solid
         End Select
 
         ' Phases slot layout: 0 mixture, 1 liquid, 2 vapor, 3 to 5 Liquid1 to Liquid3, 6

@@ -65,4 +65,24 @@ Public Class F020ThermoPackTests
         Assert.InRange(pp.DW_CalcCv_ISOL(v, 300, 100000), cpLessR - 0.01, cpLessR + 0.01)
     End Sub
 
+    ' The solid's enthalpy and entropy asked one by one come from the solid route that the phase properties take
+    ' (they were the vapour's from thermopack).
+    <Fact>
+    Public Sub SolidPropertyCallTakesTheSolidRoute()
+        Dim run = Program.Run("<Host><Plugin>" & GetType(ThermoPackPengRobinsonPropertyPackage).Assembly.Location & "</Plugin><Compounds>Methane, Ethane</Compounds>" &
+            "<PropertyPackage name='PR' type='ThermoPackPengRobinsonPropertyPackage' /><MaterialStream name='G' T='320' P='100000' molarflow='1' composition='Methane:0.9, Ethane:0.1' package='PR' /><Calculate /></Host>",
+            Examples(), New StringWriter())
+        Dim pp = DirectCast(run.Flowsheet.PropertyPackages("PR"), ThermoPackPengRobinsonPropertyPackage)
+        Dim g = DirectCast(run.Flowsheet.SimulationObjects("G"), WELNOLIO.Thermodynamics.Streams.MaterialStream)
+        pp.CurrentMaterialStream = g
+        For Each c In g.Phases(0).Compounds.Keys
+            g.Phases(7).Compounds(c).MoleFraction = g.Phases(0).Compounds(c).MoleFraction
+        Next
+        Dim s = WELNOLIO.Thermodynamics.PropertyPackages.Phase.Solid, solid = WELNOLIO.Thermodynamics.PropertyPackages.State.Solid
+        pp.DW_CalcProp("enthalpy", s)
+        pp.DW_CalcProp("entropy", s)
+        Assert.Equal(pp.DW_CalcEnthalpy(pp.RET_VMOL(s), 320, 100000, solid), g.Phases(7).Properties.enthalpy.Value)
+        Assert.Equal(pp.DW_CalcEntropy(pp.RET_VMOL(s), 320, 100000, solid), g.Phases(7).Properties.entropy.Value)
+    End Sub
+
 End Class
