@@ -201,11 +201,11 @@ Public Class RestrictionOrifice
                 A1 = 19000 * Me.Beta / Me.Reynolds
                 A2 = A1 ^ 0.8
 
-                ' 71.12 mm is 2.8 in, so the term (2.8 - d in inches) reaches zero at the
-                ' threshold and only adds to C below it. Example: d = 25.4 mm and Beta = 0.5
-                ' give 0.011 * 0.25 * 1.8 = 0.00495.
-                If OrificeDiameter * 1000 < 71.12 Then
-                    A3 = 0.011 * (0.75 - Me.Beta) * (2.8 - Me.OrificeDiameter * 1000 / 25.4)
+                ' 71.12 mm is 2.8 in, so the term (2.8 - D in inches, D the pipe bore) reaches
+                ' zero at the threshold and only adds to C below it. Example: D = 25.4 mm and
+                ' Beta = 0.5 give 0.011 * 0.25 * 1.8 = 0.00495.
+                If Me.PipeInternalDiameter * 1000 < 71.12 Then
+                    A3 = 0.011 * (0.75 - Me.Beta) * (2.8 - Me.PipeInternalDiameter * 1000 / 25.4)
                 Else
                     A3 = 0
                 End If
@@ -268,8 +268,8 @@ Public Class RestrictionOrifice
                 A1 = 19000 * Me.Beta / Me.Reynolds
                 A2 = A1 ^ 0.8
 
-                If Me.OrificeDiameter * 1000 < 71.12 Then
-                    A3 = 0.011 * (0.75 - Me.Beta) * (2.8 - Me.OrificeDiameter * 1000 / 25.4)
+                If Me.PipeInternalDiameter * 1000 < 71.12 Then
+                    A3 = 0.011 * (0.75 - Me.Beta) * (2.8 - Me.PipeInternalDiameter * 1000 / 25.4)
                 Else
                     A3 = 0
                 End If

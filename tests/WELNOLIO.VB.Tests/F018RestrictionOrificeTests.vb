@@ -49,6 +49,11 @@ Public Class F018RestrictionOrificeTests
         Assert.Equal(0.4 / rho, Math.PI * o.OrificeDiameter ^ 2 / 4 * o.Y * o.C * Math.Sqrt(2 * o.PressureDrop / rho), 0.000001)
         Assert.Equal(1.0, Reynolds(r, 0.4, o.OrificeDiameter) / o.Reynolds, 0.00001)
         Assert.InRange(o.C, 0.6, 0.62)
+        ' Reader-Harris/Gallagher (corner taps); the small-pipe term takes the 52.5 mm pipe bore, not the orifice.
+        Dim b = o.Beta, re = o.Reynolds
+        Assert.Equal(0.5961 + 0.0261 * b ^ 2 - 0.216 * b ^ 8 + 0.000521 * (1000000.0 * b / re) ^ 0.7 +
+                     (0.0188 + 0.0063 * (19000 * b / re) ^ 0.8) * b ^ 3.5 * (1000000.0 / re) ^ 0.3 +
+                     0.011 * (0.75 - b) * (2.8 - 52.5 / 25.4), o.C, 9)
         Assert.InRange(o.Y, 0.93, 0.94)
         Assert.Equal(0.4, S(r, "Out1").GetMassFlow(), 9)
         Assert.Equal(800000, S(r, "Out1").GetPressure(), 6)
