@@ -99,6 +99,13 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void AeratedWaterCorrodesAtItsOxygenLimitingCurrent()
+        {
+            // 8 ppm O2 at 25 °C and 1 m/s: a limiting current of a few A/m², by Faraday (Fe → Fe²⁺) 1.16 mm/yr per A/m².
+            Assert.InRange(CorrosionModels.O2CorrosionRate(8000, 25, 1), 2.0, 8.0);
+        }
+
+        [Fact]
         public void GasCO2IsNotCountedAsDissolved()
         {
             // The same liquid under the same gas, at 2 % and at 50 % vapour: the same water chemistry.

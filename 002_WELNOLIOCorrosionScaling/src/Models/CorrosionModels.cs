@@ -276,8 +276,8 @@ namespace WELNOLIO.CorrosionScaling.Models
             // Chloride correction
             double f_Cl = 1.0 + 0.5 * Math.Log10(1.0 + Cl_molal / 0.1);
 
-            // Current density converted to penetration rate (mm/yr)
-            double final_CR = i_lim * 0.00116 * f_T * f_Cl * MaterialFactor(material);
+            // Current density converted to penetration rate (mm/yr): Fe → Fe²⁺, 1 A/m² ≈ 1.16 mm/yr
+            double final_CR = i_lim * 1.16 * f_T * f_Cl * MaterialFactor(material);
             // f_Cl example: Cl = 0 gives 1.0, and Cl = 0.9 mol/kg gives 1 + 0.5·log10(10) = 1.5.
             return Math.Max(0, final_CR);
         }
