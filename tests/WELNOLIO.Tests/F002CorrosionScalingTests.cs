@@ -90,6 +90,13 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void DebyeHuckelAIsTheLog10One()
+        {
+            // Davies for a divalent ion at I = 0.1 mol/kg, 25 °C: log10 γ = -0.509·4·(√I/(1+√I) - 0.3·I), γ = 0.37.
+            Assert.InRange(ElectrolyteSpeciation.DaviesActivityCoefficient(0.1, 2, 298.15), 0.36, 0.38);
+        }
+
+        [Fact]
         public void FlowingLineCorrodesAtTheDeWaardRate()
         {
             // 60 °C, 1 bar CO2, pH 4, 4" bore: de Waard-Milliams about 4.6 mm/yr; flow only adds a mass-transfer limit.

@@ -60,8 +60,9 @@ namespace WELNOLIO.CorrosionScaling.Models
         public static double DebyeHuckelA(double T_K)
         {
             double T = T_K;
-            // At 298.15 K this gives 1.131, and it rises quadratically with temperature.
-            return 1.131 + 0.001335 * (T - 298.15) + 1.164e-5 * Math.Pow(T - 298.15, 2);
+            // log10 form, as the Davies and extended Debye-Huckel equations below take it: 0.5092 at
+            // 298.15 K, rising quadratically with temperature (0.4913 at 0°C, 0.5998 at 100°C).
+            return 0.5092 + 0.000846 * (T - 298.15) + 4.85e-6 * Math.Pow(T - 298.15, 2);
         }
 
         /// <summary>
