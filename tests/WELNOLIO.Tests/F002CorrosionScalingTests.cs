@@ -97,6 +97,14 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void SodiumInTenthMolalBrineHasKiellandsActivityCoefficient()
+        {
+            // 0.1 mol/kg NaCl at 25 °C, Na+ of 4 Å: log10 γ = -0.509·√I/(1 + 0.328·4·√I), γ = 0.77.
+            var spec = ElectrolyteSpeciation.Compute(298.15, 101325, 0, 0, 0, 0, 0, 0, 0, 0.1, 0, 0.1, 0);
+            Assert.InRange(spec.ActivityCoefficients["Na+"], 0.76, 0.78);
+        }
+
+        [Fact]
         public void FlowingLineCorrodesAtTheDeWaardRate()
         {
             // 60 °C, 1 bar CO2, pH 4, 4" bore: de Waard-Milliams about 4.6 mm/yr; flow only adds a mass-transfer limit.

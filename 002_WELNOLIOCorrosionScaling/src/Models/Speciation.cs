@@ -66,11 +66,11 @@ namespace WELNOLIO.CorrosionScaling.Models
         }
 
         /// <summary>
-        /// Debye-Huckel B parameter at T (K)
+        /// Debye-Huckel B parameter at T (K), per Å of ion size (0.3281 Å⁻¹ at 25°C)
         /// </summary>
         public static double DebyeHuckelB(double T_K)
         {
-            return 3.281 + 0.005793 * (T_K - 298.15);
+            return 0.3281 + 0.0005793 * (T_K - 298.15);
         }
 
         /// <summary>
