@@ -91,10 +91,27 @@ namespace WELNOLIO.Tests
         [InlineData("AmineGasEquilibrium", "AmineGasEquilibrium", "pH                                  8.887")]
         [InlineData("ENRTLData", "ENRTLData", "NaCl       | tau(w,ca)=  8.8850  tau(ca,w)= -4.5490")]
         [InlineData("ElectrolyteNRTL", "ElectrolyteNRTL", "1.0            0.03478      -0.4326      0.6488         0.657")]
-        [InlineData("EquilibriumSolver", "EquilibriumSolver", "Ksp-CaCO3           : SI = -1.8")]
+        [InlineData("EquilibriumSolver", "EquilibriumSolver", "Ksp-CaCO3           : SI = +0.000  (em equilíbrio)")]
         public void ProgramsPrintTheirTables(string folder, string exe, string line)
         {
             Assert.Contains(line, RunProgram(folder, exe));
+        }
+
+        [Fact]
+        public void EquilibriumSolverKeepsTheWeakAcidTotal()
+        {
+            // 0.1 mol acetic acid in 1 kg water: HAc + Ac- stays 0.1 mol and the pH is near 2.88.
+            var sys = new EquilibriumSolver.EquilibriumSystem { ActivityModel = EquilibriumSolver.ActivityModel.ENRTL, Verbose = false };
+            sys.AddSpecies(new EquilibriumSolver.ChemSpecies("H2O", EquilibriumSolver.SpeciesType.Solvent, EquilibriumSolver.Phase.Aqueous, 0, 18.015) { Amount = 55.50929780738274 });
+            sys.AddSpecies(new EquilibriumSolver.ChemSpecies("H+", EquilibriumSolver.SpeciesType.Cation, EquilibriumSolver.Phase.Aqueous, 1, 1.008) { Amount = 1e-7 });
+            sys.AddSpecies(new EquilibriumSolver.ChemSpecies("OH-", EquilibriumSolver.SpeciesType.Anion, EquilibriumSolver.Phase.Aqueous, -1, 17.008) { Amount = 1e-7 });
+            sys.AddSpecies(new EquilibriumSolver.ChemSpecies("CH3COOH", EquilibriumSolver.SpeciesType.Neutral, EquilibriumSolver.Phase.Aqueous, 0, 60.052) { Amount = 0.1 });
+            sys.AddSpecies(new EquilibriumSolver.ChemSpecies("CH3COO-", EquilibriumSolver.SpeciesType.Anion, EquilibriumSolver.Phase.Aqueous, -1, 59.044) { Amount = 1e-7 });
+            sys.AddReaction(new EquilibriumSolver.Reaction("Kw", EquilibriumSolver.ReactionType.AcidBase, -14.0) { Stoich = { ["H+"] = 1, ["OH-"] = 1, ["H2O"] = -1 } });
+            sys.AddReaction(new EquilibriumSolver.Reaction("Ka", EquilibriumSolver.ReactionType.AcidBase, -4.756) { Stoich = { ["H+"] = 1, ["CH3COO-"] = 1, ["CH3COOH"] = -1 } });
+            var r = sys.Solve();
+            Assert.Equal(0.1, r.Species["CH3COOH"].Amount + r.Species["CH3COO-"].Amount, 6);
+            Assert.InRange(r.pH, 2.8, 2.95);
         }
 
         [Fact]

@@ -133,7 +133,7 @@ namespace EquilibriumSolver
         }
 
         // ─────────────────────────────────────────────────────────────────────
-        // Residuals  —  log Q − log K por reação + balanço de carga
+        // Residuals  —  log Q − log K por reação + balanço de carga + balanço de massa
         // ─────────────────────────────────────────────────────────────────────
 
         private double[] Residuals(
@@ -147,10 +147,10 @@ namespace EquilibriumSolver
                 freeSpecies[i].Amount = Math.Exp(lnN[i]);
 
             UpdateActivities();
-            int R = activeRxns.Count;
-            // The system has R reaction rows plus one charge row against N unknowns. It is
-            // generally non-square, which is why SolveLLS uses least squares.
-            var F = new double[R + 1];
+            int R = activeRxns.Count, N = freeSpecies.Count;
+            // The system has R reaction rows, one charge row and N mass-balance rows against N
+            // unknowns. It is non-square, which is why SolveLLS uses least squares.
+            var F = new double[R + 1 + N];
 
             for (int j = 0; j < R; j++)
                 F[j] = LogQ(activeRxns[j]) - activeRxns[j].LogKAtT(Temperature);
@@ -162,13 +162,22 @@ namespace EquilibriumSolver
                 charge += s.Charge * (s.Amount / _kgWater);
             F[R] = charge;
 
+            // Mass balance, as in the Gibbs fallback: each row is the part of the change from the
+            // feed that no reaction extent explains. A shift along the ion charges counts as
+            // explained, so a feed that is not electroneutral is left to the charge row.
+            var nNow = freeSpecies.Select(s => s.Amount).ToArray();
+            var chargeShift = new Reaction("charge", ReactionType.AcidBase, 0);
+            foreach (var s in freeSpecies.Where(s => s.IsIon)) chargeShift.Stoich[s.Name] = s.Charge;
+            var nBal = ProjectOntoMassBalance(freeSpecies.Select(s => Math.Max(_feedAmounts.GetValueOrDefault(s.Name, 0), 1e-20)).ToArray(), nNow, BuildStoichMatrix(activeRxns.Append(chargeShift).ToList(), freeSpecies), R + 1, N);
+            for (int i = 0; i < N; i++) F[R + 1 + i] = (nNow[i] - nBal[i]) / _kgWater;
+
             return F;
         }
 
         private double[,] NumericalJacobian(
             double[] lnN, List<Reaction> activeRxns, List<ChemSpecies> freeSpecies)
         {
-            int N = lnN.Length, M = activeRxns.Count + 1;
+            int N = lnN.Length, M = activeRxns.Count + 1 + N;
             var J = new double[M, N];
             // Forward differences are taken in ln n, so eps = 1e-6 is a relative change of about
             // 0.0001% for every species, however small its amount. Each column costs a full
@@ -440,8 +449,8 @@ namespace EquilibriumSolver
             UpdateActivities();
             var F = Residuals((double[])cur.Clone(), activeRxns, freeSpecies);
             if (Verbose) Console.WriteLine($"  [Gibbs] ‖F‖ final = {Norm(F):E4}");
-            // Success is judged on the same log Q − log K and charge residual as Newton, with a
-            // tolerance 10000× looser.
+            // Success is judged on the same log Q − log K, charge and mass-balance residual as
+            // Newton, with a tolerance 10000× looser.
             return Norm(F) < Tolerance * 10000;
         }
 
@@ -647,7 +656,8 @@ namespace EquilibriumSolver
             if (ActivityModel == ActivityModel.ExtendedUNIQUAC)
                 ValidateUNIQUACParameters();
 
-            // All balances (Gibbs projection, solid extents, gas release) refer to this snapshot.
+            // All balances (Newton's mass-balance rows, Gibbs projection, solid extents, gas
+            // release) refer to this snapshot.
             // A second Solve call treats the current amounts as the new feed.
             _feedAmounts.Clear();
             foreach (var s in Species) _feedAmounts[s.Name] = s.Amount;
