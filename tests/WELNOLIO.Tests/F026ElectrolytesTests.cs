@@ -98,6 +98,25 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void ENRTLModelTakesTheCompositionItIsGiven()
+        {
+            // 1 mol/kg NaCl handed in Vx with its species list; the model's own Species is unset.
+            ElectrolyteNRTL.ENRTLModel NaCl()
+            {
+                var m = new ElectrolyteNRTL.ENRTLModel();
+                foreach (var ion in new[] { "Na+", "Cl-" }) { m.SetTau("H2O", ion, 8.885); m.SetTau(ion, "H2O", -4.549); }
+                return m;
+            }
+            var species = new System.Collections.Generic.List<ElectrolyteNRTL.Species> { new ElectrolyteNRTL.Species("H2O", ElectrolyteNRTL.SpeciesType.Solvent, 0),
+                new ElectrolyteNRTL.Species("Na+", ElectrolyteNRTL.SpeciesType.Cation, 1), new ElectrolyteNRTL.Species("Cl-", ElectrolyteNRTL.SpeciesType.Anion, -1) };
+            var x = new[] { 0.96522, 0.01739, 0.01739 };
+            var expected = NaCl();
+            expected.Species = species.Select((s, i) => new ElectrolyteNRTL.Species(s.Name, s.Type, s.Charge, x[i])).ToList();
+            var g = (double[])NaCl().CalcActivityCoefficients(298.15, x, species);
+            Assert.Equal(Math.Exp(expected.CalculateActivityCoefficients(298.15)["Na+"]), g[1], 9);
+        }
+
+        [Fact]
         public void EquilibriumSolverKeepsTheWeakAcidTotal()
         {
             // 0.1 mol acetic acid in 1 kg water: HAc + Ac- stays 0.1 mol and the pH is near 2.88.

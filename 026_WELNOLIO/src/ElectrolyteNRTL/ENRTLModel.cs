@@ -308,21 +308,22 @@ namespace ElectrolyteNRTL
 
         // --------------------------------------------------------------------
         // IActivityCoefficientBase implementation
-        // otherargs must be a List<Species>; mole fractions are taken from Species
+        // otherargs must be a List<Species>; mole fractions are taken from Vx
         // --------------------------------------------------------------------
         public System.Array CalcActivityCoefficients(double T, System.Array Vx, object otherargs)
         {
-            // The list is only type-checked; the values come from the Species field, and Vx only
-            // sets the output length.
+            // The list gives the species and Vx their mole fractions, in the same order; together
+            // they become the model's Species.
             if (!(otherargs is List<Species> speciesList))
                 throw new ArgumentException("otherargs must be a List<Species>.");
 
             int n = Vx.Length;
+            Species = speciesList.Select((s, i) => new Species(s.Name, s.Type, s.Charge, (double)Vx.GetValue(i))).ToList();
             var lnG = CalculateActivityCoefficients(T);
             double[] g = new double[n];
             for (int i = 0; i < n; i++)
             {
-                // Indexes Species by position, so Vx must be no longer than Species and in the
+                // Indexes Species by position, so Vx must be no longer than the list and in the
                 // same order.
                 double lnGi = lnG.TryGetValue(Species[i].Name, out double v) ? v : 0.0;
                 g[i] = Math.Exp(lnGi);
