@@ -47,6 +47,8 @@ namespace WELNOLIO.Tests
             Assert.True(Math.Abs(pos - neg) / pos < 1e-6);
             var curve = calc.EquilibriumCurve(40.0, AmineGasEquilibrium.AmineType.MEA, 30.0, AmineGasEquilibrium.AcidGasType.CO2, new[] { 0.01, 0.1, 1.0 });
             Assert.True(curve[0].Item2 < curve[1].Item2 && curve[1].Item2 < curve[2].Item2);
+            var both = calc.EquilibriumCurve(40.0, AmineGasEquilibrium.AmineType.MEA, 30.0, AmineGasEquilibrium.AcidGasType.Both, new[] { 0.01, 0.1 });
+            Assert.True(0 < both[0].Item2 && both[0].Item2 < both[1].Item2);
         }
 
         [Fact]

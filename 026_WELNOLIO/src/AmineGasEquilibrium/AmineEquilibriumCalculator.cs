@@ -212,12 +212,12 @@ namespace AmineGasEquilibrium
             var curve = new List<(double, double)>();
             foreach (double ptotal in pressurePoints)
             {
-                // ptotal is applied entirely to the selected gas, and the other gas pressure is 0.
-                double pco2 = gasType == AcidGasType.CO2 ? ptotal : 0;
-                double ph2s = gasType == AcidGasType.H2S ? ptotal : 0;
+                // ptotal is applied entirely to each selected gas (both for Both), and the other gas
+                // pressure is 0.
+                double pco2 = gasType != AcidGasType.H2S ? ptotal : 0;
+                double ph2s = gasType != AcidGasType.CO2 ? ptotal : 0;
                 var result = Calculate(temperatureC, amine, amineWeightPercent, pco2, ph2s, gasType);
-                // Only CO2 or H2S selects a loading; for Both the H2S loading is returned, but
-                // both pressures are 0 so the curve is flat.
+                // Only CO2 or H2S selects a loading; for Both the H2S loading is returned.
                 double alpha = gasType == AcidGasType.CO2 ? result.AlphaCO2 : result.AlphaH2S;
                 curve.Add((ptotal, alpha));
             }
