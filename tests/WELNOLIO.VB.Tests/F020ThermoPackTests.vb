@@ -53,12 +53,17 @@ Public Class F020ThermoPackTests
         Assert.NotInRange(dew, 275.4, 275.7)
     End Sub
 
+    ' A 90/10 methane-ethane gas stream G at 1 bar on the PR package.
+    Private Shared Function MethaneEthaneGas(t As Integer) As HostRun
+        Return Program.Run("<Host><Plugin>" & GetType(ThermoPackPengRobinsonPropertyPackage).Assembly.Location & "</Plugin><Compounds>Methane, Ethane</Compounds>" &
+            "<PropertyPackage name='PR' type='ThermoPackPengRobinsonPropertyPackage' /><MaterialStream name='G' T='" & t & "' P='100000' molarflow='1' composition='Methane:0.9, Ethane:0.1' package='PR' /><Calculate /></Host>",
+            Examples(), New StringWriter())
+    End Function
+
     ' Cv of a gas near the ideal state is Cp less R/M (it was dH/dT divided by R/M: 5.16 for a Cp of 1.91).
     <Fact>
     Public Sub CvIsCpLessROverM()
-        Dim run = Program.Run("<Host><Plugin>" & GetType(ThermoPackPengRobinsonPropertyPackage).Assembly.Location & "</Plugin><Compounds>Methane, Ethane</Compounds>" &
-            "<PropertyPackage name='PR' type='ThermoPackPengRobinsonPropertyPackage' /><MaterialStream name='G' T='300' P='100000' molarflow='1' composition='Methane:0.9, Ethane:0.1' package='PR' /><Calculate /></Host>",
-            Examples(), New StringWriter())
+        Dim run = MethaneEthaneGas(300)
         Dim pp = DirectCast(run.Flowsheet.PropertyPackages("PR"), ThermoPackPengRobinsonPropertyPackage)
         Dim v = WELNOLIO.Thermodynamics.PropertyPackages.Phase.Vapor
         Dim cpLessR = pp.DW_CalcCp_ISOL(v, 300, 100000) - 8.314 / pp.AUX_MMM(v)
@@ -69,9 +74,7 @@ Public Class F020ThermoPackTests
     ' (they were the vapour's from thermopack).
     <Fact>
     Public Sub SolidPropertyCallTakesTheSolidRoute()
-        Dim run = Program.Run("<Host><Plugin>" & GetType(ThermoPackPengRobinsonPropertyPackage).Assembly.Location & "</Plugin><Compounds>Methane, Ethane</Compounds>" &
-            "<PropertyPackage name='PR' type='ThermoPackPengRobinsonPropertyPackage' /><MaterialStream name='G' T='320' P='100000' molarflow='1' composition='Methane:0.9, Ethane:0.1' package='PR' /><Calculate /></Host>",
-            Examples(), New StringWriter())
+        Dim run = MethaneEthaneGas(320)
         Dim pp = DirectCast(run.Flowsheet.PropertyPackages("PR"), ThermoPackPengRobinsonPropertyPackage)
         Dim g = DirectCast(run.Flowsheet.SimulationObjects("G"), WELNOLIO.Thermodynamics.Streams.MaterialStream)
         pp.CurrentMaterialStream = g
