@@ -1472,9 +1472,9 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             else
             {
                 // Without an override, the cooling-side coefficient is one of two fixed values, 80
-                // or 4 000 W/m²K. The choice depends on whether this flow-based ratio is below 5.
-                h_cool = coolingIn.GetMassFlow() / (coolingIn.GetMolarFlow()
-                    * CalcMixtureMolarMass(coolingIn.GetOverallComposition()))
+                // or 4 000 W/m²K. A fluid whose density (mass over volumetric flow) is below 5 kg/m³
+                // is a gas such as air and takes 80; a liquid such as water takes 4 000.
+                h_cool = coolingIn.GetMassFlow() / coolingIn.GetVolumetricFlow()
                     < 5.0 ? 80.0 : 4000.0;
             }
 
@@ -1532,7 +1532,7 @@ namespace WELNOLIO.UnitOperations.VaporCompressionChiller
             var comps = this.FlowSheet.SelectedCompounds.Values.ToList();
             double mw = 0;
             // z must follow the flowsheet compound order, because index i is paired with compound
-            // i. The cooling-fluid composition is passed through here as well.
+            // i.
             for (int i = 0; i < z.Length && i < comps.Count; i++)
                 mw += z[i] * comps[i].Molar_Weight / 1000.0; // g/mol → kg/mol
             // Molar weights are read in g/mol and summed in kg/mol. 0.044 kg/mol is used only when

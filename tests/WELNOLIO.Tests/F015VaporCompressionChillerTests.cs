@@ -78,6 +78,18 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void CondenserCoolingSideTakesTheLiquidCoefficientForCoolingWater()
+        {
+            // 298.15 K water at 3 bar is a liquid (about 1000 kg/m³): 4 000 W/m²K on the cooling side, not a gas's 80.
+            var r = Run("");
+            F004LifeCycleAssessmentTests.Errors(0, r);
+            var hx = Vcc(r).CondenserSizing;
+            Assert.Equal(4000.0, hx.U_processSide);
+            Assert.Equal(hx.Duty / (hx.U_overall * hx.LMTD), hx.Area, 9);
+            Assert.True(hx.Area < 20);
+        }
+
+        [Fact]
         public void TheTargetIsTheProcessOutletsTemperature()
         {
             // Recalculated after DeCalculate cleared the outlets: the same duty.
