@@ -143,6 +143,16 @@ namespace WELNOLIO.Tests
             Assert.Contains(exe.GetReferencedAssemblies(), a => a.Name == typeof(ElectrolyteNRTLPropertyPackage).Assembly.GetName().Name);
         }
 
+        [Fact]
+        public void TauDictionarySkipsAPairSaltMissingFromTheWaterTable()
+        {
+            // NaCl and LiCl requested; a NaCl–LiCl pair is listed but LiCl has no water pair.
+            var db = ENRTLData.ENRTLDatabase.LoadFromJson("{'water_electrolyte_pairs':[{'id':'nacl','salt':'NaCl','cation':'Na+','anion':'Cl-','tau_w_ca':8.885,'tau_ca_w':-4.549}]," +
+                "'electrolyte_electrolyte_pairs':[{'salt1':'NaCl','salt2':'LiCl','tau_ca_c2a2':0.1}]}");
+            var tau = db.BuildTauDictionary(new[] { "NaCl", "LiCl" });
+            Assert.Equal(8.885, tau[("H2O", "Na+")]);
+        }
+
         static HostRun Flowsheet(string package, string steps, string compounds = "Water, Sodium ion, Chloride ion, Carbon dioxide",
             string composition = "Water:0.97, Sodium ion:0.0145, Chloride ion:0.0145, Carbon dioxide:0.001", string tp = "T='298.15' P='101325'") =>
             Program.Run("<Host><Plugin>" + typeof(ElectrolyteNRTLPropertyPackage).Assembly.Location + "</Plugin>" +

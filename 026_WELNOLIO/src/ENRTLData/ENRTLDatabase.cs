@@ -440,9 +440,9 @@ namespace ENRTLData
             {
                 // Both salts of a pair must have been requested, matched case-insensitively.
                 if (!saltsList.Contains(salt1Key, StringComparer.OrdinalIgnoreCase) ||
-                    !saltsList.Contains(salt2Key, StringComparer.OrdinalIgnoreCase)) continue;
+                    !saltsList.Contains(salt2Key, StringComparer.OrdinalIgnoreCase) ||
+                    !Contains(salt1Key) || !Contains(salt2Key)) continue;
 
-                // GetPair throws here if a pair names a salt that is absent from the water table.
                 var ep = GetElectrolytePair(salt1Key, salt2Key);
                 var p1 = GetPair(salt1Key);
                 var p2 = GetPair(salt2Key);
