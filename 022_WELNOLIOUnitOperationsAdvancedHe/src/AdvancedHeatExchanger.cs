@@ -1868,7 +1868,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 case "Tube Passes per Shell": return (double)p.Tube_PassesPerShell;
                 case "Tube Pitch": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.diameter, p.Tube_Pitch / 1000.0);
                 case "Tube Layout": return p.Tube_Layout.ToString();
-                case "Tube Thermal Conductivity": return p.Tube_ThermalConductivity;
+                case "Tube Thermal Conductivity": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.thermalConductivity, p.Tube_ThermalConductivity);
                 case "Tube Roughness": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.diameter, p.Tube_Roughness / 1000.0);
                 case "Tube-Baffle Diametral Clearance": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.diameter, p.Tube_BaffleClearance / 1000.0);
                 case "Tube-Side Fluid": return new string[] { "Hot", "Cold" }[p.Tube_Fluid];
@@ -2029,7 +2029,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     TubeLayoutEnum layout;
                     if (Enum.TryParse(s, out layout)) p.Tube_Layout = layout;
                     return true;
-                case "Tube Thermal Conductivity": p.Tube_ThermalConductivity = val; return true;
+                case "Tube Thermal Conductivity": p.Tube_ThermalConductivity = WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertToSI(units.thermalConductivity, val); return true;
                 case "Tube Roughness": p.Tube_Roughness = WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertToSI(units.diameter, val) * 1000.0; return true;
                 case "Tube-Baffle Diametral Clearance": p.Tube_BaffleClearance = WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertToSI(units.diameter, val) * 1000.0; return true;
                 case "Tube-Side Fluid": p.Tube_Fluid = s == "Cold" ? 1 : 0; return true;

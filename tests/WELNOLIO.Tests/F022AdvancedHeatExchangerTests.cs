@@ -140,6 +140,16 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void TubeConductivityIsSetAndReadInTheUnitSystem()
+        {
+            var hx = Hx(Run(""));
+            // 26 BTU/[ft.h.R] is 45.0 W/[m.K].
+            Assert.True(hx.SetPropertyValue("Tube Thermal Conductivity", "26", new English()));
+            Assert.Equal(26 * 1.730734666, hx.STProperties.Tube_ThermalConductivity, 6);
+            Assert.Equal(26, (double)hx.GetPropertyValue("Tube Thermal Conductivity", new English()), 6);
+        }
+
+        [Fact]
         public void SaveRefusesLoadRestoresAndJsonClones()
         {
             var hx = Hx(Run("<Property object='AHX' name='Calculation Mode' value='Simulation'/><Property object='AHX' name='Overall Coefficient' value='450'/>" +
