@@ -1890,8 +1890,8 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                 case "Shell-Side Coefficient": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.heat_transf_coeff, ShellSideCoefficient);
                 case "Tube-Side Coefficient": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.heat_transf_coeff, TubeSideCoefficient);
                 case "Overall Fouling Factor": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.foulingfactor, OverallFoulingFactor);
-                case "Shell-Side Pressure Drop": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.pressure, ShellSidePressureDrop);
-                case "Tube-Side Pressure Drop": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.pressure, TubeSidePressureDrop);
+                case "Shell-Side Pressure Drop": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.deltaP, ShellSidePressureDrop);
+                case "Tube-Side Pressure Drop": return WELNOLIO.SharedClasses.SystemsOfUnits.Converter.ConvertFromSI(units.deltaP, TubeSidePressureDrop);
                 default: return base.GetPropertyValue(prop, su);
             }
         }
@@ -1939,7 +1939,7 @@ namespace WELNOLIO.UnitOperations.AdvancedHeatExchanger
                     return units.heatflow;
                 case "Shell-Side Pressure Drop":
                 case "Tube-Side Pressure Drop":
-                    return units.pressure;
+                    return units.deltaP;
                 case "Heat Transfer Area":
                     return "m²";
                 case "Shell Fouling Factor":

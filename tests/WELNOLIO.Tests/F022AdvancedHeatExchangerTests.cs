@@ -150,6 +150,16 @@ namespace WELNOLIO.Tests
         }
 
         [Fact]
+        public void PressureDropsTakeTheDeltaPUnit()
+        {
+            var hx = Hx(Run("<Calculate/>"));
+            // Pressures in bar, pressure differences in kPa: a drop is a difference, as the editor shows it.
+            var units = new Metric { deltaP = "kPa" };
+            Assert.Equal("kPa", hx.GetPropertyUnit("Tube-Side Pressure Drop", units));
+            Assert.Equal(hx.TubeSidePressureDrop / 1000, (double)hx.GetPropertyValue("Tube-Side Pressure Drop", units), 9);
+        }
+
+        [Fact]
         public void SaveRefusesLoadRestoresAndJsonClones()
         {
             var hx = Hx(Run("<Property object='AHX' name='Calculation Mode' value='Simulation'/><Property object='AHX' name='Overall Coefficient' value='450'/>" +
