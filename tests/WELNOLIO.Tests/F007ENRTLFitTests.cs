@@ -91,5 +91,17 @@ namespace WELNOLIO.Tests
             Assert.InRange((double)fit["tau_wca"], 8.5, 9.5);
             Assert.InRange((double)fit["tau_caw"], -5.0, -4.2);
         }
+
+        [Fact]
+        public void ASidecarPathThatCannotBeWrittenIsReportedNotThrown()
+        {
+            var xml = File.ReadAllText(Path.Combine(Repo(), "examples", "007-enrtl-fit.xml"))
+                .Replace("007_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit.dll", typeof(ENRTLFitHandler).Assembly.Location)
+                .Replace("/tmp/007-enrtl_parameters_user.json", "/tmp/007-no-such-folder/enrtl_parameters_user.json");
+            var r = Program.Run(xml, Path.Combine(Repo(), "examples"), new StringWriter());
+            // A folder that is not there: the save shows a message box (answered OK), as a failed load does.
+            Assert.True(r.Errors == 0, r.Out.ToString());
+            Assert.Equal(4, Regex.Matches(r.Out.ToString(), "Dialog opened:").Count);
+        }
     }
 }

@@ -83,5 +83,19 @@ namespace WELNOLIO.Tests
                 Assert.Equal(2, core.System.NuPlus);  // one arrow click on nu+ from 1 (was 1.1: shown as 1, read as 1)
             }
         }
+
+        [Fact]
+        public void ASidecarPathThatCannotBeWrittenIsReportedNotThrown()
+        {
+            var dir = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            var xml = File.ReadAllText(Path.Combine(dir, "examples", "027-exuniquac-fit.xml"))
+                .Replace("027_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit.dll", typeof(ExUNIQUACFitHandler).Assembly.Location)
+                .Replace("/tmp/027-ExtendedUNIQUAC_Parameters_user.json", "/tmp/027-no-such-folder/ExtendedUNIQUAC_Parameters_user.json");
+            var r = Program.Run(xml, Path.Combine(dir, "examples"), new StringWriter());
+            // A folder that is not there: the save shows a message box (answered OK), as a failed load does.
+            Assert.True(r.Errors == 0, r.Out.ToString());
+            Assert.Equal(4, Regex.Matches(r.Out.ToString(), "Dialog opened:").Count);
+        }
     }
 }

@@ -495,8 +495,12 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit
                     _txtSidecarPath.Text = path;
                 }
             }
-            File.WriteAllText(path, top.ToString(Formatting.Indented));
-            Log("Saved sidecar: " + path);
+            try
+            {
+                File.WriteAllText(path, top.ToString(Formatting.Indented));
+                Log("Saved sidecar: " + path);
+            }
+            catch (Exception ex) { MessageBox.Show("Save failed: " + ex.Message); }
         }
 
         private static bool TryD(object v, out double d)

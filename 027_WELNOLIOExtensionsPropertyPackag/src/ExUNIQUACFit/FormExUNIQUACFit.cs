@@ -522,8 +522,12 @@ namespace WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit
                     _txtSidecarPath.Text = path;
                 }
             }
-            File.WriteAllText(path, root.ToString(Newtonsoft.Json.Formatting.Indented));
-            Log("Saved sidecar: " + path);
+            try
+            {
+                File.WriteAllText(path, root.ToString(Newtonsoft.Json.Formatting.Indented));
+                Log("Saved sidecar: " + path);
+            }
+            catch (Exception ex) { MessageBox.Show("Save failed: " + ex.Message); }
         }
 
         // =========================================================
