@@ -57,11 +57,15 @@ namespace WELNOLIO.Tests
             Assert.InRange((double)JObject.Parse(File.ReadAllText(sidecar))["fitted_parameters"]["tau_wca"], 8.5, 9.5);
         }
 
-        static string Repo()
+        // The example run from this build's plug-in, with one text of it replaced.
+        static HostRun RunExample(string text, string replacement)
         {
             var dir = AppDomain.CurrentDomain.BaseDirectory;
             while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
-            return dir;
+            var xml = File.ReadAllText(Path.Combine(dir, "examples", "007-enrtl-fit.xml"))
+                .Replace("007_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit.dll", typeof(ENRTLFitHandler).Assembly.Location)
+                .Replace(text, replacement);
+            return Program.Run(xml, Path.Combine(dir, "examples"), new StringWriter());
         }
 
         [Fact]
@@ -81,10 +85,7 @@ namespace WELNOLIO.Tests
         {
             const string sidecar = "/tmp/007-enrtl_parameters_user.json";
             File.Delete(sidecar);
-            var xml = File.ReadAllText(Path.Combine(Repo(), "examples", "007-enrtl-fit.xml"))
-                .Replace("007_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit.dll", typeof(ENRTLFitHandler).Assembly.Location)
-                .Replace("<EditorInput control=\"Save", "<EditorInput control=\"_gridParams\" row=\"tau_wca\" column=\"4\" value=\"false\" /><EditorInput control=\"Save");
-            var r = Program.Run(xml, Path.Combine(Repo(), "examples"), new StringWriter());
+            var r = RunExample("<EditorInput control=\"Save", "<EditorInput control=\"_gridParams\" row=\"tau_wca\" column=\"4\" value=\"false\" /><EditorInput control=\"Save");
             Assert.True(r.Errors == 0, r.Out.ToString());
             // tau_wca unticked after the fit: each fitted value still under its own name (tau_caw took tau_wca's 9.08).
             var fit = JObject.Parse(File.ReadAllText(sidecar))["fitted_parameters"];
@@ -95,10 +96,7 @@ namespace WELNOLIO.Tests
         [Fact]
         public void ASidecarPathThatCannotBeWrittenIsReportedNotThrown()
         {
-            var xml = File.ReadAllText(Path.Combine(Repo(), "examples", "007-enrtl-fit.xml"))
-                .Replace("007_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ENRTLFit.dll", typeof(ENRTLFitHandler).Assembly.Location)
-                .Replace("/tmp/007-enrtl_parameters_user.json", "/tmp/007-no-such-folder/enrtl_parameters_user.json");
-            var r = Program.Run(xml, Path.Combine(Repo(), "examples"), new StringWriter());
+            var r = RunExample("/tmp/007-enrtl_parameters_user.json", "/tmp/007-no-such-folder/enrtl_parameters_user.json");
             // A folder that is not there: the save shows a message box (answered OK), as a failed load does.
             Assert.True(r.Errors == 0, r.Out.ToString());
             Assert.Equal(4, Regex.Matches(r.Out.ToString(), "Dialog opened:").Count);

@@ -55,17 +55,23 @@ namespace WELNOLIO.Tests
             finally { CultureInfo.CurrentCulture = culture; }
         }
 
+        // The example run from this build's plug-in, with one text of it replaced.
+        static HostRun RunExample(string text, string replacement)
+        {
+            var dir = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
+            var xml = File.ReadAllText(Path.Combine(dir, "examples", "027-exuniquac-fit.xml"))
+                .Replace("027_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit.dll", typeof(ExUNIQUACFitHandler).Assembly.Location)
+                .Replace(text, replacement);
+            return Program.Run(xml, Path.Combine(dir, "examples"), new StringWriter());
+        }
+
         [Fact]
         public void TheSidecarNamesTheFittedValuesAsTheFitRanThoughTheGridChangedAfter()
         {
             const string sidecar = "/tmp/027-ExtendedUNIQUAC_Parameters_user.json";
             File.Delete(sidecar);
-            var dir = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
-            var xml = File.ReadAllText(Path.Combine(dir, "examples", "027-exuniquac-fit.xml"))
-                .Replace("027_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit.dll", typeof(ExUNIQUACFitHandler).Assembly.Location)
-                .Replace("<EditorInput control=\"Save", "<EditorInput control=\"_gridParams\" row=\"H2O\" column=\"6\" value=\"false\" /><EditorInput control=\"Save");
-            var r = Program.Run(xml, Path.Combine(dir, "examples"), new StringWriter());
+            var r = RunExample("<EditorInput control=\"Save", "<EditorInput control=\"_gridParams\" row=\"H2O\" column=\"6\" value=\"false\" /><EditorInput control=\"Save");
             Assert.True(r.Errors == 0, r.Out.ToString());
             // H2O-Na+ u0 unticked after the fit: the three fitted pairs are still written, each with its own u0.
             var pairs = (JObject)JObject.Parse(File.ReadAllText(sidecar))["interaction_parameters"];
@@ -87,12 +93,7 @@ namespace WELNOLIO.Tests
         [Fact]
         public void ASidecarPathThatCannotBeWrittenIsReportedNotThrown()
         {
-            var dir = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(dir, "examples"))) dir = Path.GetDirectoryName(dir);
-            var xml = File.ReadAllText(Path.Combine(dir, "examples", "027-exuniquac-fit.xml"))
-                .Replace("027_WELNOLIOExtensionsPropertyPackag/src/bin/Debug/WELNOLIO.Extensions.PropertyPackages.Electrolytes.ExUNIQUACFit.dll", typeof(ExUNIQUACFitHandler).Assembly.Location)
-                .Replace("/tmp/027-ExtendedUNIQUAC_Parameters_user.json", "/tmp/027-no-such-folder/ExtendedUNIQUAC_Parameters_user.json");
-            var r = Program.Run(xml, Path.Combine(dir, "examples"), new StringWriter());
+            var r = RunExample("/tmp/027-ExtendedUNIQUAC_Parameters_user.json", "/tmp/027-no-such-folder/ExtendedUNIQUAC_Parameters_user.json");
             // A folder that is not there: the save shows a message box (answered OK), as a failed load does.
             Assert.True(r.Errors == 0, r.Out.ToString());
             Assert.Equal(4, Regex.Matches(r.Out.ToString(), "Dialog opened:").Count);
